@@ -1,0 +1,83 @@
+using System;
+using ValbeTo;
+using NLog;
+
+namespace AuditData.DatastoreItems.Contents
+{
+    /// <summary>
+    /// Toc related class
+    /// </summary>
+    [Serializable()]
+    public sealed class TocItem : BaseItem
+    {
+
+        /// <summary>
+        /// Instanz vom NLog Logger
+        /// </summary>
+        private static Logger _moLogger = NLog.LogManager.GetCurrentClassLogger();
+
+        /// <summary>
+        /// default Konstruktor für XML-Serialisierung
+        /// </summary>
+        public TocItem() : base()
+        {
+        }
+
+        /// <summary>
+        /// Returns the mapped TreeNode-Type for this datastore-item
+        /// </summary>
+        public override Type GetNodeType()
+        {
+            // Unlike the other content items, the table of contents maps to a node type in the
+            // Branches namespace.
+            return typeof(TreeNodes.Branches.TocNode);
+        }
+
+        /// <summary>
+        /// Erstellt einen neuen BaseNode(ableitung) mit der Referenz auf dieses BaseItem(ableitung)
+        /// </summary>
+        public override TreeNodes.BaseNode CreateNewReferenceNode()
+        {
+            var oNode = new TreeNodes.Branches.TocNode();
+            // An empty Guid is passed to InitNewItemNode, so no specific key is supplied by this
+            // call.
+            return InitNewItemNode(oNode, default(Guid));
+        }
+
+        /// <summary>
+        /// Name des Datastore-Elements, wenn kein Name definiert ist, wird stattdessen der Standardname der Klasse zurückgegeben
+        /// </summary>
+        /// <param name="pbDisplayItemType">
+        /// wenn true wird der Typ des Elements auf deutsch zurückgegeben anstelle des Namens falls dieser definiert ist
+        /// </param>
+        public override string DisplayNameOrType(bool pbDisplayItemType = false)
+        {
+            string DisplayNameOrType = null;
+            ValbeTo.Logging.TraceEnterMethods();
+            // A blank Name, or a request for the type, yields the placeholder label.
+            if (string.IsNullOrWhiteSpace(Name) | pbDisplayItemType)
+            {
+                // Placeholder label for the table of contents, marked by the leading percent sign.
+                DisplayNameOrType = "%Inhaltsverzeichnis";
+            }
+            else
+            {
+                DisplayNameOrType = Name;
+            }
+
+            ValbeTo.Logging.TraceLeaveMethods();
+            return DisplayNameOrType;
+        }
+
+        /// <summary>
+        /// Instanz vom NLog Logger
+        /// </summary>
+        protected override NLog.Logger moLogger
+        {
+            get
+            {
+                return _moLogger;
+            }
+        }
+    }
+}

@@ -1,0 +1,154 @@
+Option Explicit On
+Option Infer On
+Option Strict On
+
+Imports System.Net
+Imports NLog
+Imports ServiceInterchanger.Interchangers.Common
+
+Namespace Files.Gets
+Public Class GetSetNLogDebugLevel
+    Inherits Interchanger
+
+
+    Private Shared _moLogger As Logger = LogManager.GetCurrentClassLogger
+    Protected Overrides ReadOnly Property moLogger() As NLog.Logger
+        Get
+            Return _moLogger
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ActionKey() As String
+        Get
+            Return "GetSetNLogDebugLevel"
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property RequestMethodType As InterchangeRequestMethodType
+        Get
+            Return InterchangeRequestMethodType.GET
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property RequestContentType As InterchangeRequestContentType
+        Get
+            Return InterchangeRequestContentType.NONE
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ResponseContentType As InterchangeResponseContentType
+        Get
+            Return InterchangeResponseContentType.NONE
+        End Get
+    End Property
+
+    Public Overrides Function RequestDuration() As Double
+        Return 5
+    End Function
+
+    Public Overrides Function RequestLoad() As Double
+        Return 0.2
+    End Function
+
+    Public Overrides Function CanThrowBusyInfo() As Boolean
+        Return True
+    End Function
+    Private _ServerRootPath As String
+
+    Public Property ServerRootPath() As String
+        Get
+            Return _ServerRootPath
+        End Get
+        Set(ByVal value As String)
+            _ServerRootPath = value
+        End Set
+    End Property
+
+    Public Overrides Sub SendResponse(ByVal poContext As HttpListenerContext, ByVal pdMaxRequestDuration As Double)
+        moLogger.Trace("SendResponse.ENTER")
+        Dim loRequestID As Guid = Guid.NewGuid
+        Try
+            ThrowExceptionOnInvalidBaseChecks(poContext, loRequestID, pdMaxRequestDuration)
+
+            Dim loNVC = System.Web.HttpUtility.ParseQueryString(poContext.Request.Url.Query, System.Text.Encoding.UTF8)
+            Dim lsLogRuleName As String = loNVC.Item("logrulename")
+            Dim lsNLogLevel As String = ""
+
+            If loNVC.Item("levelaction") = "get" Then
+                moLogger.Debug("levelaction: {0}", loNVC.Item("levelaction"))
+                moLogger.Debug("logRuleName: {0}", lsLogRuleName)
+                lsNLogLevel = ASCommon.Logging.GetMinNLogLevel(lsLogRuleName)
+                If String.IsNullOrWhiteSpace(lsNLogLevel) Then
+                    Throw New Exception(String.Format("Das LogLevel für die Regel '{0}' konnte nicht ermittelt werden.", lsLogRuleName))
+                End If
+            Else
+                Dim lbdebugonoff As Boolean = CBool(loNVC.Item("debugonoff"))
+                lsNLogLevel = ASCommon.Logging.SwitchDebugNLogLevel(lsLogRuleName, lbdebugonoff)
+                If String.IsNullOrWhiteSpace(lsNLogLevel) Then
+                    If lbdebugonoff Then
+                        Throw New Exception(String.Format("Das LogLevel 'Debug' konnte für die Regel '{0}' nicht aktiviert werden.", lsLogRuleName))
+                    Else
+                        Throw New Exception(String.Format("Das LogLevel 'Info' konnte für die Regel '{0}' nicht deaktiviert werden.", lsLogRuleName))
+                    End If
+                End If
+            End If
+
+            With poContext.Response
+                Dim lbBytes() As Byte = System.Text.Encoding.Default.GetBytes(lsNLogLevel)
+                .ContentType = "application/octet-stream"
+                .ContentLength64 = lbBytes.Length
+                .SendChunked = False
+                .OutputStream.Write(lbBytes, 0, lbBytes.Length)
+                .OutputStream.Dispose()
+                .StatusCode = 200
+            End With
+        Catch ex As Exception
+            If Mid(ex.Message, 4, 1) = "_" Then
+                Dim lsMessage = Mid(ex.Message, 5)
+                If Left(ex.Message, 3).ToUpper = "INF" Then
+                    moLogger.Info("SendResponse: {0}", lsMessage)
+                Else
+                    moLogger.Error("SendResponse: {0}", lsMessage)
+                End If
+            Else
+                moLogger.Error(ex, "SendResponse: {0}", ex.Message)
+            End If
+
+            With poContext.Response
+                .StatusCode = 500
+                .StatusDescription = ex.Message
+            End With
+        Finally
+            Try
+                DeleteFromRequestQueue(loRequestID)
+
+                ASCommon.Logging.TraceLeaveMethods(Me, "")
+            Catch ex As Exception
+                moLogger.Error(ex, "SendResponse.FINALLY: {0}", ex.Message)
+            End Try
+
+            With poContext.Response
+                .OutputStream.Dispose()
+                .KeepAlive = False
+                .Close()
+            End With
+        End Try
+    End Sub
+
+    Public Function SendRequest(psLogRuleName As String, psAction As String, pbDebugOnOff As Boolean) As String
+        ASCommon.Logging.TraceEnterMethods(Me, "")
+        Try
+            Dim loWebClient As ExtendedWebClient = GetNewWebClient()
+            Dim loUri As New Uri(GetURI.ToString & "&logrulename=" & System.Web.HttpUtility.UrlEncode(psLogRuleName, System.Text.Encoding.UTF8) & "&levelaction=" & System.Web.HttpUtility.UrlEncode(psAction, System.Text.Encoding.UTF8) & "&debugonoff=" & System.Web.HttpUtility.UrlEncode(pbDebugOnOff.ToString, System.Text.Encoding.UTF8))
+            Return loWebClient.DownloadString(loUri)
+        Catch ex As System.Net.WebException When ex.Status = System.Net.WebExceptionStatus.ProtocolError
+            Dim response As HttpWebResponse = CType(ex.Response, HttpWebResponse)
+            Dim lsMsg As String = System.Net.WebUtility.HtmlDecode(response.StatusDescription).Replace("<br>", vbCrLf)
+            Throw New Exception(IIf(Mid(lsMsg, 4, 1) = "_", IIf(Left(lsMsg, 3).ToUpper <> "INF", Mid(lsMsg, 5), lsMsg), lsMsg & String.Format(" (status={0})", response.StatusCode.ToString)).ToString, ex)
+        Finally
+            ASCommon.Logging.TraceLeaveMethods(Me, "")
+        End Try
+    End Function
+
+End Class
+End Namespace

@@ -1,0 +1,129 @@
+Imports System.Net
+Imports System.Web
+Imports System.IO
+Imports ServiceInterchanger.Interchangers.Common
+Imports System.Collections.Specialized
+Imports System.Text
+
+Namespace Net.Complex
+    Public Class DummyTestInterchanger
+        Inherits BaseInterchangerComplex
+
+        Private Shared _moLogger As NLog.Logger = NLog.LogManager.GetCurrentClassLogger()
+
+#Region "Properties"
+
+        Protected Overrides ReadOnly Property moLogger As NLog.Logger
+            Get
+                Return _moLogger
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property ActionKey As String
+            Get
+                Return "DummyTestInterchanger"
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property RequestMethodType As InterchangeRequestMethodType
+            Get
+                Return InterchangeRequestMethodType.GET
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property RequestContentType As InterchangeRequestContentType
+            Get
+                Return InterchangeRequestContentType.NONE
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property ResponseContentType As InterchangeResponseContentType
+            Get
+                Return InterchangeResponseContentType.FILE
+            End Get
+        End Property
+
+#End Region
+
+        Public Overrides Function RequestDuration() As Double
+            Return 8
+        End Function
+
+        Public Overrides Function RequestLoad() As Double
+            Return 0.20
+        End Function
+
+        Public Overrides Function CanThrowBusyInfo() As Boolean
+            Return True
+        End Function
+
+        Public Overrides Sub SendResponse(poContext As HttpListenerContext, pdMaxRequestDuration As Double)
+            Dim oMessure As Stopwatch = Nothing
+            If ASCommon.ConfigSettings.ActivateMethodTrace Then
+                oMessure = Stopwatch.StartNew()
+                ASCommon.Logging.TraceEnterMethods(Me, "")
+            End If
+
+            Dim oRequestID As Guid = Guid.NewGuid()
+            Try
+                ThrowExceptionOnInvalidBaseChecks(poContext, oRequestID, pdMaxRequestDuration)
+
+                Dim oParams As NameValueCollection
+                oParams = HttpUtility.ParseQueryString(poContext.Request.Url.Query, Encoding.UTF8)
+
+            Catch exc As Exception
+                If Mid(exc.Message, 4, 1) = "_" Then
+                    Dim sLogMsg As String = Mid(exc.Message, 5)
+                    If Left(exc.Message, 3).ToUpper() = "INF" Then
+                        moLogger.Info("SendResponse: {0}", sLogMsg)
+                    Else
+                        moLogger.Error("SendResponse: {0}", sLogMsg)
+                    End If
+                Else
+                    moLogger.Error(exc, "SendResponse: {0}", exc.Message)
+                End If
+
+                With poContext.Response
+                    .StatusCode = 500
+                    .StatusDescription = EncodeHTML(exc.Message)
+                End With
+            Finally
+                Try
+                    DeleteFromRequestQueue(oRequestID)
+
+                    If ASCommon.ConfigSettings.ActivateMethodTrace Then
+                        oMessure.Stop()
+                        ASCommon.Logging.TraceLeaveMethods(Me, $"[{oMessure.Elapsed.ToString("mm\:ss\:ff")}]")
+                        oMessure = Nothing
+                    End If
+                Catch exc As Exception
+                    moLogger.Error(exc, "SendResponse.FINALLY: {0}", exc.Message)
+                End Try
+                With poContext.Response
+                    .OutputStream.Dispose()
+                    .KeepAlive = False
+                    .Close()
+                End With
+            End Try
+        End Sub
+
+        Public Sub SendRequest()
+            ASCommon.Logging.TraceEnterMethods(Me, "")
+            Try
+                Dim oWebClient As ExtendedWebClient = GetNewWebClient()
+                Dim oURI As New Uri(GetURI().ToString())
+
+                oWebClient.DownloadData(oURI)
+
+            Catch exHttp As WebException When exHttp.Status = WebExceptionStatus.ProtocolError
+                Dim resp As HttpWebResponse = DirectCast(exHttp.Response, HttpWebResponse)
+                Dim sMsg As String = WebUtility.HtmlDecode(resp.StatusDescription).Replace("<br>", vbNewLine)
+                Throw New Exception(IIf(Mid(sMsg, 4, 1) = "_", IIf(Left(sMsg, 3).ToUpper() <> "INF", Mid(sMsg, 5), sMsg), sMsg & $" (status={resp.StatusCode.ToString()})").ToString(), exHttp)
+            Finally
+                ASCommon.Logging.TraceLeaveMethods(Me, "")
+            End Try
+        End Sub
+
+    End Class
+
+End Namespace

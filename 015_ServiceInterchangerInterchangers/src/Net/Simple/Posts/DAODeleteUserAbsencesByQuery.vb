@@ -1,0 +1,41 @@
+Imports auditDAO.Records
+Imports System.Net.HttpListenerContext
+Imports ServiceInterchanger.Interchangers.Simple
+
+Namespace Net.Simple.Posts
+	''' <summary>
+	''' Deletes UserAbsencesRecord through DAODeleteByQuery. Its 0.01 / 0.01 figures are the same as
+	''' those of the by-records delete.
+	''' </summary>
+	Public Class DAODeleteUserAbsencesByQuery
+		Inherits DAODeleteByQuery(Of UserAbsencesRecord)
+		Private Shared _moLogger As NLog.Logger = NLog.LogManager.GetCurrentClassLogger
+		Protected Overrides ReadOnly Property moLogger As NLog.Logger
+			Get
+				Return _moLogger
+			End Get
+		End Property
+
+		Public Overrides Function RequestDuration() As Double
+			Return 0.01
+		End Function
+
+		Public Overrides Function RequestLoad() As Double
+			Return 0.01
+		End Function
+
+		Public Overrides Function CanThrowBusyInfo() As Boolean
+			Return False
+		End Function
+
+		''' <summary>
+		''' The key equals the class name.
+		''' </summary>
+		Public Overrides ReadOnly Property ActionKey() As String
+			Get
+				Return "DAODeleteUserAbsencesByQuery"
+			End Get
+		End Property
+
+	End Class
+End Namespace

@@ -1,0 +1,38 @@
+Imports auditDAO.Records
+Namespace Net.Simple.Posts
+    ''' <summary>
+    ''' Read only. The base read runs its select inside a transaction, and this class defines no
+    ''' lock chain.
+    ''' </summary>
+    Public Class DAOReadAssessments
+        Inherits DAORead(Of AssessmentsRecord)
+
+        Private Shared _moLogger As NLog.Logger = NLog.LogManager.GetCurrentClassLogger()
+
+
+        Protected Overrides ReadOnly Property moLogger As NLog.Logger
+            Get
+                Return _moLogger
+            End Get
+        End Property
+
+        Public Overrides Function RequestDuration() As Double
+            Return 0.001
+        End Function
+
+        Public Overrides Function RequestLoad() As Double
+            Return 0.01
+        End Function
+
+        Public Overrides Function CanThrowBusyInfo() As Boolean
+            Return False
+        End Function
+
+        Public Overrides ReadOnly Property ActionKey As String
+            Get
+                ' Matches the class name, like the other interchangers.
+                Return "DAOReadAssessments"
+            End Get
+        End Property
+    End Class
+End Namespace

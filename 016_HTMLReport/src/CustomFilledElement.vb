@@ -1,0 +1,19 @@
+''' <summary>
+''' Element with children whose tag name is supplied at run time.
+''' </summary>
+Public Class CustomFilledElement
+    Inherits FilledElement
+
+    Private Tag As String
+    Protected Overrides ReadOnly Property Name As String
+        Get
+            Return Tag
+        End Get
+    End Property
+
+    Public Sub New(psTag As String)
+        ' Used verbatim as the XElement name, so it must be a valid XML name or the build throws.
+        Tag = psTag
+    End Sub
+
+End Class
