@@ -35,7 +35,17 @@ namespace ValbeTo
             // A null window handle gives the device context of the whole screen, so the
             // screen-coordinate cursor position can be used directly. The context is released
             // right after reading the one pixel.
-            IntPtr hdc = GetDC(IntPtr.Zero);
+            IntPtr hdc;
+            try { hdc = GetDC(IntPtr.Zero); }
+            catch (TypeLoadException)
+            {
+                // No user32 (Mono on X11): the pixel is copied from the screen through GDI+.
+                using (Bitmap oPixel = new Bitmap(1, 1))
+                {
+                    using (Graphics g = Graphics.FromImage(oPixel)) g.CopyFromScreen(oPos, Point.Empty, new Size(1, 1));
+                    return oPixel.GetPixel(0, 0);
+                }
+            }
             uint pixel = GetPixel(hdc, oPos.X, oPos.Y);
             ReleaseDC(IntPtr.Zero, hdc);
             // GetPixel returns a COLORREF laid out as 0x00BBGGRR. The lowest byte is red, the next

@@ -53,9 +53,9 @@ Public MustInherit Class BaseText
                     AddElement(Inserts(Index))
                     bMatchFound = True
                 End If
-                ' Whenever the value was split at least once, a part that is not a marker is
-                ' prefixed with "<".
-                If Not bMatchFound AndAlso ValueParts.Count > 1 Then Part = "<" & Part
+                ' A part after the first that is not a marker gets back the "<" the split took
+                ' from it; the text before the first "<" had none.
+                If Not bMatchFound AndAlso Part IsNot ValueParts(0) Then Part = "<" & Part
                 AddElement(New PlainText(Part))
             End If
         Next

@@ -340,7 +340,7 @@ Public Class ProxyProvider
             ' time. The first match wins. Byte 8 of DefaultConnectionSettings holds these flags.
             If String.IsNullOrWhiteSpace(ManualProxyAddress) Then
                 ' Ist ein Proxy gesetzt und aktiviert oder Auto-Konfiguration (Wpad oder Directory) aktiviert
-                If Not moHKeyCU_Connections.GetValue("DefaultConnectionSettings", Nothing) Is Nothing AndAlso
+                If Not moHKeyCU_Connections?.GetValue("DefaultConnectionSettings", Nothing) Is Nothing AndAlso
                         CBool(moHKeyCU_Connections.GetValue("DefaultConnectionSettings", "0")(8) And &H8) Then
 
                     ProxyIsSystemProxy = True
@@ -349,14 +349,14 @@ Public Class ProxyProvider
                 Else
                     moHKeyLM = My.Computer.Registry.LocalMachine.OpenSubKey(csConnectionsKey)
 
-                    If Not moHKeyLM.GetValue("DefaultConnectionSettings", Nothing) Is Nothing AndAlso
+                    If Not moHKeyLM?.GetValue("DefaultConnectionSettings", Nothing) Is Nothing AndAlso
                             CBool(moHKeyLM.GetValue("DefaultConnectionSettings", "0")(8) And &H8) Then
 
                         ProxyIsSystemProxy = True
 
                         moLogger.Debug("InitDefaultWebProxy.LM.AutoDetectConfig{0}: {1}", psTestDescription, ProxyIsSystemProxy.ToString)
                     Else
-                        If Not moHKeyCU_Connections.GetValue("DefaultConnectionSettings", Nothing) Is Nothing AndAlso
+                        If Not moHKeyCU_Connections?.GetValue("DefaultConnectionSettings", Nothing) Is Nothing AndAlso
                            CBool(moHKeyCU_Connections.GetValue("DefaultConnectionSettings", "0")(8) And &H4) Then
 
                             ProxyIsSystemProxy = True
@@ -365,7 +365,7 @@ Public Class ProxyProvider
                         Else
                             moHKeyLM = My.Computer.Registry.LocalMachine.OpenSubKey(csConnectionsKey)
 
-                            If Not moHKeyLM.GetValue("DefaultConnectionSettings", Nothing) Is Nothing AndAlso
+                            If Not moHKeyLM?.GetValue("DefaultConnectionSettings", Nothing) Is Nothing AndAlso
                                                 CBool(moHKeyLM.GetValue("DefaultConnectionSettings", "0")(8) And &H4) Then
 
                                 ProxyIsSystemProxy = True
@@ -373,7 +373,7 @@ Public Class ProxyProvider
                                 moLogger.Debug("InitDefaultWebProxy.LM.AutoConfigScript{0}: {1}", psTestDescription, ProxyIsSystemProxy.ToString)
                             Else
                                 ' Ist eine feste Proxy-Konfiguration vorhanden
-                                If Not moHKeyCU_Connections.GetValue("DefaultConnectionSettings", Nothing) Is Nothing AndAlso
+                                If Not moHKeyCU_Connections?.GetValue("DefaultConnectionSettings", Nothing) Is Nothing AndAlso
                                                 CBool(moHKeyCU_Connections.GetValue("DefaultConnectionSettings", "0")(8) And &H2) Then
 
                                     ProxyIsSystemProxy = True
@@ -382,7 +382,7 @@ Public Class ProxyProvider
                                 Else
                                     moHKeyLM = My.Computer.Registry.LocalMachine.OpenSubKey(csConnectionsKey)
 
-                                    If Not moHKeyLM.GetValue("DefaultConnectionSettings", Nothing) Is Nothing AndAlso
+                                    If Not moHKeyLM?.GetValue("DefaultConnectionSettings", Nothing) Is Nothing AndAlso
                                                 CBool(moHKeyLM.GetValue("DefaultConnectionSettings", "0")(8) And &H2) Then
 
                                         ProxyIsSystemProxy = True

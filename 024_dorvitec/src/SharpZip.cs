@@ -216,9 +216,9 @@ namespace dorvitec
                 ZipEntry theEntry;
                 while ((theEntry = s.GetNextEntry()) != null)
                 {
-                    // Zip entry names use forward slashes; they are turned into Windows separators
-                    // before any path handling, so "a/b.txt" becomes "a\b.txt".
-                    string lcEntryFileName = theEntry.Name.Replace("/", @"\");
+                    // Zip entry names use forward slashes; they are turned into the system's
+                    // separators before any path handling, so "a/b.txt" becomes "a\b.txt" on Windows.
+                    string lcEntryFileName = theEntry.Name.Replace('/', Path.DirectorySeparatorChar);
                     string lcFQTargetFile = null;
 
                     // Directory entries only create folders and carry no data. When flattening,
@@ -299,9 +299,9 @@ namespace dorvitec
                                 // "a/b.txt" with "c.txt" becomes "a\c.txt". Without one, the
                                 // entry's own path is used.
                                 if (string.IsNullOrWhiteSpace(psExtractedFileName))
-                                    psExtractedFileName = theEntry.Name.Replace("/", @"\");
+                                    psExtractedFileName = theEntry.Name.Replace('/', Path.DirectorySeparatorChar);
                                 else
-                                    psExtractedFileName = Path.Combine( Path.GetDirectoryName( theEntry.Name.Replace("/", @"\") ), psExtractedFileName );
+                                    psExtractedFileName = Path.Combine( Path.GetDirectoryName( theEntry.Name.Replace('/', Path.DirectorySeparatorChar) ), psExtractedFileName );
 
                                 string lcFQTargetFile = null;
 

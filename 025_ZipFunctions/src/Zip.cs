@@ -103,15 +103,14 @@ namespace ZipFunctions
         }
         public static bool AddEntryBytes(ZipFile poZip, string psFQFilename, DateTime pdTimestamp, byte[] pbContent)
         {
-            poZip.BeginUpdate();
-
             bool r = false;
             r = false;
             string sFilename = psFQFilename;
             // An existing entry of the same name is removed first so the archive does not end up
             // holding two entries with that name. DeleteEntry runs its own
-            // BeginUpdate/CommitUpdate inside the update opened above.
+            // BeginUpdate/CommitUpdate, so this entry's update is begun after it.
             if (Zip.EntryExists(poZip, psFQFilename) == true) Zip.DeleteEntry(poZip, psFQFilename);
+            poZip.BeginUpdate();
             ZipEntry e = new ZipEntry(psFQFilename);
             MemoryStream stream = new MemoryStream();
             stream.Write(pbContent, 0, pbContent.Length);

@@ -398,8 +398,8 @@ namespace ValbeTo.Helper
 				throw new InvalidOperationException($"Ungültige Herstellerschlüssel-Liste '{psFile}': {loEx.Message}", loEx);
 			}
 			try {
-				var loBlock = loStore.GetDataBlock(DataBlockId.VendorKeys)
-				              ?? throw new InvalidOperationException($"Der Block {DataBlockId.VendorKeys} fehlt.");
+				var loBlock = loStore.GetDataBlock(DataBlockId.DORVITEC_PublicVendorKeys)
+				              ?? throw new InvalidOperationException($"Der Block {DataBlockId.DORVITEC_PublicVendorKeys} fehlt.");
 				var loKeys = new List<Entry>();
 				foreach(var loItem in loBlock.Items) {
 					var loEntry = ParseStoreValue(loItem.Value);
@@ -496,8 +496,8 @@ namespace ValbeTo.Helper
 
 		private static KeyListInfo ReadInfo(ItemStore poStore)
 		{
-			var loBlock = poStore.GetDataBlock(DataBlockId.Info)
-			              ?? throw new InvalidOperationException($"Der Block {DataBlockId.Info} fehlt.");
+			var loBlock = poStore.GetDataBlock(DataBlockId.DORVITEC_PublicVendorKeyInfos)
+			              ?? throw new InvalidOperationException($"Der Block {DataBlockId.DORVITEC_PublicVendorKeyInfos} fehlt.");
 			string lsVersion = loBlock.GetItem(InfoVersion)?.Value;
 			// NumberStyles.None accepts only digits: " 3", "+3" or "-1" are rejected and a missing
 			// item throws.

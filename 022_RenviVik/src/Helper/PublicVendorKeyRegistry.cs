@@ -373,10 +373,10 @@ namespace RenviVik.Helper
             }
             try
             {
-                DataBlock loVendorKeyBlock = loStore.GetDataBlock(DataBlockId.DorvitecVendorKeyRegistry);
+                DataBlock loVendorKeyBlock = loStore.GetDataBlock(DataBlockId.DORVITEC_PublicVendorKeys);
                 if (loVendorKeyBlock == null)
                 {
-                    throw new InvalidOperationException("Der Block " + DataBlockId.DorvitecVendorKeyRegistry.ToString() + " fehlt.");
+                    throw new InvalidOperationException("Der Block " + DataBlockId.DORVITEC_PublicVendorKeys.ToString() + " fehlt.");
                 }
                 List<Entry> laKeys = new List<Entry>();
                 foreach (CollectionItem loItem in loVendorKeyBlock.Items)
@@ -429,7 +429,7 @@ namespace RenviVik.Helper
             ValidateKeys(laKeys, loMasterParams);
 
             ItemStore loStore = new ItemStore();
-            DataBlock loVendorKeyBlock = loStore.AddDataBlock(DataBlockId.DorvitecVendorKeyRegistry);
+            DataBlock loVendorKeyBlock = loStore.AddDataBlock(DataBlockId.DORVITEC_PublicVendorKeys);
             DataBlock loInfoBlock;
             foreach (Entry loEntry in laKeys)
             {
@@ -437,7 +437,7 @@ namespace RenviVik.Helper
                 // exactly this key when it reads them back.
                 loVendorKeyBlock.AddItem(loEntry.ApplicationVendorGuid.ToString("D"), ToStoreValue(loEntry));
             }
-            loInfoBlock = loStore.AddDataBlock(DataBlockId.DorvitecVendorKeyRegistryInfo);
+            loInfoBlock = loStore.AddDataBlock(DataBlockId.DORVITEC_PublicVendorKeyInfos);
             // Version is always written with invariant digits. ReadInfo rejects a list without it.
             loInfoBlock.AddItem(InfoVersion, poInfo.Version.ToString(CultureInfo.InvariantCulture));
             if (!string.IsNullOrWhiteSpace(poInfo.CustomerName))
@@ -566,10 +566,10 @@ namespace RenviVik.Helper
         /// <summary>Metadaten aus dem Info-Block; Pflichtangabe ist die Version.</summary>
         private static KeyListInfo ReadInfo(ItemStore poStore)
         {
-            DataBlock loInfoBlock = poStore.GetDataBlock(DataBlockId.DorvitecVendorKeyRegistryInfo);
+            DataBlock loInfoBlock = poStore.GetDataBlock(DataBlockId.DORVITEC_PublicVendorKeyInfos);
             if (loInfoBlock == null)
             {
-                throw new InvalidOperationException("Der Block " + DataBlockId.DorvitecVendorKeyRegistryInfo.ToString() + " fehlt.");
+                throw new InvalidOperationException("Der Block " + DataBlockId.DORVITEC_PublicVendorKeyInfos.ToString() + " fehlt.");
             }
             string msVersion = loInfoBlock.GetItem(InfoVersion)?.Value;
             int lVersion;
