@@ -43,7 +43,7 @@ Public Class ComplexExpressionEvaluator
     End Class
 
 #Region "private members"
-    Private Shared MyProvider As New VBCodeProvider
+    Private Shared MyProvider As New InProcessVBCodeProvider
     Private Shared Function GTAB(ByVal plCount As Integer) As String
         Dim lsReturn As String = ""
         For i As Integer = 0 To plCount - 1

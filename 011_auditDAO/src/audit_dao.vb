@@ -21,6 +21,19 @@ Namespace My
     End Class
 End Namespace
 
+''' <summary>
+''' Kinds of random values that SetRandomData writes into fields carrying the RandomType attribute.
+''' </summary>
+Public Enum RandomTypes
+	[DATE]
+	NUMERIC
+	NUMERIC_PROGRESS
+	NAMES
+	FIRMEN
+	GUID
+	TEXT
+End Enum
+
 Namespace Attributes
 	<AttributeUsage(AttributeTargets.Field Or AttributeTargets.Property, Inherited:=True)>
 	Public Class ColumnName
@@ -182,6 +195,16 @@ Namespace Attributes
 End Namespace
 
 Namespace Queries
+	Public Enum SortTypes
+		Ascending = 0
+		Descending = 1
+	End Enum
+
+	Public Enum ConditionOperators
+		Equal = 0
+		NotEqual = 1
+	End Enum
+
 	Public Class OrderClause
 		Public ColumnName As String
 		''' <summary>
@@ -243,6 +266,18 @@ Namespace Queries
 End Namespace
 
 Namespace Records
+	''' <summary>
+	''' AE licence level: the number behind the "E" in the licence part of UsersRecord.Identity
+	''' ("1|login|ME2" gives Manager); "E" alone gives Standard. None is the value of users without
+	''' an AE licence.
+	''' </summary>
+	Public Enum UserLevelAE
+		None = 0
+		Standard = 1
+		Manager = 2
+		Developer = 3
+	End Enum
+
 	''' <summary>
 	''' Base for all mapped records. Subclasses map public fields to columns through ColumnName, and
 	''' their class gets its table from TableName.
@@ -661,6 +696,374 @@ Namespace Records
 			Completed = 3
 			Deleted = 4
 		End Enum
+	End Class
+
+	''' <summary>
+	''' Active, WinLogin, LicenseAM, LicenseAE and UserLevelAE have no column: the service fills them
+	''' from Identity ("active|login|licences", e.g. "1|login|ME2") and builds Identity from them.
+	''' </summary>
+	<Attributes.TableName("benutzer")>
+	Public Class UsersRecord
+		Inherits Record
+
+		<Attributes.ColumnName("name")>
+		Public Name As String
+		<Attributes.ColumnName("identitaet")>
+		<Attributes.Encrypted(True)>
+		Public Identity As String
+		<Attributes.ColumnName("letzteanmeldung")>
+		Public LastLogin As Date
+		<Attributes.ColumnName("geaendert")>
+		Public ModifyDate As Date
+		<Attributes.ColumnName("tagesarbeitsstunden")>
+		Public DailyWorkingHours As Double
+
+		Public Active As Boolean
+		Public WinLogin As String
+		Public LicenseAM As Boolean
+		Public LicenseAE As Boolean
+		Public UserLevelAE As UserLevelAE
+	End Class
+
+	<Attributes.TableName("benutzergruppen")>
+	Public Class UsergroupsRecord
+		Inherits Record
+
+		<Attributes.ColumnName("name")>
+		Public Name As String
+		<Attributes.ColumnName("beschreibung")>
+		Public Description As String
+	End Class
+
+	<Attributes.TableName("benutzergruppenbenutzer")>
+	Public Class UsergroupUserRecord
+		Inherits Record
+
+		<Attributes.ColumnName("id_benutzergruppe")>
+		<Attributes.DependentParent(GetType(UsergroupsRecord))>
+		Public idUsergroup As Guid
+		<Attributes.ColumnName("id_benutzer")>
+		<Attributes.DependentParent(GetType(UsersRecord))>
+		Public idUser As Guid
+	End Class
+
+	''' <summary>
+	''' Subjects form a tree: Parent holds the ID of the group above, Guid.Empty at the root.
+	''' </summary>
+	<Attributes.TableName("gegenstaende")>
+	Public Class SubjectsRecord
+		Inherits Record
+
+		<Attributes.ColumnName("name")>
+		Public Name As String
+		<Attributes.ColumnName("beschreibung")>
+		Public Description As String
+		<Attributes.ColumnName("istgruppe")>
+		Public IsGroup As Boolean
+		<Attributes.ColumnName("parent")>
+		Public Parent As Guid
+		<Attributes.ColumnName("angelegt")>
+		Public CreateDate As Date
+		<Attributes.ColumnName("geaendert")>
+		Public ModifyDate As Date
+	End Class
+
+	<Attributes.TableName("datensets")>
+	Public Class DatasetsRecord
+		Inherits Record
+
+		<Attributes.ColumnName("name")>
+		Public Name As String
+		<Attributes.ColumnName("beschreibung")>
+		Public Description As String
+		<Attributes.ColumnName("angelegt")>
+		Public CreateDate As Date
+		<Attributes.ColumnName("geaendert")>
+		Public ModifyDate As Date
+		<Attributes.ColumnName("angelegtvon")>
+		Public CreatedBy As String
+		<Attributes.ColumnName("geaendertvon")>
+		Public ModifiedBy As String
+		<Attributes.ColumnName("istgruppe")>
+		Public IsGroup As Boolean
+		<Attributes.ColumnName("parent")>
+		Public Parent As Guid
+		<Attributes.ColumnName("typ")>
+		Public Type As Integer
+		<Attributes.ColumnName("zielpunkt")>
+		Public Targetflag As String
+		<Attributes.ColumnName("datenquelle")>
+		Public Datasource As String
+		<Attributes.ColumnName("elementanzahl")>
+		Public ElementCount As Integer
+	End Class
+
+	''' <summary>
+	''' UserInfos holds the users separated by "|", each with ";"-separated fields.
+	''' </summary>
+	<Attributes.TableName("archive")>
+	Public Class ArchivesRecord
+		Inherits Record
+
+		<Attributes.ColumnName("name")>
+		Public Name As String
+		<Attributes.ColumnName("beschreibung")>
+		Public Description As String
+		<Attributes.ColumnName("istgruppe")>
+		Public IsGroup As Boolean
+		<Attributes.ColumnName("parent")>
+		Public Parent As Guid
+		<Attributes.ColumnName("angelegt")>
+		Public CreateDate As Date
+		<Attributes.ColumnName("geaendert")>
+		Public ModifyDate As Date
+		<Attributes.ColumnName("angelegtvon")>
+		Public CreatedBy As String
+		<Attributes.ColumnName("geaendertvon")>
+		Public ModifiedBy As String
+		<Attributes.ColumnName("start")>
+		Public StartDate As Date
+		<Attributes.ColumnName("ende")>
+		Public EndDate As Date
+		<Attributes.ColumnName("gegenstand")>
+		Public Subject As String
+		<Attributes.ColumnName("vorlagename")>
+		Public TemplateName As String
+		<Attributes.ColumnName("vorlageversion")>
+		Public TemplateVersion As Double
+		<Attributes.ColumnName("vorlageidentitaet")>
+		Public TemplateIdentity As String
+		<Attributes.ColumnName("editorversion")>
+		Public EditorVersion As String
+		<Attributes.ColumnName("benutzerinfos")>
+		Public UserInfos As String
+		<Attributes.ColumnName("aktiv_variable_count")>
+		Public ActiveVariablesTotal As Integer
+		<Attributes.ColumnName("aktiv_nichterfasst_count")>
+		Public ActiveVariablesUnassigned As Integer
+		<Attributes.ColumnName("aktiv_benutzererfasst_count")>
+		Public ActiveVariablesUserAssigned As Integer
+		<Attributes.ColumnName("aktiv_importerfasst_count")>
+		Public ActiveVariablesImportAssigned As Integer
+		<Attributes.ColumnName("aktiv_optional_count")>
+		Public ActiveVariablesOptional As Integer
+		<Attributes.ColumnName("aktiv_notizen_count")>
+		Public ActiveNotesCount As Integer
+		<Attributes.ColumnName("aktiv_referenzen_count")>
+		Public ActiveReferencesCount As Integer
+		<Attributes.ColumnName("aktiv_ueberarbeitungen_count")>
+		Public ActiveAdaptionNodesCount As Integer
+		<Attributes.ColumnName("aktiv_ausblendungen_count")>
+		Public ActiveAdaptionFlagsCount As Integer
+	End Class
+
+	''' <summary>
+	''' Calendar entries of the scheduler. A changed or deleted occurrence of a series (Type above 1)
+	''' keeps the ID of its series in RecurrenceBaseID.
+	''' </summary>
+	<Attributes.TableName("termine")>
+	Public Class AppointmentsRecord
+		Inherits Record
+
+		<Attributes.ColumnName("betreff")>
+		Public Subject As String
+		<Attributes.ColumnName("beschreibung")>
+		Public Description As String
+		<Attributes.ColumnName("ort")>
+		Public Location As String
+		<Attributes.ColumnName("start")>
+		Public StartDate As Date
+		<Attributes.ColumnName("ende")>
+		Public EndDate As Date
+		<Attributes.ColumnName("ganztaegig")>
+		Public AllDay As Boolean
+		<Attributes.ColumnName("label")>
+		Public Label As Integer
+		<Attributes.ColumnName("status")>
+		Public Status As Integer
+		<Attributes.ColumnName("typ")>
+		Public Type As Integer
+		<Attributes.ColumnName("wiederholung")>
+		Public RecurrenceInfo As String
+		<Attributes.ColumnName("erinnerung")>
+		Public ReminderInfo As String
+		<Attributes.ColumnName("ressourcen")>
+		Public ResourceIds As String
+		<Attributes.ColumnName("id_serie")>
+		Public RecurrenceBaseID As Guid
+		<Attributes.ColumnName("anzahlwiederholungen")>
+		Public OccurrenceCount As Integer
+		<Attributes.ColumnName("teilnehmer")>
+		Public Participants As String
+		<Attributes.ColumnName("teilnehmerlogins")>
+		Public ParticipantLogins As String
+		<Attributes.ColumnName("angelegtvon")>
+		Public CreatedBy As String
+		<Attributes.ColumnName("geaendertvon")>
+		Public ModifiedBy As String
+	End Class
+
+	<Attributes.TableName("terminlabels")>
+	Public Class AppointmentLabelsRecord
+		Inherits Record
+
+		<Attributes.ColumnName("name")>
+		Public Name As String
+		<Attributes.ColumnName("labelkey")>
+		Public Labelkey As Integer
+		<Attributes.ColumnName("listindex")>
+		Public ListIndex As Integer
+		<Attributes.ColumnName("systemfarbe")>
+		Public SystemColor As Integer
+		<Attributes.ColumnName("benutzerfarbe")>
+		Public UserColor As Integer
+		<Attributes.ColumnName("inlisteanzeigen")>
+		Public ShowInListBox As Boolean
+		<Attributes.ColumnName("standardlabel")>
+		Public DefaultLabel As Boolean
+		<Attributes.ColumnName("geaendert")>
+		Public ModifyDate As Date
+		<Attributes.ColumnName("geaendertvon")>
+		Public ModifiedBy As String
+	End Class
+
+	<Attributes.TableName("pruefungenbenutzer")>
+	Public Class AssessmentUserRecord
+		Inherits Record
+
+		<Attributes.ColumnName("id_pruefung")>
+		<Attributes.DependentParent(GetType(AssessmentsRecord))>
+		Public idAssessment As Guid
+		<Attributes.ColumnName("id_benutzer")>
+		<Attributes.DependentParent(GetType(UsersRecord))>
+		Public idUser As Guid
+		<Attributes.ColumnName("aufwand")>
+		Public PredictedEffort As Double
+		<Attributes.ColumnName("verfuegbarkeit")>
+		Public Availability As Double
+		<Attributes.ColumnName("letztersync")>
+		Public LastSync As Date
+		<Attributes.ColumnName("benutzeraktiv")>
+		Public UserIsActive As Boolean
+		<Attributes.ColumnName("benutzerzugeordnet_count")>
+		Public VarsUserAssigned As Integer
+		<Attributes.ColumnName("aktiv_benutzerzugeordnet_count")>
+		Public ActiveVarsUserAssigned As Integer
+		<Attributes.ColumnName("alle_benutzerzugeordnet_count")>
+		Public TotalVarsUserAssigned As Integer
+		<Attributes.ColumnName("gruppenzugeordnet_count")>
+		Public VarsUsergroupsAssigned As Integer
+		<Attributes.ColumnName("gruppen_count")>
+		Public UserGroupsAssigned As Integer
+		<Attributes.ColumnName("benutzererfasst_count")>
+		Public VarsUserReported As Integer
+	End Class
+
+	<Attributes.TableName("pruefungenbenutzergruppen")>
+	Public Class AssessmentUsergroupRecord
+		Inherits Record
+
+		<Attributes.ColumnName("id_pruefung")>
+		<Attributes.DependentParent(GetType(AssessmentsRecord))>
+		Public idAssessment As Guid
+		<Attributes.ColumnName("id_benutzergruppe")>
+		<Attributes.DependentParent(GetType(UsergroupsRecord))>
+		Public idUsergroup As Guid
+		<Attributes.ColumnName("zugeordnet_count")>
+		Public VariablesAssigned As Integer
+		<Attributes.ColumnName("erfasst_count")>
+		Public VariablesReported As Integer
+	End Class
+
+	''' <summary>
+	''' The licence groups of a vendor's templates. The bindings are stored encrypted; queries on
+	''' them compare with the encrypted value.
+	''' </summary>
+	<Attributes.TableName("herstellervorlagen")>
+	Public Class VendortemplatesRecord
+		Inherits Record
+
+		<Attributes.ColumnName("vorlagenbindung")>
+		<Attributes.Encrypted(True)>
+		Public BindingTemplate As String
+		<Attributes.ColumnName("herstellerbindung")>
+		<Attributes.Encrypted(True)>
+		Public BindingVendor As String
+		<Attributes.ColumnName("beschreibung")>
+		Public Description As String
+	End Class
+
+	<Attributes.TableName("herstellervorlagenbenutzer")>
+	Public Class VendortemplateUserRecord
+		Inherits Record
+
+		<Attributes.ColumnName("id_herstellervorlage")>
+		<Attributes.DependentParent(GetType(VendortemplatesRecord))>
+		Public idVendortemplate As Guid
+		<Attributes.ColumnName("id_benutzer")>
+		<Attributes.DependentParent(GetType(UsersRecord))>
+		Public idUser As Guid
+	End Class
+
+	''' <summary>
+	''' One row per database. The licence columns are read only for the applications: updating the
+	''' record writes State only. LicenseDate has the form "dd.MM.yyyy HH:mm:ss".
+	''' </summary>
+	<Attributes.TableName("datenbankinfo")>
+	Public Class DatabaseInfoRecord
+		Inherits Record
+
+		<Attributes.ColumnName("kundenbindung")>
+		<Attributes.Encrypted(True)>
+		<Attributes.ReadOnlyCA(True)>
+		Public BindingCustomer As String
+		<Attributes.ColumnName("herstellerbindung")>
+		<Attributes.Encrypted(True)>
+		<Attributes.ReadOnlyCA(True)>
+		Public BindingVendor As String
+		<Attributes.ColumnName("lizenzdatum")>
+		<Attributes.ReadOnlyCA(True)>
+		Public LicenseDate As String
+		<Attributes.ColumnName("version")>
+		<Attributes.ReadOnlyCA(True)>
+		Public Version As String
+		<Attributes.ColumnName("bundesland")>
+		Public State As String
+	End Class
+
+	<Attributes.TableName("systeminfos")>
+	Public Class SysteminfosRecord
+		Inherits Record
+
+		<Attributes.ColumnName("sysinfo0")>
+		Public Sysinfo0 As String
+		<Attributes.ColumnName("sysinfo1")>
+		Public Sysinfo1 As String
+		<Attributes.ColumnName("sysinfo2")>
+		Public Sysinfo2 As String
+		<Attributes.ColumnName("sysinfo3")>
+		Public Sysinfo3 As String
+		<Attributes.ColumnName("sysinfod")>
+		Public SysinfoD As Date
+	End Class
+
+	<Attributes.TableName("serviceinfo")>
+	Public Class ServiceInfoRecord
+		Inherits Record
+	End Class
+
+	''' <summary>
+	''' The requests running in the service; spServiceIsBusy adds them and the interchangers remove
+	''' them when done.
+	''' </summary>
+	<Attributes.TableName("requestqueue")>
+	Public Class RequestQueueRecord
+		Inherits Record
+	End Class
+
+	<Attributes.TableName("variablenrisikomatrix")>
+	Public Class VariableRiskmatrixRecord
+		Inherits Record
 	End Class
 
 End Namespace

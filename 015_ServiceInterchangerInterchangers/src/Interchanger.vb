@@ -4,7 +4,7 @@ Imports System.Net
 Imports auditDAO.Queries
 Imports ServiceInterchanger.Interchangers.Common
 Imports auditDAL.Handlers
-Imports System.Data.SqlClient
+Imports Npgsql
 
 ''' <summary>
 ''' Abstract class as template for all Interchangers.
@@ -405,20 +405,20 @@ Public MustInherit Class Interchanger
     Private Function BusyOnInsertIntoRequestQueue(poRequestID As Guid, pdMaxRequestDuration As Double) As Boolean
 
         Dim lbReturnValue As Boolean
-        Using loSQLConnection As SqlConnection = New SqlConnection(MSSQLConnectionString)
+        Using loSQLConnection As NpgsqlConnection = New NpgsqlConnection(MSSQLConnectionString)
             loSQLConnection.Open()
-            Using loSQLCommand As SqlCommand = New SqlCommand With {.Connection = loSQLConnection}
+            Using loSQLCommand As NpgsqlCommand = New NpgsqlCommand With {.Connection = loSQLConnection}
                 loSQLCommand.CommandText = "spServiceIsBusy"
                 loSQLCommand.CommandType = CommandType.StoredProcedure
 
                 With loSQLCommand
-                    .Parameters.Add(New SqlParameter With {.ParameterName = "@poRequestId", .Direction = ParameterDirection.Input, .SqlDbType = SqlDbType.UniqueIdentifier})
-                    .Parameters.Add(New SqlParameter With {.ParameterName = "@psRequestType", .Direction = ParameterDirection.Input, .SqlDbType = SqlDbType.NVarChar})
-                    .Parameters.Add(New SqlParameter With {.ParameterName = "@pfRequestDuration", .Direction = ParameterDirection.Input, .SqlDbType = SqlDbType.Float})
-                    .Parameters.Add(New SqlParameter With {.ParameterName = "@pfRequestLoad", .Direction = ParameterDirection.Input, .SqlDbType = SqlDbType.Float})
-                    .Parameters.Add(New SqlParameter With {.ParameterName = "@pfMaxRequestDuration", .Direction = ParameterDirection.Input, .SqlDbType = SqlDbType.Float})
-                    .Parameters.Add(New SqlParameter With {.ParameterName = "@pfDurationBeforeBusy", .Direction = ParameterDirection.Input, .SqlDbType = SqlDbType.Float})
-                    .Parameters.Add(New SqlParameter With {.ParameterName = "@pbReturnValue", .Direction = ParameterDirection.ReturnValue, .SqlDbType = SqlDbType.Bit})
+                    .Parameters.Add(New NpgsqlParameter With {.ParameterName = "@poRequestId", .Direction = ParameterDirection.Input, .DbType = DbType.Guid})
+                    .Parameters.Add(New NpgsqlParameter With {.ParameterName = "@psRequestType", .Direction = ParameterDirection.Input, .DbType = DbType.String})
+                    .Parameters.Add(New NpgsqlParameter With {.ParameterName = "@pfRequestDuration", .Direction = ParameterDirection.Input, .DbType = DbType.Double})
+                    .Parameters.Add(New NpgsqlParameter With {.ParameterName = "@pfRequestLoad", .Direction = ParameterDirection.Input, .DbType = DbType.Double})
+                    .Parameters.Add(New NpgsqlParameter With {.ParameterName = "@pfMaxRequestDuration", .Direction = ParameterDirection.Input, .DbType = DbType.Double})
+                    .Parameters.Add(New NpgsqlParameter With {.ParameterName = "@pfDurationBeforeBusy", .Direction = ParameterDirection.Input, .DbType = DbType.Double})
+                    .Parameters.Add(New NpgsqlParameter With {.ParameterName = "@pbReturnValue", .Direction = ParameterDirection.Output, .DbType = DbType.Boolean})
 
                     .Parameters("@poRequestId").Value = poRequestID
                     ' Namespace-qualified name of the concrete derived class, so renaming or
@@ -433,8 +433,8 @@ Public MustInherit Class Interchanger
                     .Parameters("@pfDurationBeforeBusy").Value = pdMaxRequestDuration * 4
 
                     .ExecuteNonQuery()
-                    ' The procedure's RETURN value. True means the service is busy and the request
-                    ' is refused.
+                    ' The function's result, which Npgsql hands out as an output value. True means the
+                    ' service is busy and the request is refused.
                     lbReturnValue = CBool(.Parameters("@pbReturnValue").Value)
                 End With
             End Using
@@ -449,11 +449,11 @@ Public MustInherit Class Interchanger
     ''' </summary>
     Protected Sub DeleteFromRequestQueue(poRequestId As Guid)
         Try
-            Using loSQLConnection As SqlConnection = New SqlConnection(MSSQLConnectionString)
-                Using loSQLCommand As SqlCommand = New SqlCommand With {.Connection = loSQLConnection, .CommandType = CommandType.Text}
+            Using loSQLConnection As NpgsqlConnection = New NpgsqlConnection(MSSQLConnectionString)
+                Using loSQLCommand As NpgsqlCommand = New NpgsqlCommand With {.Connection = loSQLConnection, .CommandType = CommandType.Text}
                     loSQLConnection.Open()
-                    loSQLCommand.CommandText = "delete requestqueue where id  = @poRequestId"
-                    loSQLCommand.Parameters.Add(New SqlParameter With {.ParameterName = "@poRequestId", .Direction = ParameterDirection.Input, .SqlDbType = SqlDbType.UniqueIdentifier, .Value = poRequestId})
+                    loSQLCommand.CommandText = "delete FROM requestqueue where id  = @poRequestId"
+                    loSQLCommand.Parameters.Add(New NpgsqlParameter With {.ParameterName = "@poRequestId", .Direction = ParameterDirection.Input, .DbType = DbType.Guid, .Value = poRequestId})
                     loSQLCommand.ExecuteNonQuery()
                 End Using
             End Using

@@ -388,8 +388,7 @@ namespace ExpressionEvaluator
                 // Cleared first so a failed compile never leaves an older assembly in use.
                 _Evaluator = null;
                 _Assembly = null;
-                //VB-CodeProvider generieren (für das Ausdruck-Assembly)
-                using (VBCodeProvider loCodeProvider = new VBCodeProvider())
+                // In-process VB compile (Roslyn) instead of CodeDom's VBCodeProvider, which needs an external vbc/vbnc
                 {
                     CompilerParameters loParameters;
 
@@ -407,10 +406,10 @@ namespace ExpressionEvaluator
                     string loBaseDirectory = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
                     // The generated code uses the variable and exception types, so this library
                     // must be referenced from the directory of the running assembly.
-                    loParameters.ReferencedAssemblies.AddRange(new string[] { "System.dll", "Microsoft.VisualBasic.dll", loBaseDirectory + "\\ExpressionEvaluator.dll" });
+                    loParameters.ReferencedAssemblies.AddRange(new string[] { "System.dll", "Microsoft.VisualBasic.dll", Path.Combine(loBaseDirectory, "ExpressionEvaluator.dll") });
 
                     // Compile the assembly with the appropriate references
-                    results = loCodeProvider.CompileAssemblyFromSource(loParameters, _CompiledSourceCode);
+                    results = InProcessVBCompiler.CompileAssemblyFromSource(loParameters, _CompiledSourceCode);
                     if (!results.Errors.HasErrors)
                     {
                         //_Evaluator ist eine Instanz des Ausdruck-Assemblies

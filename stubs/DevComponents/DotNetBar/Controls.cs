@@ -1,0 +1,193 @@
+// Stand-in for the outside DevComponents control library: panels, labels, buttons, forms and the message box.
+using System;
+using System.ComponentModel;
+using System.Drawing;
+using System.Windows.Forms;
+
+namespace DevComponents.DotNetBar
+{
+    // A panel painted from its ItemStyle: background, border and its own text.
+    public class PanelEx : Panel
+    {
+        public PanelEx()
+        {
+            SetStyle(ControlStyles.ResizeRedraw | ControlStyles.OptimizedDoubleBuffer, true);
+        }
+
+        [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+        public ItemStyle Style { get; } = new ItemStyle();
+        [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+        public ItemStyle StyleMouseOver { get; } = new ItemStyle();
+        [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+        public ItemStyle StyleMouseDown { get; } = new ItemStyle();
+        public Color CanvasColor { get; set; } = SystemColors.Control;
+        public eDotNetBarStyle ColorSchemeStyle { get; set; }
+        public Color DisabledBackColor { get; set; } = Color.Empty;
+        public bool AntiAlias { get; set; }
+        public bool ShowFocusRectangle { get; set; }
+
+        [Browsable(true), EditorBrowsable(EditorBrowsableState.Always)]
+        public override string Text { get => base.Text; set { base.Text = value; Invalidate(); } }
+
+        protected override void OnPaintBackground(PaintEventArgs e)
+        {
+            Color back = Style.BackColor1.GetColor();
+            if (!Enabled && !DisabledBackColor.IsEmpty) back = DisabledBackColor;
+            using (var b = new SolidBrush(back.IsEmpty ? BackColor : back))
+                e.Graphics.FillRectangle(b, ClientRectangle);
+        }
+
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            base.OnPaint(e);
+            if (Style.Border != eBorderType.None && Style.BorderWidth > 0)
+            {
+                Color c = Style.BorderColor.GetColor();
+                using (var pen = new Pen(c.IsEmpty ? SystemColors.ControlDark : c, Style.BorderWidth))
+                {
+                    if (Style.Border == eBorderType.DotDash) pen.DashStyle = System.Drawing.Drawing2D.DashStyle.DashDot;
+                    var r = ClientRectangle;
+                    r.Width -= 1; r.Height -= 1;
+                    e.Graphics.DrawRectangle(pen, r);
+                }
+            }
+            if (!string.IsNullOrEmpty(Text))
+            {
+                Color fore = Style.ForeColor.GetColor();
+                using (var b = new SolidBrush(fore.IsEmpty ? ForeColor : fore))
+                using (var sf = new StringFormat { Alignment = Style.Alignment, LineAlignment = Style.LineAlignment })
+                {
+                    if (Style.UseMnemonic) sf.HotkeyPrefix = System.Drawing.Text.HotkeyPrefix.Show;
+                    e.Graphics.DrawString(Text, Style.Font ?? Font, b, DisplayRectangle, sf);
+                }
+            }
+        }
+    }
+
+    // A label that honours the alignment, wrapping and bold settings of DotNetBar labels.
+    public class LabelX : Label
+    {
+        [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+        public ElementStyle BackgroundStyle { get; } = new ElementStyle();
+        public eDotNetBarStyle Style { get; set; }
+        public bool TextMarkupEnabled { get; set; } = true;
+        public bool SingleLineColor { get; set; }
+        public Color BorderColor { get; set; }
+        public eBorderSide BorderSide { get; set; }
+        public eStyleBorderType BorderType { get; set; }
+        public int PaddingLeft { get => Padding.Left; set => Padding = new Padding(value, Padding.Top, Padding.Right, Padding.Bottom); }
+        public int PaddingRight { get => Padding.Right; set => Padding = new Padding(Padding.Left, Padding.Top, value, Padding.Bottom); }
+        public int PaddingTop { get => Padding.Top; set => Padding = new Padding(Padding.Left, value, Padding.Right, Padding.Bottom); }
+        public int PaddingBottom { get => Padding.Bottom; set => Padding = new Padding(Padding.Left, Padding.Top, Padding.Right, value); }
+        public eImagePosition ImagePosition { get; set; }
+
+        private StringAlignment _TextAlignment = StringAlignment.Near;
+        private StringAlignment _TextLineAlignment = StringAlignment.Center;
+
+        public StringAlignment TextAlignment
+        {
+            get => _TextAlignment;
+            set { _TextAlignment = value; ApplyAlign(); }
+        }
+
+        public StringAlignment TextLineAlignment
+        {
+            get => _TextLineAlignment;
+            set { _TextLineAlignment = value; ApplyAlign(); }
+        }
+
+        public bool WordWrap { get => !AutoSize; set { if (value) AutoSize = false; } }
+
+        public bool FontBold
+        {
+            get => Font.Bold;
+            set => Font = new Font(Font, value ? Font.Style | FontStyle.Bold : Font.Style & ~FontStyle.Bold);
+        }
+
+        private void ApplyAlign()
+        {
+            int col = (int)_TextAlignment, row = (int)_TextLineAlignment;
+            ContentAlignment[,] map =
+            {
+                { ContentAlignment.TopLeft, ContentAlignment.MiddleLeft, ContentAlignment.BottomLeft },
+                { ContentAlignment.TopCenter, ContentAlignment.MiddleCenter, ContentAlignment.BottomCenter },
+                { ContentAlignment.TopRight, ContentAlignment.MiddleRight, ContentAlignment.BottomRight }
+            };
+            TextAlign = map[col, row];
+        }
+
+        public LabelX()
+        {
+            AutoSize = false;
+            ApplyAlign();
+        }
+    }
+
+    public class ButtonX : Button
+    {
+        public eButtonColor ColorTable { get; set; }
+        public eDotNetBarStyle Style { get; set; }
+        public bool FadeEffect { get; set; }
+        public bool FocusCuesEnabled { get; set; } = true;
+        public eHotTrackingStyle HotTrackingStyle { get; set; }
+        public eButtonTextAlignment TextAlignment
+        {
+            get => TextAlign == ContentAlignment.MiddleLeft ? eButtonTextAlignment.Left
+                : TextAlign == ContentAlignment.MiddleRight ? eButtonTextAlignment.Right : eButtonTextAlignment.Center;
+            set => TextAlign = value == eButtonTextAlignment.Left ? ContentAlignment.MiddleLeft
+                : value == eButtonTextAlignment.Right ? ContentAlignment.MiddleRight : ContentAlignment.MiddleCenter;
+        }
+
+        public eImagePosition ImagePosition
+        {
+            get => TextImageRelation == TextImageRelation.ImageAboveText ? eImagePosition.Top
+                : TextImageRelation == TextImageRelation.TextAboveImage ? eImagePosition.Bottom
+                : TextImageRelation == TextImageRelation.TextBeforeImage ? eImagePosition.Right : eImagePosition.Left;
+            set => TextImageRelation = value == eImagePosition.Top ? TextImageRelation.ImageAboveText
+                : value == eImagePosition.Bottom ? TextImageRelation.TextAboveImage
+                : value == eImagePosition.Right ? TextImageRelation.TextBeforeImage : TextImageRelation.ImageBeforeText;
+        }
+    }
+
+    public class Office2007Form : Form
+    {
+        public bool EnableGlass { get; set; }
+        public bool RenderFormIcon { get; set; } = true;
+        public bool RenderFormText { get; set; } = true;
+        public bool CloseEnabled { get; set; } = true;
+    }
+
+    public class Office2007RibbonForm : Office2007Form
+    {
+    }
+
+    // DotNetBar's message box: shows the system's message box.
+    public static class MessageBoxEx
+    {
+        public static bool EnableGlass { get; set; }
+        public static bool UseSystemLocalizedString { get; set; }
+
+        public static DialogResult Show(string text) => MessageBox.Show(text);
+        public static DialogResult Show(string text, string caption) => MessageBox.Show(text, caption);
+        public static DialogResult Show(string text, string caption, MessageBoxButtons buttons) => MessageBox.Show(text, caption, buttons);
+        public static DialogResult Show(string text, string caption, MessageBoxButtons buttons, MessageBoxIcon icon) => MessageBox.Show(text, caption, buttons, icon);
+        public static DialogResult Show(string text, string caption, MessageBoxButtons buttons, MessageBoxIcon icon, MessageBoxDefaultButton defaultButton) => MessageBox.Show(text, caption, buttons, icon, defaultButton);
+        public static DialogResult Show(IWin32Window owner, string text) => MessageBox.Show(owner, text);
+        public static DialogResult Show(IWin32Window owner, string text, string caption) => MessageBox.Show(owner, text, caption);
+        public static DialogResult Show(IWin32Window owner, string text, string caption, MessageBoxButtons buttons) => MessageBox.Show(owner, text, caption, buttons);
+        public static DialogResult Show(IWin32Window owner, string text, string caption, MessageBoxButtons buttons, MessageBoxIcon icon) => MessageBox.Show(owner, text, caption, buttons, icon);
+        public static DialogResult Show(IWin32Window owner, string text, string caption, MessageBoxButtons buttons, MessageBoxIcon icon, MessageBoxDefaultButton defaultButton) => MessageBox.Show(owner, text, caption, buttons, icon, defaultButton);
+    }
+}
+
+namespace DevComponents.DotNetBar.Controls
+{
+    public class ProgressBarX : ProgressBar
+    {
+        [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+        public ElementStyle BackgroundStyle { get; } = new ElementStyle();
+        public eDotNetBarStyle Style { get; set; }
+        public bool FocusCuesEnabled { get; set; }
+        public bool TextVisible { get; set; }
+    }
+}
