@@ -118,7 +118,7 @@ namespace TorroBex
             try 
             {
                 // If this throws, both lists stay null.
-                string[] vsFiles = Directory.GetFiles( psImagePath, "*.*", SearchOption.AllDirectories );
+                string[] vsFiles = Directory.GetFiles( psImagePath.Replace( '\\', Path.DirectorySeparatorChar ), "*.*", SearchOption.AllDirectories );
                 _GraphicList = new List<Image>();
                 _GrpahicListKeys = new List<string>();
                 foreach( string vsFile in vsFiles ) 

@@ -1,6 +1,10 @@
 using System.Security.Cryptography;
 
+#if PRITANEX
+namespace PritaNex
+#else
 namespace TorroBex
+#endif
 {
     public class DLLCustomPart
     {

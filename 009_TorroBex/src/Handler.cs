@@ -9,7 +9,6 @@ using System.Drawing.Printing;
 using System.ComponentModel;
 using System.Resources;
 using DevComponents.DotNetBar;
-using TorroBex.Utils;
 using TorroBex.GUI.Dialogs;
 using NLog;
 
@@ -65,7 +64,7 @@ namespace TorroBex
         private static DefaultValueHandler _DefaultValueHandler = null;
         public static WaitCursor       CursorHandler = null;
 
-        private static FormSplashScreen _SpashForm = null;
+        private static frmSplashScreen _SpashForm = null;
 
         /// <summary>
         /// ThreadStatic gives each thread its own instance ID. A second thread gets a different
@@ -959,7 +958,7 @@ namespace TorroBex
                 {
                     // The splash needs ApplicationLicense, so it can only be shown after
                     // ReloadLicenseFiles.
-                    _SpashForm = new FormSplashScreen(BrandingSettings, "Version " + AppVersion, Handler.ApplicationLicense.GetLicenseInfoString);
+                    _SpashForm = new frmSplashScreen(BrandingSettings, "Version " + AppVersion, Handler.ApplicationLicense.GetLicenseInfoString);
                     _SpashForm.Show();
                     // DoEvents lets the splash paint before the long startup steps that follow.
                     Application.DoEvents();

@@ -26,7 +26,7 @@ namespace TorroBex
             // Ist ein Punkt im eingegebenen Objektnamen enthalten
             if (sKeyNameSpace.IndexOf(".") + 1 != 0)
             {
-                sKeyNameSpace = sKeyNameSpace.Substring(1, sKeyNameSpace.IndexOf(".") - 1);
+                sKeyNameSpace = sKeyNameSpace.Substring(0, sKeyNameSpace.IndexOf("."));
                 if (poObject.GetType().GetField(sKeyNameSpace) != null)
                 {
                     // Reads the field's current value through reflection. If that value is null,

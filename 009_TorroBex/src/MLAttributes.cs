@@ -1,5 +1,4 @@
 using System;
-using Handler;
 
 namespace TorroBex
 {
@@ -18,7 +17,7 @@ namespace TorroBex
 		{
 			get
 			{
-				return Convert.ToString(LanguageHandler.GetValueByString(base.DisplayName));
+				return Convert.ToString(Handler.LanguageHandler.GetValueByString(base.DisplayName));
 			}
 		}
 	}
@@ -36,7 +35,7 @@ namespace TorroBex
 		{
 			get
 			{
-				return Convert.ToString(LanguageHandler.GetValueByString(base.Description));
+				return Convert.ToString(Handler.LanguageHandler.GetValueByString(base.Description));
 			}
 		}
 	}
@@ -56,13 +55,13 @@ namespace TorroBex
 		{
 			get
 			{
-				return Convert.ToString(LanguageHandler.GetValueByString(base.Category));
+				return Convert.ToString(Handler.LanguageHandler.GetValueByString(base.Category));
 			}
 		}
 
 		protected override string GetLocalizedString(string key)
 		{
-			return Convert.ToString(LanguageHandler.GetValueByString(key));			
+			return Convert.ToString(Handler.LanguageHandler.GetValueByString(key));			
 		}
 	}//end class MLCategoryAttribute
 }

@@ -30,6 +30,7 @@ namespace TorroBex
 		{
 			// move events to nlog
 			EventTarget = new ApplicationEventTarget();
+			EventTarget.EventReceived += CatchEvent;
 
 			moApplicationCallbackMethod = poCallback;
 

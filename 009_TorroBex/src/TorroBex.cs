@@ -630,7 +630,7 @@ namespace TorroBex
             {
                 // The search includes all subfolders. The lists are only replaced after GetFiles
                 // succeeds.
-                string[] aFiles = Directory.GetFiles(_IconPath, "*.*", System.IO.SearchOption.AllDirectories);
+                string[] aFiles = Directory.GetFiles(_IconPath.Replace('\\', Path.DirectorySeparatorChar), "*.*", System.IO.SearchOption.AllDirectories);
                 this._ImageList16 = new ImageList();
                 this._ImageList16.ColorDepth = ColorDepth.Depth32Bit;
                 this._ImageList16.ImageSize = new Size(16, 16);

@@ -55,7 +55,8 @@ namespace TorroBex
   
 		public WaitCursor(string psFilename)
 		{
-			WaitCursorHandle = LoadCursorFromFile(psFilename);
+			// Without user32 (Mono on Linux) there is no cursor to load, as for an unreadable file.
+			try { WaitCursorHandle = LoadCursorFromFile(psFilename); } catch (DllNotFoundException) { } catch (EntryPointNotFoundException) { }
 		}
   
 		public void StartAnimatedCursor()

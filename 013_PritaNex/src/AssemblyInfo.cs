@@ -5,7 +5,11 @@ using System.Reflection;
 using System.Runtime.InteropServices;
 using System.Text.RegularExpressions;
 
+#if TORROBEX
+namespace TorroBex
+#else
 namespace PritaNex
+#endif
 {
 
 

@@ -85,7 +85,7 @@ namespace PritaNex
             string[] ImageExtentions = new string[] { ".png" };
             try
             {
-                string[] FileList = Directory.GetFiles(psImagePath, "*.*", SearchOption.AllDirectories);
+                string[] FileList = Directory.GetFiles(psImagePath.Replace('\\', Path.DirectorySeparatorChar), "*.*", SearchOption.AllDirectories);
                 _GraphicList = new List<Image>();
                 _GrpahicListKeys = new List<string>();
                 foreach (string File in FileList)

@@ -5,7 +5,11 @@ using Microsoft.Win32;
 using System.Windows.Forms;
 using System.Security;
 
+#if TORROBEX
+namespace TorroBex
+#else
 namespace PritaNex
+#endif
 {
     /// <summary>
     /// Stellt die Schnittstell zum System für das Öffnen von Dateien mit externen Programmen (Beispielsweise MS WORD, Acrobat Reader) zur verfügung.

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using RenviVik;
-using RenviVik.Data;
 using DevComponents.DotNetBar;
 using System.IO;
 using System.Windows.Forms;
@@ -12,7 +11,6 @@ using System.ComponentModel;
 // NLog configuration ...
 // ***********************************************************************
 using NLog;
-using RenviVik.Data.Reporting;
 using System.Diagnostics;
 using PritaNex.GUI.Dialogs;
 
@@ -1003,6 +1001,15 @@ namespace PritaNex
                                 _ProgressForm.ProgressDetailText = psDetails;
                                 _ProgressForm.NextProgressStep();
                         }
+                }
+
+                /// <summary>
+                /// Shows an information message over the given owner, e.g. over the splash while
+                /// the main window is not yet visible.
+                /// </summary>
+                public static void InfoMsgDialog(IWin32Window poOwner, string psMessage)
+                {
+                        MessageBoxEx.Show(poOwner, psMessage, LanguageHandler.AllText.Labels.T_Information, MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
 
                 /// <summary>

@@ -387,6 +387,22 @@ namespace PritaNex
         }
 
         ///<summary>
+        ///Returns the desired 16x16 icon; the size most windows use.
+        ///</summary>
+        public Icon GetIcon(string psKey)
+        {
+            return GetIcon(psKey, ImageSizes.Size16x16);
+        }
+
+        ///<summary>
+        ///Returns the desired 16x16 icon as an image, or null for an unknown key.
+        ///</summary>
+        public Image GetImage(string psKey)
+        {
+            return GetImage(psKey, ImageSizes.Size16x16);
+        }
+
+        ///<summary>
         ///Converst an icon to a bitmap of the given size.
         ///</summary>
         ///<returns>
@@ -466,6 +482,22 @@ namespace PritaNex
                 default:
                     return _ImageList16;
             }
+        }
+
+        ///<summary>
+        ///Returns a copy of the 16x16 image list.
+        ///</summary>
+        public ImageList get_ImageList()
+        {
+            return get_ImageList(ImageSizes.Size16x16);
+        }
+
+        ///<summary>
+        ///Returns a copy of the 16x16 image list, as get_ImageList() does.
+        ///</summary>
+        public ImageList ImageList()
+        {
+            return get_ImageList(ImageSizes.Size16x16);
         }
 
         ///<summary>
@@ -576,7 +608,7 @@ namespace PritaNex
             {
                 // Searches all subfolders and lists every file; only the extension filter below
                 // decides what is loaded.
-                string[] aIconList = System.IO.Directory.GetFiles(_IconPath, "*.*", System.IO.SearchOption.AllDirectories);
+                string[] aIconList = System.IO.Directory.GetFiles(_IconPath.Replace('\\', System.IO.Path.DirectorySeparatorChar), "*.*", System.IO.SearchOption.AllDirectories);
 
                 // The lists are created only after the file search succeeds. If GetFiles fails,
                 // they stay null from the setter and every later lookup fails.

@@ -5,7 +5,7 @@ namespace PritaNex
 	#region C_AllText
 	public class LanguageHandler
 	{
-		public readonly C_AllText AllText = new C_AllText();
+		public C_AllText AllText = new C_AllText();
 		public LanguageHandler() {}	
 		#region GetValueByString
 		/// <summary>

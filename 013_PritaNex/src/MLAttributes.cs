@@ -1,4 +1,3 @@
-using Handler;
 using System;
 using System.ComponentModel;
 using System.Linq;
@@ -21,7 +20,7 @@ namespace PritaNex
         {
             get
             {
-               return LanguageHandler.GetValueByString(base.DisplayName).ToString();
+               return Handler.LanguageHandler.GetValueByString(base.DisplayName).ToString();
             }
         }
     }
@@ -38,7 +37,7 @@ namespace PritaNex
         {
             get
             {
-                return LanguageHandler.GetValueByString(base.Description).ToString();
+                return Handler.LanguageHandler.GetValueByString(base.Description).ToString();
             }
         }
     }
@@ -63,13 +62,13 @@ namespace PritaNex
         {
             get
             {
-                return LanguageHandler.GetValueByString(base.Category).ToString();
+                return Handler.LanguageHandler.GetValueByString(base.Category).ToString();
             }
         }
 
         protected override string GetLocalizedString(string key)
         {
-            return LanguageHandler.GetValueByString(key).ToString();
+            return Handler.LanguageHandler.GetValueByString(key).ToString();
         }
     }
 }

@@ -49,7 +49,8 @@ namespace PritaNex
         {
             // Loads a cursor file, such as an animated one; a missing or unreadable file gives a
             // zero handle.
-            WaitCursorHandle = LoadCursorFromFile(psFilename);
+            // Without user32 (Mono on Linux) there is no cursor to load, as for an unreadable file.
+            try { WaitCursorHandle = LoadCursorFromFile(psFilename); } catch (DllNotFoundException) { } catch (EntryPointNotFoundException) { }
         }
 
         public void StartAnimatedCursor()

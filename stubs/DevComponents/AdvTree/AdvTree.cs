@@ -48,33 +48,30 @@ namespace DevComponents.AdvTree
         public string DataFieldName { get; set; }
     }
 
-    public class ColumnHeaderCollection : Collection<ColumnHeader>
+    public class ColumnHeaderCollection : System.Collections.CollectionBase
     {
         private readonly AdvTree _Tree;
         internal ColumnHeaderCollection(AdvTree tree) { _Tree = tree; }
 
-        public ColumnHeader this[string name] => this.FirstOrDefault(c => c.Name == name);
+        public ColumnHeader this[int index] => (ColumnHeader)List[index];
+        public ColumnHeader this[string name] => List.Cast<ColumnHeader>().FirstOrDefault(c => c.Name == name);
+        public int Add(ColumnHeader column) => List.Add(column);
+        public int IndexOf(ColumnHeader column) => List.IndexOf(column);
 
-        protected override void InsertItem(int index, ColumnHeader item)
+        protected override void OnInsertComplete(int index, object value)
         {
-            item.Tree = _Tree;
-            base.InsertItem(index, item);
+            ((ColumnHeader)value).Tree = _Tree;
             _Tree.InvalidateLayout();
         }
 
-        protected override void RemoveItem(int index)
+        protected override void OnRemoveComplete(int index, object value)
         {
-            this[index].Tree = null;
-            base.RemoveItem(index);
+            ((ColumnHeader)value).Tree = null;
             _Tree.InvalidateLayout();
         }
 
-        protected override void ClearItems()
-        {
-            foreach (var c in this) c.Tree = null;
-            base.ClearItems();
-            _Tree.InvalidateLayout();
-        }
+        protected override void OnClear() { foreach (ColumnHeader c in List) c.Tree = null; }
+        protected override void OnClearComplete() => _Tree.InvalidateLayout();
     }
 
     // One cell of a node; the node's first cell is the node's own text.

@@ -2,7 +2,11 @@ using DevComponents.DotNetBar;
 using System;
 using System.Windows.Forms;
 
+#if PRITANEX
+namespace PritaNex.GUI.Dialogs
+#else
 namespace TorroBex.GUI.Dialogs
+#endif
 {
     /// <summary>
     /// A borderless window with no taskbar entry, shown modeless over its owner while work runs on
@@ -24,7 +28,7 @@ namespace TorroBex.GUI.Dialogs
         //lokale Variablen
         private int miMaxSteps;
         private int miCurrentStep;
-        private Form moFormOwner;
+        private IWin32Window moFormOwner;
 
         [System.Diagnostics.DebuggerNonUserCode()]
         protected override void Dispose(bool disposing)
@@ -131,6 +135,14 @@ namespace TorroBex.GUI.Dialogs
             moFormOwner = poOwner;
         }
 
+        /// <summary>
+        /// PritaNex's Handler creates the form without an owner and hands the owner to
+        /// ShowProgress instead.
+        /// </summary>
+        public FormProgressInfo() : this(null)
+        {
+        }
+
         public int ProgressSteps
         {
             get { return miMaxSteps; }
@@ -164,6 +176,15 @@ namespace TorroBex.GUI.Dialogs
             }
             //Sofort und nicht im nächsten Nachrichtenzyklus
             Update();
+        }
+
+        /// <summary>
+        /// The owner given here is used when the form is first shown.
+        /// </summary>
+        public void ShowProgress(IWin32Window poOwner)
+        {
+            moFormOwner = poOwner;
+            ShowProgress();
         }
 
         /// <summary>
