@@ -477,9 +477,7 @@ namespace lanneTec.Elements
             Run oTextRun;
 
             Text oText = new Text(this.Text);
-            // The xml:space attribute is set twice, raw and through the typed property; both give
-            // "preserve", so leading and trailing spaces stay whatever Preserve is.
-            oText.SetAttribute(new OpenXmlAttribute("space", "", "preserve"));
+            // xml:space="preserve" keeps leading and trailing spaces, whatever Preserve is.
             oText.Space = SpaceProcessingModeValues.Preserve;
 
             oTextRun = new Run(oText);
@@ -511,7 +509,6 @@ namespace lanneTec.Elements
             Run oTextRun;
 
             Text oText = new Text(this.Text);
-            oText.SetAttribute(new OpenXmlAttribute("space", "", "preserve"));
             oText.Space = SpaceProcessingModeValues.Preserve;
 
             oTextRun = new Run(oText);

@@ -176,9 +176,7 @@ namespace lanneTec.Elements
             // ... stel het voetnoot nummer in
 
             DocumentFormat.OpenXml.Wordprocessing.Text _FootNoteNumber = new DocumentFormat.OpenXml.Wordprocessing.Text((liFootNoteId - lanneTec.Document.Generators.DOCXGenerator.FootnotesOffsetWorkaround).ToString() + " ");   //zodat er een witruimte ontstaat als afscheider met de voetnoot
-            // Preserve is set both as a raw attribute and through the Space property so that the
-            // trailing space survives in the output.
-            _FootNoteNumber.SetAttribute(new OpenXmlAttribute("space", "", "preserve"));
+            // Space is set to preserve so that the trailing space survives in the output.
             _FootNoteNumber.Space = SpaceProcessingModeValues.Preserve;
 
             _RunForFootNote.Append(_FootNoteNumber);

@@ -6,8 +6,6 @@ using DocumentFormat.OpenXml;
 using DocumentFormat.OpenXml.Wordprocessing;
 using lanneTec.Document;
 using lanneTec.Document.Elements;
-using ValbeTo.Extensions.NetFramework.SystemString;
-using ValbeTo.Extensions.NetFramework.SystemDrawingColor;
 
 namespace lanneTec.Elements
 {
@@ -180,16 +178,13 @@ namespace lanneTec.Elements
             DocumentFormat.OpenXml.Wordprocessing.Text poText = new DocumentFormat.OpenXml.Wordprocessing.Text(_Text);
             // Preserve keeps leading and trailing spaces in the link text, which would otherwise
             // be trimmed.
-            poText.SetAttribute(new OpenXmlAttribute("space", "", "preserve"));
             poText.Space = SpaceProcessingModeValues.Preserve;
 
             Run poRun = new Run(
-                poStyle,
                 poText);
 
-            // This creates a fresh RunProperties, so the RunStyle passed into the constructor may
-            // be replaced here.
-            poRun.RunProperties = new RunProperties();
+            // The run properties hold the Hyperlink style and the link colour.
+            poRun.RunProperties = new RunProperties(poStyle);
             poRun.RunProperties.Color = new DocumentFormat.OpenXml.Wordprocessing.Color();
 
             // The color is written as six hex digits with alpha left out. For example, Color.Black

@@ -146,15 +146,18 @@ namespace DevComponents.AdvTree
         {
             _Cells = new CellCollection(this);
             _Cells.Add(new Cell(text));
+            _Nodes = new NodeCollection(base.Nodes, this);
         }
 
         private readonly CellCollection _Cells;
-        private NodeCollection _Nodes;
+        private readonly NodeCollection _Nodes;
+        private bool _Visible = true;
+        internal NodeCollection Owner;
 
         public CellCollection Cells => _Cells;
-        public new NodeCollection Nodes => _Nodes ?? (_Nodes = new NodeCollection(base.Nodes));
-        public new Node Parent => base.Parent as Node;
-        public AdvTree TreeControl => TreeView as AdvTree;
+        public new NodeCollection Nodes => _Nodes;
+        public new Node Parent => Owner?.OwnerNode;
+        public AdvTree TreeControl => TreeView as AdvTree ?? Parent?.TreeControl;
         public ElementStyle Style { get; set; }
         public ElementStyle StyleSelected { get; set; }
         public string TagString { get; set; }
@@ -165,30 +168,45 @@ namespace DevComponents.AdvTree
         public string Tooltip { get => ToolTipText; set => ToolTipText = value; }
         public Image Image { get; set; }
 
+        // A hidden node stays in its parent's Nodes but is taken out of the tree view.
+        public bool Visible
+        {
+            get => _Visible;
+            set
+            {
+                if (_Visible == value) return;
+                _Visible = value;
+                Owner?.VisibilityChanged(this);
+            }
+        }
+
+        public void CollapseAll() => Collapse(false);
+
         internal void SetBaseText(string text) { base.Text = text; }
 
         // Removes the node from its parent or tree.
-        public void Remove(eTreeAction action) { Remove(); }
+        public void Remove(eTreeAction action) { Owner?.Remove(this, action); }
     }
 
-    // The nodes of a tree or node (over the TreeView's own collection), or a free list such as the selection.
+    // The nodes of a tree or node (hidden ones included; the visible ones also stand in the TreeView's own
+    // collection), or a free list such as the selection.
     public class NodeCollection : IEnumerable<Node>
     {
         private readonly TreeNodeCollection _Inner;
-        private readonly List<Node> _List;
+        private readonly List<Node> _List = new List<Node>();
+        internal readonly Node OwnerNode;
 
-        internal NodeCollection(TreeNodeCollection inner) { _Inner = inner; }
-        internal NodeCollection() { _List = new List<Node>(); }
+        internal NodeCollection(TreeNodeCollection inner, Node ownerNode) { _Inner = inner; OwnerNode = ownerNode; }
+        internal NodeCollection() { }
 
-        public int Count => _Inner?.Count ?? _List.Count;
-        public Node this[int index] => _Inner != null ? (Node)_Inner[index] : _List[index];
+        public int Count => _List.Count;
+        public Node this[int index] => _List[index];
 
         public int Add(Node node) => Add(node, eTreeAction.Code);
 
         public int Add(Node node, eTreeAction action)
         {
-            if (_Inner != null) return _Inner.Add(node);
-            _List.Add(node);
+            Insert(_List.Count, node, action);
             return _List.Count - 1;
         }
 
@@ -197,27 +215,43 @@ namespace DevComponents.AdvTree
 
         public void Insert(int index, Node node, eTreeAction action)
         {
-            if (_Inner != null) _Inner.Insert(index, node); else _List.Insert(index, node);
+            if (_Inner != null) node.Owner?.Remove(node);
+            _List.Insert(index, node);
+            if (_Inner == null) return;
+            node.Owner = this;
+            if (node.Visible) _Inner.Insert(ViewIndex(node), node);
+        }
+
+        private int ViewIndex(Node node) => _List.TakeWhile(n => n != node).Count(n => n.Visible);
+
+        internal void VisibilityChanged(Node node)
+        {
+            if (_Inner == null) return;
+            if (node.Visible) _Inner.Insert(ViewIndex(node), node); else _Inner.Remove(node);
         }
 
         public void Remove(Node node) => Remove(node, eTreeAction.Code);
 
         public void Remove(Node node, eTreeAction action)
         {
-            if (_Inner != null) _Inner.Remove(node); else _List.Remove(node);
+            if (!_List.Remove(node)) return;
+            if (_Inner == null) return;
+            _Inner.Remove(node);
+            node.Owner = null;
         }
 
-        public void RemoveAt(int index) { if (_Inner != null) _Inner.RemoveAt(index); else _List.RemoveAt(index); }
-        public void Clear() { if (_Inner != null) _Inner.Clear(); else _List.Clear(); }
-        public bool Contains(Node node) => _Inner?.Contains(node) ?? _List.Contains(node);
-        public int IndexOf(Node node) => _Inner?.IndexOf(node) ?? _List.IndexOf(node);
-        public void CopyTo(Node[] array, int index) { for (int i = 0; i < Count; i++) array[index + i] = this[i]; }
+        public void RemoveAt(int index) => Remove(_List[index]);
 
-        public IEnumerator<Node> GetEnumerator()
+        public void Clear()
         {
-            for (int i = 0; i < Count; i++) yield return this[i];
+            if (_Inner != null) { foreach (var n in _List) n.Owner = null; _Inner.Clear(); }
+            _List.Clear();
         }
 
+        public bool Contains(Node node) => _List.Contains(node);
+        public int IndexOf(Node node) => _List.IndexOf(node);
+        public void CopyTo(Node[] array, int index) => _List.CopyTo(array, index);
+        public IEnumerator<Node> GetEnumerator() => _List.ToList().GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
 
@@ -230,20 +264,24 @@ namespace DevComponents.AdvTree
 
     public delegate void AdvTreeNodeEventHandler(object sender, AdvTreeNodeEventArgs e);
 
-    public class TreeDragDropEventArgs : AdvTreeNodeEventArgs
+    public class AdvTreeMultiNodeCancelEventArgs : AdvTreeNodeEventArgs
+    {
+        public AdvTreeMultiNodeCancelEventArgs(eTreeAction action, Node[] nodes) : base(action, nodes.FirstOrDefault()) { Nodes = nodes; }
+        public Node[] Nodes { get; }
+        public bool Cancel { get; set; }
+    }
+
+    public class TreeDragDropEventArgs : AdvTreeMultiNodeCancelEventArgs
     {
         public TreeDragDropEventArgs(eTreeAction action, Node[] nodes, Node oldParentNode, Node newParentNode)
-            : base(action, nodes.FirstOrDefault())
+            : base(action, nodes)
         {
-            Nodes = nodes;
             OldParentNode = oldParentNode;
             NewParentNode = newParentNode;
         }
 
-        public Node[] Nodes { get; }
         public Node OldParentNode { get; }
         public Node NewParentNode { get; }
-        public bool Cancel { get; set; }
     }
 
     public delegate void TreeDragDropEventHandler(object sender, TreeDragDropEventArgs e);
@@ -274,7 +312,7 @@ namespace DevComponents.AdvTree
             DrawMode = TreeViewDrawMode.OwnerDrawText;
             HideSelection = false;
             ShowNodeToolTips = true;
-            _Nodes = new NodeCollection(base.Nodes);
+            _Nodes = new NodeCollection(base.Nodes, null);
             Columns = new ColumnHeaderCollection(this);
             AllowDrop = true;
         }
@@ -298,6 +336,7 @@ namespace DevComponents.AdvTree
         public Color GridLinesColor { get; set; } = Color.LightGray;
         public ElementStyle BackgroundStyle { get; } = new ElementStyle();
         public ElementStyle NodeStyle { get; set; }
+        public ElementStyle NodeStyleSelected { get; set; }
         public NodeConnector NodesConnector { get; set; }
         public Collection<ElementStyle> Styles { get; } = new Collection<ElementStyle>();
         public eSelectionStyle SelectionBoxStyle { get; set; }
@@ -441,9 +480,9 @@ namespace DevComponents.AdvTree
             if (_ColumnLefts == null) LayoutColumns(e.Graphics);
 
             bool selected = _SelectedNodes.Contains(node) || (e.State & TreeNodeStates.Selected) != 0;
-            var style = selected && node.StyleSelected != null ? node.StyleSelected : node.Style ?? NodeStyle;
+            var style = selected && (node.StyleSelected ?? NodeStyleSelected) != null ? node.StyleSelected ?? NodeStyleSelected : node.Style ?? NodeStyle;
             Font font = style?.Font ?? node.NodeFont ?? Font;
-            Color fore = selected && node.StyleSelected == null ? SystemColors.HighlightText
+            Color fore = selected && style != (node.StyleSelected ?? NodeStyleSelected) ? SystemColors.HighlightText
                 : style != null && !style.ResolvedTextColor.IsEmpty ? style.ResolvedTextColor : ForeColor;
             Color back = selected ? SystemColors.Highlight : style != null && !style.ResolvedBackColor.IsEmpty ? style.ResolvedBackColor : BackColor;
 
@@ -517,11 +556,7 @@ namespace DevComponents.AdvTree
             var drop = new TreeDragDropEventArgs(eTreeAction.Mouse, nodes, nodes[0].Parent, args.ParentNode);
             BeforeNodeDrop?.Invoke(this, drop);
             if (drop.Cancel) return;
-            foreach (var n in nodes)
-            {
-                n.Remove();
-                args.ParentNode.Nodes.Add(n, eTreeAction.Mouse);
-            }
+            foreach (var n in nodes) args.ParentNode.Nodes.Add(n, eTreeAction.Mouse);
             args.ParentNode.Expand();
             AfterNodeDrop?.Invoke(this, drop);
         }

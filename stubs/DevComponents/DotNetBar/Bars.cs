@@ -109,6 +109,8 @@ namespace DevComponents.DotNetBar
         public bool Stretch { get; set; }
         public bool TabNavigation { get; set; }
         public bool CloseSingleTab { get; set; }
+        public bool RoundCorners { get; set; }
+        public Color SingleLineColor { get; set; }
         public eDockSide DockSide { get; set; }
         public eTabStripAlignment DockTabAlignment
         {
@@ -259,6 +261,12 @@ namespace DevComponents.DotNetBar
         public bool UseCustomizeDialog { get; set; }
         public bool UseExternalCustomization { get; set; }
 
+        public RibbonTabItem SelectedRibbonTabItem
+        {
+            get => Items.OfType<RibbonTabItem>().FirstOrDefault(t => t.Checked);
+            set { if (value != null) SelectTab(value); }
+        }
+
         protected override bool ShowsItem(BaseItem item)
         {
             if (item is RibbonTabItem tab)
@@ -308,13 +316,15 @@ namespace DevComponents.DotNetBar
         public string Symbol { get; set; }
         public float SymbolSize { get; set; }
         public Image Image { get; set; }
+        public int CenterButtonDiameter { get; set; } = 32;
+        public Point MenuLocation { get; set; } = Point.Empty;
 
         protected override void OnClick(EventArgs e)
         {
             base.OnClick(e);
             _Menu.Items.Clear();
             foreach (var item in Items) ItemViews.Add(item, _Menu.Items, true);
-            _Menu.Show(this, new Point(0, Height));
+            if (MenuLocation.IsEmpty) _Menu.Show(this, new Point(0, Height)); else _Menu.Show(MenuLocation);
         }
 
         protected override void OnPaint(PaintEventArgs e)
@@ -454,8 +464,11 @@ namespace DevComponents.DotNetBar
         public SuperTooltipInfo() { }
         public SuperTooltipInfo(string headerText, string footerText, string bodyText, Image bodyImage, Image footerImage, eTooltipColor color)
         {
-            HeaderText = headerText; FooterText = footerText; BodyText = bodyText; Color = color;
+            HeaderText = headerText; FooterText = footerText; BodyText = bodyText; BodyImage = bodyImage; FooterImage = footerImage; Color = color;
         }
+
+        public Image BodyImage { get; set; }
+        public Image FooterImage { get; set; }
 
         public string HeaderText { get; set; }
         public string FooterText { get; set; }

@@ -80,6 +80,7 @@ namespace DevComponents.DotNetBar
         public int PaddingTop { get => Padding.Top; set => Padding = new Padding(Padding.Left, value, Padding.Right, Padding.Bottom); }
         public int PaddingBottom { get => Padding.Bottom; set => Padding = new Padding(Padding.Left, Padding.Top, Padding.Right, value); }
         public eImagePosition ImagePosition { get; set; }
+        public int ImageTextSpacing { get; set; }
 
         private StringAlignment _TextAlignment = StringAlignment.Near;
         private StringAlignment _TextLineAlignment = StringAlignment.Center;
@@ -130,6 +131,28 @@ namespace DevComponents.DotNetBar
         public bool FadeEffect { get; set; }
         public bool FocusCuesEnabled { get; set; } = true;
         public eHotTrackingStyle HotTrackingStyle { get; set; }
+        public EllipticalShapeDescriptor Shape { get; set; }
+        public int ImageTextSpacing { get; set; }
+        public string Tooltip { get => _Tip.GetToolTip(this); set => _Tip.SetToolTip(this, value); }
+
+        private readonly ToolTip _Tip = new ToolTip();
+        private bool _Checked;
+
+        // A checked button stays pressed (drawn in the highlight colour).
+        public bool Checked
+        {
+            get => _Checked;
+            set
+            {
+                _Checked = value;
+                FlatStyle = value ? FlatStyle.Flat : FlatStyle.Standard;
+                FlatAppearance.BorderColor = SystemColors.Highlight;
+                FlatAppearance.CheckedBackColor = SystemColors.GradientActiveCaption;
+                BackColor = value ? SystemColors.GradientActiveCaption : SystemColors.Control;
+                UseVisualStyleBackColor = !value;
+            }
+        }
+
         public eButtonTextAlignment TextAlignment
         {
             get => TextAlign == ContentAlignment.MiddleLeft ? eButtonTextAlignment.Left

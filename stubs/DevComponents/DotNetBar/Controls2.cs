@@ -274,6 +274,8 @@ namespace DevComponents.DotNetBar
     {
         private Control _AttachedControl;
 
+        public Image Image { get; set; }
+
         public Control AttachedControl
         {
             get => _AttachedControl;

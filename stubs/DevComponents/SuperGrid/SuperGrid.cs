@@ -91,6 +91,14 @@ namespace DevComponents.DotNetBar.SuperGrid
         public SuperGridControl SuperGrid => GridPanel?.Control;
         public object Tag { get; set; }
         public virtual bool IsSelected { get; set; }
+
+        // Scrolls the grid so the row, cell or column is in view.
+        public void EnsureVisible()
+        {
+            if (this is GridRow r) SuperGrid?.EnsureRowVisible(r);
+            else if (this is GridCell c && c.GridRow != null) { SuperGrid?.EnsureRowVisible(c.GridRow); if (c.GridColumn != null) SuperGrid?.EnsureColumnVisible(c.GridColumn); }
+            else if (this is GridColumn col) SuperGrid?.EnsureColumnVisible(col);
+        }
     }
 
     public class GridItemsCollection : Collection<GridElement>
@@ -142,6 +150,7 @@ namespace DevComponents.DotNetBar.SuperGrid
         public GridCellCollection Cells { get; }
         public CellVisualStyles CellStyles { get; } = new CellVisualStyles();
         public int RowHeight { get; set; }
+        public bool AllowSelection { get; set; } = true;
         public bool Visible { get => _Visible; set { _Visible = value; GridPanel?.ModelChanged(); } }
         public int Index => GridPanel?.Rows.IndexOf(this) ?? -1;
         public int RowIndex => Index;
@@ -153,7 +162,6 @@ namespace DevComponents.DotNetBar.SuperGrid
             set => GridPanel?.SelectRow(this, value);
         }
 
-        public void EnsureVisible() => GridPanel?.Control?.EnsureRowVisible(this);
         public void SetActive(bool active) { if (active) GridPanel?.SetActiveRow(this); }
     }
 
@@ -212,6 +220,7 @@ namespace DevComponents.DotNetBar.SuperGrid
         public int StartDisplayIndex { get; set; }
         public int EndDisplayIndex { get; set; }
         public CellVisualStyles HeaderStyles { get; } = new CellVisualStyles();
+        public int RowHeight { get; set; }
     }
 
     public class GridColumn : GridElement
@@ -237,6 +246,7 @@ namespace DevComponents.DotNetBar.SuperGrid
         public ColumnResizeMode ResizeMode { get; set; }
         public ColumnAutoSizeMode AutoSizeMode { get; set; }
         public int MinimumWidth { get; set; }
+        public string ToolTip { get; set; }
         public CellVisualStyles CellStyles { get; } = new CellVisualStyles();
         public CellVisualStyles HeaderStyles { get; } = new CellVisualStyles();
         public Control EditControl { get; private set; }
@@ -365,7 +375,8 @@ namespace DevComponents.DotNetBar.SuperGrid
 
         public void ClearSelectedRows() { foreach (var r in Rows.OfType<GridRow>()) SelectRow(r, false); }
         public void ClearSelectedCells() => Control?.ClearSelection();
-        public bool SetActiveRow(GridContainer row) => Control?.SetActiveRow(row as GridRow) ?? false;
+        public bool SetActiveRow(GridElement row) => Control?.SetActiveRow(row as GridRow) ?? false;
+        public int VisibleRowCount => Rows.OfType<GridRow>().Count(r => r.Visible);
 
         public SelectedElementCollection GetSelectedElements() => Control?.GetSelectedElements() ?? new SelectedElementCollection(new GridElement[0]);
         public SelectedElementCollection GetSelectedRows() => new SelectedElementCollection(SelectedRows);

@@ -3,7 +3,6 @@ using DocumentFormat.OpenXml.Wordprocessing;
 using lanneTec.Document.Elements;
 using lanneTec.Document.Generators;
 using lanneTec.Document.Generators.Attributes;
-using lanneTec.Document.Generators.StyleFiles;
 using System;
 using System.Collections.Generic;
 using System.Linq;

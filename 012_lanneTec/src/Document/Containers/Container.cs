@@ -5,6 +5,7 @@ using System.Collections.Generic;
 using lanneTec.Document.Blocks;
 using lanneTec.Document.Elements;
 using lanneTec.Document.Generators.Attributes;
+using Attribute = lanneTec.Document.Generators.Attributes.Attribute;
 
 #endregion
 

@@ -7,9 +7,9 @@ using DocumentFormat.OpenXml;
 using DocumentFormat.OpenXml.Wordprocessing;
 
 using lanneTec.Document.Blocks;
-using lanneTec.Document.Constants;
 using lanneTec.Document.Elements;
 using lanneTec.Document.Generators.Attributes;
+using Attribute = lanneTec.Document.Generators.Attributes.Attribute;
 
 #endregion
 

@@ -7,7 +7,6 @@ using DocumentFormat.OpenXml.Packaging;
 using DocumentFormat.OpenXml.Wordprocessing;
 
 using lanneTec;
-using dorvitecBookmarks;
 using lanneTec.Document.Containers;
 
 #endregion

@@ -6,8 +6,6 @@ using
 using DocumentFormat.OpenXml.Packaging;
 using DocumentFormat.OpenXml.Wordprocessing;
 
-using dorvitecBookmarks;
-using lanneTec.Document.Attachments;
 #endregion
 
 namespace lanneTec.Document.Renderers
