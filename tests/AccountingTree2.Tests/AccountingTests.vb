@@ -88,12 +88,12 @@ Public Class AccountingTests
             Accounting.FillItemTreeview(loTree, loPlan, True, True)
             Dim loRowA = loTree.Nodes(0).Nodes.Single(Function(n) n.Tag Is loPlan.FindItem(".*.A"))
             Assert.Equal(loTree.Columns.Count, loRowA.Cells.Count)
-            Assert.Equal(CStr(1150D), loRowA.Cells(loTree.Columns.Select(Function(c) c.Text).ToList().IndexOf("2023")).Text)
+            Assert.Equal(CStr(1150D), loRowA.Cells(loTree.Columns.Cast(Of DevComponents.AdvTree.ColumnHeader)().Select(Function(c) c.Text).ToList().IndexOf("2023")).Text)
 
             Accounting.FillNodeTreeview(loTree, loRoot, False)
             Dim loRow1 = loTree.Nodes(0).Nodes.Single(Function(n) n.Tag Is loRoot.FindNodes(".*.1").Single())
             Assert.Equal(loTree.Columns.Count, loRow1.Cells.Count)
-            Assert.StartsWith(Format(200.0, "C") & " / 1", loRow1.Cells(loTree.Columns.Select(Function(c) c.Text).ToList().IndexOf("2023 Vorträge")).Text)
+            Assert.StartsWith(Format(200.0, "C") & " / 1", loRow1.Cells(loTree.Columns.Cast(Of DevComponents.AdvTree.ColumnHeader)().Select(Function(c) c.Text).ToList().IndexOf("2023 Vorträge")).Text)
         End Using
     End Sub
 

@@ -17,7 +17,6 @@ namespace DevComponents.AdvTree
     public class NodeConnector : Component
     {
         public Color LineColor { get; set; } = SystemColors.ControlText;
-        public int LineWidth { get; set; } = 1;
     }
 
     public class ColumnWidth
@@ -42,10 +41,6 @@ namespace DevComponents.AdvTree
         public bool Visible { get; set; } = true;
         public ColumnWidth Width { get; } = new ColumnWidth();
         public ElementStyle StyleNormal { get; set; }
-        public bool SortingEnabled { get; set; } = true;
-        public bool Editable { get; set; } = true;
-        public int MinimumWidth { get; set; }
-        public string DataFieldName { get; set; }
     }
 
     public class ColumnHeaderCollection : System.Collections.CollectionBase
@@ -87,7 +82,6 @@ namespace DevComponents.AdvTree
         public bool TextMarkupEnabled { get; set; } = true;
         public ElementStyle StyleNormal { get; set; }
         public ElementStyle StyleSelected { get; set; }
-        public bool Editable { get; set; } = true;
         public string TextDisplayFormat { get; set; }
 
         // The text as shown: formatted by TextDisplayFormat where the text is a number or a date.
@@ -161,8 +155,6 @@ namespace DevComponents.AdvTree
         public ElementStyle Style { get; set; }
         public ElementStyle StyleSelected { get; set; }
         public string TagString { get; set; }
-        public object DataKey { get; set; }
-        public bool Editable { get; set; } = true;
 
         public new string Text { get => _Cells[0].Text; set => _Cells[0].Text = value; }
         public string Tooltip { get => ToolTipText; set => ToolTipText = value; }
@@ -181,6 +173,7 @@ namespace DevComponents.AdvTree
         }
 
         public void CollapseAll() => Collapse(false);
+        public void ExpandAll(eTreeAction action) => ExpandAll();
 
         internal void SetBaseText(string text) { base.Text = text; }
 
@@ -354,6 +347,12 @@ namespace DevComponents.AdvTree
         public event TreeDragFeedbackEventHander NodeDragFeedback;
         public event TreeDragDropEventHandler BeforeNodeDrop;
         public event TreeDragDropEventHandler AfterNodeDrop;
+
+        public void EndUpdate(bool performLayoutAndRefresh)
+        {
+            EndUpdate();
+            if (performLayoutAndRefresh) InvalidateLayout();
+        }
 
         public void BeginInit() { }
         public void EndInit() { }

@@ -14,7 +14,6 @@ namespace DevComponents.DotNetBar.Charts.Style
         public Background() { }
         public Background(Color color) { Color1 = color; }
         public Color Color1 { get; set; } = Color.Empty;
-        public Color Color2 { get; set; } = Color.Empty;
     }
 
     public class BorderColor

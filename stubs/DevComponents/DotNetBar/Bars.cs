@@ -108,7 +108,6 @@ namespace DevComponents.DotNetBar
         public bool IsMaximized { get; set; }
         public bool Stretch { get; set; }
         public bool TabNavigation { get; set; }
-        public bool CloseSingleTab { get; set; }
         public bool RoundCorners { get; set; }
         public Color SingleLineColor { get; set; }
         public eDockSide DockSide { get; set; }
@@ -299,7 +298,6 @@ namespace DevComponents.DotNetBar
     public class RadialMenuColorTable
     {
         public Color RadialMenuItemDisabledForeground { get; set; }
-        public Color RadialMenuBackground { get; set; }
     }
 
     // A round button that opens its items as a menu.
@@ -464,11 +462,10 @@ namespace DevComponents.DotNetBar
         public SuperTooltipInfo() { }
         public SuperTooltipInfo(string headerText, string footerText, string bodyText, Image bodyImage, Image footerImage, eTooltipColor color)
         {
-            HeaderText = headerText; FooterText = footerText; BodyText = bodyText; BodyImage = bodyImage; FooterImage = footerImage; Color = color;
+            HeaderText = headerText; FooterText = footerText; BodyText = bodyText; BodyImage = bodyImage; Color = color;
         }
 
         public Image BodyImage { get; set; }
-        public Image FooterImage { get; set; }
 
         public string HeaderText { get; set; }
         public string FooterText { get; set; }

@@ -24,7 +24,6 @@ namespace DevComponents.DotNetBar
         public eDotNetBarStyle ColorSchemeStyle { get; set; }
         public Color DisabledBackColor { get; set; } = Color.Empty;
         public bool AntiAlias { get; set; }
-        public bool ShowFocusRectangle { get; set; }
 
         [Browsable(true), EditorBrowsable(EditorBrowsableState.Always)]
         public override string Text { get => base.Text; set { base.Text = value; Invalidate(); } }
@@ -74,9 +73,6 @@ namespace DevComponents.DotNetBar
         public bool SingleLineColor { get; set; }
         public Color BorderColor { get; set; }
         public eBorderSide BorderSide { get; set; }
-        public eStyleBorderType BorderType { get; set; }
-        public int PaddingLeft { get => Padding.Left; set => Padding = new Padding(value, Padding.Top, Padding.Right, Padding.Bottom); }
-        public int PaddingRight { get => Padding.Right; set => Padding = new Padding(Padding.Left, Padding.Top, value, Padding.Bottom); }
         public int PaddingTop { get => Padding.Top; set => Padding = new Padding(Padding.Left, value, Padding.Right, Padding.Bottom); }
         public int PaddingBottom { get => Padding.Bottom; set => Padding = new Padding(Padding.Left, Padding.Top, Padding.Right, value); }
         public eImagePosition ImagePosition { get; set; }
@@ -174,10 +170,6 @@ namespace DevComponents.DotNetBar
 
     public class Office2007Form : Form
     {
-        public bool EnableGlass { get; set; }
-        public bool RenderFormIcon { get; set; } = true;
-        public bool RenderFormText { get; set; } = true;
-        public bool CloseEnabled { get; set; } = true;
     }
 
     public class Office2007RibbonForm : Office2007Form
@@ -187,9 +179,6 @@ namespace DevComponents.DotNetBar
     // DotNetBar's message box: shows the system's message box.
     public static class MessageBoxEx
     {
-        public static bool EnableGlass { get; set; }
-        public static bool UseSystemLocalizedString { get; set; }
-
         public static DialogResult Show(string text) => MessageBox.Show(text);
         public static DialogResult Show(string text, string caption) => MessageBox.Show(text, caption);
         public static DialogResult Show(string text, string caption, MessageBoxButtons buttons) => MessageBox.Show(text, caption, buttons);
@@ -209,8 +198,7 @@ namespace DevComponents.DotNetBar.Controls
     {
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         public ElementStyle BackgroundStyle { get; } = new ElementStyle();
-        public eDotNetBarStyle Style { get; set; }
+        public new eDotNetBarStyle Style { get; set; }
         public bool FocusCuesEnabled { get; set; }
-        public bool TextVisible { get; set; }
     }
 }

@@ -95,7 +95,6 @@ namespace DevComponents.DotNetBar.Controls
         public Color CanvasColor { get; set; } = SystemColors.Control;
         public eDotNetBarStyle ColorSchemeStyle { get; set; }
         public Color DisabledBackColor { get; set; } = Color.Empty;
-        public bool DrawTitleBox { get; set; }
     }
 
     public class ReflectionImage : PictureBox
@@ -139,7 +138,7 @@ namespace DevComponents.DotNetBar.Controls
         public AdvTree.AdvTree AdvTree { get; }
         public AdvTree.NodeCollection Nodes => AdvTree.Nodes;
         public AdvTree.ColumnHeaderCollection Columns => AdvTree.Columns;
-        public new ImageList ImageList { get => AdvTree.ImageList; set => AdvTree.ImageList = value; }
+        public ImageList ImageList { get => AdvTree.ImageList; set => AdvTree.ImageList = value; }
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         public ElementStyle BackgroundStyle { get; } = new ElementStyle();
         public InputButtonSettings ButtonDropDown { get; } = new InputButtonSettings();
@@ -188,7 +187,15 @@ namespace DevComponents.DotNetBar
         public object Tag { get; set; }
         public Image Image { get; set; }
         public CheckState CheckState { get; set; }
+        internal ListBoxAdv Owner;
         public override string ToString() => Text ?? "";
+
+        // Selects or deselects the item in the list that holds it.
+        public void SetIsSelected(bool value, eEventSource source)
+        {
+            int i = Owner == null ? -1 : Owner.Items.IndexOf(this);
+            if (i >= 0) Owner.SetSelected(i, value);
+        }
         public int CompareTo(object obj) => string.Compare(ToString(), obj?.ToString(), StringComparison.CurrentCulture);
     }
 
@@ -197,13 +204,26 @@ namespace DevComponents.DotNetBar
     // The items of a ListBoxAdv (over the ListBox's own collection), sortable by text.
     public class ListBoxAdvItemCollection : IEnumerable
     {
+        private readonly ListBoxAdv _Owner;
         private readonly ListBox.ObjectCollection _Inner;
-        internal ListBoxAdvItemCollection(ListBox.ObjectCollection inner) { _Inner = inner; }
+        internal ListBoxAdvItemCollection(ListBoxAdv owner, ListBox.ObjectCollection inner) { _Owner = owner; _Inner = inner; }
 
         public int Count => _Inner.Count;
         public object this[int index] => _Inner[index];
-        public int Add(object item) => _Inner.Add(item);
-        public void Remove(object item) => _Inner.Remove(item);
+        public int IndexOf(object item) => _Inner.IndexOf(item);
+
+        public int Add(object item)
+        {
+            if (item is ListBoxItem li) li.Owner = _Owner;
+            return _Inner.Add(item);
+        }
+
+        public void Remove(object item)
+        {
+            _Inner.Remove(item);
+            if (item is ListBoxItem li && li.Owner == _Owner) li.Owner = null;
+        }
+
         public void Clear() => _Inner.Clear();
 
         public void Sort()
@@ -220,14 +240,14 @@ namespace DevComponents.DotNetBar
     {
         public ListBoxAdv()
         {
-            _Items = new ListBoxAdvItemCollection(base.Items);
+            _Items = new ListBoxAdvItemCollection(this, base.Items);
             base.SelectionMode = System.Windows.Forms.SelectionMode.MultiExtended;
         }
 
         private readonly ListBoxAdvItemCollection _Items;
 
         public new ListBoxAdvItemCollection Items => _Items;
-        public new List<object> SelectedItems => base.SelectedItems.Cast<object>().ToList();
+        public new List<ListBoxItem> SelectedItems => base.SelectedItems.OfType<ListBoxItem>().ToList();
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         public ElementStyle BackgroundStyle { get; } = new ElementStyle();
         public string CheckStateMember { get; set; }
@@ -310,7 +330,7 @@ namespace DevComponents.DotNetBar
 
         public int SelectedTabIndex { get => SelectedIndex; set => SelectedIndex = value; }
 
-        public SuperTabItem SelectedTab
+        public new SuperTabItem SelectedTab
         {
             get => Tabs.OfType<SuperTabItem>().FirstOrDefault(t => t.AttachedControl == SelectedTab2);
             set { if (value?.AttachedControl is TabPage p) SelectedTab2 = p; }

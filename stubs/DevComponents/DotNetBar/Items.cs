@@ -132,8 +132,6 @@ namespace DevComponents.DotNetBar
         public eImagePosition ImagePosition { get; set; }
         public int SubItemsExpandWidth { get; set; }
         public bool AutoExpandOnClick { get; set; }
-        public bool AutoCheckOnClick { get; set; }
-        public string OptionGroup { get; set; }
         public eHotTrackingStyle HotTrackingStyle { get; set; }
         public Size ImageFixedSize { get; set; }
         public int ImagePaddingHorizontal { get; set; }
@@ -152,12 +150,6 @@ namespace DevComponents.DotNetBar
                 if (View is ToolStripButton b) b.Checked = value;
                 else if (View is ToolStripMenuItem m) m.Checked = value;
             }
-        }
-
-        protected override void OnClick()
-        {
-            if (AutoCheckOnClick) Checked = !Checked;
-            base.OnClick();
         }
 
         internal override ToolStripItem CreateView(bool inMenu)
@@ -196,7 +188,6 @@ namespace DevComponents.DotNetBar
         public StringAlignment TextLineAlignment { get; set; }
         public Image Image { get; set; }
         public eBorderSide BorderSide { get; set; }
-        public eBorderType BorderType { get; set; }
         public int Width { get; set; }
 
         internal override ToolStripItem CreateView(bool inMenu)
@@ -214,7 +205,6 @@ namespace DevComponents.DotNetBar
 
         public Image CheckBoxImageChecked { get; set; }
         public Image CheckBoxImageUnChecked { get; set; }
-        public bool ThreeState { get; set; }
         public event EventHandler CheckedChanged;
 
         public bool Checked
@@ -262,9 +252,6 @@ namespace DevComponents.DotNetBar
         public ElementStyle TitleMouseOverStyle { get; } = new ElementStyle();
         public eOrientation LayoutOrientation { get; set; }
         public int ItemSpacing { get; set; }
-        public bool MultiLine { get; set; }
-        public eItemAlignment HorizontalItemAlignment { get; set; }
-        public eItemAlignment VerticalItemAlignment { get; set; }
         public Size MinimumSize { get; set; }
     }
 

@@ -62,8 +62,6 @@ namespace DevComponents.DotNetBar
         public int BorderBottomWidth { get; set; }
         public int BorderLeftWidth { get; set; }
         public int BorderRightWidth { get; set; }
-        public int PaddingLeft { get; set; }
-        public int PaddingRight { get; set; }
         public int PaddingTop { get; set; }
         public int PaddingBottom { get; set; }
         public eStyleTextAlignment TextAlignment { get; set; }
@@ -83,7 +81,6 @@ namespace DevComponents.DotNetBar
     {
         public Color Color { get; set; } = Color.Empty;
         public eColorSchemePart ColorSchemePart { get; set; }
-        public int Alpha { get; set; } = 255;
         public Color GetColor() => !Color.IsEmpty ? Color : ColorScheme.Resolve(ColorSchemePart);
     }
 

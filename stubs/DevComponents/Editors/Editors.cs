@@ -113,6 +113,5 @@ namespace DevComponents.DotNetBar.Layout
         public Size MinSize { get; set; }
         public eLayoutPosition TextPosition { get; set; }
         public eLayoutSizeType WidthType { get; set; }
-        public eLayoutSizeType HeightType { get; set; }
     }
 }

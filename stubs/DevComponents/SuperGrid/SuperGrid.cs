@@ -245,7 +245,6 @@ namespace DevComponents.DotNetBar.SuperGrid
         public SortIndicator SortIndicator { get; set; }
         public ColumnResizeMode ResizeMode { get; set; }
         public ColumnAutoSizeMode AutoSizeMode { get; set; }
-        public int MinimumWidth { get; set; }
         public string ToolTip { get; set; }
         public CellVisualStyles CellStyles { get; } = new CellVisualStyles();
         public CellVisualStyles HeaderStyles { get; } = new CellVisualStyles();
@@ -309,7 +308,6 @@ namespace DevComponents.DotNetBar.SuperGrid
     {
         public SelectedElementCollection(IEnumerable<GridElement> items) : base(items) { }
         public List<GridCell> GetCells() => this.OfType<GridCell>().ToList();
-        public List<GridRow> GetRows() => this.OfType<GridRow>().ToList();
     }
 
     public class GridPanel : GridContainer
@@ -486,6 +484,7 @@ namespace DevComponents.DotNetBar.SuperGrid
             AllowUserToResizeRows = false;
             RowHeadersVisible = false;
             AutoGenerateColumns = false;
+            BackgroundColor = SystemColors.Window;
             PrimaryGrid = new GridPanel { Control = this };
         }
 
@@ -499,7 +498,7 @@ namespace DevComponents.DotNetBar.SuperGrid
 
         public new event EventHandler<GridEventArgs> SelectionChanged;
         public new event EventHandler<GridCellValueChangedEventArgs> CellValueChanged;
-        public event EventHandler<GridEditEventArgs> EndEdit;
+        public new event EventHandler<GridEditEventArgs> EndEdit;
         public new event EventHandler<GridCellMouseEventArgs> CellMouseMove;
 
         public GridRow ActiveRow
@@ -573,7 +572,8 @@ namespace DevComponents.DotNetBar.SuperGrid
                             Visible = c.Visible,
                             ReadOnly = c.ReadOnly || !c.AllowEdit,
                             SortMode = DataGridViewColumnSortMode.Programmatic,
-                            Frozen = Columns.Count < PrimaryGrid.FrozenColumnCount
+                            Frozen = Columns.Count < PrimaryGrid.FrozenColumnCount,
+                            ToolTipText = c.ToolTip
                         };
                         if (c.HeaderStyles.Default.Font != null) col.HeaderCell.Style.Font = c.HeaderStyles.Default.Font;
                         Columns.Add(col);
@@ -717,7 +717,8 @@ namespace DevComponents.DotNetBar.SuperGrid
             Sync();
             return base.SelectedCells.Cast<DataGridViewCell>()
                 .OrderBy(c => c.RowIndex).ThenBy(c => c.ColumnIndex)
-                .Select(c => ModelCell(c.RowIndex, c.ColumnIndex)).Where(c => c != null && c.AllowSelection).ToList();
+                .Select(c => ModelCell(c.RowIndex, c.ColumnIndex))
+                .Where(c => c != null && c.AllowSelection && c.GridRow.AllowSelection && (c.GridColumn?.AllowSelection ?? true)).ToList();
         }
 
         internal IEnumerable<GridColumn> ModelSelectedColumns()
