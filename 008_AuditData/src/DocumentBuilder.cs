@@ -7,10 +7,8 @@ using lanneTec.Document.Blocks;
 using lanneTec.Elements;
 using lanneTec.Document.Renderers;
 using lanneTec.Document.Generators;
-using AuditData.Facts;
 using AuditData.TreeNodes.Branches;
 using ValbeTo;
-using AuditDAO.DataSetProjectTableAdapters;
 using AuditData.TreeNodes;
 
 namespace AuditData
@@ -111,7 +109,7 @@ namespace AuditData
                         loParentChapter = (ChapterNode)orChildNode.FindParentTypeNode(typeof(ChapterNode));
                     }
 
-                    label.Justification = DOCXGenerator.JustificationTypes.center;
+                    label.Justification = DOCXGenerator.JustificationTypes.Center;
                     if (loParentChapter != null)
                     {
                         // Only the last list entry gets the chapter link prefix, and only when

@@ -4,10 +4,10 @@ namespace AuditData.CustomAttributes
 {
     /// <summary>A multi edit enabled.</summary>
     [AttributeUsage(AttributeTargets.Field | System.AttributeTargets.Property, Inherited = true)]
-    public class MultiEditEnabled : Attribute
+    public class MultiEditEnabledAttribute : Attribute
     {
         /// <summary>Constructor.</summary>
-        public MultiEditEnabled()
+        public MultiEditEnabledAttribute()
         {
         }
     }

@@ -806,7 +806,7 @@ namespace AuditData.Handler
                     {
                         // The display text is cropped by TextCrop with the arguments 500 and 5
                         // before AddAdaptionNode shortens it further to 200 characters.
-                        lsDetailText = ((AdaptionParagraphNode)poItem.DeclarationNode).GetAdaptionDisplayText().TextCrop(500,5,false);
+                        lsDetailText = StringFunctions.TextCrop(((AdaptionParagraphNode)poItem.DeclarationNode).GetAdaptionDisplayText(), 500, 5, false);
                     }
                     AddAdaptionNode(loADNodeToAdd, poClassRoot, poDocumentRoot, poDialogRoot, lsDetailText);
                 }

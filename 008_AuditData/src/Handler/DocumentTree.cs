@@ -7,18 +7,14 @@ using AuditData.DatastoreItems;
 using AuditData.Handler;
 using AuditData.Exceptions;
 using NLog;
-using AdonetExtensions;
 using AuditData.DatastoreItems.Branches;
 using ExpressionEvaluator;
-using AuditData.TreeNodes.Leaves;
 using AuditData.TreeNodes.Branches;
-using AuditData.TreeNodes.DependencyTree;
 using AuditData.Permissions;
 using System.Xml.Serialization;
 using auditDAO;
 using ValbeTo;
 using auditDAO.Records;
-using AuditData.Modules;
 
 namespace AuditData.Handler
 {

@@ -1,5 +1,4 @@
 using System;
-using AuditData.Resources;
 
 namespace AuditData.Permissions
 {

@@ -6,7 +6,6 @@ using System.Xml.Serialization;
 using AuditData.DatastoreItems.Contents;
 using AuditData.TreeNodes.Branches;
 using AuditData.TreeNodes;
-using AuditData.TreeNodes.Visitor;
 using AuditData.DatastoreItems;
 
 

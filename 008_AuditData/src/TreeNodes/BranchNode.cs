@@ -13,32 +13,18 @@ using lanneTec.Document;
 using lanneTec.Document.Blocks;
 using lanneTec.Document.Containers;
 using lanneTec.Document.Elements;
-using lanneTec.Exceptions;
-using lanneTec.Collections;
 using lanneTec.Document.DOCXStyles;
 
 using AuditData.Handler;
-using AuditData.EvalDataTable;
-using AuditData.HelperStuff;
-using AuditData.HelperStuff.dotNET_Stuff;
-using AuditData.HelperStuff.BranchBuilding;
-using AuditData.HelperStuff.Enumerations;
 
 using AuditData.DatastoreItems;
 using AuditData.DatastoreItems.Adaptions;
 using AuditData.DatastoreItems.Branches;
 using AuditData.DatastoreItems.Contents;
-using AuditData.DatastoreItems.Controls;
-using AuditData.DatastoreItems.Variables;
-using AuditData.DatastoreItems.Variables.Numerics;
-using AuditData.DatastoreItems.Elements;
-using AuditData.DatastoreItems.Elements.Footnotes;
 
 using AuditData.TreeNodes.ClassElements;
 using AuditData.TreeNodes.Contents;
 
-using AECCommon = COM_ExpressionEvaluator.Common;
-using AECImports = COM_ExpressionEvaluator.Imports;
 
 #endregion
 
@@ -112,6 +98,22 @@ namespace AuditData.TreeNodes {
 				}
 			}
 
+			/// <summary>
+			/// This method will create the DOM for the TocNode: a table of contents block in the
+			/// parent container
+			/// </summary>
+			public override void BuildDOM(bool pbIgnoreSwitches, DOM poDOM, StructureContainer poParentStructureContainer, Block poBlock, bool pbBuildClassElementsAsTextReferences, List<BaseNode> poMarkupNodes, Type poADNodeStopType = null) {
+				if(poDOM.StartNodeCallback != null) {
+					poDOM.StartNodeCallback(this);
+				}
+
+				if(IsHiddenInDocument()) {
+					return;
+				}
+
+				poParentStructureContainer.AddBlock(new TOCBlock(GetStyleAttributes(GetStyleName())));
+			}
+
 			public TocItem Item
 			{
 				get
@@ -160,6 +162,25 @@ namespace AuditData.TreeNodes {
 			// Delegate to set the appropriate item handler
 			internal override void SetItemReferenceHandler(Guid poItemKey, Datastore poDS, bool bAddNodeReference = true) {
 				SetItemReferenceHandler<ParagraphItem>(poItemKey, poDS, bAddNodeReference);
+			}
+
+
+			/// <summary>
+			/// This method will create the DOM for the SectionNode: a section block with the page
+			/// orientation of the item in the parent container
+			/// </summary>
+			public override void BuildDOM(bool pbIgnoreSwitches, DOM poDOM, StructureContainer poParentStructureContainer, Block poBlock, bool pbBuildClassElementsAsTextReferences, List<BaseNode> poMarkupNodes, Type poADNodeStopType = null) {
+				if(poDOM.StartNodeCallback != null) {
+					poDOM.StartNodeCallback(this);
+				}
+
+				if(IsHiddenInDocument()) {
+					return;
+				}
+
+				SectionBlock loSectionBlock = new SectionBlock(GetStyleAttributes(GetStyleName()));
+				loSectionBlock.SectionType = this.Item.PageOrientation;
+				poParentStructureContainer.AddBlock(loSectionBlock);
 			}
 
 
@@ -389,7 +410,7 @@ namespace AuditData.TreeNodes {
 			}
 
 			if (!lbIgnoreControlNodes) {
-			List<BaseNode>.Enumerator loChildNodeEnum = this.Nodes.GetEnumerator();
+			IEnumerator<BaseNode> loChildNodeEnum = this.Nodes.GetEnumerator();
 			BaseNode loChildNode;
 
 				((ParagraphBlock)poBlock).AddElement(loImage);
@@ -743,6 +764,66 @@ namespace AuditData.TreeNodes {
 				}
 			}
 
+			/// <summary>
+			/// This method will create the DOM for the TableCellNode: a cell in the given row with one
+			/// paragraph holding the content of the child nodes
+			/// </summary>
+			public override void BuildDOM(bool pbIgnoreSwitches, DOM poDOM, StructureContainer poParentStructureContainer, Block poBlock, bool pbBuildClassElementsAsTextReferences, List<BaseNode> poMarkupNodes, Type poADNodeStopType = null) {
+				if(poDOM.StartNodeCallback != null) {
+					poDOM.StartNodeCallback(this);
+				}
+
+				if(!(poBlock is TableRowBlock)) {
+					throw new Exception("Eine Zelle muss in eine Tabellenzeile eingefügt werden!");
+				}
+
+				string lsStyleName = GetStyleName();
+				lanneTec.Document.Generators.DOCXGenerator.JustificationTypes leJustification = GetTextJustification();
+
+				// A style overload below the cell replaces the style and the justification of the cell
+				DocumentStyleOverloadNode loStyleOverload = FindActiveDocumentStyleOverloadNode();
+				if(loStyleOverload != null) {
+					if(!String.IsNullOrWhiteSpace(loStyleOverload.Item.StyleName)) {
+						lsStyleName = loStyleOverload.Item.StyleName;
+					}
+					leJustification = loStyleOverload.Item.Justification;
+				}
+
+				TableCellBlock loCellBlock = new TableCellBlock();
+				loCellBlock.MergeLeft = this.Item.MergeLeft;
+				loCellBlock.MergeUp = this.Item.MergeUp;
+				loCellBlock.ColSpan = this.Item.Colspan;
+				loCellBlock.RowSpan = this.Item.Rowspan;
+				loCellBlock.Justification = leJustification;
+				loCellBlock.VerticalAlignment = this.Item.VerticalAlignment;
+				((TableRowBlock)poBlock).AddCell(loCellBlock);
+
+				ParagraphBlock loParagraph = new ParagraphBlock(GetStyleAttributes(lsStyleName));
+				loParagraph.AutoSpacing = this.Item.AutomaticSpacing;
+				loParagraph.Justification = leJustification;
+				loCellBlock.AddParagraph(loParagraph);
+
+				// A hidden cell keeps its place in the row, but stays empty
+				if(!IsHiddenInDocument()) {
+					BuildChildNodesDOM(pbIgnoreSwitches, poDOM, poParentStructureContainer, loParagraph, pbBuildClassElementsAsTextReferences, poMarkupNodes);
+				}
+			}
+
+
+			/// <summary>
+			/// Liefert den gesamten Text der Zelle; dabei werden alle untergeordneten Knoten verschmolzen.
+			/// </summary>
+			public string GetFullCellText(string psTempPath, string psExcelChartSystemTemplatesPath, string psExcelChartCustomTemplatesPath, bool pbIgnoreSwitches) {
+			DOM loDOM = new DOM(psTempPath, psExcelChartSystemTemplatesPath, psExcelChartCustomTemplatesPath, psTempPath, "preview_", new lanneTec.Document.Renderers.PlainTextRenderer(), new obmeNex.Renderers.NullRenderer());
+			StructureContainer loContainer = new StructureContainer();
+			TableRowBlock loRowBlock = new TableRowBlock();
+
+				loContainer.AddBlock(loRowBlock);
+				BuildDOM(pbIgnoreSwitches, loDOM, loContainer, loRowBlock, false, null);
+
+				return(loContainer.GetPlainText());
+			}
+
 			public TableCellItem Item
 			{
 				get
@@ -846,6 +927,64 @@ namespace AuditData.TreeNodes {
 			protected override Logger moLogger {
 				get {
 					return _moLogger;
+				}
+			}
+
+
+			/// <summary>
+			/// This method will create the DOM for the TableNode: a table block in the parent
+			/// container, with the individualization text before, after or in place of it
+			/// </summary>
+			public override void BuildDOM(bool pbIgnoreSwitches, DOM poDOM, StructureContainer poParentStructureContainer, Block poBlock, bool pbBuildClassElementsAsTextReferences, List<BaseNode> poMarkupNodes, Type poADNodeStopType = null) {
+				if(poDOM.StartNodeCallback != null) {
+					poDOM.StartNodeCallback(this);
+				}
+
+				if(IsHiddenInDocument()) {
+					return;
+				}
+
+				BlockIndividualization loIndividualization = this.Item.BlockIndividualization;
+
+				if(loIndividualization != null && (loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.Before | loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.Replace)) {
+					BuildIndivdualizationDOM(loIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer);
+				}
+
+				if(loIndividualization == null || (loIndividualization.TextPosition != BlockIndividualization.IndividualTextPositions.Replace && loIndividualization.TextPosition != BlockIndividualization.IndividualTextPositions.Remove)) {
+				TableBlock loTableBlock = new TableBlock(GetStyleAttributes(GetStyleName()));
+				List<TableColumnNode> loColumns = GetChildNodesByType<TableColumnNode>();
+
+					loTableBlock.TableTotalWidthPercent = this.Item.TableWidthTotalPercent;
+
+					// Column widths are relative: each column gets its share of the table width in
+					// percent. A table without columns divides its width evenly among the cells of
+					// its first row.
+					if(loColumns != null) {
+					double ldTotalWidth = loColumns.Sum(loColumn => loColumn.Item.ColWidth);
+
+						foreach(TableColumnNode loColumn in loColumns) {
+							loTableBlock.ColumnSizePercentDefinitions.Add(ldTotalWidth > 0 ? loColumn.Item.ColWidth * 100d / ldTotalWidth : 100d / loColumns.Count);
+						}
+					}
+					else {
+					List<TableRowNode> loRows = GetAllChildNodesByTypeRecursivly<TableRowNode>();
+					List<TableCellNode> loCells = loRows != null ? loRows[0].GetChildNodesByType<TableCellNode>() : null;
+
+						if(loCells != null) {
+							foreach(TableCellNode loCell in loCells) {
+								loTableBlock.ColumnSizePercentDefinitions.Add(100d / loCells.Count);
+							}
+						}
+					}
+
+					poParentStructureContainer.AddBlock(loTableBlock);
+
+					// Rows, switches and labels are built into the table block
+					BuildChildNodesDOM(pbIgnoreSwitches, poDOM, poParentStructureContainer, loTableBlock, pbBuildClassElementsAsTextReferences, poMarkupNodes);
+				}
+
+				if(loIndividualization != null && loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.After) {
+					BuildIndivdualizationDOM(loIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer);
 				}
 			}
 
@@ -985,6 +1124,66 @@ namespace AuditData.TreeNodes {
 				{
 					return loTreeParentNode.AppendAllowed(poNodeType);
 				}
+			}
+
+			/// <summary>
+			/// This method will create the DOM for the ParagraphNode: a paragraph block in the parent
+			/// container holding the content of the child nodes, with the individualization text
+			/// before, after or in place of it
+			/// </summary>
+			public override void BuildDOM(bool pbIgnoreSwitches, DOM poDOM, StructureContainer poParentStructureContainer, Block poBlock, bool pbBuildClassElementsAsTextReferences, List<BaseNode> poMarkupNodes, Type poADNodeStopType = null) {
+				if(poDOM.StartNodeCallback != null) {
+					poDOM.StartNodeCallback(this);
+				}
+
+				if(IsHiddenInDocument()) {
+					return;
+				}
+
+				BlockIndividualization loIndividualization = this.Item.BlockIndividualization;
+
+				if(loIndividualization != null && (loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.Before | loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.Replace)) {
+					BuildIndivdualizationDOM(loIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer);
+				}
+
+				if(loIndividualization == null || (loIndividualization.TextPosition != BlockIndividualization.IndividualTextPositions.Replace && loIndividualization.TextPosition != BlockIndividualization.IndividualTextPositions.Remove)) {
+				string lsStyleName = GetStyleName();
+				lanneTec.Document.Generators.DOCXGenerator.JustificationTypes leJustification = GetTextJustification();
+
+					// A style overload below the paragraph replaces its style and justification
+					DocumentStyleOverloadNode loStyleOverload = FindActiveDocumentStyleOverloadNode();
+					if(loStyleOverload != null) {
+						if(!String.IsNullOrWhiteSpace(loStyleOverload.Item.StyleName)) {
+							lsStyleName = loStyleOverload.Item.StyleName;
+						}
+						leJustification = loStyleOverload.Item.Justification;
+					}
+
+				ParagraphBlock loParagraph = new ParagraphBlock(GetStyleAttributes(lsStyleName));
+
+					loParagraph.AutoSpacing = this.Item.AutomaticSpacing;
+					loParagraph.Justification = leJustification;
+					poParentStructureContainer.AddBlock(loParagraph);
+
+					BuildChildNodesDOM(pbIgnoreSwitches, poDOM, poParentStructureContainer, loParagraph, pbBuildClassElementsAsTextReferences, poMarkupNodes);
+				}
+
+				if(loIndividualization != null && loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.After) {
+					BuildIndivdualizationDOM(loIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer);
+				}
+			}
+
+
+			/// <summary>
+			/// Liefert den gesamten Text des Absatzes; dabei werden alle untergeordneten Knoten verschmolzen.
+			/// </summary>
+			public string GetFullParagraphText(string psTempPath, string psExcelChartSystemTemplatesPath, string psExcelChartCustomTemplatesPath, bool pbIgnoreSwitches, bool pbBuildClassElementsAsTextReferences) {
+			DOM loDOM = new DOM(psTempPath, psExcelChartSystemTemplatesPath, psExcelChartCustomTemplatesPath, psTempPath, "preview_", new lanneTec.Document.Renderers.PlainTextRenderer(), new obmeNex.Renderers.NullRenderer());
+			StructureContainer loContainer = new StructureContainer();
+
+				BuildDOM(pbIgnoreSwitches, loDOM, loContainer, null, pbBuildClassElementsAsTextReferences, null);
+
+				return(loContainer.GetPlainText());
 			}
 
 			public ParagraphItem Item

@@ -1,6 +1,5 @@
 using System;
 using ValbeTo;
-using lanneTec.Document.Generators.DOCXGenerator;
 
 namespace AuditData.DatastoreItems.Adaptions
 {

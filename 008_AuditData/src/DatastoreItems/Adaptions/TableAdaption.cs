@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Security.Policy;
-using lanneTec.Document.Generators.DOCXGenerator;
+using static lanneTec.Document.Generators.DOCXGenerator;
 
 namespace AuditData.DatastoreItems.Adaptions
 {

@@ -72,7 +72,7 @@ namespace AuditData.DatastoreItems.Branches
 
 		public override AuditData.TreeNodes.BaseNode CreateNewReferenceNode()
 		{
-			return this.InitNewItemNode(new IfNode(), System.Guid.Empty, false);
+			return this.InitNewItemNode(new IfNode(), System.Guid.Empty);
 		}
 
 		public override ExpressionEvaluator.Deklarations.Classes.SharedClass RegisterToExpressionEvaluator(ExpressionEvaluator.Evaluator poEvaluator, ExpressionEvaluator.Deklarations.Classes.SharedClass poEvaluatorClass)

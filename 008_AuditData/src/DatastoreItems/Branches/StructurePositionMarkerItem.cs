@@ -34,7 +34,7 @@ namespace AuditData.DatastoreItems.Branches
 
         public override BaseNode CreateNewReferenceNode()
         {
-            return (BaseNode)this.InitNewItemNode((BaseNode)new StructurePositionMarkerNode(), new Guid(), false);
+            return (BaseNode)this.InitNewItemNode((BaseNode)new StructurePositionMarkerNode(), new Guid());
         }
 
         public override string DisplayNameOrType(bool pbDisplayItemType = false)

@@ -55,7 +55,7 @@ namespace AuditData.DatastoreItems.Branches
 
         public override BaseNode CreateNewReferenceNode()
         {
-            return (BaseNode)this.InitNewItemNode((BaseNode)new TableCellNode(), new Guid(), false);
+            return (BaseNode)this.InitNewItemNode((BaseNode)new TableCellNode(), new Guid());
         }
 
         public override string DisplayNameOrType(bool pbDisplayItemType = false)

@@ -1,8 +1,6 @@
 using System;
 using System.Xml.Serialization;
 using ValbeTo;
-using ValbeTo.DataObjects;
-using ValbeTo.DataObjects.AuditEditorDataset;
 using AuditData.Handler;
 using AuditData.TreeNodes;
 using AuditData.TreeNodes.Branches;

@@ -2,8 +2,6 @@ using System;
 using System.ComponentModel;
 using System.Xml.Serialization;
 using ValbeTo;
-using ValbeTo.DataObjects;
-using ValbeTo.DataObjects.AuditEditorDataset;
 using AuditData.TreeNodes;
 using AuditData.DatastoreItems;
 using AuditData.Handler;

@@ -2,8 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Xml.Serialization;
 using ValbeTo;
-using ValbeTo.DataObjects;
-using ValbeTo.DataObjects.AuditEditorDataset;
 using AuditData.TreeNodes;
 using ExpressionEvaluator.Deklarations.Methods;
 using ExpressionEvaluator.Deklarations.Properties;

@@ -1,8 +1,6 @@
 using System;
 using AuditData.TreeNodes;
 using ValbeTo;
-using ValbeTo.DataObjects;
-using ValbeTo.DataObjects.AuditEditorDataset;
 using System.Xml.Serialization;
 using AuditData.TreeNodes.Contents;
 

@@ -1,8 +1,6 @@
 using System;
 using AuditData.TreeNodes;
 using ValbeTo;
-using ValbeTo.DataObjects;
-using ValbeTo.DataObjects.AuditEditorDataset;
 using AuditData.TreeNodes.Contents;
 
 namespace AuditData.DatastoreItems.Contents

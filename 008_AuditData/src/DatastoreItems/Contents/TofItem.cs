@@ -1,7 +1,6 @@
 using System;
 using AuditData.TreeNodes;
 using ValbeTo;
-using ValbeTo.DataObjects;
 using AuditData.TreeNodes.Contents;
 using AuditData.TreeNodes.Branches;
 

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using AuditData.Handler;
 using System.Xml.Serialization;
 using ValbeTo;
-using AuditData.Resources;
 using AuditData.Merge.Actions;
 
 namespace AuditData.Merge.Series

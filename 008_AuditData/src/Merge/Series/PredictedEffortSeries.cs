@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Xml.Serialization;
 using ValbeTo;
-using ValbeTo.DocClasses;
 using AuditData.Handler;
 using AuditData.TreeNodes;
 using AuditData.TreeNodes.Branches;

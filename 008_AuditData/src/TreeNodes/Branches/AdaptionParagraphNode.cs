@@ -2,9 +2,13 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text.RegularExpressions;
-using ValbeTo.GlobalSettings;
 using System.Xml.Serialization;
 using NLog;
+using System.IO;
+using AuditData.DatastoreItems.Adaptions;
+using lanneTec.Document;
+using lanneTec.Document.Blocks;
+using lanneTec.Document.Containers;
 
 namespace AuditData.TreeNodes.Branches
 {
@@ -253,6 +257,147 @@ namespace AuditData.TreeNodes.Branches
             return lsReturn;
         }
 
+
+        /// <summary>
+        /// Baut die Anpassungen der Überarbeitung der Reihe nach als eigene Blöcke in den übergeordneten Container:
+        /// Texte als Absätze (Wert-Verweise aufgelöst), Bilder, Diagramme (mit ihren benutzerdefinierten Einstellungen),
+        /// Tabellen und Seitenumbrüche. Gelöschte oder ausgeblendete Überarbeitungen erscheinen nicht.
+        /// </summary>
+        public override void BuildDOM(bool pbIgnoreSwitches, DOM poDOM, StructureContainer poParentStructureContainer, Block poBlock, bool pbBuildClassElementsAsTextReferences, List<BaseNode> poMarkupNodes, Type poADNodeStopType = null)
+        {
+            if (poDOM.StartNodeCallback != null)
+            {
+                poDOM.StartNodeCallback(this);
+            }
+
+            if (Item.DeletedState || IsHiddenInDocument() || Item.Adaptions == null)
+            {
+                return;
+            }
+
+            foreach (BaseAdaption loAdaption in Item.Adaptions)
+            {
+                if (loAdaption is PargraphAdaption loTextAdaption)
+                {
+                    BuildMarginalieDOM(loTextAdaption.MarginalieTitle, loTextAdaption.MarginalieText, pbBuildClassElementsAsTextReferences, poParentStructureContainer);
+                    ParagraphBlock loParagraph = AddAdaptionParagraph(loTextAdaption, DocumentBuilder.StyleMapping.DefaultStyleParagraphNode, poParentStructureContainer);
+
+                    foreach (BaseSplitType loPart in GetItemSplit(loTextAdaption.Text ?? ""))
+                    {
+                        if (loPart is TextSplitPart loTextPart)
+                        {
+                            AddTextWithValueReferences(loParagraph, loTextPart.Text, true, GetIndividualizationColor());
+                        }
+                        else if (pbBuildClassElementsAsTextReferences)
+                        {
+                            loParagraph.AddElement(new lanneTec.Elements.TextPart(((ReferenceSplitPart)loPart).ReferenceString, GetIndividualizationColor()));
+                        }
+                        else
+                        {
+                            // An unresolved reference keeps its placeholder text in the colour of invalid references
+                            ReferenceSplitPart loReferencePart = (ReferenceSplitPart)loPart;
+                            System.Drawing.Color loColor = DocumentBuilder.ColorizeVariablesAndFunctions ? ValbeTo.GlobalSettings.DocumentBuilder.ColorVariables : System.Drawing.Color.Black;
+                            if (loReferencePart.Key == Guid.Empty)
+                            {
+                                loColor = ValbeTo.GlobalSettings.DocumentBuilder.ColorInvalidReference;
+                            }
+                            loParagraph.AddElement(new lanneTec.Elements.TextPart(loReferencePart.DisplayText, loColor));
+                        }
+                    }
+                }
+                else if (loAdaption is PictureAdaption loPictureAdaption)
+                {
+                    if (loPictureAdaption.PictureBytes != null)
+                    {
+                        // The picture is written to a file of its own in the temp folder, since the image element reads it from there
+                        string lsExtension = Path.GetExtension(loPictureAdaption.PictureName ?? "");
+                        string lsPictureFile = Path.Combine(poDOM.TempDirectory, "DOM_PIC" + Key.ToString() + "(" + poDOM.PictureCustomCreateCounter.ToString() + ")" + (string.IsNullOrEmpty(lsExtension) ? ".png" : lsExtension));
+                        poDOM.PictureCustomCreateCounter++;
+                        File.WriteAllBytes(lsPictureFile, loPictureAdaption.PictureBytes);
+
+                        AddAdaptionParagraph(loPictureAdaption, DocumentBuilder.StyleMapping.DefaultStyleImageNode, poParentStructureContainer)
+                            .AddElement(new lanneTec.Elements.Image(lsPictureFile, loPictureAdaption.PictureName ?? "", loPictureAdaption.WidthPercentage));
+                    }
+                }
+                else if (loAdaption is ChartAdaption loChartAdaption)
+                {
+                    // The reference names the chart node, or else the chart item of its declaration
+                    ChartNode loChartNode = RootNode.FindNodeByKey(loChartAdaption.ChartReference) as ChartNode;
+                    if (loChartNode == null)
+                    {
+                        loChartNode = RootNode.Tree.GetDatastoreHandler().GetItemByKey(loChartAdaption.ChartReference)?.DeclarationNode as ChartNode;
+                    }
+
+                    if (loChartNode != null)
+                    {
+                        ParagraphBlock loParagraph = AddAdaptionParagraph(loChartAdaption, DocumentBuilder.StyleMapping.DefaultStyleChartNode, poParentStructureContainer);
+                        loChartNode.BuildDOMCustom(loChartAdaption.CustomChart, pbIgnoreSwitches, poDOM, poParentStructureContainer, loParagraph, pbBuildClassElementsAsTextReferences, poMarkupNodes);
+                    }
+                }
+                else if (loAdaption is TableAdaption loTableAdaption)
+                {
+                    if (loTableAdaption.CustomTable != null)
+                    {
+                        poParentStructureContainer.AddBlock(BuildCustomTableDOM(loTableAdaption, pbBuildClassElementsAsTextReferences));
+                    }
+                }
+                else if (loAdaption is PagebreakAdaption loPagebreakAdaption)
+                {
+                    AddAdaptionParagraph(loPagebreakAdaption, DocumentBuilder.StyleMapping.DefaultStyleParagraphNode, poParentStructureContainer).AddElement(new lanneTec.Elements.PageBreak());
+                }
+            }
+        }
+
+        /// <summary>
+        /// Neuer Absatz im Container mit der Formatvorlage der Anpassung, ohne eine solche mit der übergebenen
+        /// </summary>
+        private ParagraphBlock AddAdaptionParagraph(BaseDocumentAdaption poAdaption, string psDefaultStyle, StructureContainer poParentStructureContainer)
+        {
+            ParagraphBlock loParagraph = new ParagraphBlock(GetStyleAttributes(string.IsNullOrWhiteSpace(poAdaption.Style) ? psDefaultStyle : poAdaption.Style));
+            poParentStructureContainer.AddBlock(loParagraph);
+            return loParagraph;
+        }
+
+        /// <summary>
+        /// Baut die benutzerdefinierte Tabelle: Spaltenbreiten in Prozent der Tabelle, Zeilen mit Kopfzeilen-Kennung,
+        /// Zellen mit Verbindung nach links/oben, Ausrichtung, Formatvorlage und Text (Wert-Verweise aufgelöst)
+        /// </summary>
+        private TableBlock BuildCustomTableDOM(TableAdaption poTableAdaption, bool pbBuildClassElementsAsTextReferences)
+        {
+            CustomTable loCustomTable = poTableAdaption.CustomTable;
+            string lsStyle = !string.IsNullOrWhiteSpace(loCustomTable.Stylename) ? loCustomTable.Stylename
+                : (!string.IsNullOrWhiteSpace(poTableAdaption.Style) ? poTableAdaption.Style : DocumentBuilder.StyleMapping.DefaultStyleTableNode);
+            TableBlock loTableBlock = new TableBlock(GetStyleAttributes(lsStyle));
+
+            loTableBlock.TableTotalWidthPercent = (int)Math.Round(loCustomTable.TotalWidthPercentage);
+            foreach (CustomColumn loColumn in loCustomTable.Columns)
+            {
+                loTableBlock.ColumnSizePercentDefinitions.Add(loColumn.WidthPercentage);
+            }
+
+            foreach (CustomRow loRow in loCustomTable.Rows)
+            {
+                TableRowBlock loRowBlock = new TableRowBlock();
+                loRowBlock.TableHeader = loRow.TableHeader;
+                loTableBlock.AddRow(loRowBlock);
+
+                foreach (CustomCell loCell in loRow.Cells)
+                {
+                    TableCellBlock loCellBlock = new TableCellBlock();
+                    loCellBlock.MergeLeft = loCell.MergeLeft;
+                    loCellBlock.MergeUp = loCell.MergeUp;
+                    loCellBlock.Justification = loCell.Justification;
+                    loRowBlock.AddCell(loCellBlock);
+
+                    ParagraphBlock loParagraph = new ParagraphBlock(GetStyleAttributes(string.IsNullOrWhiteSpace(loCell.StyleName) ? DocumentBuilder.StyleMapping.DefaultStyleTableCellNode : loCell.StyleName));
+                    loParagraph.Justification = loCell.Justification;
+                    AddTextWithValueReferences(loParagraph, loCell.Value, pbBuildClassElementsAsTextReferences, GetIndividualizationColor());
+                    loCellBlock.AddParagraph(loParagraph);
+                }
+            }
+
+            return loTableBlock;
+        }
 
         // Methoden
         // --------

@@ -9,7 +9,6 @@ using ExpressionEvaluator.Deklarations.Classes;
 using lanneTec.Document;
 using lanneTec.Document.Blocks;
 using lanneTec.Document.Containers;
-using lanneTec.Document.Contents;
 using System;
 using System.Collections.Generic;
 using System.Diagnostics.CodeAnalysis;
@@ -149,7 +148,131 @@ namespace AuditData.TreeNodes.Branches
         /// <param name="pbBuildClassElementsAsTextReferences">ClassVariablen und Klassen werden nicht aufgelöst sondern bleiben Referenzen</param>
         /// <param name="poMarkupNodes">alle Nodes, die für das Markup im Content während der Erstellung des Contents nachgelagert behandelt werden müssen</param>
         /// <param name="poADNodeStopType">wenn gefüllt: wird der Baum bis zu diesem Node-Typ ignoriert</param>
-        public abstract void BuildDOM(bool pbIgnoreSwitches, DOM poDOM, StructureContainer poParentStructureContainer, Block poBlock, bool pbBuildClassElementsAsTextReferences, List<BaseNode> poMarkupNodes, Type poADNodeStopType = null);
+        public abstract void BuildDOM(bool pbIgnoreSwitches, DOM poDOM, StructureContainer poParentStructureContainer, Block poBlock, bool pbBuildClassElementsAsTextReferences, List<BaseNode> poMarkupNodes = null, Type poADNodeStopType = null);
+
+        /// <summary>
+        /// Stil-Attribute für DOCX (Formatvorlage) und HTML (CSS-Klasse) mit demselben Namen
+        /// </summary>
+        protected static lanneTec.Document.Generators.Attributes.Attribute[] GetStyleAttributes(string psStyleName)
+        {
+            return new lanneTec.Document.Generators.Attributes.Attribute[] { new lanneTec.Document.Generators.Attributes.DOCXStyle(psStyleName), new lanneTec.Document.Generators.Attributes.HTMLStyle(psStyleName) };
+        }
+
+        /// <summary>
+        /// true, wenn der Knoten über seine Anpassungs-Flags im Dokument ausgeblendet ist
+        /// </summary>
+        protected bool IsHiddenInDocument()
+        {
+            return Item != null && Item.HasAdaptionFlags() && Item.AdaptionFlags.HideInDocumentFlag;
+        }
+
+        /// <summary>
+        /// Schreibt einen Text mit Wert-Verweisen (&lt;WERT:Key|Format&gt;) zeilenweise in den Absatz.
+        /// Die Verweise werden zu ihren formatierten Werten aufgelöst, oder bleiben als Verweis stehen,
+        /// wenn pbBuildClassElementsAsTextReferences gesetzt ist.
+        /// </summary>
+        protected void AddTextWithValueReferences(ParagraphBlock poParagraph, string psText, bool pbBuildClassElementsAsTextReferences, System.Drawing.Color poColor)
+        {
+            string lsText = psText ?? "";
+
+            if (!pbBuildClassElementsAsTextReferences)
+            {
+                lsText = System.Text.RegularExpressions.Regex.Replace(lsText, "<WERT:.+?>", loMatch =>
+                {
+                    string[] larrComponents = loMatch.Value.Split('|');
+                    string lsFormat = larrComponents.Length > 1 ? larrComponents[1].Substring(0, larrComponents[1].Length - 1) : "";
+                    Guid loKey;
+                    if (Guid.TryParse(larrComponents[0].Substring(6).TrimEnd('>'), out loKey) && RootNode != null && RootNode.Tree != null)
+                    {
+                        if (RootNode.Tree.GetDatastoreHandler().GetItemByKey(loKey) is BaseClassElementItem loItem)
+                        {
+                            return loItem.ValueFormatedString(lsFormat);
+                        }
+                    }
+                    return "{Ungültige Referenz}";
+                });
+            }
+
+            string[] larrLines = lsText.Replace("\r\n", "\r").Replace("\n", "\r").Split('\r');
+            for (int liLine = 0; liLine < larrLines.Length; liLine++)
+            {
+                if (!string.IsNullOrEmpty(larrLines[liLine]))
+                {
+                    poParagraph.AddElement(new lanneTec.Elements.TextPart(larrLines[liLine], poColor, false));
+                }
+                if (liLine < larrLines.Length - 1)
+                {
+                    poParagraph.AddElement(new lanneTec.Elements.LineFeed());
+                }
+            }
+        }
+
+        /// <summary>
+        /// Schreibt eine Marginalie (Titel und Text) als eigenen Absatz in der Kommentar-Formatvorlage; ohne Inhalt wird nichts geschrieben
+        /// </summary>
+        protected void BuildMarginalieDOM(string psTitle, string psText, bool pbBuildClassElementsAsTextReferences, StructureContainer poParentStructureContainer)
+        {
+            if (string.IsNullOrWhiteSpace(psTitle) && string.IsNullOrWhiteSpace(psText))
+            {
+                return;
+            }
+
+            ParagraphBlock loParagraph = new ParagraphBlock(GetStyleAttributes(DocumentBuilder.StyleMapping.DefaultStyleCommentProperty));
+            AddTextWithValueReferences(loParagraph, ((psTitle ?? "") + "\n" + (psText ?? "")).Trim(), pbBuildClassElementsAsTextReferences, GetIndividualizationColor());
+            poParentStructureContainer.AddBlock(loParagraph);
+        }
+
+        /// <summary>
+        /// Farbe für individualisierten Text: in der farbigen Vorschau die Individualisierungs-Farbe, sonst Schwarz
+        /// </summary>
+        protected static System.Drawing.Color GetIndividualizationColor()
+        {
+            return DocumentBuilder.ColorizeVariablesAndFunctions ? GlobalSettings.DocumentBuilder.ColorTextIndividualization : System.Drawing.Color.Black;
+        }
+
+        /// <summary>
+        /// DOM-Erstellung für die Absätze einer Block-Individualisierung; jeder Benutzer-Absatz wird ein eigener Absatz
+        /// im StructureContainer (mit seiner Formatvorlage, sonst der Standard-Absatz-Formatvorlage)
+        /// </summary>
+        /// <param name="poIndividualization">die Individualisierung des Blocks</param>
+        /// <param name="pbBuildClassElementsAsTextReferences">Wert-Verweise werden nicht aufgelöst sondern bleiben Referenzen</param>
+        /// <param name="poDOM">das DOM-Dokument</param>
+        /// <param name="poParentStructureContainer">der StructureContainer, in den die Absätze geschrieben werden</param>
+        protected void BuildIndivdualizationDOM(BlockIndividualization poIndividualization, bool pbBuildClassElementsAsTextReferences, DOM poDOM, StructureContainer poParentStructureContainer)
+        {
+            if (poIndividualization.Paragraphs == null)
+            {
+                return;
+            }
+
+            foreach (UserParagraph loUserParagraph in poIndividualization.Paragraphs)
+            {
+                BuildMarginalieDOM(loUserParagraph.MarginalieTitle, loUserParagraph.MarginalieText, pbBuildClassElementsAsTextReferences, poParentStructureContainer);
+
+                string lsStyle = string.IsNullOrWhiteSpace(loUserParagraph.Style) ? DocumentBuilder.StyleMapping.DefaultStyleParagraphNode : loUserParagraph.Style;
+                ParagraphBlock loParagraph = new ParagraphBlock(GetStyleAttributes(lsStyle));
+                AddTextWithValueReferences(loParagraph, loUserParagraph.Text, pbBuildClassElementsAsTextReferences, GetIndividualizationColor());
+                poParentStructureContainer.AddBlock(loParagraph);
+            }
+        }
+
+        /// <summary>
+        /// Baut die Kindknoten in den übergebenen Block: Zweige mit Container und Block, Inhalte in den Block
+        /// </summary>
+        protected void BuildChildNodesDOM(bool pbIgnoreSwitches, DOM poDOM, StructureContainer poParentStructureContainer, Block poBlock, bool pbBuildClassElementsAsTextReferences, List<BaseNode> poMarkupNodes)
+        {
+            foreach (BaseNode loNode in Nodes)
+            {
+                if (loNode is BaseBranchNode)
+                {
+                    ((BaseBranchNode)loNode).BuildDOM(pbIgnoreSwitches, poDOM, poParentStructureContainer, poBlock, pbBuildClassElementsAsTextReferences, poMarkupNodes);
+                }
+                else if (loNode is Contents.BaseContentNode)
+                {
+                    ((Contents.BaseContentNode)loNode).BuildDOM(poDOM, poBlock, pbBuildClassElementsAsTextReferences, poMarkupNodes);
+                }
+            }
+        }
 
         #endregion Methods Documentgeneration
 
@@ -325,7 +448,7 @@ namespace AuditData.TreeNodes.Branches
         /// </summary>
         /// pbOnlyTrueSwitched: nur True-Schaltzweige werden berücksichtigt
         /// <returns>Liste der Elemente</returns>
-        public List<T> GetFirstChildNodesByTypeRecursivly<T>(bool pbOnlyTrueSwitched) where T : BaseNode
+        public List<T> GetFirstChildNodesByTypeRecursivly<T>(bool pbOnlyTrueSwitched = false) where T : BaseNode
         {
             List<T> rlResult = new List<T>();
 
@@ -395,7 +518,7 @@ namespace AuditData.TreeNodes.Branches
         /// <param name="pbIncludeIfParams">schaut auch in WennDann-Bedingungen rein</param>
         /// <param name="poIgnorePathTypes">ignoriert Pfade gemäß des ADNode-Types (es wird dann auch nicht weiterverfolgt bei Rekursion)</param>
         /// <returns>Liste mit der gewünschten Collection</returns>
-        public List<T> GetAllChildNodesByTypeRecursivly<T>(bool pbOnlyTrueSwitched, bool pbIncludeFunctionParams = false, bool pbIncludeIfParams = false, Type[] poIgnorePathTypes = null) where T : BaseNode
+        public List<T> GetAllChildNodesByTypeRecursivly<T>(bool pbOnlyTrueSwitched = false, bool pbIncludeFunctionParams = false, bool pbIncludeIfParams = false, Type[] poIgnorePathTypes = null) where T : BaseNode
         {
             // Only an exact runtime type match is skipped; subclasses of an ignored type are still
             // searched. The check runs on entry, so this node itself can be skipped.

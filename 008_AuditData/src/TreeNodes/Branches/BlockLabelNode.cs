@@ -23,6 +23,25 @@ namespace AuditData.TreeNodes.Branches
             : base()
         { }
 
+        /// <summary>
+        /// Baut die Beschriftung (Text aus dem Überladungstext) für das Beschriftungsverzeichnis ihrer Gruppe in den
+        /// übergeordneten Container, auch wenn sie unter einer Tabelle oder einem Diagramm steht
+        /// </summary>
+        public override void BuildDOM(bool pbIgnoreSwitches, lanneTec.Document.DOM poDOM, lanneTec.Document.Containers.StructureContainer poParentStructureContainer, lanneTec.Document.Blocks.Block poBlock, bool pbBuildClassElementsAsTextReferences, System.Collections.Generic.List<BaseNode> poMarkupNodes, Type poADNodeStopType = null)
+        {
+            if (poDOM.StartNodeCallback != null)
+            {
+                poDOM.StartNodeCallback(this);
+            }
+
+            if (IsHiddenInDocument())
+            {
+                return;
+            }
+
+            poParentStructureContainer.AddBlock(new lanneTec.Document.Blocks.TOFLabelBlock(OverloadText(), LabelGroupName, GetStyleAttributes(GetStyleName())));
+        }
+
         // Implementierung für MustOverride von Basiklasse
         public override System.Type GetItemType()
         { return typeof(DatastoreItems.Branches.BlockLabelItem); }

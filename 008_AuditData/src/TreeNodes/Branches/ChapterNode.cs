@@ -1,4 +1,3 @@
-using AuditData.DatastoreItems.Attributes;
 using AuditData.DatastoreItems.Branches;
 using NLog;
 using System;
@@ -6,6 +5,7 @@ using AuditData.TreeNodes.Branches;
 using lanneTec.Document.Blocks;
 using lanneTec.Document.Containers;
 using lanneTec.Document;
+using System.Collections.Generic;
 
 namespace AuditData.TreeNodes.Branches
 {
@@ -71,6 +71,44 @@ namespace AuditData.TreeNodes.Branches
                 lsOutput = loParentOfChapterType.GetOrdinalNumber(lsOutput);
 
             return lsOutput;
+        }
+
+        /// <summary>
+        /// Baut das Kapitel als eigenen StructureContainer im übergeordneten Container: zuerst die Überschrift
+        /// (ohne Nummer, wenn der Renderer die Kapitel selbst nummeriert), dann die Kindknoten.
+        /// </summary>
+        public override void BuildDOM(bool pbIgnoreSwitches, DOM poDOM, StructureContainer poParentStructureContainer, Block poBlock, bool pbBuildClassElementsAsTextReferences, List<BaseNode> poMarkupNodes, Type poADNodeStopType = null)
+        {
+            if (poDOM.StartNodeCallback != null)
+            {
+                poDOM.StartNodeCallback(this);
+            }
+
+            if (IsHiddenInDocument())
+            {
+                return;
+            }
+
+            // Top-level chapters get heading level 1
+            int liLevel = GetNodeTypeTreeLevel() + 1;
+            string lsTitle = OverloadText();
+            if (!poDOM.TargetRenerer.UseRenderersChapterNumbering)
+            {
+                lsTitle = GetOrdinalNumber("") + " " + lsTitle;
+            }
+
+            // Each build gets a new container, so a second build does not repeat the first one's blocks
+            _DOMStructureContainer = new StructureContainer();
+            poParentStructureContainer.AddContainer(_DOMStructureContainer);
+            _DOMStructureContainer.AddBlock(new TOCHeadingBlock(lsTitle, Key, liLevel, GetStyleAttributes(GetStyleName(liLevel))));
+
+            foreach (BaseNode loNode in Nodes)
+            {
+                if (loNode is BaseBranchNode)
+                {
+                    ((BaseBranchNode)loNode).BuildDOM(pbIgnoreSwitches, poDOM, _DOMStructureContainer, null, pbBuildClassElementsAsTextReferences, poMarkupNodes);
+                }
+            }
         }
 
         public override Type GetItemType()

@@ -1,9 +1,7 @@
-using ValbeTo.CommonHelpers;
 using AuditData.Handler;
 using AuditData.TreeNodes.Contents;
 using lanneTec.Document.Blocks;
 using lanneTec.Document.Containers;
-using lanneTec.Document.Controls;
 using lanneTec.Document.Elements;
 using NLog;
 using System;

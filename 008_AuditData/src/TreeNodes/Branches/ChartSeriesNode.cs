@@ -1,12 +1,8 @@
-using ValbeTo.CommonHelpers;
-using ValbeTo.GlobalSettings;
 using AuditData.Handler;
 using AuditData.TreeNodes.Contents;
 using lanneTec.Document.Blocks;
 using lanneTec.Document.Containers;
-using lanneTec.Document.Controls;
 using lanneTec.Document.Elements;
-using lanneTec.Document.Sections;
 using NLog;
 using System;
 using System.Collections.Generic;

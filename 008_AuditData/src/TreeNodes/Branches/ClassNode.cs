@@ -1,15 +1,12 @@
 using System;
 using System.Collections.Generic;
 using AuditData.DatastoreItems.Branches;
-using ValbeTo.GlobalSettings;
 using AuditData.TreeNodes.Contents;
 using lanneTec.Document.Blocks;
 using lanneTec.Document.Containers;
 using lanneTec.Document.Elements;
 using System.Xml.Serialization;
 using AuditData.TreeNodes.ClassElements;
-using lanneTec.Document.Controls;
-using ValbeTo.CommonHelpers;
 using AuditData.Handler;
 using NLog;
 

@@ -117,7 +117,7 @@ namespace AuditData.TreeNodes.Branches
         /// Evaluator names are joined with '.', display names with '|'. Returns an empty string for
         /// a null item or when no referencing node lies under a class.
         /// </summary>
-        public string GetClassPath(BaseItem poADItem, Boolean pbEvaluatorNames)
+        public string GetClassPath(BaseItem poADItem, Boolean pbEvaluatorNames = false)
         {
             string lsPath = null;
 

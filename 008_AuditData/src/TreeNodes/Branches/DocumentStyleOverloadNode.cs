@@ -4,13 +4,10 @@ using AuditData.Handler;
 
 using System.Xml.Serialization;
 using AuditData.DatastoreItems.Branches;
-using ValbeTo.GlobalSettings;
-using ValbeTo.CommonHelpers;
 using AuditData.TreeNodes.ClassElements;
 using lanneTec.Document.Blocks;
 using lanneTec.Document.Containers;
 using lanneTec.Document.Elements;
-using lanneTec.Charts;
 using AuditData.TreeNodes.Contents;
 using NLog;
 

@@ -5,7 +5,6 @@ using lanneTec.Document.Elements;
 using lanneTec.Elements;
 using System;
 using System.Collections.Generic;
-using AuditData.DatastoreItems.Attributes;
 using AuditData.DatastoreItems.Branches;
 using AuditData.Serializer;
 using AuditData.TreeNodes.Branches;

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using AuditData.DatastoreItems.Attributes;
 using AuditData.DatastoreItems.Branches;
 using AuditData.TreeNodes.Branches;
 using AuditData.TreeNodes.ClassElements;

@@ -1,4 +1,3 @@
-using AuditData.DatastoreItems.Attributes;
 using AuditData.DatastoreItems.Branches;
 using AuditData.Serializer;
 using AuditData.TreeNodes.Contents;
@@ -6,6 +5,10 @@ using NLog;
 using System;
 using AuditData.TreeNodes.Branches;
 using AuditData.TreeNodes.ClassElements;
+using System.Collections.Generic;
+using lanneTec.Document;
+using lanneTec.Document.Blocks;
+using lanneTec.Document.Containers;
 
 namespace AuditData.TreeNodes.Branches
 {
@@ -48,6 +51,87 @@ namespace AuditData.TreeNodes.Branches
         #endregion
 
         #region protected members
+
+        /// <summary>
+        /// Baut den Listenpunkt als Liste mit einem Eintrag: im Eintrag eines übergeordneten Listenknotens als
+        /// Unterliste, sonst im übergeordneten Container. Der Inhalt steht im Absatz des Eintrags, untergeordnete
+        /// Listenknoten werden dessen Unterlisten. Die Individualisierung steht davor, danach oder an seiner Stelle.
+        /// </summary>
+        public override void BuildDOM(bool pbIgnoreSwitches, DOM poDOM, StructureContainer poParentStructureContainer, Block poBlock, bool pbBuildClassElementsAsTextReferences, List<BaseNode> poMarkupNodes, Type poADNodeStopType = null)
+        {
+            if (poDOM.StartNodeCallback != null)
+            {
+                poDOM.StartNodeCallback(this);
+            }
+
+            if (IsHiddenInDocument())
+            {
+                return;
+            }
+
+            BlockIndividualization loIndividualization = Item.BlockIndividualization;
+
+            if (loIndividualization != null && (loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.Before || loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.Replace))
+            {
+                BuildIndivdualizationDOM(loIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer);
+            }
+
+            if (loIndividualization == null || (loIndividualization.TextPosition != BlockIndividualization.IndividualTextPositions.Replace && loIndividualization.TextPosition != BlockIndividualization.IndividualTextPositions.Remove))
+            {
+                // Top-level lists use the style of level 1, nested lists the next ones
+                int liLevel = GetNodeTypeTreeLevel() + 1;
+                ListBlock loListBlock = new ListBlock(GetStyleAttributes(GetStyleName(liLevel)));
+                ListItemBlock loListItemBlock = new ListItemBlock();
+                ParagraphBlock loParagraph = new ParagraphBlock();
+
+                loParagraph.AutoSpacing = Item.AutomaticSpacing;
+                loListItemBlock.AddParagraph(loParagraph);
+                loListBlock.AddItem(loListItemBlock);
+
+                if (poBlock is ListItemBlock)
+                {
+                    ((ListItemBlock)poBlock).AddSubList(loListBlock);
+                }
+                else
+                {
+                    poParentStructureContainer.AddBlock(loListBlock);
+                }
+
+                foreach (BaseNode loNode in Nodes)
+                {
+                    if (loNode is ListNode)
+                    {
+                        ((ListNode)loNode).BuildDOM(pbIgnoreSwitches, poDOM, poParentStructureContainer, loListItemBlock, pbBuildClassElementsAsTextReferences, poMarkupNodes);
+                    }
+                    else if (loNode is BaseBranchNode)
+                    {
+                        ((BaseBranchNode)loNode).BuildDOM(pbIgnoreSwitches, poDOM, poParentStructureContainer, loParagraph, pbBuildClassElementsAsTextReferences, poMarkupNodes);
+                    }
+                    else if (loNode is BaseContentNode)
+                    {
+                        ((BaseContentNode)loNode).BuildDOM(poDOM, loParagraph, pbBuildClassElementsAsTextReferences, poMarkupNodes);
+                    }
+                }
+            }
+
+            if (loIndividualization != null && loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.After)
+            {
+                BuildIndivdualizationDOM(loIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer);
+            }
+        }
+
+        /// <summary>
+        /// Liefert den gesamten Text des Listenknotens; dabei werden alle untergeordneten Knoten verschmolzen.
+        /// </summary>
+        public string GetFullListNodeText(string psTempPath, string psExcelChartSystemTemplatesPath, string psExcelChartCustomTemplatesPath, bool pbIgnoreSwitches, bool pbBuildClassElementsAsTextReferences)
+        {
+            DOM loDOM = new DOM(psTempPath, psExcelChartSystemTemplatesPath, psExcelChartCustomTemplatesPath, psTempPath, "preview_", new lanneTec.Document.Renderers.PlainTextRenderer(), new obmeNex.Renderers.NullRenderer());
+            StructureContainer loContainer = new StructureContainer();
+
+            BuildDOM(pbIgnoreSwitches, loDOM, loContainer, null, pbBuildClassElementsAsTextReferences, null);
+
+            return loContainer.GetPlainText();
+        }
 
         public override Type GetItemType()
         {

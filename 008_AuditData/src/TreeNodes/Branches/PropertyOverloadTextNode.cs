@@ -39,7 +39,7 @@ namespace AuditData.TreeNodes.Branches
         {
             // The temp path is used both as the working folder and as the output folder. Output
             // files get the "preview_" prefix.
-            lanneTec.Document.DOM oDOM = new lanneTec.Document.DOM(psTempPath, psExcelChartSystemTemplatesPath, psExcelChartCustomTemplatesPath, psTempPath, "preview_", new PlainTextRenderer());
+            lanneTec.Document.DOM oDOM = new lanneTec.Document.DOM(psTempPath, psExcelChartSystemTemplatesPath, psExcelChartCustomTemplatesPath, psTempPath, "preview_", new PlainTextRenderer(), new obmeNex.Renderers.NullRenderer());
             StructureContainer oParentStructureContainer = new lanneTec.Document.Containers.StructureContainer();
             lanneTec.Document.Blocks.ParagraphBlock oBlock = new lanneTec.Document.Blocks.ParagraphBlock();
             // Für RTF-Erstellung nötig, sonst doppelter Zeilenabstand

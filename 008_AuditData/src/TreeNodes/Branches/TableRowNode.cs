@@ -1,4 +1,3 @@
-using AuditData.DatastoreItems.Attributes;
 using AuditData.DatastoreItems.Branches;
 using AuditData.Serializer;
 using AuditData.TreeNodes.ClassElements;

@@ -22,6 +22,24 @@ namespace AuditData.TreeNodes.Branches
 
         internal TofNode() : base() { }
 
+        /// <summary>
+        /// Baut das Beschriftungsverzeichnis der Beschriftungsgruppe dieses Knotens in den übergeordneten Container
+        /// </summary>
+        public override void BuildDOM(bool pbIgnoreSwitches, lanneTec.Document.DOM poDOM, lanneTec.Document.Containers.StructureContainer poParentStructureContainer, lanneTec.Document.Blocks.Block poBlock, bool pbBuildClassElementsAsTextReferences, System.Collections.Generic.List<BaseNode> poMarkupNodes, Type poADNodeStopType = null)
+        {
+            if (poDOM.StartNodeCallback != null)
+            {
+                poDOM.StartNodeCallback(this);
+            }
+
+            if (IsHiddenInDocument())
+            {
+                return;
+            }
+
+            poParentStructureContainer.AddBlock(new lanneTec.Document.Blocks.TOFBlock(LabelGroupName, GetStyleAttributes(GetStyleName())));
+        }
+
         public override System.Type GetItemType()
         {
             return typeof(TofItem);

@@ -1,4 +1,3 @@
-using ValbeTo.GlobalSettings;
 using AuditData.CustomAttributes;
 using NLog;
 using System;
@@ -54,6 +53,11 @@ namespace AuditData.TreeNodes.ClassElements
         protected override Logger moLogger
         {
             get { return _moLogger; }
+        }
+
+        public new DatastoreItems.ClassElements.BaseClassVariableItem Item
+        {
+            get { return (DatastoreItems.ClassElements.BaseClassVariableItem)base.Item; }
         }
 
         // Methoden
