@@ -46,7 +46,7 @@ namespace AuditHandler
             _DialogTreeHandler = BaseTree.CreateTree<DialogTree>(DatastoreHandler, null);
 
             _ClasstreeHandler = BaseTree.CreateTree<ClassTree>(DatastoreHandler, null);
-            _CompilerJPTree = new GroupJumpPoint(null, "", "", GroupJumpPoint.GroupTypes.All);
+            _CompilerJPTree = new GroupJumpPoint(null, "", "", GroupJumpPoint.GroupTypes.ErrorRootGroup);
 
             // auditDB
 
@@ -314,7 +314,7 @@ namespace AuditHandler
             // A user permission resolves to at most one record. A group permission resolves to
             // every member found in _UsergroupUserRecords, so null records give an empty list. Any
             // other legitimation type throws.
-            if (poPermission.LegitimationType == LegitimationTypes.User)
+            if (poPermission.LegitimationType == LegitimationTypes.ByUser)
             {
                 UsersRecord loUsersRecord = GetLegitimationUserRecord(poPermission.LegitimatedID);
                 if (loUsersRecord != null)
@@ -322,9 +322,9 @@ namespace AuditHandler
                     loRet.Add(loUsersRecord);
                 }
             }
-            else if (poPermission.LegitimationType == LegitimationTypes.UserGroup)
+            else if (poPermission.LegitimationType == LegitimationTypes.ByUsergroup)
             {
-                UsergroupRecord loUsersgroupRecord = GetLegitimationGroupRecord(poPermission.LegitimatedID);
+                UsergroupsRecord loUsersgroupRecord = GetLegitimationGroupRecord(poPermission.LegitimatedID);
                 if (_UsergroupUserRecords != null)
                 {
                     foreach (UsergroupUserRecord loUsergroupUser in _UsergroupUserRecords)
@@ -346,6 +346,45 @@ namespace AuditHandler
             }
             return loRet;
 
+        }
+        /// <summary>
+        /// The user's or the group's name from the record lists; "" when the record is not there.
+        /// </summary>
+        private string GetPermissionNameText(BasePermission poPermission)
+        {
+            if (poPermission.LegitimationType == LegitimationTypes.ByUser)
+            {
+                UsersRecord loUsersRecord = GetLegitimationUserRecord(poPermission.LegitimatedID);
+                if (loUsersRecord != null) return loUsersRecord.Name;
+            }
+            else if (poPermission.LegitimationType == LegitimationTypes.ByUsergroup)
+            {
+                UsergroupsRecord loUsergroupsRecord = GetLegitimationGroupRecord(poPermission.LegitimatedID);
+                if (loUsergroupsRecord != null) return loUsergroupsRecord.Name;
+            }
+            return "";
+        }
+        private UsersRecord GetLegitimationUserRecord(Guid pgUserID)
+        {
+            if (_UserRecords != null)
+            {
+                foreach (UsersRecord loUsersRecord in _UserRecords)
+                {
+                    if (loUsersRecord.ID.Equals(pgUserID)) return loUsersRecord;
+                }
+            }
+            return null;
+        }
+        private UsergroupsRecord GetLegitimationGroupRecord(Guid pgUsergroupID)
+        {
+            if (_UsergroupRecords != null)
+            {
+                foreach (UsergroupsRecord loUsergroupsRecord in _UsergroupRecords)
+                {
+                    if (loUsergroupsRecord.ID.Equals(pgUsergroupID)) return loUsergroupsRecord;
+                }
+            }
+            return null;
         }
         public void RefreshMetaData(string pdEditorVersion, double pdContainerStructurVersion, bool pbCheckInstallableState)
         {
@@ -436,6 +475,22 @@ namespace AuditHandler
                 }
                 return lbRet;
             }
+        }
+        /// <summary>
+        /// One permission grants when it names the user with this Windows login, or a group the
+        /// user belongs to. Logins are compared ignoring case, as in GetUsernameByWinLogin. The
+        /// user level is judged by the list overload.
+        /// </summary>
+        public bool HasPermission(BasePermission poPermission, string psWinLogin, int piUserLevel)
+        {
+            foreach (UsersRecord loUsersRecord in GetUsersByPermission(poPermission))
+            {
+                if (psWinLogin != null && loUsersRecord.WinLogin != null && loUsersRecord.WinLogin.ToUpper().Equals(psWinLogin.ToUpper()))
+                {
+                    return true;
+                }
+            }
+            return false;
         }
         public void RebaseAsCopySource()
         {

@@ -1,5 +1,4 @@
 using ValbeTo;
-using ValbeTo.Filehandling;
 using AEZip;
 using auditDAO.Records;
 using AuditHandler.ContainerInfo;
@@ -334,10 +333,10 @@ namespace AuditHandler
                         DirtyFlag = false;
 
 
-                        /// Cleaning...
+                        /// Cleaning... only with all trees loaded: items of a tree that was not loaded have no nodes here
                         try
                         {
-                            CleanUnusedObjects();
+                            if (!IsPartialContainer()) CleanUnusedObjects();
                         }
                         catch (Exception ex)
                         {
@@ -385,7 +384,7 @@ namespace AuditHandler
         }
 
         public void LoadContainer(bool pbUserBackupHandling, string psFQFilename,
-                                    bool SuppressProgress, System.Windows.Forms.Form poProgressOwnerForm)
+                                    bool SuppressProgress, System.Windows.Forms.Form poProgressOwnerForm = null)
         {
             // The legacy signatures are loaded before any XML is deserialised in
             // LoadContainerPartial.

@@ -1,7 +1,6 @@
 using System;
 using System.Windows.Forms;
 using System.Linq;
-using AETools.Zip;
 using TorroBex;
 using ValbeTo;
 
@@ -15,7 +14,6 @@ using AuditData.TreeNodes.Branches;
 using AuditData.DatastoreItems.ClassElements;
 using AuditData.TreeNodes.ClassElements;
 using AuditData.Handler.JumpPoints;
-using AEXmlDeSerializer;
 
 namespace AuditHandler
 {
@@ -297,7 +295,7 @@ namespace AuditHandler
                     ClearBranchVars(poBranchNode, psWinLogin, ldModifyDateTime);
                 }
                 FillActiveVarsWithRandomValues(poBranchNode, psWinLogin, ldModifyDateTime, pbOnValue);
-                if (_DocumentTreeHandler.RootNode.IsBranchValuesCompleted(false) == BaseBranchNode.BranchCompleteTypes.BranchIsNotComplete)
+                if (_DocumentTreeHandler.RootNode.IsBranchValuesCompleted(false) == BaseBranchNode.BranchCompleteTypes.NotCompleted)
                 {
                     TorroBex.Handler.CloseProgress();
                     return false;
@@ -311,7 +309,7 @@ namespace AuditHandler
                     loBoolNode.Item.Assignment.Value = pbOnValue;
                     ((BaseItem)loBoolNode.Item).DeclarationNode.SetExpressionEvaluatorValue();
                     FillActiveVarsWithRandomValues(poBranchNode, psWinLogin, ldModifyDateTime, pbOnValue);
-                    if (_DocumentTreeHandler.RootNode.IsBranchValuesCompleted(false) == BaseBranchNode.BranchCompleteTypes.BranchIsNotComplete)
+                    if (_DocumentTreeHandler.RootNode.IsBranchValuesCompleted(false) == BaseBranchNode.BranchCompleteTypes.NotCompleted)
                     {
                         TorroBex.Handler.CloseProgress();
                         return false;

@@ -4,7 +4,6 @@ using System.Linq;
 using System.Threading.Tasks;
 using AuditData.Handler;
 using AuditData.Serializer;
-using AuditHandler.Properties;
 using lanneTec;
 using auditDAO.Records;
 using AuditData.TreeNodes;
@@ -12,7 +11,6 @@ using AuditData.TreeNodes.Branches;
 using AuditData.DatastoreItems.Branches;
 using AuditData.DatastoreItems;
 using AuditData.DatastoreItems.ClassElements;
-using AuditData.DatastoreItems.Helper;
 using AuditHandler.Results;
 using SignedStoreHandler;
 using dorlaVik;
@@ -706,7 +704,7 @@ namespace AuditHandler
                     }
 
                     if (!LegacySignatures.VerifyFunctionSignature(
-                            SignedStoreHandler.DataBlockType.ClassFunction,
+                            SignedStoreHandler.DataBlockType.AEFunctions,
                             this.MetaData.VendorPublicKey,
                             poF.FunctionText,
                             poF.FunctionTextSignature))

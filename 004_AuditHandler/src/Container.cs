@@ -366,12 +366,12 @@ namespace AuditHandler
         public GroupJumpPoint GetQuestionSearchJumpPoints(string psTempPath, Search.QuestionSearch poSearchSettings, string psWinUser, int liCurrentUserLevel)
         {
             Logging.TraceEnterMethods();
-            GroupJumpPoint loResultRoot = new GroupJumpPoint(null, poSearchSettings.GetSearchShortDescription(), "", GroupJumpPoint.GroupTypes.Root);
-            GroupJumpPoint loClassRoot = new GroupJumpPoint(loResultRoot, "", "", GroupJumpPoint.GroupTypes.ClassGroup);
+            GroupJumpPoint loResultRoot = new GroupJumpPoint(null, poSearchSettings.GetSearchShortDescription(), "", GroupJumpPoint.GroupTypes.SearchRootGroup);
+            GroupJumpPoint loClassRoot = new GroupJumpPoint(loResultRoot, "", "", GroupJumpPoint.GroupTypes.SearchClassGroup);
             loResultRoot.Childs.Add(loClassRoot);
-            GroupJumpPoint loDocumentRoot = new GroupJumpPoint(loResultRoot, "", "", GroupJumpPoint.GroupTypes.DocumentGroup);
+            GroupJumpPoint loDocumentRoot = new GroupJumpPoint(loResultRoot, "", "", GroupJumpPoint.GroupTypes.SearchDocumentGroup);
             loResultRoot.Childs.Add(loDocumentRoot);
-            GroupJumpPoint loDialogRoot = new GroupJumpPoint(loResultRoot, "", "", GroupJumpPoint.GroupTypes.DialogGroup);
+            GroupJumpPoint loDialogRoot = new GroupJumpPoint(loResultRoot, "", "", GroupJumpPoint.GroupTypes.SearchDialogGroup);
             loResultRoot.Childs.Add(loDialogRoot);
 
             int liMatchCount = 0;
@@ -576,12 +576,12 @@ namespace AuditHandler
         public GroupJumpPoint GetSearchJumpPoints(string psTempPath, BaseSearchSettings poSearchSettings, string psWinUser, int liCurrentUserLevel)
         {
             Logging.TraceEnterMethods();
-            GroupJumpPoint loResultRoot = new GroupJumpPoint(null, poSearchSettings.GetSearchShortDescription(), "", GroupJumpPoint.GroupTypes.Root);
-            GroupJumpPoint loClassRoot = new GroupJumpPoint(loResultRoot, "", "", GroupJumpPoint.GroupTypes.ClassGroup);
+            GroupJumpPoint loResultRoot = new GroupJumpPoint(null, poSearchSettings.GetSearchShortDescription(), "", GroupJumpPoint.GroupTypes.SearchRootGroup);
+            GroupJumpPoint loClassRoot = new GroupJumpPoint(loResultRoot, "", "", GroupJumpPoint.GroupTypes.SearchClassGroup);
             loResultRoot.Childs.Add(loClassRoot);
-            GroupJumpPoint loDocumentRoot = new GroupJumpPoint(loResultRoot, "", "", GroupJumpPoint.GroupTypes.DocumentGroup);
+            GroupJumpPoint loDocumentRoot = new GroupJumpPoint(loResultRoot, "", "", GroupJumpPoint.GroupTypes.SearchDocumentGroup);
             loResultRoot.Childs.Add(loDocumentRoot);
-            GroupJumpPoint loDialogRoot = new GroupJumpPoint(loResultRoot, "", "", GroupJumpPoint.GroupTypes.DialogGroup);
+            GroupJumpPoint loDialogRoot = new GroupJumpPoint(loResultRoot, "", "", GroupJumpPoint.GroupTypes.SearchDialogGroup);
             loResultRoot.Childs.Add(loDialogRoot);
 
             int liMatchCount = 0;

@@ -9,8 +9,7 @@ using AuditData.Handler;
 using AuditData.TreeNodes.Branches;
 using AuditData.DatastoreItems.Adaptions;
 using AuditData.DatastoreItems.Branches;
-using TorroBex.Handler;
-using AuditData.HelperClasses;
+using static TorroBex.Handler;
 using AuditData.Handler.JumpPoints;
 
 namespace AuditHandler
@@ -76,7 +75,7 @@ namespace AuditHandler
                 ConvertV1_0_To_1_1(poContainer);
                 #endregion
                 // DirtyFlag is set on every step that runs, so an upgraded container is saved
-                // again. There is no block for 1.0 to 1.1 beyond this one.
+                // again.
                 poContainer.DirtyFlag = true;
             }
             if (poContainer.MetaData.StructureVersion == 1.1)
@@ -173,15 +172,15 @@ namespace AuditHandler
                         if (loSubJumpPoint is TreeJumpPoint)
                         {
                             TreeJumpPoint loTreeJp = (TreeJumpPoint)loSubJumpPoint;
-                            if (loTreeJp.TargetTreeType == TreeJumpPoint.TargetTreeTypes.Classtree)
+                            if (loTreeJp.TargetTreeType == TreeJumpPoint.TargetTreeTypes.ClassTree)
                             {
                                 loNode = poContainer.ClasstreeHandler.GetNodeByKey(loTreeJp.ADNodeKey);
                             }
-                            else if (loTreeJp.TargetTreeType == TreeJumpPoint.TargetTreeTypes.ModelDialogtree)
+                            else if (loTreeJp.TargetTreeType == TreeJumpPoint.TargetTreeTypes.DialogTree)
                             {
                                 loNode = poContainer.DialogTreeHandler.GetNodeByKey(loTreeJp.ADNodeKey);
                             }
-                            else if (loTreeJp.TargetTreeType == TreeJumpPoint.TargetTreeTypes.ModelDocumenttree)
+                            else if (loTreeJp.TargetTreeType == TreeJumpPoint.TargetTreeTypes.DocumentTree)
                             {
                                 loNode = poContainer.DocumentTreeHandler.GetNodeByKey(loTreeJp.ADNodeKey);
                             }
@@ -227,8 +226,8 @@ namespace AuditHandler
 
         /// <summary>
         /// Part of the 1.1 to 1.2 step. Each item's individualization is mapped by its position.
-        /// "hidden" only hides the item. "replace" hides the item and adds an adaption paragraph
-        /// before it. "before" adds the paragraph before the item, and "after" adds it after. In
+        /// Remove only hides the item. Replace hides the item and adds an adaption paragraph
+        /// before it. Before adds the paragraph before the item, and After adds it after. In
         /// every case the individualization and its login and date are cleared, so running this
         /// again finds nothing left to convert.
         /// </summary>
@@ -242,7 +241,7 @@ namespace AuditHandler
                 {
                     BlockIndividualization loIndiv = loItem.GetIndividualization();
                     // A position outside these four values leaves the individualization in place.
-                    if (loIndiv.TextPosition == BlockIndividualization.IndividualTextPositions.hidden)
+                    if (loIndiv.TextPosition == BlockIndividualization.IndividualTextPositions.Remove)
                     {
                         loItem.AdaptionFlags = new AuditData.TreeNodes.Branches.AdaptionItemFlags();
                         loItem.AdaptionFlags.HideInDocumentFlag = true;
@@ -252,7 +251,7 @@ namespace AuditHandler
                         loItem.SetIndividualizationWinLogin("");
                         loItem.SetIndividualizationModifyDate(new DateTime());
                     }
-                    else if (loIndiv.TextPosition == BlockIndividualization.IndividualTextPositions.replace)
+                    else if (loIndiv.TextPosition == BlockIndividualization.IndividualTextPositions.Replace)
                     {
                         loItem.AdaptionFlags = new AuditData.TreeNodes.Branches.AdaptionItemFlags();
                         loItem.AdaptionFlags.HideInDocumentFlag = true;
@@ -278,7 +277,7 @@ namespace AuditHandler
                         loItem.SetIndividualizationModifyDate(new DateTime());
 
                     }
-                    else if (loIndiv.TextPosition == BlockIndividualization.IndividualTextPositions.before)
+                    else if (loIndiv.TextPosition == BlockIndividualization.IndividualTextPositions.Before)
                     {
                         AdaptionParagraphNode loADNewNode = (AdaptionParagraphNode)poContainer.DatastoreHandler.CreateNewItem(typeof(AdaptionParagraphItem)).CreateNewDeclarationNode();
                         loADNewNode.Item.Name = "Abschnitt";
@@ -294,7 +293,7 @@ namespace AuditHandler
                         loItem.SetIndividualizationWinLogin("");
                         loItem.SetIndividualizationModifyDate(new DateTime());
                     }
-                    else if (loIndiv.TextPosition == BlockIndividualization.IndividualTextPositions.after)
+                    else if (loIndiv.TextPosition == BlockIndividualization.IndividualTextPositions.After)
                     {
                         AdaptionParagraphNode loADNewNode = (AdaptionParagraphNode)poContainer.DatastoreHandler.CreateNewItem(typeof(AdaptionParagraphItem)).CreateNewDeclarationNode();
                         loADNewNode.Item.Name = "Abschnitt";
@@ -320,6 +319,15 @@ namespace AuditHandler
             }
         }
 
+
+        #region ConvertV1_0_To_1_1
+        private void ConvertV1_0_To_1_1(Container poContainer)
+        {
+            // The bookmarks and comments of 1.0 are already turned into notes before this step.
+            moLogger.Info("Container-Struktur wird von 1.0 auf 1.1 konvertiert");
+            poContainer.MetaData.StructureVersion = 1.1;
+        }
+        #endregion
 
         #region ConvertV1_1_To_1_2
         private void ConvertV1_1_To_1_2(Container poContainer)

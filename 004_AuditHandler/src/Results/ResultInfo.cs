@@ -2,7 +2,6 @@ using System;
 using System.Xml.Serialization;
 using AuditData.DatastoreItems;
 using AuditData.TreeNodes;
-using AuditData.TreeNodes.Adaptions;
 
 namespace AuditHandler.Results
 {
@@ -34,7 +33,7 @@ namespace AuditHandler.Results
         public BaseItem Item = null;
 
         public ItemResultInfo() { }
-        public ItemResultInfo(BaseItem poItem, string psMessage) : base(psMessage)
+        public ItemResultInfo(BaseItem poItem, string psMessage = "") : base(psMessage)
         {
             Item = poItem;
         }

@@ -5,7 +5,6 @@ using AuditData.TreeNodes;
 using AuditData.DatastoreItems;
 using AuditData.DatastoreItems.ClassElements;
 using AuditData.DatastoreItems.Adaptions;
-using AuditData.TreeNodes.Adaptions;
 using auditDAO.Records;
 
 namespace AuditHandler.Results

@@ -7,8 +7,6 @@ using AuditData.DatastoreItems.ClassElements;
 using AuditData.Serializer;
 using AuditData.DatastoreItems.Branches;
 using AuditData.TreeNodes.Branches;
-using AuditData.DictionaryHandling;
-using AuditData.DatastoreItems.enums;
 using AuditData;
 
 namespace AuditHandler.Search

@@ -1,3 +1,4 @@
+using AuditData.DatastoreItems;
 using AuditData.Serializer;
 using AuditData.DatastoreItems.Contents;
 using AuditData.TreeNodes;

@@ -5,16 +5,11 @@ using AuditData.DatastoreItems;
 using AuditData.TreeNodes;
 using AuditData.DatastoreItems.ClassElements;
 using AuditData.TreeNodes.ClassElements;
-using AuditData.Serializer.Xml;
-using AuditData.Managers.Dictionary;
 using AuditData.DatastoreItems.Contents;
 using AuditData.TreeNodes.Branches;
 using AuditData.DatastoreItems.Branches;
 using AuditData.TreeNodes.Contents;
-using AuditData.DictionaryHandling;
-using AuditData.DatastoreItems.enums;
 using AuditData;
-using AuditData.UI;
 using System.Windows.Forms;
 
 namespace AuditHandler.Search
@@ -69,7 +64,7 @@ namespace AuditHandler.Search
 
 				if (lbFound == false)
 				{
-					List<BaseClassVariableNode> loList = loScreenItem.DeclarationNode.GetChildNodesByType<BaseClassVariableNode>();
+					List<BaseClassVariableNode> loList = ((ScreenNode)loScreenItem.DeclarationNode).GetChildNodesByType<BaseClassVariableNode>();
 					if (loList != null)
 					{
 						if (loList.Count > 0)

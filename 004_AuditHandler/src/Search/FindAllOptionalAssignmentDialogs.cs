@@ -2,7 +2,6 @@ using AuditData.DatastoreItems;
 using AuditData.DatastoreItems.Branches;
 using AuditData.DatastoreItems.ClassElements;
 using AuditData.DatastoreItems.Contents;
-using AuditData.ProcessWrapper.ClassElements;
 using AuditData.TreeNodes;
 using AuditData.TreeNodes.Branches;
 using AuditData.TreeNodes.ClassElements;
@@ -36,7 +35,7 @@ namespace AuditHandler.Search
 				// the current capture are not reported.
 				if (loScreenItem.DeclarationNode.IsIfChainActiveForNode())
 				{
-					List<BaseClassVariableNode> loChilds = loScreenItem.DeclarationNode.GetChildNodesByType<BaseClassVariableNode>();
+					List<BaseClassVariableNode> loChilds = ((ScreenNode)loScreenItem.DeclarationNode).GetChildNodesByType<BaseClassVariableNode>();
 					if (loChilds != null)
 					{
 						if (loChilds.Count > 0)

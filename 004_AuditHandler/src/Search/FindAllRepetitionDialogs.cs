@@ -1,3 +1,4 @@
+using AuditData.DatastoreItems;
 using System.Collections.Generic;
 using AuditData.Serializer;
 using AuditData.DatastoreItems.Contents;
@@ -6,8 +7,6 @@ using AuditData.DatastoreItems.ClassElements;
 using AuditData.TreeNodes.Branches;
 using AuditData.TreeNodes.ClassElements;
 using AuditData.DatastoreItems.Branches;
-using AuditData.DictionaryHandling;
-using AuditData.DatastoreItems.enums;
 using AuditData;
 
 namespace AuditHandler.Search
@@ -39,7 +38,7 @@ namespace AuditHandler.Search
 			if (loScreenItem != null)
 			{
 				// No if chain check here, so dialogs on inactive branches are reported too.
-				List<BaseClassVariableNode> loChilds = loScreenItem.DeclarationNode.GetChildNodesByType<BaseClassVariableNode>();
+				List<BaseClassVariableNode> loChilds = ((ScreenNode)loScreenItem.DeclarationNode).GetChildNodesByType<BaseClassVariableNode>();
 				if (loChilds != null)
 				{
 					if (loChilds.Count > 0)

@@ -2,11 +2,7 @@ using AuditData.DatastoreItems;
 using AuditData.DatastoreItems.Branches;
 using AuditData.DatastoreItems.ClassElements;
 using AuditData.DatastoreItems.Contents;
-using AuditData.DatastoreItems.enums;
-using AuditData.DictionaryHandling;
-using AuditData.DictionaryHandling.Serializer.Types;
 using AuditData.Serializer;
-using AuditData.Serializer.Types;
 using AuditData.TreeNodes;
 using AuditData.TreeNodes.Branches;
 using AuditData.TreeNodes.ClassElements;
@@ -15,8 +11,7 @@ using AuditData.TreeNodes.Contents;
 namespace AuditHandler.Search
 {
 	/// <summary>
-	/// Search filter with a description, tooltip and image only; matching comes from
-	/// BaseSearchSettings.
+	/// Search filter that reports numeric and date class elements whose declaration has no format.
 	/// </summary>
 	public sealed class FindClassElementsWithouFormatDefinitions : BaseSearchSettings
 	{
@@ -33,6 +28,21 @@ namespace AuditHandler.Search
 			return GetSearchShortDescription() + this.GetTootipTimeExtension();
 		}
 		public override string GetSearchImageName() { return "variable"; }
-		
+
+		public override bool Match(BaseItem poItemToCheck, string psTempPath, ref string rsFindText)
+		{
+			// Only numbers and dates are shown through a format; an IfItem is a boolean function.
+			if (poItemToCheck is NumericVariableItem || poItemToCheck is DateTimeVariableItem
+				|| poItemToCheck is NumericFunctionItem || poItemToCheck is DateTimeFunctionItem)
+			{
+				BaseClassElementNode loDecNode = poItemToCheck.DeclarationNode as BaseClassElementNode;
+				if (loDecNode != null && string.IsNullOrEmpty(loDecNode.ValueFormat))
+				{
+					rsFindText = "Keine Formatangabe in der Deklaration";
+					return true;
+				}
+			}
+			return false;
+		}
 	}
 }

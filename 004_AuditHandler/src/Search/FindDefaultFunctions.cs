@@ -9,7 +9,6 @@ using AuditData.DatastoreItems.Branches;
 using AuditData.DatastoreItems.Adaptions;
 using AuditData.TreeNodes;
 using AuditData.TreeNodes.Branches;
-using AuditData.Adaptions;
 
 namespace AuditHandler.Search
 {

@@ -6,10 +6,6 @@ using AuditData.DatastoreItems.Contents;
 using AuditData.TreeNodes.Contents;
 using AuditData.TreeNodes.Branches;
 using AuditData.DatastoreItems.Branches;
-using AuditData.Serializer.Types;
-using AuditData.DictionaryHandling.Serializer.Types;
-using AuditData.DictionaryHandling;
-using AuditData.DatastoreItems.enums;
 using AuditData;
 
 namespace AuditHandler.Search

@@ -9,8 +9,6 @@ using AuditData.TreeNodes.ClassElements;
 using AuditData.TreeNodes.Contents;
 using AuditData.TreeNodes.Branches;
 using AuditData.DatastoreItems.Branches;
-using AuditData.DictionaryHandling;
-using AuditData.DatastoreItems.enums;
 using AuditData;
 
 namespace AuditHandler.Search

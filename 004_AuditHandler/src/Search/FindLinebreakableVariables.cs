@@ -6,8 +6,6 @@ using AuditData.TreeNodes.ClassElements;
 using AuditData.DatastoreItems.Contents;
 using AuditData.TreeNodes.Branches;
 using AuditData.DatastoreItems.Branches;
-using AuditData.DictionaryHandling;
-using AuditData.DatastoreItems.enums;
 using AuditData;
 
 namespace AuditHandler.Search

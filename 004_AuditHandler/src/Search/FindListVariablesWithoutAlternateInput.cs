@@ -8,10 +8,6 @@ using AuditData.TreeNodes.Contents;
 using AuditData.TreeNodes.Branches;
 using AuditData.DatastoreItems.Branches;
 using System.Windows.Forms;
-using AuditData.DictionaryHandling;
-using AuditData.DictionaryHandling.Serializer.Types;
-using AuditData.Serializer.Types;
-using AuditData.DatastoreItems.enums;
 
 namespace AuditHandler.Search
 {

@@ -6,10 +6,6 @@ using AuditData.DatastoreItems.ClassElements;
 using AuditData.TreeNodes.ClassElements;
 using AuditData.TreeNodes.Branches;
 using AuditData.DatastoreItems.Branches;
-using AuditData.DictionaryHandling;
-using AuditData.DictionaryHandling.Serializer.Types;
-using AuditData.Serializer.Types;
-using AuditData.DatastoreItems.enums;
 
 namespace AuditHandler.Search
 {
