@@ -13,7 +13,6 @@ Imports NLog
 Imports System.Web
 
 
-Imports AuditDocuments
 Imports AuditData
 Imports AuditServiceLicense
 Imports ASCommon

@@ -69,6 +69,7 @@ Namespace Files.Gets
                 Dim vsFQFilename As String = IO.Path.Combine(Interchanger.OfficeTemplatesFolder, vsQueryParams("resourcefilename"))
 
                 With poContext.Response
+                    .StatusCode = HttpStatusCode.OK
                     If IsInsideFolder(Interchanger.OfficeTemplatesFolder, vsFQFilename) AndAlso IO.File.Exists(vsFQFilename) Then
                         Dim arrBytes As Byte() = IO.File.ReadAllBytes(vsFQFilename)
                         .AddHeader("Content-disposition", "attachment; filename=" + HttpUtility.UrlEncode(vsFQFilename, System.Text.Encoding.UTF8))
@@ -78,7 +79,6 @@ Namespace Files.Gets
                         .OutputStream.Write(arrBytes, 0, arrBytes.Length)
                         .OutputStream.Dispose()
                     End If
-                    .StatusCode = HttpStatusCode.OK
                 End With
             Catch ex As Exception
                 If Mid(ex.Message, 4, 1) = "_" Then

@@ -84,15 +84,15 @@ Public Class FileExistsInterchanger
                 .ContentType = "application/octet-stream"
                 .ContentLength64 = lbBytes.Length
                 .SendChunked = False
+                .StatusCode = 200
                 .OutputStream.Write(lbBytes, 0, lbBytes.Length)
                 .OutputStream.Dispose()
-                .StatusCode = 200
             End With
         Catch ex As Exception
             moLogger.Error(ex)
             With poContext.Response
                 .StatusCode = 500
-                .StatusDescription = ex.Message
+                .StatusDescription = EncodeHTML(ex.Message)
             End With
         Finally
             DeleteFromRequestQueue(loRequestID)

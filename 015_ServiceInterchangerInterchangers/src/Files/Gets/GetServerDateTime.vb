@@ -68,9 +68,9 @@ Public Class GetServerDateTime
                 .ContentType = "application/octet-stream"
                 .ContentLength64 = lbBytes.Length
                 .SendChunked = False
+                .StatusCode = 200
                 .OutputStream.Write(lbBytes, 0, lbBytes.Length)
                 .OutputStream.Dispose()
-                .StatusCode = 200
             End With
 
         Catch ex As Exception
@@ -87,7 +87,7 @@ Public Class GetServerDateTime
 
             With poContext.Response
                 .StatusCode = 500
-                .StatusDescription = ex.Message
+                .StatusDescription = EncodeHTML(ex.Message)
             End With
         Finally
             Try

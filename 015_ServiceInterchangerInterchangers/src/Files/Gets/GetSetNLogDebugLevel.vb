@@ -98,9 +98,9 @@ Public Class GetSetNLogDebugLevel
                 .ContentType = "application/octet-stream"
                 .ContentLength64 = lbBytes.Length
                 .SendChunked = False
+                .StatusCode = 200
                 .OutputStream.Write(lbBytes, 0, lbBytes.Length)
                 .OutputStream.Dispose()
-                .StatusCode = 200
             End With
         Catch ex As Exception
             If Mid(ex.Message, 4, 1) = "_" Then
@@ -116,7 +116,7 @@ Public Class GetSetNLogDebugLevel
 
             With poContext.Response
                 .StatusCode = 500
-                .StatusDescription = ex.Message
+                .StatusDescription = EncodeHTML(ex.Message)
             End With
         Finally
             Try

@@ -75,15 +75,15 @@ Namespace Files.Gets
                     .ContentType = "application/octet-stream"
                     .ContentLength64 = arrBytes.Length
                     .SendChunked = False
+                    .StatusCode = HttpStatusCode.OK
                     .OutputStream.Write(arrBytes, 0, arrBytes.Length)
                     .OutputStream.Dispose()
-                    .StatusCode = HttpStatusCode.OK
                 End With
             Catch ex As Exception
                 moLogger.Error(ex)
                 With poContext.Response
                     .StatusCode = HttpStatusCode.InternalServerError
-                    .StatusDescription = ex.Message
+                    .StatusDescription = EncodeHTML(ex.Message)
                 End With
             Finally
                 DeleteFromRequestQueue(loGuid)

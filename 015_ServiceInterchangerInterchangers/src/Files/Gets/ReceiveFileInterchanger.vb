@@ -80,9 +80,9 @@ Public Class ReceiveFileInterchanger
                     .ContentType = "application/octet-stream"
                     .ContentLength64 = lbBytes.Length
                     .SendChunked = False
+                    .StatusCode = 200
                     .OutputStream.Write(lbBytes, 0, lbBytes.Length)
                     .OutputStream.Dispose()
-                    .StatusCode = 200
                 Else
                     Throw New Exception("msg_Die Datei: '" & lsFileName & "' existiert nicht.")
                 End If
@@ -91,7 +91,7 @@ Public Class ReceiveFileInterchanger
             moLogger.Error(ex)
             With poContext.Response
                 .StatusCode = 500
-                .StatusDescription = ex.Message
+                .StatusDescription = EncodeHTML(ex.Message)
             End With
         Finally
             DeleteFromRequestQueue(loRequestID)
@@ -168,7 +168,7 @@ Public Class ReceiveFileInterchanger
             AddHandler loWebClient.DownloadDataCompleted, AddressOf DownloadCompleted
             Dim loUri As New Uri(GetURI.ToString & "&filename=" & System.Web.HttpUtility.UrlEncode(IO.Path.GetFileName(lsLocalFilePath), System.Text.Encoding.UTF8))
             loWebClient.DownloadDataAsync(loUri, New ReceiveFileProgressToken() With {.LocalPath = lsLocalFilePath, .RemotePath = lsRemoteFilename})
-        Catch ex As System.Net.WebException When ex.Status = Net.WebExceptionStatus.ProtocolError
+        Catch ex As System.Net.WebException When ex.Status = System.Net.WebExceptionStatus.ProtocolError
             Dim response As HttpWebResponse = CType(ex.Response, HttpWebResponse)
             Dim lsMsg As String = response.StatusDescription
             If Left(lsMsg.ToLower, 3) = "msg" Then
@@ -185,7 +185,7 @@ Public Class ReceiveFileInterchanger
             Dim loWebClient As ExtendedWebClient = GetNewWebClient()
             Dim loUri As New Uri(GetURI.ToString & "&filename=" & System.Web.HttpUtility.UrlEncode(RemoteFilename, System.Text.Encoding.UTF8))
             loWebClient.DownloadFile(loUri, LocalFilePath)
-        Catch ex As System.Net.WebException When ex.Status = Net.WebExceptionStatus.ProtocolError
+        Catch ex As System.Net.WebException When ex.Status = System.Net.WebExceptionStatus.ProtocolError
             Dim response As HttpWebResponse = CType(ex.Response, HttpWebResponse)
             Dim lsMsg As String = response.StatusDescription
             If Left(lsMsg.ToLower, 3) = "msg" Then

@@ -96,11 +96,10 @@ Public Class ReceiveZippedLogFiles
           .ContentLength64 = oBytes.Length
           .SendChunked = False
 
-          .OutputStream.Write(oBytes, 0, oBytes.Length)
-          .OutputStream.Dispose()
-
           ' Statuscode - OK
           .StatusCode = HttpStatusCode.OK
+          .OutputStream.Write(oBytes, 0, oBytes.Length)
+          .OutputStream.Dispose()
         End With
       End Using
 
@@ -112,7 +111,7 @@ Public Class ReceiveZippedLogFiles
       ' StatusCode und zugehörigen Text ensprechend der Exception setzen
       With poContext.Response
         .StatusCode = HttpStatusCode.InternalServerError
-        .StatusDescription = ex.Message
+        .StatusDescription = EncodeHTML(ex.Message)
       End With
 
     Finally

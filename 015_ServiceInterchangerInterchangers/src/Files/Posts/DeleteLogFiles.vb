@@ -113,7 +113,7 @@ Public Class DeleteLogFiles
       ' StatusCode und zugehörigen Text ensprechend der Exception setzen
       With poContext.Response
         .StatusCode = HttpStatusCode.InternalServerError
-        .StatusDescription = ex.Message
+        .StatusDescription = EncodeHTML(ex.Message)
         moLogger.Debug("SendResponse-ErrMsg: {0}", .StatusDescription)
       End With
 

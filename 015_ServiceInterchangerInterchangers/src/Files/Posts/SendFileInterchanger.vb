@@ -56,16 +56,16 @@ Namespace Files.Posts
           .ContentLength64 = loResponseBuffer.Length
           .SendChunked = False
           ' RückMeldung senden
+          .StatusCode = HttpStatusCode.OK
           .OutputStream.Write(loResponseBuffer, 0, loResponseBuffer.Length)
           .OutputStream.Dispose()
-          .StatusCode = HttpStatusCode.OK
         End With
       Catch ex As Exception
         moLogger.Error(ex)
         With poContext.Response
           ' 500 INTERNAL SERVER ERROR
           .StatusCode = HttpStatusCode.InternalServerError
-          .StatusDescription = ex.Message
+          .StatusDescription = EncodeHTML(ex.Message)
         End With
       Finally
         DeleteFromRequestQueue(loGUID)

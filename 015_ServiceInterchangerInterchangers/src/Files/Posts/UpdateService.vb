@@ -13,10 +13,8 @@ Imports NLog
 Imports System.IO
 Imports System.Linq
 Imports System.Data.SqlClient
-Imports AuditExchange.auditServiceLicense
 Imports auditDAO
 Imports AuditData
-Imports System.Data.Entity
 
 Imports System.Security.Cryptography
 Imports AuditHandler
@@ -208,7 +206,7 @@ Namespace Files.Posts
 
                 Dim resp = oWebclient.UploadData(uri, "POST", fileBytes)
 
-            Catch ex As Net.WebException When ex.Status = Net.WebExceptionStatus.ProtocolError
+            Catch ex As System.Net.WebException When ex.Status = System.Net.WebExceptionStatus.ProtocolError
                 Dim resp = CType(ex.Response, HttpWebResponse)
                 Dim respString = WebUtility.HtmlDecode(resp.StatusDescription).Replace("<br>", vbCrLf)
                 Throw New Exception(

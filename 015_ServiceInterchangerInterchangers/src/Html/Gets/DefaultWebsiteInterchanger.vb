@@ -87,9 +87,9 @@ Namespace Html.Gets
                     .ContentType = "application/octet-stream"
                     .ContentLength64 = mbResponse.Length
                     .SendChunked = False
+                    .StatusCode = 200
                     .OutputStream.Write(mbResponse, 0, mbResponse.Length)
                     .OutputStream.Dispose()
-                    .StatusCode = 200
                 End With
 
             Catch ex As Exception

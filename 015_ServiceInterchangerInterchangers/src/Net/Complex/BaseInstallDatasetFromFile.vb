@@ -95,6 +95,102 @@ Namespace Net.Complex
 		Private RepetetiveFileType As Integer = 8
 #End Region
 
+		''' <summary>
+		''' Stores the posted file as &lt;id&gt;FileExtension in the datasets folder and writes its
+		''' record. A replacement keeps the ID, creation date and creator of the replaced dataset and
+		''' needs its locks; a new install gets a new ID.
+		''' </summary>
+		Public Overrides Sub SendResponse(poContext As System.Net.HttpListenerContext, pdMaxRequestDuration As Double)
+			Dim loTimer As Stopwatch = Nothing
+			If ConfigSettings.ActivateMethodTrace Then
+				loTimer = Stopwatch.StartNew
+				Logging.TraceEnterMethods(Me, "")
+			End If
+			Dim loRequestID As Guid = Guid.NewGuid
+
+			Try
+				ThrowExceptionOnInvalidBaseChecks(poContext, loRequestID, pdMaxRequestDuration)
+
+				Dim loQuery As Specialized.NameValueCollection = HttpUtility.ParseQueryString(poContext.Request.Url.Query, System.Text.Encoding.UTF8)
+				Dim lsWinUser As String = loQuery("winuser")
+				Dim lbIsReplacement As Boolean = CBool(loQuery("isreplacement"))
+				Dim loReplacedID As Guid = Guid.Parse(loQuery("replacedid"))
+
+				ThrowExceptionOnMissingLocks(GetLockChain(Guid.Parse(loQuery("lockowner")), lsWinUser, 0, lbIsReplacement, loReplacedID))
+
+				Dim loDatasetID As Guid = Guid.NewGuid
+				If lbIsReplacement Then
+					If SelectDatasetRecord(loReplacedID.ToString) Is Nothing Then
+						Throw New Exception(String.Format("ERR_Zu ersetzender Datensetdatensatz '{0}' nicht gefunden", loReplacedID))
+					End If
+					loDatasetID = loReplacedID
+				End If
+
+				Dim lsFQDatasetFile As String = IO.Path.Combine(Interchanger.DatasetsFolder, GetDatasetFilename(loDatasetID, FileExtension))
+				Dim lyBody() As Byte = New IO.BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64))
+				IO.File.WriteAllBytes(lsFQDatasetFile, lyBody)
+				moLogger.Debug("SendResponse.FILE WRITTEN: Dataset '{0}' File '{1}'", loQuery("name"), lsFQDatasetFile)
+
+				' As in the install from an assessment: CreateDate and CreatedBy read ModifyDate and
+				' ModifiedBy, so keep that order.
+				Dim loDSR As New DatasetsRecord With {
+					.ID = loDatasetID,
+					.Name = loQuery("name"),
+					.Description = loQuery("description"),
+					.Targetflag = loQuery("targetflag"),
+					.ElementCount = CInt(loQuery("valuecount")),
+					.ModifyDate = Date.Now,
+					.CreateDate = If(lbIsReplacement, Date.ParseExact(loQuery("createdate"), "dd.MM.yyyy HH:mm:ss", Nothing), .ModifyDate),
+					.ModifiedBy = lsWinUser,
+					.CreatedBy = If(lbIsReplacement, loQuery("createuser"), .ModifiedBy),
+					.Datasource = loQuery("source"),
+					.Parent = Guid.Parse(loQuery("parentid")),
+					.Type = If(CBool(loQuery("repetitionanswersonly")), RepetetiveFileType, FileType)
+				}
+				If lbIsReplacement Then
+					UpdateDatasetRecord(loDSR)
+				Else
+					InsertDatasetRecord(loDSR)
+				End If
+				moLogger.Info("SendResponse: DATASET '{0}' INSTALLED ({1})", loDSR.Name, lsFQDatasetFile)
+
+				poContext.Response.StatusCode = 200
+
+			Catch ex As Exception
+				If Mid(ex.Message, 4, 1) = "_" Then
+					Dim lsMessage As String = Mid(ex.Message, 5)
+					If Left(ex.Message, 3).ToUpper = "INF" Then
+						moLogger.Info("SendResponse: {0}", lsMessage)
+					Else
+						moLogger.Error("SendResponse: {0}", lsMessage)
+					End If
+				Else
+					moLogger.Error(ex, "SendResponse: {0}", ex.Message)
+				End If
+
+				With poContext.Response
+					.StatusCode = 500
+					.StatusDescription = EncodeHTML(ex.Message)
+				End With
+
+			Finally
+				Try
+					DeleteFromRequestQueue(loRequestID)
+					If ConfigSettings.ActivateMethodTrace Then
+						loTimer.Stop()
+						Logging.TraceLeaveMethods(Me, String.Format("[{0}]", loTimer.Elapsed.ToString("mm\:ss\:ff")))
+					End If
+				Catch ex As Exception
+					moLogger.Error(ex, "SendResponse.FINALLY: {0}", ex.Message)
+				End Try
+				With poContext.Response
+					.OutputStream.Dispose()
+					.KeepAlive = False
+					.Close()
+				End With
+			End Try
+		End Sub
+
 
 		Public Sub SendRequest(poLockOwner As Guid, psFilenameToInstall As String,
 													 psActionsetName As String, psDescription As String, psTargetFlag As String,

@@ -10,7 +10,6 @@ Imports auditDAL
 Imports auditDAL.Handlers
 Imports AuditHandler.Results
 Imports NLog
-Imports AuditHandler.Endurance
 Imports auditDAO.Queries
 Imports ServiceInterchanger.Helper
 Imports ASCommon.Logging
@@ -27,19 +26,22 @@ Public MustInherit Class BaseInterchangerComplex
     Inherits InterchangerNET
 
     ''' <summary>
-    ''' Every member has an explicit number from 1 to 9, so adding or reordering members leaves
-    ''' existing values unchanged. No member has the value 0.
+    ''' Every member has an explicit number, so adding or reordering members leaves existing values
+    ''' unchanged. The dataset types are 1 to 9; NONE (0) is the type of a dataset group and ALL
+    ''' (10) stands for every type.
     ''' </summary>
     Enum DatasetContentType
-        VALUES = 1
-        NOTES = 2
-        ADAPTIONNODES = 3
-        EXTERNALREFERENCES = 4
-        PERMISSIONS = 5
+        NONE = 0
+        Values = 1
+        Notes = 2
+        AdaptionNodes = 3
+        ExternalReferences = 4
+        Permissions = 5
         TIMEENTRIES = 6
-        ADAPTIONFLAGS = 7
-        REPETITIONS = 8
-        PREDICTEDEFFORTS = 9
+        AdaptionFlags = 7
+        RepetitionAnswersOnly = 8
+        PredictedEfforts = 9
+        ALL = 10
     End Enum
 
 #Region "Systeminfo"
@@ -106,19 +108,19 @@ Public MustInherit Class BaseInterchangerComplex
         ' Each entry gets its own Date.Now, so the three timestamps can differ by the
         ' serialization time.
         ContainerStructure.AddSpecialEntryString(poZip, _
-                                                 AuditHandler.ContainerStructure.SpecialEntries.UsersRecord, _
+                                                 AuditHandler.ContainerStructure.SpecialEntries.AM_UserRecords, _
                                                  Date.Now, _
                                                  ObjectToString(loUsers, DeSerializationType.XML))
         moLogger.Debug("CopyUserTablesIntoContainer[Zip]: UsersRecord added to containerstructure")
 
         ContainerStructure.AddSpecialEntryString(poZip, _
-                                                  AuditHandler.ContainerStructure.SpecialEntries.UsergroupsRecord, _
+                                                  AuditHandler.ContainerStructure.SpecialEntries.AM_UsergroupRecords, _
                                                   Date.Now, _
                                                   ObjectToString(SelectAllUsergroups, DeSerializationType.XML))
         moLogger.Debug("CopyUserTablesIntoContainer[Zip]: UsergroupsRecord added to containerstructure")
 
         ContainerStructure.AddSpecialEntryString(poZip, _
-                                                 AuditHandler.ContainerStructure.SpecialEntries.UsergroupUsersRecord, _
+                                                 AuditHandler.ContainerStructure.SpecialEntries.AM_UsergroupUserRecords, _
                                                  Date.Now, _
                                                  ObjectToString(SelectAllUsergroupUserRecords, DeSerializationType.XML))
         moLogger.Debug("CopyUserTablesIntoContainer[Zip]: UsergroupUsersRecord added to containerstructure")
@@ -955,6 +957,131 @@ Public MustInherit Class BaseInterchangerComplex
             SharpZip.AddEntryBytes(poZip, lsCSVEntryName, lnBuffer)
         Else
             Me.AppendCSVEntry2Zip(poZip, lsCSVEntryName, loCSVMS, lnBuffer)
+        End If
+
+        TraceLeaveMethods(Me, "")
+
+    End Sub
+
+    ''' <summary>
+    ''' Appends one line per time entry to Istzeiten.csv, with the same layout and
+    ''' sync-before-stored precedence as WriteValuesCSV: the synced entries, or else, for a task ID
+    ''' other than Guid.Empty, all stored entries of that task, deleted ones included, where a
+    ''' non-empty psWinUser replaces modifier and time as for archive records.
+    ''' </summary>
+    Protected Sub WriteTimeEntriesCSV(poZip As ICSharpCode.SharpZipLib.Zip.ZipFile, _
+                                      poSyncTimeEntries As List(Of AuditHandler.Results.TimeEntryRecordResultInfo), _
+                                      poTaskID As Guid, _
+                                      psWinUser As String)
+        TraceEnterMethods(Me, "")
+
+        Dim lsCSVEntryName As String = "Istzeiten.csv"
+        Dim loCSVMS As New MemoryStream
+        Dim loCSVEntry As ZipEntry = Nothing
+        Dim lbCreateNewCSV As Boolean = False
+
+        Dim loSB As New System.Text.StringBuilder
+        Dim ldUpdated As String = Date.Now.ToString("yyyy.MM.dd HH:mm")
+        Dim lnBuffer As Byte()
+
+        'Alten Entry holen und löschen
+        If SharpZip.EntryExists(poZip, lsCSVEntryName) Then
+            loCSVEntry = SharpZip.GetEntry(poZip, lsCSVEntryName)
+            If Not loCSVEntry Is Nothing Then
+                loCSVMS = SharpZip.ExtractEntryMemoryStream(poZip, loCSVEntry)
+                SharpZip.DeleteEntry(poZip, loCSVEntry)
+            End If
+        Else
+            loSB.AppendLine("""Aktualisiert am"";""ID"";""Benutzer"";""Von"";""Bis"";""Stunden"";""Tätigkeit"";""Gelöscht"";""Geändert von"";""Geändert am""")
+            lbCreateNewCSV = True
+        End If
+
+        Dim loTERL As New List(Of TimeEntriesRecord)
+        If Not poSyncTimeEntries Is Nothing Then
+            loTERL.AddRange(From loTERI As AuditHandler.Results.TimeEntryRecordResultInfo In poSyncTimeEntries Select loTERI.Record)
+        ElseIf poTaskID <> Guid.Empty Then
+            loTERL.AddRange(SelectTimeEntries4Task(poTaskID, True))
+        End If
+
+        For Each loTER As TimeEntriesRecord In loTERL
+            Dim lsLine As String = """" & ldUpdated & """;" & _
+                                   """" & loTER.ID.ToString() & """;" & _
+                                   """" & loTER.UserName & """;" & _
+                                   """" & loTER.BeginDate.ToString("yyyy.MM.dd HH:mm") & """;" & _
+                                   """" & loTER.EndDate.ToString("yyyy.MM.dd HH:mm") & """;" & _
+                                   """" & loTER.Hours.ToString & """;" & _
+                                   """" & Replace(loTER.Description, """", "'") & """;" & _
+                                   """" & loTER.DeletedFlag.ToString & """;" & _
+                                   """"
+            If Not poSyncTimeEntries Is Nothing OrElse psWinUser = "" Then
+                lsLine = lsLine & loTER.ModifiedBy & """;" &
+                                  """" & loTER.ModifyDate.ToString("yyyy.MM.dd HH:mm:ss") & """"
+            Else
+                lsLine = lsLine & psWinUser & """;" &
+                                  """" & Date.Now.ToString("yyyy.MM.dd HH:mm:ss") & """"
+            End If
+            loSB.AppendLine(lsLine)
+        Next
+
+        lnBuffer = System.Text.Encoding.GetEncoding(1252).GetBytes(loSB.ToString())
+        If lbCreateNewCSV Then
+            SharpZip.AddEntryBytes(poZip, lsCSVEntryName, lnBuffer)
+        Else
+            Me.AppendCSVEntry2Zip(poZip, lsCSVEntryName, loCSVMS, lnBuffer)
+        End If
+
+        TraceLeaveMethods(Me, "")
+
+    End Sub
+
+    ''' <summary>
+    ''' Puts one block for a sync at the top of the history log (msHistoryLogFileName): who synced
+    ''' and how many values, notes, adaption flags, adaption nodes, references and time entries were
+    ''' taken over, skipped or warned about. The block has the begin and end markers of the merge
+    ''' blocks the manager writes into the same log.
+    ''' </summary>
+    Protected Sub WriteHistorySyncLog(poZip As ICSharpCode.SharpZipLib.Zip.ZipFile, _
+                                      poSyncResult As AuditHandler.Results.SyncResult, _
+                                      psWinUser As String, _
+                                      psWinLogin As String)
+        TraceEnterMethods(Me, "")
+
+        Dim loLogMS As New MemoryStream
+        Dim loLogEntry As ZipEntry = Nothing
+        Dim lbCreateNewLog As Boolean = True
+        Dim lsTimeStamp As String = Date.Now.ToString("yyyy.MM.dd HH:mm")
+        Dim loSB As New System.Text.StringBuilder
+
+        If SharpZip.EntryExists(poZip, msHistoryLogFileName) Then
+            loLogEntry = SharpZip.GetEntry(poZip, msHistoryLogFileName)
+            If Not loLogEntry Is Nothing Then
+                loLogMS = SharpZip.ExtractEntryMemoryStream(poZip, loLogEntry)
+                SharpZip.DeleteEntry(poZip, loLogEntry)
+                lbCreateNewLog = False
+            End If
+        End If
+
+        With poSyncResult
+            loSB.AppendLine("-------------------------------")
+            loSB.AppendLine(String.Format("{0} -> BeginOfSync", lsTimeStamp))
+            loSB.AppendLine(String.Format("Benutzer: {0} ({1})", psWinLogin, psWinUser))
+            loSB.AppendLine(String.Format("Aktualisierte Werte: {0}", .SyncValues.Count))
+            loSB.AppendLine(String.Format("Aktualisierte Notizen: {0}", .SyncNotes.Count))
+            loSB.AppendLine(String.Format("Aktualisierte Ausblendungen: {0}", .SyncAdaptionFlags.Count))
+            loSB.AppendLine(String.Format("Aktualisierte Abschnitte: {0}", .SyncAdaptionNodes.Count))
+            loSB.AppendLine(String.Format("Aktualisierte Referenzen: {0}", .SyncExternalReferences.Count))
+            loSB.AppendLine(String.Format("Aktualisierte Istzeiten: {0}", .SyncTimeEntries.Count))
+            loSB.AppendLine(String.Format("Übersprungen: {0}", .SkippedCount))
+            loSB.AppendLine(String.Format("Warnungen: {0}", .WarningCount))
+            loSB.AppendLine(String.Format("{0} -> EndOfSync", lsTimeStamp))
+            loSB.AppendLine("-------------------------------")
+        End With
+
+        Dim lnBuffer As Byte() = System.Text.Encoding.GetEncoding(1252).GetBytes(loSB.ToString())
+        If lbCreateNewLog Then
+            SharpZip.AddEntryBytes(poZip, msHistoryLogFileName, lnBuffer)
+        Else
+            Me.AppendHistoryEntry2Zip(poZip, msHistoryLogFileName, loLogMS, lnBuffer)
         End If
 
         TraceLeaveMethods(Me, "")
@@ -1868,14 +1995,14 @@ Public MustInherit Class BaseInterchangerComplex
                             ' InStr is 1-based and returns 0 when not found. The level is the rest
                             ' of the license text after the first E and must be numeric as a
                             ' whole. Example: 'ME2' gives level 2, while 'E' or 'E3M' fall back to
-                            ' AE_STANDARD.
+                            ' Standard.
                             lnPos = InStr(lotmp(2).ToUpper, "E")
                             .LicenseAE = lnPos > 0
                             If .LicenseAE Then
                                 If IsNumeric(Mid(lotmp(2), lnPos + 1)) Then
                                     .UserLevelAE = Mid(lotmp(2), lnPos + 1)
                                 Else
-                                    .UserLevelAE = UserLevelAE.AE_STANDARD
+                                    .UserLevelAE = UserLevelAE.Standard
                                 End If
                             End If
                             loUR = loItem
@@ -2186,11 +2313,11 @@ Public MustInherit Class BaseInterchangerComplex
                         .LicenseAE = llTmp > 0
                         If .LicenseAE Then
                             ' Mid reads the original text after the E found in the upper-cased
-                            ' copy. 'E' alone or a non-numeric rest gives AE_STANDARD.
+                            ' copy. 'E' alone or a non-numeric rest gives Standard.
                             If IsNumeric(Mid(lotmp(2), llTmp + 1)) Then
                                 .UserLevelAE = Mid(lotmp(2), llTmp + 1)
                             Else
-                                .UserLevelAE = UserLevelAE.AE_STANDARD
+                                .UserLevelAE = UserLevelAE.Standard
                             End If
                         End If
                     End With
@@ -2448,7 +2575,7 @@ Public MustInherit Class BaseInterchangerComplex
         TraceEnterMethods(Me, "")
 
         SelectTemplateRecordFromZipFile = _
-            StringToObject(ContainerStructure.ExtractSpecialEntryString(poZipFile, ContainerStructure.SpecialEntries.TemplateRecord), _
+            StringToObject(ContainerStructure.ExtractSpecialEntryString(poZipFile, ContainerStructure.SpecialEntries.AM_TemplateRecord), _
                            GetType(TemplatesRecord), DeSerializationType.XML)
 
     End Function
@@ -3477,7 +3604,7 @@ Public MustInherit Class BaseInterchangerComplex
 
                 ' Permissions without a legitimated ID are ignored for every counter.
                 If loPermission.LegitimatedID <> Guid.Empty Then
-                    If loPermission.LegitimationType = AuditData.Permissions.LegitimationTypes.Group Then
+                    If loPermission.LegitimationType = AuditData.Permissions.LegitimationTypes.ByUsergroup Then
 
                         ' loGROUPVAR counts, per group, every permission naming that group. It
                         ' later becomes VariablesAssigned of the group link.
@@ -3506,7 +3633,7 @@ Public MustInherit Class BaseInterchangerComplex
                             End If
                         End If
 
-                    ElseIf loPermission.LegitimationType = AuditData.Permissions.LegitimationTypes.User Then
+                    ElseIf loPermission.LegitimationType = AuditData.Permissions.LegitimationTypes.ByUser Then
 
                         ' loNoteVarCount counts direct user permissions per user. It becomes
                         ' VarsUserAssigned below, while loUserVarCount also includes group hits.
@@ -3685,12 +3812,12 @@ Public MustInherit Class BaseInterchangerComplex
     Enum LicenseStatus
         [ERROR] = -1
         OK = 0
-        USERNOTFOUND = 1
-        NOAPPLICATIONUSER = 2
-        USERINACTIVE = 3
-        MATCHCUSTOMERFAIL = 4
-        MATCHVENDORFAIL = 5
-        MATCHSERVERVERSIONFAIL = 6
+        UserNotFound = 1
+        UnlicensedApplicationUser = 2
+        UserInactive = 3
+        CustomerMatchFail = 4
+        VendorMatchFail = 5
+        IncompatibleInterchangerVersion = 6
 
     End Enum
 

@@ -66,6 +66,84 @@ Namespace Net.Complex
       Return True
     End Function
 
+    ''' <summary>
+    ''' Takes the posted dataset record, lets the subclass rewrite the locked dataset file from it
+    ''' (which also sets ElementCount), stores the record and answers with it.
+    ''' </summary>
+    Public Overrides Sub SendResponse(poContext As System.Net.HttpListenerContext, pdMaxRequestDuration As Double)
+      Dim loTimer As Stopwatch = Nothing
+      If ConfigSettings.ActivateMethodTrace Then
+        loTimer = Stopwatch.StartNew
+        Logging.TraceEnterMethods(Me)
+      End If
+      Dim loRequestID As Guid = Guid.NewGuid
+
+      Try
+        ThrowExceptionOnInvalidBaseChecks(poContext, loRequestID, pdMaxRequestDuration)
+
+        Dim loQuery As Specialized.NameValueCollection = System.Web.HttpUtility.ParseQueryString(poContext.Request.Url.Query, Encoding.UTF8)
+        Dim lsWinUser As String = loQuery("winuser")
+
+        Dim lyBody() As Byte = New IO.BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64))
+        Dim loDSR As DatasetsRecord = StringToObject(Encoding.UTF8.GetString(lyBody), GetType(DatasetsRecord), DeSerializationType.XML)
+        If loDSR Is Nothing Then
+          Throw New Exception("ERR_Kein Datensetdatensatz übergeben")
+        End If
+
+        ThrowExceptionOnMissingLocks(GetLockChain(Guid.Parse(loQuery("lockowner")), lsWinUser, 0, loDSR.ID))
+
+        UpdateDataset(IO.Path.Combine(Interchanger.DatasetsFolder, GetDatasetFilename(loDSR.ID, FileExtension)), loDSR)
+
+        loDSR.ModifyDate = Date.Now
+        loDSR.ModifiedBy = lsWinUser
+        UpdateDatasetRecord(loDSR)
+        moLogger.Info("SendResponse: DATASET '{0}' UPDATED", loDSR.Name)
+
+        Dim lyResponse() As Byte = Encoding.UTF8.GetBytes(ObjectToString(loDSR, DeSerializationType.XML))
+        With poContext.Response
+          .ContentType = "application/octet-stream"
+          .ContentLength64 = lyResponse.Length
+          .SendChunked = False
+          .StatusCode = 200
+          .OutputStream.Write(lyResponse, 0, lyResponse.Length)
+          .OutputStream.Dispose()
+        End With
+
+      Catch ex As Exception
+        If Mid(ex.Message, 4, 1) = "_" Then
+          Dim lsMessage As String = Mid(ex.Message, 5)
+          If Left(ex.Message, 3).ToUpper = "INF" Then
+            moLogger.Info("SendResponse: {0}", lsMessage)
+          Else
+            moLogger.Error("SendResponse: {0}", lsMessage)
+          End If
+        Else
+          moLogger.Error(ex, "SendResponse: {0}", ex.Message)
+        End If
+
+        With poContext.Response
+          .StatusCode = 500
+          .StatusDescription = EncodeHTML(ex.Message)
+        End With
+
+      Finally
+        Try
+          DeleteFromRequestQueue(loRequestID)
+          If ConfigSettings.ActivateMethodTrace Then
+            loTimer.Stop()
+            Logging.TraceLeaveMethods(Me, String.Format("[{0}]", loTimer.Elapsed.ToString("mm\:ss\:ff")))
+          End If
+        Catch ex As Exception
+          moLogger.Error(ex, "SendResponse.FINALLY: {0}", ex.Message)
+        End Try
+        With poContext.Response
+          .OutputStream.Dispose()
+          .KeepAlive = False
+          .Close()
+        End With
+      End Try
+    End Sub
+
     Public Sub SendRequest(poLockOwner As Guid, poASR As DatasetsRecord)
 
       Logging.TraceEnterMethods(Me)

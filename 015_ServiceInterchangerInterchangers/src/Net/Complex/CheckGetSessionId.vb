@@ -3,7 +3,6 @@ Imports System.Text
 Imports System.Web
 Imports ServiceInterchanger.Interchangers.Common
 Imports NLog
-Imports InterchangerNET
 Imports System.Collections.Specialized
 Imports ASCommon
 

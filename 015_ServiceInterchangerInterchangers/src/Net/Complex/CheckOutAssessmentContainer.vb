@@ -1,7 +1,6 @@
 Imports System.Net
 Imports ServiceInterchanger.Interchangers.Common
 Imports AuditHandler
-Imports auditDAO.DAOs
 Imports auditDAO.Records
 Imports ICSharpCode.SharpZipLib.Core
 Imports ICSharpCode.SharpZipLib.Zip
@@ -10,10 +9,7 @@ Imports AEZip
 Imports System.IO
 Imports System.IO.Compression
 Imports System.Web
-Imports dorvitecSharpZip
 Imports ASCommon
-Imports auditServiceLicense.Hashing
-Imports auditServiceLicense.Licensing
 
 Namespace Net.Complex
     Public Class CheckOutAssessmentContainer
@@ -74,6 +70,101 @@ Namespace Net.Complex
         Public Overrides Function CanThrowBusyInfo() As Boolean
             Return True
         End Function
+
+        ''' <summary>
+        ''' Sends a copy of the locked assessment container made ready for work outside the
+        ''' service: it carries the current assessment record, the user tables, the assessment's
+        ''' user rows and the time entries of the requesting Windows login. The stored file is left
+        ''' as it is.
+        ''' </summary>
+        Public Overrides Sub SendResponse(ByVal poContext As HttpListenerContext, ByVal pdMaxRequestDuration As Double)
+            Dim loTimer As Stopwatch = Nothing
+            If ConfigSettings.ActivateMethodTrace Then
+                loTimer = Stopwatch.StartNew
+                Logging.TraceEnterMethods(Me)
+            End If
+            Dim loRequestID As Guid = Guid.NewGuid
+            Dim lsFQCheckOutFile As String = ""
+
+            Try
+                ThrowExceptionOnInvalidBaseChecks(poContext, loRequestID, pdMaxRequestDuration)
+
+                Dim loQuery As Specialized.NameValueCollection = HttpUtility.ParseQueryString(poContext.Request.Url.Query, Encoding.UTF8)
+                Dim loAssessmentID As Guid = Guid.Parse(loQuery("id"))
+                Dim lsWinUser As String = loQuery("winuser")
+
+                Dim loAssessmentRecord As AssessmentsRecord = SelectAssessmentRecord(loAssessmentID)
+                If loAssessmentRecord Is Nothing Then
+                    Throw New Exception(String.Format("ERR_Prüfungsdatensatz '{0}' nicht gefunden", loAssessmentID))
+                End If
+
+                ThrowExceptionOnMissingLocks(GetLockChain(Guid.Parse(loQuery("lockowner")), lsWinUser, 0, loAssessmentID))
+
+                Dim lsFQAssessmentFile As String = Path.Combine(Interchanger.AssessmentsFolder, GetAssessmentFilename(loAssessmentID))
+                If Not File.Exists(lsFQAssessmentFile) Then
+                    Throw New Exception(String.Format("ERR_Prüfungsdatei '{0}' ({1}) nicht gefunden", GetAssessmentFilename(loAssessmentID), loAssessmentRecord.Name))
+                End If
+
+                lsFQCheckOutFile = Path.Combine(Interchanger.TempFolder, Guid.NewGuid.ToString & ".aec")
+                File.Copy(lsFQAssessmentFile, lsFQCheckOutFile, True)
+                moLogger.Debug("SendResponse.COPIED: Assessment '{0}' to CheckOutFile '{1}'", lsFQAssessmentFile, lsFQCheckOutFile)
+
+                Dim loContainer As New Container
+                loContainer.LoadContainer(False, lsFQCheckOutFile, True, Nothing)
+                loContainer.AssessmentRecord = loAssessmentRecord
+                CopyUserTablesIntoContainer(loContainer)
+                loContainer.AssessmentUserRelationRecords = SelectAssessmentUserRecords(loAssessmentID.ToString)
+                loContainer.TimeEntryRecords = SelectContainerTimeEntries4CheckOut(loAssessmentID, lsWinUser)
+                loContainer.SaveContainer(False, Nothing, True, True, False)
+                loContainer = Nothing
+
+                Dim lyFile As Byte() = File.ReadAllBytes(lsFQCheckOutFile)
+                With poContext.Response
+                    .ContentType = "application/octet-stream"
+                    .ContentLength64 = lyFile.Length
+                    .SendChunked = False
+                    .StatusCode = 200
+                    .OutputStream.Write(lyFile, 0, lyFile.Length)
+                    .OutputStream.Dispose()
+                End With
+
+                moLogger.Info("SendResponse: ASSESSMENT '{0}' CHECKED OUT BY '{1}'", loAssessmentRecord.Name, lsWinUser)
+
+            Catch ex As Exception
+                If Mid(ex.Message, 4, 1) = "_" Then
+                    Dim lsMessage As String = Mid(ex.Message, 5)
+                    If Left(ex.Message, 3).ToUpper = "INF" Then
+                        moLogger.Info("SendResponse: {0}", lsMessage)
+                    Else
+                        moLogger.Error("SendResponse: {0}", lsMessage)
+                    End If
+                Else
+                    moLogger.Error(ex, "SendResponse: {0}", ex.Message)
+                End If
+
+                With poContext.Response
+                    .StatusCode = 500
+                    .StatusDescription = EncodeHTML(ex.Message)
+                End With
+
+            Finally
+                Try
+                    If File.Exists(lsFQCheckOutFile) Then File.Delete(lsFQCheckOutFile)
+                    DeleteFromRequestQueue(loRequestID)
+                    If ConfigSettings.ActivateMethodTrace Then
+                        loTimer.Stop()
+                        Logging.TraceLeaveMethods(Me, String.Format("[{0}]", loTimer.Elapsed.ToString("mm\:ss\:ff")))
+                    End If
+                Catch ex As Exception
+                    moLogger.Error(ex, "SendResponse.FINALLY: {0}", ex.Message)
+                End Try
+                With poContext.Response
+                    .OutputStream.Dispose()
+                    .KeepAlive = False
+                    .Close()
+                End With
+            End Try
+        End Sub
 
         Public Sub SendRequest(ByVal poLockOwner As Guid _
                              , ByVal poAssessmentGuid As Guid _

@@ -89,10 +89,10 @@ Namespace Net.Complex
           .ContentType = "application/octet-stream"
           .ContentLength64 = buf.Length
           .SendChunked = False
+          .StatusCode = HttpStatusCode.OK
           .OutputStream.Write(buf, 0, buf.Length)
           .OutputStream.Dispose()
 
-          .StatusCode = HttpStatusCode.OK
         End With
 
       Catch e As Exception

@@ -115,7 +115,7 @@ Namespace Net.Complex
                     Throw New Exception(String.Format("ERR_Zu kopierenden Prüfungsdatensatz '{0}' nicht gefunden; ev. wurde die Prüfung archiviert / gelöscht", lsAssessmentID))
                 Else
                     ' The fetched record is reused as the new record. From here on it carries the
-                    ' new ID, name and Open state, and lsAssessmentName is the only place the
+                    ' new ID, name and Created state, and lsAssessmentName is the only place the
                     ' source name survives.
                     With loAssessmentRecord
                         lsAssessmentName = .Name
@@ -123,7 +123,7 @@ Namespace Net.Complex
                         .Name = lsTargetAssessmentName
                         .CreateDate = DateTime.Now
                         .ModifyDate = .CreateDate
-                        .State = AuditDAO.Records.AssessmentsRecord.AssessmentState.Open
+                        .State = AuditDAO.Records.AssessmentsRecord.AssessmentState.Created
                         .ModifiedBy = lsWinUser
                         .SyncChangesTotal = 0
                     End With
@@ -193,9 +193,9 @@ Namespace Net.Complex
                     .ContentType = "application/octet-stream"
                     .ContentLength64 = lbyTemp.Length
                     .SendChunked = False
+                    .StatusCode = 200
                     .OutputStream.Write(lbyTemp, 0, lbyTemp.Length)
                     .OutputStream.Dispose()
-                    .StatusCode = 200
                 End With
 
                 moLogger.Info("SendResponse: '{0}' COPIED TO '{1}' ({2})", lsAssessmentName, lsTargetAssessmentName, lsTargetFQAssessment)

@@ -82,6 +82,122 @@ Namespace Net.Complex
 
 #End Region 'AbstractInterchanger
 
+#Region "Server"
+
+        ''' <summary>
+        ''' Creates the assessment from the posted record: the locked template file is copied as
+        ''' &lt;id&gt;.aec, the record is stored with the template's and subject's data, the users of
+        ''' the template's licence group are linked (InsertAssessmentUsers removes file and record
+        ''' again when the group is not licensed), and the container gets its assessment, subject and
+        ''' user tables. The stored record is the answer.
+        ''' </summary>
+        Public Overrides Sub SendResponse(poContext As HttpListenerContext, pdMaxRequestDuration As Double)
+            Dim loswAction As Stopwatch = Nothing
+            If ConfigSettings.ActivateMethodTrace Then loswAction = Stopwatch.StartNew : Logging.TraceEnterMethods(Me, "")
+
+            Dim loRequestGuid As Guid = Guid.NewGuid()
+
+            Try
+                ThrowExceptionOnInvalidBaseChecks(poContext, loRequestGuid, pdMaxRequestDuration)
+
+                Dim loParameters As Specialized.NameValueCollection = HttpUtility.ParseQueryString(poContext.Request.Url.Query, Encoding.UTF8)
+                Dim lsWinUser As String = loParameters("winuser")
+
+                Dim lbyBody As Byte() = New IO.BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64))
+                Dim loAssessmentRecord As AuditDAO.Records.AssessmentsRecord = StringToObject(Encoding.UTF8.GetString(lbyBody), GetType(AuditDAO.Records.AssessmentsRecord), DeSerializationType.XML)
+                If loAssessmentRecord Is Nothing Then
+                    Throw New Exception("ERR_Kein Prüfungsdatensatz übergeben")
+                End If
+
+                ThrowExceptionOnMissingLocks(GetLockChain(Guid.Parse(HttpUtility.UrlDecode(loParameters("lockowner"))), lsWinUser, 0.0, loAssessmentRecord.IdTemplate))
+
+                Dim loTemplateRecord As AuditDAO.Records.TemplatesRecord = SelectTemplateRecord(loAssessmentRecord.IdTemplate.ToString)
+                If loTemplateRecord Is Nothing Then
+                    Throw New Exception(String.Format("ERR_Vorlagendatensatz '{0}' nicht gefunden", loAssessmentRecord.IdTemplate))
+                End If
+                Dim lsTemplateFile As String = IO.Path.Combine(Interchanger.TemplatesFolder, GetTemplateFilename(loTemplateRecord.ID))
+                If Not IO.File.Exists(lsTemplateFile) Then
+                    Throw New Exception(String.Format("ERR_Vorlagendatei '{0}' ({1}) nicht gefunden", GetTemplateFilename(loTemplateRecord.ID), loTemplateRecord.Name))
+                End If
+                Dim loSubjectRecord As AuditDAO.Records.SubjectsRecord = SelectSubjectRecord(loAssessmentRecord.IdSubject)
+                If loSubjectRecord Is Nothing Then
+                    Throw New Exception(String.Format("ERR_Gegenstandsdatensatz '{0}' nicht gefunden", loAssessmentRecord.IdSubject))
+                End If
+                If SelectAssessmentRecord(loAssessmentRecord.Name) IsNot Nothing Then
+                    Throw New Exception(String.Format("INF_Prüfungsname '{0}' schon vergeben", loAssessmentRecord.Name))
+                End If
+
+                With loAssessmentRecord
+                    .Subject = loSubjectRecord.Name
+                    .TemplateName = loTemplateRecord.Name
+                    .TemplateVersion = loTemplateRecord.Version
+                    .TemplateIdentity = loTemplateRecord.Identity
+                    .CreateDate = DateTime.Now
+                    .ModifyDate = .CreateDate
+                End With
+
+                Dim lsFQAssessmentFile As String = IO.Path.Combine(Interchanger.AssessmentsFolder, GetAssessmentFilename(loAssessmentRecord.ID))
+                IO.File.Copy(lsTemplateFile, lsFQAssessmentFile, False)
+                InsertAssessmentRecord(loAssessmentRecord)
+                InsertAssessmentUsers(loAssessmentRecord, loTemplateRecord.BindingTemplate, loTemplateRecord.BindingVendor, lsFQAssessmentFile)
+
+                Dim loContainer As New AuditHandler.Container
+                loContainer.LoadContainer(False, lsFQAssessmentFile, True, Nothing)
+                loContainer.AssessmentRecord = loAssessmentRecord
+                loContainer.SubjectRecord = loSubjectRecord
+                CopyUserTablesIntoContainer(loContainer)
+                loContainer.AssessmentUserRelationRecords = SelectAssessmentUserRecords(loAssessmentRecord.ID.ToString)
+                loContainer.SaveContainer(False, Nothing, True, True, False)
+                loContainer = Nothing
+
+                Dim lbyTemp As Byte() = Encoding.UTF8.GetBytes(ObjectToString(loAssessmentRecord, DeSerializationType.XML))
+                With poContext.Response
+                    .ContentType = "application/octet-stream"
+                    .ContentLength64 = lbyTemp.Length
+                    .SendChunked = False
+                    .StatusCode = 200
+                    .OutputStream.Write(lbyTemp, 0, lbyTemp.Length)
+                    .OutputStream.Dispose()
+                End With
+
+                moLogger.Info("SendResponse: ASSESSMENT '{0}' CREATED FROM TEMPLATE '{1}' ({2})", loAssessmentRecord.Name, loTemplateRecord.Name, lsFQAssessmentFile)
+
+            Catch ex As Exception
+                If Mid(ex.Message, 4, 1) = "_" Then
+                    Dim lsErrMessage = Mid(ex.Message, 5)
+                    If Left(ex.Message, 3).ToUpper = "INF" Then
+                        moLogger.Info("SendResponse: {0}", lsErrMessage)
+                    Else
+                        moLogger.Error("SendResponse: {0}", lsErrMessage)
+                    End If
+                Else
+                    moLogger.Error(ex, "SendResponse: {0}", ex.Message)
+                End If
+
+                With poContext.Response
+                    .StatusCode = 500
+                    .StatusDescription = EncodeHTML(ex.Message)
+                End With
+
+            Finally
+                Try
+                    DeleteFromRequestQueue(loRequestGuid)
+                    If ConfigSettings.ActivateMethodTrace Then loswAction.Stop() : Logging.TraceLeaveMethods(Me, String.Format("[{0}]", loswAction.Elapsed.ToString("mm\:ss\:ff"))) : loswAction = Nothing
+                Catch ex As Exception
+                    moLogger.Error(ex, "SendResponse.FINALLY: {0}", ex.Message)
+                End Try
+
+                With poContext.Response
+                    .OutputStream.Dispose()
+                    .KeepAlive = False
+                    .Close()
+                End With
+            End Try
+
+        End Sub
+
+#End Region
+
 #Region "Client"
 
 
@@ -113,7 +229,7 @@ Namespace Net.Complex
                 ' reaches the caller unchanged.
                 loAssessment.IdTemplate = Guid.Parse(psIdTemplate)
                 loAssessment.IdSubject = Guid.Parse(psIdSubject)
-                loAssessment.State = AuditDAO.Records.AssessmentsRecord.AssessmentState.Open
+                loAssessment.State = AuditDAO.Records.AssessmentsRecord.AssessmentState.Created
                 loAssessment.CreatedBy = Interchanger.WinUser
                 loAssessment.ModifiedBy = Interchanger.WinUser
 

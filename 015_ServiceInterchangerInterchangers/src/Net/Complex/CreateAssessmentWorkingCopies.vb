@@ -123,9 +123,9 @@ Namespace Net.Complex
           .ContentType = "application/octet-stream"
           .ContentLength64 = buffer.Length
           .SendChunked = False
+          .StatusCode = 200
           .OutputStream.Write(buffer, 0, buffer.Length)
           .OutputStream.Dispose()
-          .StatusCode = 200
         End With
 
       Catch ex As Exception

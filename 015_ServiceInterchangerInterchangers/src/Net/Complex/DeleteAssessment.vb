@@ -64,6 +64,90 @@ Namespace Net.Complex
             Return False
         End Function
 
+        ''' <summary>
+        ''' Deletes the assessment file and the assessment record with its user, user group and
+        ''' external reference rows, as UninstallTemplateContainer does for templates: without a
+        ''' record there is nothing to delete and the answer is still 200, and the locks are checked
+        ''' only while the file exists.
+        ''' </summary>
+        Public Overrides Sub SendResponse(ByVal poContext As HttpListenerContext, ByVal pdMaxRequestDuration As Double)
+            Dim loswAction As Stopwatch = Nothing
+            If ConfigSettings.ActivateMethodTrace Then loswAction = Stopwatch.StartNew : Logging.TraceEnterMethods(Me, "")
+
+            Dim loRequestGuid As Guid = Guid.NewGuid()
+
+            Try
+                ThrowExceptionOnInvalidBaseChecks(poContext, loRequestGuid, pdMaxRequestDuration)
+
+                Dim loParameters As Specialized.NameValueCollection = HttpUtility.ParseQueryString(poContext.Request.Url.Query, System.Text.Encoding.UTF8)
+                Dim lsAssessmentID As String = HttpUtility.UrlDecode(loParameters("assessmentid"))
+                Dim lsFQAssessmentFile As String = IO.Path.Combine(Interchanger.AssessmentsFolder, GetAssessmentFilename(Guid.Parse(lsAssessmentID)))
+
+                Dim loAssessmentRecord = SelectAssessmentRecord(Guid.Parse(lsAssessmentID))
+                If Not loAssessmentRecord Is Nothing Then
+                    Try
+                        If IO.File.Exists(lsFQAssessmentFile) Then
+                            Dim lsWinUser As String = HttpUtility.UrlDecode(loParameters("winuser"))
+                            Dim lsLockOwner As String = HttpUtility.UrlDecode(loParameters("lockowner"))
+                            ThrowExceptionOnMissingLocks(GetLockChain(Guid.Parse(lsLockOwner), lsWinUser, 0.0, Guid.Parse(lsAssessmentID)))
+
+                            IO.File.Delete(lsFQAssessmentFile)
+                        End If
+
+                        DeleteAssessmentUsers(SelectAssessmentUserRecords(lsAssessmentID))
+                        DeleteAssessmentUsergroups(SelectAssessmentUserGroupRecords(lsAssessmentID))
+                        DeleteExternalReferences(SelectExternalReferences(loAssessmentRecord.ID))
+                        DeleteAssessmentRecord(loAssessmentRecord)
+
+                        moLogger.Info("SendResponse: ASSESSMENT '{0}' DELETED ({1})", loAssessmentRecord.Name, lsFQAssessmentFile)
+
+                    Catch ex As Exception
+                        If ex.GetType Is GetType(IO.IOException) OrElse ex.GetType Is GetType(UnauthorizedAccessException) Then
+                            moLogger.Error("SendResponse.IGNOREDWITHINFO [1]: {0}", ex.Message)
+                            Throw New Exception(String.Format("INF_Die Prüfung '{0}' ist in Bearbeitung", loAssessmentRecord.Name))
+                        ElseIf Left(ex.Message, 3).ToUpper = "INF" Then
+                            Throw
+                        Else
+                            Throw New Exception(String.Format("INF_{0} {1}", ex.GetType.Name, ex.Message))
+                        End If
+                    End Try
+                End If
+
+                poContext.Response.StatusCode = 200
+
+            Catch ex As Exception
+                If Mid(ex.Message, 4, 1) = "_" Then
+                    Dim lsErrMessage = Mid(ex.Message, 5)
+                    If Left(ex.Message, 3).ToUpper = "INF" Then
+                        moLogger.Info("SendResponse: {0}", lsErrMessage)
+                    Else
+                        moLogger.Error("SendResponse: {0}", lsErrMessage)
+                    End If
+                Else
+                    moLogger.Error(ex, "SendResponse: {0}", ex.Message)
+                End If
+
+                With poContext.Response
+                    .StatusCode = 500
+                    .StatusDescription = EncodeHTML(ex.Message)
+                End With
+
+            Finally
+                Try
+                    DeleteFromRequestQueue(loRequestGuid)
+                    If ConfigSettings.ActivateMethodTrace Then loswAction.Stop() : Logging.TraceLeaveMethods(Me, String.Format("[{0}]", loswAction.Elapsed.ToString("mm\:ss\:ff"))) : loswAction = Nothing
+                Catch ex As Exception
+                    moLogger.Error(ex, "SendResponse.FINALLY: {0}", ex.Message)
+                End Try
+
+                With poContext.Response
+                    .OutputStream.Dispose()
+                    .KeepAlive = False
+                    .Close()
+                End With
+            End Try
+        End Sub
+
         Public Sub SendRequest(ByVal poLockOwner As Guid, ByVal poAssessmentID As Guid)
             Logging.TraceEnterMethods(Me)
             Dim sAssessmentID As String = poAssessmentID.ToString

@@ -90,6 +90,80 @@ Namespace Net.Complex
 
 #End Region
 
+        ''' <summary>
+        ''' Sends the locked assessment file &lt;id&gt;.aec as it is stored.
+        ''' </summary>
+        Public Overrides Sub SendResponse(poContext As HttpListenerContext, pdMaxRequestDuration As Double)
+            Dim loTimer As Stopwatch = Nothing
+            If ConfigSettings.ActivateMethodTrace Then
+                loTimer = Stopwatch.StartNew
+                Logging.TraceEnterMethods(Me)
+            End If
+            Dim loRequestID As Guid = Guid.NewGuid
+
+            Try
+                ThrowExceptionOnInvalidBaseChecks(poContext, loRequestID, pdMaxRequestDuration)
+
+                Dim loQuery As Specialized.NameValueCollection = HttpUtility.ParseQueryString(poContext.Request.Url.Query, Encoding.UTF8)
+                Dim loAssessmentID As Guid = Guid.Parse(loQuery("id"))
+
+                Dim loAssessmentRecord As AssessmentsRecord = SelectAssessmentRecord(loAssessmentID)
+                If loAssessmentRecord Is Nothing Then
+                    Throw New Exception(String.Format("ERR_Prüfungsdatensatz '{0}' nicht gefunden", loAssessmentID))
+                End If
+
+                ThrowExceptionOnMissingLocks(GetLockChain(Guid.Parse(loQuery("lockowner")), loQuery("winuser"), 0, loAssessmentID))
+
+                Dim lsFQAssessmentFile As String = Path.Combine(Interchanger.AssessmentsFolder, GetAssessmentFilename(loAssessmentID))
+                If Not File.Exists(lsFQAssessmentFile) Then
+                    Throw New Exception(String.Format("ERR_Prüfungsdatei '{0}' ({1}) nicht gefunden", GetAssessmentFilename(loAssessmentID), loAssessmentRecord.Name))
+                End If
+
+                Dim lyFile As Byte() = File.ReadAllBytes(lsFQAssessmentFile)
+                With poContext.Response
+                    .ContentType = "application/octet-stream"
+                    .ContentLength64 = lyFile.Length
+                    .SendChunked = False
+                    .StatusCode = 200
+                    .OutputStream.Write(lyFile, 0, lyFile.Length)
+                    .OutputStream.Dispose()
+                End With
+
+            Catch ex As Exception
+                If Mid(ex.Message, 4, 1) = "_" Then
+                    Dim lsMessage As String = Mid(ex.Message, 5)
+                    If Left(ex.Message, 3).ToUpper = "INF" Then
+                        moLogger.Info("SendResponse: {0}", lsMessage)
+                    Else
+                        moLogger.Error("SendResponse: {0}", lsMessage)
+                    End If
+                Else
+                    moLogger.Error(ex, "SendResponse: {0}", ex.Message)
+                End If
+
+                With poContext.Response
+                    .StatusCode = 500
+                    .StatusDescription = EncodeHTML(ex.Message)
+                End With
+
+            Finally
+                Try
+                    DeleteFromRequestQueue(loRequestID)
+                    If ConfigSettings.ActivateMethodTrace Then
+                        loTimer.Stop()
+                        Logging.TraceLeaveMethods(Me, String.Format("[{0}]", loTimer.Elapsed.ToString("mm\:ss\:ff")))
+                    End If
+                Catch ex As Exception
+                    moLogger.Error(ex, "SendResponse.FINALLY: {0}", ex.Message)
+                End Try
+                With poContext.Response
+                    .OutputStream.Dispose()
+                    .KeepAlive = False
+                    .Close()
+                End With
+            End Try
+        End Sub
+
         Public Sub SendRequest(poLockOwner As Guid, poAssessmentGuid As Guid, psSavePath As String)
 
             Logging.TraceEnterMethods(Me)

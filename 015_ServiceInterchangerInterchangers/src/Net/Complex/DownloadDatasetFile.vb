@@ -80,6 +80,87 @@ Namespace Net.Complex
       Return True
     End Function
 
+    ''' <summary>
+    ''' Sends the locked dataset file &lt;id&gt;&lt;datasetfileextension&gt; from the datasets
+    ''' folder.
+    ''' </summary>
+    Public Overrides Sub SendResponse(ByVal poContext As System.Net.HttpListenerContext, ByVal pdMaxRequestDuration As Double)
+      Dim loSWWatch As Stopwatch = Nothing
+      If ConfigSettings.ActivateMethodTrace Then
+        loSWWatch = Stopwatch.StartNew
+        Logging.TraceEnterMethods(Me)
+      End If
+      Dim loRequestID As Guid = Guid.NewGuid
+
+      Try
+        ThrowExceptionOnInvalidBaseChecks(poContext, loRequestID, pdMaxRequestDuration)
+
+        Dim loParams As Specialized.NameValueCollection = Web.HttpUtility.ParseQueryString(poContext.Request.Url.Query, Text.Encoding.UTF8)
+        Dim loDatasetID As Guid = Guid.Parse(loParams("id"))
+        Dim lsDatasetFilename As String = GetDatasetFilename(loDatasetID, loParams("datasetfileextension"))
+        If IO.Path.GetFileName(lsDatasetFilename) <> lsDatasetFilename Then
+          Throw New Exception($"ERR_Ungültige Dateiendung '{loParams("datasetfileextension")}'")
+        End If
+
+        Dim loDSR As auditDAO.Records.DatasetsRecord = SelectDatasetRecord(loDatasetID.ToString)
+        If loDSR Is Nothing Then
+          Throw New Exception($"ERR_Datensetdatensatz '{loDatasetID}' nicht gefunden")
+        End If
+
+        ThrowExceptionOnMissingLocks(GetLockChain(Guid.Parse(loParams("lockowner")), loParams("winuser"), 0, loDatasetID, loParams("datasetfileextension")))
+
+        Dim lsFQDatasetFile As String = IO.Path.Combine(Interchanger.DatasetsFolder, lsDatasetFilename)
+        If Not IO.File.Exists(lsFQDatasetFile) Then
+          Throw New Exception($"ERR_Datensetdatei '{lsDatasetFilename}' ({loDSR.Name}) nicht gefunden")
+        End If
+
+        Dim lyFile As Byte() = IO.File.ReadAllBytes(lsFQDatasetFile)
+        With poContext.Response
+          .ContentType = "application/octet-stream"
+          .ContentLength64 = lyFile.Length
+          .SendChunked = False
+          .StatusCode = 200
+          .OutputStream.Write(lyFile, 0, lyFile.Length)
+          .OutputStream.Dispose()
+        End With
+
+      Catch ex As Exception
+        If Mid(ex.Message, 4, 1) = "_" Then
+          Dim lsMessage As String = Mid(ex.Message, 5)
+          If Left(ex.Message, 3).ToUpper = "INF" Then
+            moLogger.Info("SendResponse: {0}", lsMessage)
+          Else
+            moLogger.Error("SendResponse: {0}", lsMessage)
+          End If
+        Else
+          moLogger.Error(ex, "SendResponse: {0}", ex.Message)
+        End If
+        With poContext.Response
+          .StatusCode = 500
+          .StatusDescription = EncodeHTML(ex.Message)
+        End With
+
+      Finally
+        Try
+          DeleteFromRequestQueue(loRequestID)
+          If ConfigSettings.ActivateMethodTrace Then
+            With loSWWatch
+              .Stop()
+              Logging.TraceLeaveMethods(Me, $"[{.Elapsed.ToString("mm\:ss\:ff")}]")
+            End With
+            loSWWatch = Nothing
+          End If
+        Catch ex As Exception
+          moLogger.Error(ex, "SendResponse.FINALLY: {0}", ex.Message)
+        End Try
+        With poContext.Response
+          .OutputStream.Dispose()
+          .KeepAlive = False
+          .Close()
+        End With
+      End Try
+    End Sub
+
     Public Overloads Sub SendRequest(ByVal poLockOwner As Guid,
                                      ByVal poDatasetID As Guid,
                                      ByVal psSavePath As String)

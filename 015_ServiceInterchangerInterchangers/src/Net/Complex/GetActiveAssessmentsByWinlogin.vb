@@ -117,7 +117,7 @@ Namespace Net.Complex
 
                                 Dim aResult As List(Of AssessmentsRecord) = MainAssHandler.SelectObjects(query)
                                 For Each oAss As AssessmentsRecord In aResult
-                                    If oAss.State = AssessmentsRecord.AssessmentState.Released Then
+                                    If oAss.State = AssessmentsRecord.AssessmentState.Activated Then
                                         If oUserAss.TotalVarsUserAssigned > 0 OrElse oUserAss.UserGroupsAssigned > 0 Then
                                             bAnyResult = True
                                             aResultList.Add(oAss)
@@ -181,9 +181,9 @@ Namespace Net.Complex
                         ' Die Länge muss dem HTML Header mitgegeben werden
                         .ContentLength64 = FileContent.Length
                         .SendChunked = False
+                        .StatusCode = 200
                         .OutputStream.Write(FileContent, 0, FileContent.Length)
                         .OutputStream.Dispose()
-                        .StatusCode = 200
                     End With
 
                     moRecordhandler.CommitTransaction()

@@ -98,9 +98,9 @@ Namespace Net.Complex
                 oResponse.ContentLength64 = baReturn.Length
                 ' Not chunked, so ContentLength64 must equal the bytes written exactly.
                 oResponse.SendChunked = False
+                oResponse.StatusCode = 200
                 oResponse.OutputStream.Write(baReturn, 0, baReturn.Length)
                 oResponse.OutputStream.Dispose()
-                oResponse.StatusCode = 200
             Catch oExc As Exception
                 ' Messages shaped "XXX_text" carry a three-letter level prefix. The prefix is cut
                 ' for the log, and "INF" logs at Info level instead of Error. The client still

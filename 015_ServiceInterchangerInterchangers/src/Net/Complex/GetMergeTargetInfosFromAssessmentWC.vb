@@ -90,8 +90,8 @@ Namespace Net.Complex
                     .ContentType = "application/octet-stream"
                     .ContentLength64 = baReturn.Length
                     .SendChunked = False
-                    .OutputStream.Write(baReturn, 0, baReturn.Length) : .OutputStream.Dispose()
                     .StatusCode = 200
+                    .OutputStream.Write(baReturn, 0, baReturn.Length) : .OutputStream.Dispose()
                 End With
             Catch oExc As Exception
                 If Mid(oExc.Message, 4, 1) = "_" Then

@@ -117,9 +117,9 @@ Namespace Net.Complex
                     .ContentType = "application/octet-stream"
                     .ContentLength64 = baContent.Length
                     .SendChunked = False
+                    .StatusCode = HttpStatusCode.OK
                     .OutputStream.Write(baContent, 0, baContent.Length)
                     .OutputStream.Dispose()
-                    .StatusCode = HttpStatusCode.OK
                 End With
 
             Catch ex As Exception

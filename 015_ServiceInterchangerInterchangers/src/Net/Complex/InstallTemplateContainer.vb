@@ -81,6 +81,105 @@ Namespace Net.Complex
 
 #End Region 'AbstractInterchanger
 
+#Region "Server"
+
+        ''' <summary>
+        ''' Stores the posted template container as &lt;id&gt;.aet and its template record, read from
+        ''' the container. A new install gets a new ID; a replacement keeps the ID of the locked
+        ''' template it replaces, so the assessments made from it stay linked.
+        ''' </summary>
+        Public Overrides Sub SendResponse(poContext As HttpListenerContext, pdMaxRequestDuration As Double)
+            Dim loswAction As Stopwatch = Nothing
+            If ConfigSettings.ActivateMethodTrace Then loswAction = Stopwatch.StartNew : Logging.TraceEnterMethods(Me, "")
+
+            Dim loRequestGuid As Guid = Guid.NewGuid()
+            Dim lsFQUploadFile As String = ""
+
+            Try
+                ThrowExceptionOnInvalidBaseChecks(poContext, loRequestGuid, pdMaxRequestDuration)
+
+                Dim loParameters As Specialized.NameValueCollection = HttpUtility.ParseQueryString(poContext.Request.Url.Query, Encoding.UTF8)
+                Dim lsWinUser As String = loParameters("winuser")
+                Dim lbIsReplacement As Boolean = CBool(loParameters("isreplacement"))
+                Dim loTemplateID As Guid = Guid.Parse(loParameters("templateid"))
+
+                ThrowExceptionOnMissingLocks(GetLockChain(Guid.Parse(loParameters("lockowner")), lsWinUser, 0.0, lbIsReplacement, loTemplateID))
+
+                Dim loOldTemplateRecord As AuditDAO.Records.TemplatesRecord = Nothing
+                If lbIsReplacement Then
+                    loOldTemplateRecord = SelectTemplateRecord(loTemplateID.ToString)
+                    If loOldTemplateRecord Is Nothing Then
+                        Throw New Exception(String.Format("ERR_Zu ersetzender Vorlagendatensatz '{0}' nicht gefunden", loTemplateID))
+                    End If
+                Else
+                    loTemplateID = Guid.NewGuid
+                End If
+
+                lsFQUploadFile = Path.Combine(Interchanger.TempFolder, Path.GetRandomFileName)
+                File.WriteAllBytes(lsFQUploadFile, New BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64)))
+                moLogger.Debug("SendResponse.FILE WRITTEN: Template '{0}' to '{1}'", loParameters("filename"), lsFQUploadFile)
+
+                Dim loZipFile As AEZip.BaseZipFile = AuditHandler.ContainerStructure.Open(lsFQUploadFile, "")
+                Dim loTemplateRecord As AuditDAO.Records.TemplatesRecord = SelectTemplateRecordFromZipFile(loZipFile)
+                loZipFile.Close()
+                If loTemplateRecord Is Nothing Then
+                    Throw New Exception(String.Format("ERR_Die Datei '{0}' enthält keine Vorlageninformationen", loParameters("filename")))
+                End If
+
+                With loTemplateRecord
+                    .ID = loTemplateID
+                    .CreateDate = Date.ParseExact(loParameters("createdate"), "dd.MM.yyyy HH:mm:ss", Nothing)
+                    .ModifyDate = Date.Now
+                End With
+
+                Dim lsFQTemplateFile As String = Path.Combine(Interchanger.TemplatesFolder, GetTemplateFilename(loTemplateID))
+                File.Copy(lsFQUploadFile, lsFQTemplateFile, True)
+                If loOldTemplateRecord IsNot Nothing Then
+                    DeleteTemplateRecord(loOldTemplateRecord)
+                End If
+                InsertTemplateRecord(loTemplateRecord)
+
+                moLogger.Info("SendResponse: TEMPLATE '{0}' INSTALLED ({1})", loTemplateRecord.Name, lsFQTemplateFile)
+
+                poContext.Response.StatusCode = 200
+
+            Catch ex As Exception
+                If Mid(ex.Message, 4, 1) = "_" Then
+                    Dim lsErrMessage = Mid(ex.Message, 5)
+                    If Left(ex.Message, 3).ToUpper = "INF" Then
+                        moLogger.Info("SendResponse: {0}", lsErrMessage)
+                    Else
+                        moLogger.Error("SendResponse: {0}", lsErrMessage)
+                    End If
+                Else
+                    moLogger.Error(ex, "SendResponse: {0}", ex.Message)
+                End If
+
+                With poContext.Response
+                    .StatusCode = 500
+                    .StatusDescription = EncodeHTML(ex.Message)
+                End With
+
+            Finally
+                Try
+                    If File.Exists(lsFQUploadFile) Then File.Delete(lsFQUploadFile)
+                    DeleteFromRequestQueue(loRequestGuid)
+                    If ConfigSettings.ActivateMethodTrace Then loswAction.Stop() : Logging.TraceLeaveMethods(Me, String.Format("[{0}]", loswAction.Elapsed.ToString("mm\:ss\:ff"))) : loswAction = Nothing
+                Catch ex As Exception
+                    moLogger.Error(ex, "SendResponse.FINALLY: {0}", ex.Message)
+                End Try
+
+                With poContext.Response
+                    .OutputStream.Dispose()
+                    .KeepAlive = False
+                    .Close()
+                End With
+            End Try
+
+        End Sub
+
+#End Region
+
 #Region "Client"
 
 

@@ -6,14 +6,10 @@ Imports System.Web
 Imports ICSharpCode.SharpZipLib.Core
 Imports ICSharpCode.SharpZipLib.Zip
 Imports ServiceInterchanger.Interchangers.Common
-Imports auditDAO.DAOs
 Imports auditDAO.Records
-Imports auditServiceLicense.Hashing
-Imports auditServiceLicense.Licensing
 Imports AuditHandler
 Imports ASCommon
 Imports AEZip
-Imports dorvitecSharpZip
 
 Namespace Net.Complex
     Public Class Logon
@@ -85,7 +81,7 @@ Namespace Net.Complex
                 Dim sDecodedBindingCustomer As String = HttpUtility.UrlDecode(oQS("bindingcustomer"))
                 Dim oUserRecord As UsersRecord = SelectUserRecord(HttpUtility.UrlDecode(oQS("winuser")))
                 If oUserRecord Is Nothing Then
-                    oResponse = Encoding.UTF8.GetBytes((BaseInterchangerComplex.LicenseStatus.USERNOTFOUND).ToString)
+                    oResponse = Encoding.UTF8.GetBytes((BaseInterchangerComplex.LicenseStatus.UserNotFound).ToString)
                 Else
                     Dim bValidUser As Boolean = False
                     If sDecodedBindingScope = "AM" And oUserRecord.LicenseAM _
@@ -93,16 +89,16 @@ Namespace Net.Complex
                         bValidUser = True
                     End If
                     If Not bValidUser Then
-                        oResponse = Encoding.UTF8.GetBytes(BaseInterchangerComplex.LicenseStatus.NOAPPLICATIONUSER.ToString)
+                        oResponse = Encoding.UTF8.GetBytes(BaseInterchangerComplex.LicenseStatus.UnlicensedApplicationUser.ToString)
                     ElseIf Not oUserRecord.Active Then
-                        oResponse = Encoding.UTF8.GetBytes(BaseInterchangerComplex.LicenseStatus.USERINACTIVE.ToString)
+                        oResponse = Encoding.UTF8.GetBytes(BaseInterchangerComplex.LicenseStatus.UserInactive.ToString)
                     End If
                 End If
                 If sDecodedBindingCustomer.ToUpper <> SelectBindingCustomer.ToUpper Then
-                    oResponse = Encoding.UTF8.GetBytes(BaseInterchangerComplex.LicenseStatus.MATCHCUSTOMERFAIL.ToString & "|" & SelectBindingCustomer)
+                    oResponse = Encoding.UTF8.GetBytes(BaseInterchangerComplex.LicenseStatus.CustomerMatchFail.ToString & "|" & SelectBindingCustomer)
                 End If
                 If sDecodedBindingVendor.ToUpper <> SelectBindingVendor.ToUpper Then
-                    oResponse = Encoding.UTF8.GetBytes(BaseInterchangerComplex.LicenseStatus.MATCHVENDORFAIL.ToString & "|" & SelectBindingVendor)
+                    oResponse = Encoding.UTF8.GetBytes(BaseInterchangerComplex.LicenseStatus.VendorMatchFail.ToString & "|" & SelectBindingVendor)
                 End If
                 If oResponse.SequenceEqual(Encoding.UTF8.GetBytes((BaseInterchangerComplex.LicenseStatus.OK).ToString)) Then
                     oUserRecord.LastLogin = DateTime.Now
@@ -112,9 +108,9 @@ Namespace Net.Complex
                     .ContentType = "application/octet-stream"
                     .ContentLength64 = oResponse.Length
                     .SendChunked = False
+                    .StatusCode = HttpStatusCode.OK
                     .OutputStream.Write(oResponse, 0, oResponse.Length)
                     .OutputStream.Dispose()
-                    .StatusCode = HttpStatusCode.OK
                 End With
             Catch ex As Exception
                 If Mid(ex.Message, 4, 1) = "_" Then
@@ -129,7 +125,7 @@ Namespace Net.Complex
                 End If
                 With poContext.Response
                     .StatusCode = HttpStatusCode.InternalServerError
-                    .StatusDescription = BaseInterchangerComplex.EncodeHTML(ex.Message)
+                    .StatusDescription = EncodeHTML(ex.Message)
                 End With
             Finally
                 Try

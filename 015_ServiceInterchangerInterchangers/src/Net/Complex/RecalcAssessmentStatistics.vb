@@ -1,6 +1,4 @@
-Imports auditDAL.DAO
 Imports ServiceInterchanger.Interchangers.Common
-Imports InterchangerNET
 Imports AuditHandler
 Imports ASCommon
 
@@ -94,10 +92,10 @@ Namespace Net.Complex
         If loParams("checkprerequisites") Then
           moLogger.Debug("SendResponse.checkprerequisites: TRUE")
           'load cleaned Assessmentcontainer
-          loContainer.LoadContainer(False, lsSourceFile, True)
+          loContainer.LoadContainer(False, lsSourceFile, True, Nothing)
           CopyUserTablesIntoContainer(loContainer)
           If loContainer.AssessmentUserRelationRecords Is Nothing Then loContainer.AssessmentUserRelationRecords = SelectAssessmentUserRecords(lsAssessmentID)
-          loContainer.SaveContainer(False, , True, True)
+          loContainer.SaveContainer(False, Nothing, True, True)
         End If
 
         'first copy AECfile to temporary container 
@@ -106,7 +104,7 @@ Namespace Net.Complex
         moLogger.Debug("SendResponse.COPIED: AssessmentFile '{0}' to  TempUpdPermsFile '{1}'", lsSourceFile, lsTargetFile)
 
         'now update and send the tempfile
-        loContainer.LoadContainer(False, lsTargetFile, True)
+        loContainer.LoadContainer(False, lsTargetFile, True, Nothing)
         loContainer.BuildAssembly()
         'updates each table counters and builds tableCounters for each. returns values for AssessmentsTablecounters
         UpdateAssessmentStatistics(loAssessments, loContainer)
@@ -118,9 +116,9 @@ Namespace Net.Complex
           .ContentType = "application/octet-stream"
           .ContentLength64 = lbyBinary.LongLength
           .SendChunked = False
+          .StatusCode = 200
           .OutputStream.Write(lbyBinary, 0, lbyBinary.Length)
           .OutputStream.Dispose()
-          .StatusCode = 200
         End With
 
       Catch ex As Exception

@@ -1,6 +1,4 @@
-Imports auditDAL.DAO
 Imports ServiceInterchanger.Interchangers.Common
-Imports InterchangerNET
 Imports AuditHandler
 Imports ASCommon
 
@@ -92,10 +90,10 @@ Namespace Net.Complex
         If loParams("checkprerequisites") Then
           moLogger.Debug("SendResponse.checkprerequisites: TRUE")
           'load cleaned Assessmentcontainer
-          loContainer.LoadContainer(False, lsSourceFile, True)
+          loContainer.LoadContainer(False, lsSourceFile, True, Nothing)
           CopyUserTablesIntoContainer(loContainer)
           If loContainer.AssessmentUserRelationRecords Is Nothing Then loContainer.AssessmentUserRelationRecords = SelectAssessmentUserRecords(lsAssessmentID)
-          loContainer.SaveContainer(False, , True, True)
+          loContainer.SaveContainer(False, Nothing, True, True)
         End If
 
         'first copy AECfile to temporary container 
@@ -104,11 +102,11 @@ Namespace Net.Complex
         moLogger.Debug("SendResponse.COPIED: AssessmentFile '{0}' to  TempUpdPermsFile '{1}'", lsSourceFile, lsTargetFile)
 
         'now update and send the tempfile
-        loContainer.LoadContainer(False, lsTargetFile, True)
+        loContainer.LoadContainer(False, lsTargetFile, True, Nothing)
         loContainer.BuildAssembly()
 
         'updates each assessment_users Counters
-        UpdateAssessmentUsersStatistics(lsAssessmentID, loContainer)
+        UpdateAssessmentUsersStatistics(lsAssessmentID, loContainer, CBool(loParams("calcservicecounters")))
 
         poContext.Response.StatusCode = 200
 

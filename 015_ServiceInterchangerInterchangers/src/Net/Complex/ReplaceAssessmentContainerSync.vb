@@ -188,22 +188,22 @@ Namespace Net.Complex
                         With loReplacementContainer.MetaData.LastSyncResult
                             For Each loContentType As BaseInterchangerComplex.DatasetContentType In [Enum].GetValues(GetType(BaseInterchangerComplex.DatasetContentType))
                                 Select Case loContentType
-                                    Case BaseInterchangerComplex.DatasetContentType.VALUES
+                                    Case BaseInterchangerComplex.DatasetContentType.Values
                                         If Not .SyncValues Is Nothing AndAlso .SyncValues.Count > 0 Then
                                             WriteValuesCSV(loZip, .SyncValues, Nothing, "")
                                             moLogger.Debug("ReplaceAssessmentContainerSync.After: WriteValuesCSV")
                                         End If
-                                    Case BaseInterchangerComplex.DatasetContentType.NOTES
+                                    Case BaseInterchangerComplex.DatasetContentType.Notes
                                         If Not .SyncNotes Is Nothing AndAlso .SyncNotes.Count > 0 Then
                                             WriteNotesCSV(loZip, .SyncNotes, Nothing, "")
                                             moLogger.Debug("ReplaceAssessmentContainerSync.After: WriteNotesCSV")
                                         End If
-                                    Case BaseInterchangerComplex.DatasetContentType.ADAPTIONNODES
+                                    Case BaseInterchangerComplex.DatasetContentType.AdaptionNodes
                                         If Not .SyncAdaptionNodes Is Nothing AndAlso .SyncAdaptionNodes.Count > 0 Then
                                             WriteAdaptionNodesCSV(loZip, .SyncAdaptionNodes, Nothing, "")
                                             moLogger.Debug("ReplaceAssessmentContainerSync.After: WriteAdaptionNodesCSV")
                                         End If
-                                    Case BaseInterchangerComplex.DatasetContentType.EXTERNALREFERENCES
+                                    Case BaseInterchangerComplex.DatasetContentType.ExternalReferences
                                         If Not .SyncExternalReferences Is Nothing AndAlso .SyncExternalReferences.Count > 0 Then
                                             WriteExternalReferencesCSV(loZip, .SyncExternalReferences, Nothing, "")
                                             moLogger.Debug("ReplaceAssessmentContainerSync.After: WriteExternalReferencesCSV")
@@ -213,7 +213,7 @@ Namespace Net.Complex
                                             WriteTimeEntriesCSV(loZip, .SyncTimeEntries, Guid.Empty, Nothing)
                                             moLogger.Debug("ReplaceAssessmentContainerSync.After: WriteTimeEntriesCSV")
                                         End If
-                                    Case BaseInterchangerComplex.DatasetContentType.ADAPTIONFLAGS
+                                    Case BaseInterchangerComplex.DatasetContentType.AdaptionFlags
                                         If Not .SyncAdaptionFlags Is Nothing AndAlso .SyncAdaptionFlags.Count > 0 Then
                                             WriteAdaptionFlagsCSV(loZip, .SyncAdaptionFlags, Nothing, "")
                                             moLogger.Debug("ReplaceAssessmentContainerSync.After: WriteAdaptionFlagsCSV")

@@ -52,6 +52,97 @@ Namespace Net.Complex
             Return True
         End Function
 
+        ''' <summary>
+        ''' Writes the posted container over the working copy in the temp folder. For an assessment
+        ''' replacement the working copy is then restored into the assessment the way
+        ''' RestoreAssessmentWorkingCopy does it, and the replaced file is kept in the backups
+        ''' folder as ReplaceAssessmentContainerSync keeps it.
+        ''' </summary>
+        Public Overrides Sub SendResponse(ByVal poContext As System.Net.HttpListenerContext, ByVal pdMaxRequestDuration As Double)
+            Dim oWatch As Stopwatch = Nothing
+            If ASCommon.ConfigSettings.ActivateMethodTrace Then
+                oWatch = Stopwatch.StartNew() : ASCommon.Logging.TraceEnterMethods(Me, "")
+            End If
+            Dim oRequestGuid As Guid = Guid.NewGuid()
+
+            Try
+                ThrowExceptionOnInvalidBaseChecks(poContext, oRequestGuid, pdMaxRequestDuration)
+
+                Dim oQueryValues As Specialized.NameValueCollection = HttpUtility.ParseQueryString(poContext.Request.Url.Query, Encoding.UTF8)
+                Dim sAssessmentId As String = oQueryValues("assessmentid")
+                Dim sWinUser As String = oQueryValues("winuser")
+                Dim sWorkingCopyName As String = oQueryValues("workingcopyfilename")
+                If String.IsNullOrEmpty(sWorkingCopyName) OrElse Path.GetFileName(sWorkingCopyName) <> sWorkingCopyName Then
+                    Throw New Exception(String.Format("ERR_Ungültiger Name der Arbeitskopie '{0}'", sWorkingCopyName))
+                End If
+
+                Dim oAssessmentsRecord As auditDAO.Records.AssessmentsRecord = SelectAssessmentRecord(Guid.Parse(sAssessmentId))
+                If oAssessmentsRecord Is Nothing Then Throw New Exception(String.Format("ERR_Prüfungsdatensatz '{0}' nicht gefunden", sAssessmentId))
+                Dim sFQAssessmentFile As String = Path.Combine(Interchanger.AssessmentsFolder, sAssessmentId & ".aec")
+                If Not File.Exists(sFQAssessmentFile) Then Throw New Exception(String.Format("ERR_Prüfungsdatei '{0}' ({1}) nicht gefunden", sAssessmentId & ".aec", oAssessmentsRecord.Name))
+
+                Dim sWorkingCopyFile As String = Path.Combine(Interchanger.TempFolder, sWorkingCopyName)
+                File.WriteAllBytes(sWorkingCopyFile, New BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64)))
+                moLogger.Debug("SendResponse.FILE WRITTEN: WorkingCopyFile '{0}'", sWorkingCopyFile)
+
+                If CBool(oQueryValues("isassessmentreplacement")) Then
+                    Dim oContainer As New AuditHandler.Container
+                    oContainer.LoadContainer(False, sWorkingCopyFile, True, Nothing)
+                    CopyUserTablesIntoContainer(oContainer)
+                    oContainer.BuildAssembly()
+
+                    UpdateAssessmentStatistics(oAssessmentsRecord, oContainer)
+                    UpdateAssessmentUsersStatistics(sAssessmentId, oContainer, True)
+                    UpdateAssessmentUserGroupTable(sAssessmentId, oContainer)
+                    UpdateAssessmentReferences4Assessment(oAssessmentsRecord, oContainer)
+                    oAssessmentsRecord.ModifiedBy = sWinUser
+                    UpdateAssessmentRecord(oAssessmentsRecord)
+                    oContainer.AssessmentRecord = oAssessmentsRecord
+                    oContainer.SaveContainer(False, Nothing, True, True, False)
+                    oContainer = Nothing
+
+                    Dim sFQBackupFile As String = Path.Combine(Interchanger.BackupsFolder, sAssessmentId & "_ReplacedAssessment_" & Format(Date.Now, "yyyyMMddhhmmss") & ".aeb")
+                    File.Move(sFQAssessmentFile, sFQBackupFile)
+                    File.Copy(sWorkingCopyFile, sFQAssessmentFile, True)
+                    moLogger.Info("SendResponse: ASSESSMENT '{0}' REPLACED (backup '{1}')", oAssessmentsRecord.Name, sFQBackupFile)
+                End If
+
+                poContext.Response.StatusCode = 200
+
+            Catch ex As Exception
+                If Mid(ex.Message, 4, 1) = "_" Then
+                    Dim sMsg As String = Mid(ex.Message, 5)
+                    If Left(ex.Message, 3).ToUpper = "INF" Then
+                        moLogger.Info("SendResponse: {0}", sMsg)
+                    Else
+                        moLogger.Error("SendResponse: {0}", sMsg)
+                    End If
+                Else
+                    moLogger.Error(ex, "SendResponse: {0}", ex.Message)
+                End If
+                With poContext.Response
+                    .StatusCode = 500
+                    .StatusDescription = EncodeHTML(ex.Message)
+                End With
+
+            Finally
+                Try
+                    DeleteFromRequestQueue(oRequestGuid)
+                    If ASCommon.ConfigSettings.ActivateMethodTrace Then
+                        oWatch.Stop()
+                        ASCommon.Logging.TraceLeaveMethods(Me, String.Format("[{0}]", oWatch.Elapsed.ToString("mm\:ss\:ff")))
+                    End If
+                Catch ex As Exception
+                    moLogger.Error(ex, "SendResponse.FINALLY: {0}", ex.Message)
+                End Try
+                With poContext.Response
+                    .OutputStream.Dispose()
+                    .KeepAlive = False
+                    .Close()
+                End With
+            End Try
+        End Sub
+
         Public Sub SendRequest(ByVal psFQReplacementFile As String, ByVal poAssessmentID As Guid, ByVal psWorkingCopyFileName As String, ByVal pbIsAssessmentReplacement As Boolean)
             ASCommon.Logging.TraceEnterMethods(Me, "")
             Try

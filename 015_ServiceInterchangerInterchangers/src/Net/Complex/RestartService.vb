@@ -94,7 +94,7 @@ Namespace Net.Complex
         End Sub
 
         Public Function SendRequest() As Boolean
-            Logging.TraceEnterMethods(Me, "")
+            ASCommon.Logging.TraceEnterMethods(Me, "")
 
             Dim lbResponse As Boolean = False
             Try

@@ -90,9 +90,9 @@ Namespace Net.Complex
                     .ContentType = "application/octet-stream"
                     .ContentLength64 = bytes.Length
                     .SendChunked = False
+                    .StatusCode = 200
                     .OutputStream.Write(bytes, 0, bytes.Length)
                     .OutputStream.Dispose()
-                    .StatusCode = 200
                 End With
 
             Catch exc As Exception

@@ -117,13 +117,13 @@ Namespace Net.Complex
 
                             Try
 
-                                If oPerm.LegitimationType = LegitimationTypes.UserGroup Then
+                                If oPerm.LegitimationType = LegitimationTypes.ByUsergroup Then
                                     Dim oUsergroup As auditDAO.Records.UsergroupsRecord = oUserUsergroupsDict(oPerm.LegitimatedID)
 
-                                    Dim oUsers As List(Of auditDAO.Records.UsersRecord) = SelectAllUsergroupUsers(oPerm.LegitimatedID)
+                                    Dim oUsers As List(Of auditDAO.Records.UsergroupUserRecord) = SelectAllUsergroupUsers(oPerm.LegitimatedID)
                                     If oUsers.Count = 0 Then Throw New KeyNotFoundException()
 
-                                ElseIf oPerm.LegitimationType = LegitimationTypes.User Then
+                                ElseIf oPerm.LegitimationType = LegitimationTypes.ByUser Then
                                     Dim oUser As auditDAO.Records.UsersRecord = oUsersDict(oPerm.LegitimatedID)
 
                                 End If

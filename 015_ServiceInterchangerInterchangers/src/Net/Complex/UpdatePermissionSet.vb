@@ -3,7 +3,6 @@ Imports NLog
 Imports AuditData.Merge.Series
 Imports auditDAO.Records
 Imports ServiceInterchanger.Interchangers.Common
-Imports InterchangerNET
 
 Namespace Net.Complex
   Public Class UpdatePermissionSet

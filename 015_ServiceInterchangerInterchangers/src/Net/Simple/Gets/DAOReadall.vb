@@ -694,7 +694,7 @@ Namespace Net.Simple.Gets
                         Else
                             ' Applied when "E" is the last character or is followed by anything
                             ' non-numeric.
-                            loRecord.UserLevelAE = UserLevelAE.audit_einsteiger
+                            loRecord.UserLevelAE = UserLevelAE.Standard
                         End If
 
                     End If

@@ -68,6 +68,9 @@ Namespace Net.Simple.Gets
 				'' Sending the Response 
 				'' =========================================================================
 
+				'Setting the status
+				loResponse.StatusCode = HttpStatusCode.OK
+
 				'Setting Headers
 				loResponse.ContentType = "application/octet-stream"
 				' The length is the UTF-8 byte count, not the character count. With chunking off,
@@ -78,9 +81,6 @@ Namespace Net.Simple.Gets
 				loResponse.SendChunked = False
 				loResponse.OutputStream.Write(oResponseDataBytes, 0, oResponseDataBytes.Length)
 				loResponse.OutputStream.Dispose()
-
-				'Setting the status
-				loResponse.StatusCode = HttpStatusCode.OK
 
 			Catch ex As Exception
 				' Messages shaped "XXX_text" carry a three-letter prefix. "INF" in any case logs

@@ -64,6 +64,7 @@ Namespace Net.Simple.Posts
             If GetType(T).GetField("Name") IsNot Nothing AndAlso loRecords.Count = 1 Then
                 With loRecords(0)
                     NLog.ScopeContext.PushProperty("Name", .GetType.GetField("Name").GetValue(loRecords(0)))
+                    msItemName = CStr(.GetType.GetField("Name").GetValue(loRecords(0)))
                 End With
             End If
 

@@ -1,6 +1,5 @@
 Imports auditDAO.Records
 Imports System.Net.HttpListenerContext
-Imports ServiceInterchanger.Interchangers.Simple
 
 Namespace Net.Simple.Posts
 	''' <summary>

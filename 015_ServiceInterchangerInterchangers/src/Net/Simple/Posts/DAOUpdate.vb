@@ -70,6 +70,7 @@ Namespace Net.Simple.Posts
                 If loRecords.Count = 1 Then
                     With loRecords(0)
                         NLog.ScopeContext.PushProperty("Name", .GetType.GetField("Name").GetValue(loRecords(0)))
+                        msItemName = CStr(.GetType.GetField("Name").GetValue(loRecords(0)))
                     End With
                 Else
                     Dim lsName As String = ""

@@ -68,9 +68,9 @@ Namespace Net.Simple.Posts
                     .ContentType = "application/octet-stream"
                     .ContentLength64 = mbResponse.Length
                     .SendChunked = False
+                    .StatusCode = 200
                     .OutputStream.Write(mbResponse, 0, mbResponse.Length)
                     .OutputStream.Dispose()
-                    .StatusCode = 200
 
                 End With
 
@@ -91,6 +91,11 @@ Namespace Net.Simple.Posts
                         NLog.ScopeContext.PushProperty("RecordType", "Prüfungsname '{0}'")
                     End If
                     With poContext.Response
+                        ' Duplicates still answer 500. Only the INF_ prefix in StatusDescription
+                        ' sets them apart from real errors. The code is set before the
+                        ' description: Mono's HttpListenerResponse drops a description set
+                        ' before the code.
+                        .StatusCode = 500
                         Dim oRecordType As Object = New Object
                         Dim sRecordType As String = ""
                         ' Reads back the label pushed above. Record types not listed leave it
@@ -115,9 +120,6 @@ Namespace Net.Simple.Posts
                             moLogger.Info("INF_Der Datensatz ist bereits vorhanden")
                             .StatusDescription = EncodeHTML("INF_Der Datensatz ist bereits vorhanden")
                         End If
-                        ' Duplicates still answer 500. Only the INF_ prefix in StatusDescription
-                        ' sets them apart from real errors.
-                        .StatusCode = 500
                     End With
                 Else
                     moLogger.Error(String.Format("SendResponse: {0}", ex.Message))
