@@ -43,7 +43,7 @@ namespace AMEngine.Helper
                         if (lePermission is AuditData.Permissions.EditVariablePermission)
                              { 
                             if (lePermission.LegitimationType ==
-                               AuditData.Permissions.LegitimationTypes.User)
+                               AuditData.Permissions.LegitimationTypes.ByUser)
                             {
                                 // Variable zugeordnet
                                 foreach (UsersRecord userRecord in poC.UserRecords)
@@ -58,7 +58,7 @@ namespace AMEngine.Helper
                                 }
                             }
                             else if (lePermission.LegitimationType ==
-                                AuditData.Permissions.LegitimationTypes.UserGroup)
+                                AuditData.Permissions.LegitimationTypes.ByUsergroup)
                             {
                                 // Variable zugeordnet
                                 foreach (UsergroupsRecord usergroupRecord in poC.UsergroupRecords)
@@ -396,7 +396,7 @@ namespace AMEngine.Helper
                 /// <param name="poMergeResult"></param>
                 /// <param name="poAANRL"></param>
                 public static void WriteAdaptionNodesLog(ZipFile poZipFile, AuditData.Merge.MergeResult poMergeResult,
-                    List<AuditHandler.Archive.ArchiveAdaptionNodeRecord> poAANRL)
+                    List<AuditHandler.Archive.ArchiveAdaptionNodeRecord> poAANRL = null)
                 {
                     string sHistoryLogNameInZip = "Abschnitte.csv";
 
@@ -603,7 +603,7 @@ namespace AMEngine.Helper
                 /// <param name="poMergeResult"></param>
                 /// <param name="poBIL"></param>
                 public static void WritePermissionsLog(ZipFile poZipFile, AuditData.Merge.MergeResult poMergeResult,
-                    List<AuditData.DatastoreItems.BaseItem> poBIL)
+                    List<AuditData.DatastoreItems.BaseItem> poBIL = null)
                 {
                     string sHistoryLogNameInZip = "Berechtigungen.csv";
 
@@ -655,7 +655,7 @@ namespace AMEngine.Helper
                             foreach (AuditData.Permissions.BasePermission lePermission in leItem.Permissions)
                             {
                                 if (lePermission.LegitimationType.Equals(
-                                    AuditData.Permissions.LegitimationTypes.User))
+                                    AuditData.Permissions.LegitimationTypes.ByUser))
                                 {
                                     // The Dictionary indexer throws KeyNotFoundException for an ID
                                     // that is missing from DictUsers. The null check below only
@@ -1392,7 +1392,7 @@ namespace AMEngine.Helper
                             foreach (AuditData.Permissions.BasePermission lePermission in leItem.Permissions)
                             {
                                 if (lePermission.LegitimationType.Equals(
-                                    AuditData.Permissions.LegitimationTypes.User))
+                                    AuditData.Permissions.LegitimationTypes.ByUser))
                                 {
                                     // This has the same precondition as the CSV permissions log:
                                     // every referenced ID must be a key in DictUsers or
@@ -1698,7 +1698,7 @@ namespace AMEngine.Helper
                         if (!lePermission.LegitimatedID.Equals(Guid.Empty))
                         {
                             #region Gruppenberechtigung (mit mehrfach User-Prüfung)
-                            if (lePermission.LegitimationType.Equals(AuditData.Permissions.LegitimationTypes.UserGroup))
+                            if (lePermission.LegitimationType.Equals(AuditData.Permissions.LegitimationTypes.ByUsergroup))
                             {
                                 // The group's variable count rises for each group permission. A
                                 // group listed twice on the same item counts twice.
@@ -1748,7 +1748,7 @@ namespace AMEngine.Helper
                             #endregion
 
                             #region Benutzerberechtigung
-                            if (lePermission.LegitimationType.Equals(AuditData.Permissions.LegitimationTypes.User))
+                            if (lePermission.LegitimationType.Equals(AuditData.Permissions.LegitimationTypes.ByUser))
                             {
                                 // Direct user permissions are counted once per permission, without
                                 // the per-variable deduplication. CountUserVariable below still

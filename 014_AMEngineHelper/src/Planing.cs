@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Linq;
 using auditDAO.Records;
-using ASCommon;
 using RenviVik;
 using System.Windows.Forms;
 using DevComponents.DotNetBar;
@@ -141,7 +140,7 @@ namespace AMEngine.Helper
                 foreach (AssessmentsRecord loOAR in poPossibleOverlappingARL)
                 {
                     // Finished assessments are never counted as overlapping.
-                    if (loOAR.State != AssessmentsRecord.AssessmentState.Finished) // don't count finsihed
+                    if (loOAR.State != AssessmentsRecord.AssessmentState.Completed) // don't count finsihed
                     {
                         bool lbOverlap = false;
                         DateTime ldOverlapStartDate;
@@ -232,8 +231,8 @@ namespace AMEngine.Helper
                     else
                     {
                         // UserAbsences
-                        List<UserAbsencesRecord> loUserAbsences = poAMEngine.DAOReadUserAbsences(poAR.StartDate, poAR.EndDate);
-                        foreach (UserAbsencesRecord loOUAR in loUserAbsences)
+                        List<UserAbsencesRecord> loOAUserAbsences = poAMEngine.DAOReadUserAbsences(poAR.StartDate, poAR.EndDate);
+                        foreach (UserAbsencesRecord loOUAR in loOAUserAbsences)
                         {
                             if (!loOA.DailyUserAbsences.ContainsKey(loOUAR.AbsenceDate))
                             {

@@ -1,0 +1,119 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Reflection;
+using System.Xml.Linq;
+using auditDAO.Records;
+using Npgsql;
+using Xunit;
+
+/// <summary>
+/// The auditService host on a free 127.0.0.1 port with its own database (made by the service's
+/// create-db.sh) and its folders in a temp folder; the test data are the users TESTER and OTHER
+/// (both licensed for the manager) and the database's customer and vendor binding. Engines start
+/// behind the framework's licence check: the test hands the private constructor what a passed
+/// InitFramework leaves (the settings, the licences' bindings and Windows user).
+/// </summary>
+public class EngineFixture : IDisposable
+{
+    public const string Customer = "Prüfkunde";
+    public const string Vendor = "Prüfhersteller";
+    private const string csDatabase = "amengine_tests";
+
+    public readonly string Folder = Path.Combine(Path.GetTempPath(), "amengine_tests_" + Guid.NewGuid().ToString("N"));
+    public readonly string Prefix;
+    private readonly string msConnectionString;
+    private readonly auditService.ServiceHost moHost;
+
+    public EngineFixture()
+    {
+        var loBuilder = new NpgsqlConnectionStringBuilder("Host=127.0.0.1;Username=audit;Password=audit;Database=postgres;Pooling=false");
+        Execute(loBuilder.ConnectionString, "DROP DATABASE IF EXISTS " + csDatabase);
+        using (Process loCreate = Process.Start(new ProcessStartInfo("bash", "create-db.sh " + csDatabase)
+                   { UseShellExecute = false, WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory }))
+        {
+            loCreate.WaitForExit();
+            Assert.Equal(0, loCreate.ExitCode);
+        }
+        loBuilder.Database = csDatabase;
+        msConnectionString = loBuilder.ConnectionString;
+
+        var loUsers = new auditDAL.Handlers.MSSQLDataHandler<UsersRecord>(msConnectionString);
+        loUsers.BeginTransaction();
+        loUsers.InsertObjects(new[] { new UsersRecord { ID = Guid.NewGuid(), Name = "Tester", Identity = "1|TESTER|M" },
+                                      new UsersRecord { ID = Guid.NewGuid(), Name = "Other", Identity = "1|OTHER|M" } });
+        loUsers.CommitTransaction();
+
+        var loPort = new TcpListener(IPAddress.Loopback, 0);
+        loPort.Start();
+        Prefix = string.Format("http://127.0.0.1:{0}/auditServer/", ((IPEndPoint)loPort.LocalEndpoint).Port);
+        loPort.Stop();
+
+        Directory.CreateDirectory(Folder);
+        string lsConfig = Path.Combine(Folder, "SystemConfig.xml");
+        XDocument loConfig = XDocument.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SystemConfig.xml"));
+        loConfig.Root.Element("ServerListenerPrefix").Value = Prefix;
+        loConfig.Root.Element("ConnectionString").Value = msConnectionString;
+        loConfig.Save(lsConfig);
+        moHost = new auditService.ServiceHost(lsConfig);
+        moHost.Start();
+
+        // The bindings are stored encrypted the way the service reads them (read-only columns for
+        // the service's data layer).
+        AMEngine.Engine loEngine = NewEngine("TESTER");
+        using (var loConnection = new NpgsqlConnection(msConnectionString))
+        using (var loCommand = new NpgsqlCommand("INSERT INTO datenbankinfo (id, kundenbindung, herstellerbindung) VALUES (@id, @c, @v)", loConnection))
+        {
+            loConnection.Open();
+            loCommand.Parameters.AddWithValue("id", Guid.NewGuid());
+            loCommand.Parameters.AddWithValue("c", loEngine.EncryptTD(Customer));
+            loCommand.Parameters.AddWithValue("v", loEngine.EncryptTD(Vendor));
+            loCommand.ExecuteNonQuery();
+        }
+    }
+
+    /// <summary>
+    /// An engine of the user psWinUser (a new session) talking to psPrefix (default: this service).
+    /// </summary>
+    public AMEngine.Engine NewEngine(string psWinUser, string psCustomer = Customer, string psPrefix = null)
+    {
+        var loHandler = new PritaNex.Handler
+        {
+            SystemSettings = new PritaNex.SystemSettings
+            {
+                ServerListenerPrefix = psPrefix ?? Prefix,
+                ApplicationTempDir = Path.Combine(Folder, "client", "temp"),
+                ApplicationDownloadDir = Path.Combine(Folder, "client", "download")
+            },
+            BrandingSettings = new PritaNex.BrandingSettings(),
+            UserSettings = new PritaNex.UserSettings(),
+            DynamicSettings = new PritaNex.DynamicSettings()
+        };
+        ConstructorInfo loConstructor = typeof(AMEngine.Engine).GetConstructor(BindingFlags.NonPublic | BindingFlags.Instance, null,
+            new[] { typeof(PritaNex.Handler), typeof(string), typeof(string), typeof(string) }, null);
+        return (AMEngine.Engine)loConstructor.Invoke(new object[] { loHandler, psCustomer, Vendor, psWinUser });
+    }
+
+    private static void Execute(string psConnectionString, string psSql)
+    {
+        using (var loConnection = new NpgsqlConnection(psConnectionString))
+        using (var loCommand = new NpgsqlCommand(psSql, loConnection))
+        {
+            loConnection.Open();
+            loCommand.ExecuteNonQuery();
+        }
+    }
+
+    public void Dispose()
+    {
+        moHost.Stop();
+        // The framework makes its ProgramData folder from a Windows path ("...\\dorvitec\\..."), a name
+        // that Mono does not remove again.
+        try { Directory.Delete(Folder, true); } catch (IOException) { }
+    }
+}
+
+[CollectionDefinition("engine", DisableParallelization = true)]
+public class EngineCollection : ICollectionFixture<EngineFixture> { }
