@@ -106,12 +106,10 @@ Public Class ServiceTests
     End Sub
 
     ''' <summary>
-    ''' A template is installed from its container file, an assessment is created from it (under
-    ''' the template's locks), downloaded and deleted (under the assessment's locks).
+    ''' A template installed from its container file and an assessment of oSubject created from it
+    ''' (under the template's locks).
     ''' </summary>
-    <Fact>
-    Public Sub Assessment_CreatedFromInstalledTemplateDownloadedAndDeleted()
-        Dim oOwner As Guid = Guid.NewGuid
+    Private Function NewAssessment(oOwner As Guid, oSubject As SubjectsRecord) As AssessmentsRecord
         Dim sTemplateName As String = "Vorlage " & Guid.NewGuid.ToString("N")
         Dim oTemplate As New AuditHandler.Container
         oTemplate.ClearContainer()
@@ -123,7 +121,6 @@ Public Class ServiceTests
         Call New InstallTemplateContainer().SendRequest(oOwner, sTemplateFile, False, Date.Now, Guid.Empty)
         Dim oTemplateID As Guid = New DAOReadAllTemplates().SendRequest().Single(Function(t) t.Name = sTemplateName).ID
 
-        Dim oSubject As New SubjectsRecord With {.ID = Guid.NewGuid, .Name = "Firma " & Guid.NewGuid.ToString("N")}
         Call New DAOCreateSubjects().SendRequest({oSubject})
         Dim oTemplateLocks As ICLockChain = New CreateAssessment().GetLockChain(oOwner, ServiceFixture.WinUser, 60, oTemplateID)
         Call New CreateLocks().SendRequest(oTemplateLocks)
@@ -132,6 +129,19 @@ Public Class ServiceTests
         Call New RemoveLocks().SendRequest(oTemplateLocks)
         Assert.Equal(sTemplateName, oAssessment.TemplateName)
         Assert.Equal(oSubject.Name, oAssessment.Subject)
+
+        Return oAssessment
+    End Function
+
+    ''' <summary>
+    ''' A template is installed from its container file, an assessment is created from it (under
+    ''' the template's locks), downloaded and deleted (under the assessment's locks).
+    ''' </summary>
+    <Fact>
+    Public Sub Assessment_CreatedFromInstalledTemplateDownloadedAndDeleted()
+        Dim oOwner As Guid = Guid.NewGuid
+        Dim oSubject As New SubjectsRecord With {.ID = Guid.NewGuid, .Name = "Firma " & Guid.NewGuid.ToString("N")}
+        Dim oAssessment As AssessmentsRecord = NewAssessment(oOwner, oSubject)
 
         Dim sDownload As String = IO.Path.Combine(moFixture.Folder, "download.aec")
         Assert.ThrowsAny(Of Exception)(Sub() Call New DownloadAssessmentWC().SendRequest(oOwner, oAssessment.ID, sDownload))
@@ -199,6 +209,35 @@ Public Class ServiceTests
         Call New DownloadDatasetFile().SendRequest(oOwner, oDataset.ID, sDownload)
         Assert.Contains(sName & " neu", IO.File.ReadAllText(sDownload))
         Assert.Equal(ServiceFixture.WinUser, New DAOReadAllDatasets().SendRequest().Single(Function(d) d.ID = oDataset.ID).ModifiedBy)
+    End Sub
+
+    ''' <summary>
+    ''' A permission set from an assessment's working copy (under the assessment's locks): the service
+    ''' refuses an unsigned container, since it must compile it first, and stores no dataset. Behind
+    ''' that check, the handler's export step stores the set as a dataset of its kind.
+    ''' </summary>
+    <Fact>
+    Public Sub Dataset_FromAssessmentRefusedUnsignedAndStoredBehindTheCheck()
+        Dim oOwner As Guid = Guid.NewGuid
+        Dim oAssessment As AssessmentsRecord = NewAssessment(oOwner, New SubjectsRecord With {.ID = Guid.NewGuid, .Name = "Firma " & Guid.NewGuid.ToString("N")})
+        Dim sName As String = "Berechtigungen " & Guid.NewGuid.ToString("N")
+        Dim oInstall As New InstallPermissionSetFromAssessment
+        Call New CreateLocks().SendRequest(oInstall.GetLockChain(oOwner, ServiceFixture.WinUser, 60, oAssessment.ID))
+        Dim sWorkingCopy As String = New CreateAssessmentWorkingCopies().SendRequest(oAssessment.ID)
+        Dim oRefused = Assert.ThrowsAny(Of Exception)(Sub() oInstall.SendRequest(oOwner, oAssessment.ID, sName, "", Guid.Empty, "Prüfung", False, Date.Now, "", False, sWorkingCopy, Guid.Empty, False))
+        Assert.StartsWith("Der Container ist nicht signiert und kann nicht kompiliert werden.", oRefused.Message)
+        Assert.DoesNotContain(New DAOReadAllDatasets().SendRequest(), Function(d) d.Name = sName)
+
+        Dim oWorkingCopy As New AuditHandler.Container
+        oWorkingCopy.LoadContainer(False, IO.Path.Combine(Interchanger.TempFolder, sWorkingCopy), True, Nothing)
+        Dim sFile As String = IO.Path.Combine(Interchanger.DatasetsFolder, Guid.NewGuid.ToString & ".aeperms")
+        oInstall.InstallDataset(oWorkingCopy, sName, "aus Prüfung", "", False, sFile, oAssessment.Name, Guid.Parse(IO.Path.GetFileNameWithoutExtension(sFile)),
+                                False, Date.Now, "", ServiceFixture.WinUser, "Prüfung", Guid.Empty.ToString, False)
+        Dim oDataset As DatasetsRecord = New DAOReadAllDatasets().SendRequest().Single(Function(d) d.Name = sName)
+        Assert.Equal({"5", ServiceFixture.WinUser, IO.Path.GetFileNameWithoutExtension(sFile)}, {oDataset.Type.ToString, oDataset.CreatedBy, oDataset.ID.ToString})
+        Using oReader As New IO.StreamReader(sFile)
+            Assert.Equal("aus Prüfung", CType(New Xml.Serialization.XmlSerializer(GetType(AuditData.Merge.Series.PermissionsSeries)).Deserialize(oReader), AuditData.Merge.Series.PermissionsSeries).Description)
+        End Using
     End Sub
 
 End Class

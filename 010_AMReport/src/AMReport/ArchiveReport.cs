@@ -223,7 +223,7 @@ namespace AMReport
 
             if (image == null)
             {
-                image = moAMEngine.AppHandler.IconHandler.GetImage("file_unknown", IconHandler.ImageSizes.SMALL);
+                image = moAMEngine.AppHandler.IconHandler.GetImage("file_unknown", IconHandler.ImageSizes.Size16x16);
             }
             image.Save(lsFQFile2Save, ImageFormat.Png);
         }

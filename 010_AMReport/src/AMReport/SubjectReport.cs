@@ -58,13 +58,13 @@ namespace AMReport
                 {
                     switch (item.State)
                     {
-                        case AssessmentsRecord.AssessmentState.DEACTIVATED:
+                        case AssessmentsRecord.AssessmentState.Stopped:
                             psIconPath = Path.GetFullPath(".\\repository\\icons\\16\\assessment_deactivated.png");
                             break;
-                        case AssessmentsRecord.AssessmentState.NORMAL:
+                        case AssessmentsRecord.AssessmentState.Activated:
                             psIconPath = Path.GetFullPath(".\\repository\\icons\\16\\assessment_activated.png");
                             break;
-                        case AssessmentsRecord.AssessmentState.FROZEN:
+                        case AssessmentsRecord.AssessmentState.Completed:
                             psIconPath = Path.GetFullPath(".\\repository\\icons\\16\\assessment_locked.png");
                             break;
                     }

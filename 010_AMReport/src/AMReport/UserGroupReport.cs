@@ -59,13 +59,13 @@ namespace AMReport
                     string lsIcon = "";
                     switch (loAsses.State)
                     {
-                        case AssessmentsRecord.AssessmentState.deactivated:
+                        case AssessmentsRecord.AssessmentState.Stopped:
                             lsIcon = Path.GetFullPath("./repository/icons/16/assessment_deactivated.png");
                             break;
-                        case AssessmentsRecord.AssessmentState.activated:
+                        case AssessmentsRecord.AssessmentState.Activated:
                             lsIcon = Path.GetFullPath("./repository/icons/16/assessment_activated.png");
                             break;
-                        case AssessmentsRecord.AssessmentState.closed:
+                        case AssessmentsRecord.AssessmentState.Completed:
                             lsIcon = Path.GetFullPath("./repository/icons/16/assessment_locked.png");
                             break;
                     }

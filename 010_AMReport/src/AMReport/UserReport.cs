@@ -91,13 +91,13 @@ namespace AMReport
 						string lsIcon = "";
 						switch (loAssessment.State)
 						{
-							case AssessmentsRecord.AssessmentState.deactivated:
+							case AssessmentsRecord.AssessmentState.Stopped:
 								lsIcon = Path.GetFullPath("./repository/icons/16/assessment_deactivated.png");
 								break;
-							case AssessmentsRecord.AssessmentState.activated:
+							case AssessmentsRecord.AssessmentState.Activated:
 								lsIcon = Path.GetFullPath("./repository/icons/16/assessment_activated.png");
 								break;
-							case AssessmentsRecord.AssessmentState.closed:
+							case AssessmentsRecord.AssessmentState.Completed:
 								lsIcon = Path.GetFullPath("./repository/icons/16/assessment_locked.png");
 								break;
 						}
@@ -120,7 +120,7 @@ namespace AMReport
 						{
 							bool lbShow = true;
 
-							HTMLReport.Div loDiv = new HTMLReport.Div()
+							HTMLReport.Div loDiv = (HTMLReport.Div)new HTMLReport.Div()
 							.AddAttribute(new HTMLReport.StyleAttribute("display:flex"));
 
 							loDiv.AddElement(
@@ -150,7 +150,7 @@ namespace AMReport
 								lbShow = false;
 							}
 							
-							HTMLReport.Div loDiv2 = new HTMLReport.Div()
+							HTMLReport.Div loDiv2 = (HTMLReport.Div)new HTMLReport.Div()
 							.AddAttribute(new HTMLReport.StyleAttribute("display:flex"));
 
 							loDiv2.AddElement(
@@ -183,7 +183,7 @@ namespace AMReport
 							if(lbShow)
 							{
 
-							HTMLReport.Div loDiv3 = new HTMLReport.Div()
+							HTMLReport.Div loDiv3 = (HTMLReport.Div)new HTMLReport.Div()
 							.AddAttribute(new HTMLReport.StyleAttribute("display:flex"));
 
 							loDiv3.AddElement(
@@ -213,7 +213,7 @@ namespace AMReport
 						}
 						if (moTETime.ContainsKey(loAssessment.ID) && PritaNex.Handler.ApplicationLicense.TimeEntriesAreLicensed(moAMEngine.CurrentWinUser))
 						{
-							HTMLReport.Div loDiv = new HTMLReport.Div()
+							HTMLReport.Div loDiv = (HTMLReport.Div)new HTMLReport.Div()
 							.AddAttribute(new HTMLReport.StyleAttribute("display:flex"));
 							loDiv.AddElement(
 								new HTMLReport.Image("icon", Path.GetFullPath("./repository/icons/16/time-table.png"), 16, 16)
@@ -230,7 +230,7 @@ namespace AMReport
 						}
 						if (loRec.LastSync != DateTime.MinValue)
 						{
-							HTMLReport.Div loDiv = new HTMLReport.Div()
+							HTMLReport.Div loDiv = (HTMLReport.Div)new HTMLReport.Div()
 							.AddAttribute(new HTMLReport.StyleAttribute("display:flex"));
 							loDiv.AddElement(
 								new HTMLReport.Image("icon", Path.GetFullPath("./repository/icons/16/ae_sync.png"), 16, 16)
@@ -308,7 +308,7 @@ namespace AMReport
 					case UserLevelAE.Developer:
 						lsLevelAE = PritaNex.Handler.LanguageHandler.AllText.Labels.T_AE_Developer;
 						break;
-					case UserLevelAE.Reporter:
+					case UserLevelAE.Standard:
 					default:
 						lsLevelAE = PritaNex.Handler.LanguageHandler.AllText.Labels.T_AE_Reporter;
 						break;

@@ -55,7 +55,7 @@ Public Class DeleteOfficeTemplate
   Public Overloads Function GetLockChain(poLockOwner As Guid, psWinUser As String, pdDuration As Double, psTemplateFilename As String) As ICLockChain
     Dim oPlsKeys As New ICLockChain(poLockOwner)
 
-    oPlsKeys.Locks.Add(New ICFileLock(oPlsKeys.OwnerID, TargetFolders.TemplatesFolder, psTemplateFilename, PerformanceFactor, pdDuration, psWinUser))
+    oPlsKeys.Locks.Add(New ICFileLock(oPlsKeys.OwnerID, TargetFolders.OfficeTemplatesFolder, psTemplateFilename, PerformanceFactor, pdDuration, psWinUser))
 
     Return oPlsKeys
   End Function

@@ -43,12 +43,17 @@ Namespace Files.Posts
         lsIDNucleus = HttpUtility.UrlDecode(loNVC("idassessment"))
 
         Dim lsArchiveFilename As String = HttpUtility.UrlDecode(loNVC("filename"))
+        ' Die Systemdateien eines Archivs (der Container der archivierten Prüfung) liegen unter "system".
+        Dim lsPart As String = If(loNVC("issystemfile") = Boolean.TrueString, "system", "customer")
 
-        Dim lsFQArchiveFileName As String = Path.Combine(ArchivesFolder, lsIDNucleus, "customer", lsArchiveFilename)
-        Dim lsCustomerFolder As String = Path.Combine(ArchivesFolder, lsIDNucleus, "customer")
+        Dim lsFQArchiveFileName As String = Path.Combine(ArchivesFolder, lsIDNucleus, lsPart, lsArchiveFilename)
+        Dim lsCustomerFolder As String = Path.Combine(ArchivesFolder, lsIDNucleus, lsPart)
         If Not IsInsideFolder(ArchivesFolder, lsCustomerFolder) OrElse Not IsInsideFolder(lsCustomerFolder, lsFQArchiveFileName) Then
           Throw New ArgumentException(String.Format("Ungültiger Dateiname '{0}'", lsArchiveFilename))
         End If
+        ' Das Archivverzeichnis mit beiden Teilen anlegen (GetAdditionalArchiveFilenames liest beide).
+        Directory.CreateDirectory(Path.Combine(ArchivesFolder, lsIDNucleus, "system"))
+        Directory.CreateDirectory(Path.Combine(ArchivesFolder, lsIDNucleus, "customer"))
 
         File.Delete(lsFQArchiveFileName)
 
@@ -117,12 +122,12 @@ Namespace Files.Posts
       End Try
     End Sub
 
-    Public Sub SendRequest(psFQUploadFile As String, poIdAssessment As Guid)
+    Public Sub SendRequest(psFQUploadFile As String, poIdAssessment As Guid, Optional pbIsSystemFile As Boolean = False)
       Logging.TraceEnterMethods(Me)
       Try
         Dim loWC As ExtendedWebClient = GetNewWebClient()
         Dim lyFile() As Byte = IO.File.ReadAllBytes(psFQUploadFile)
-        Dim loUri As Uri = New Uri(GetURI().ToString() & "&filename=" & HttpUtility.UrlEncode(Path.GetFileName(psFQUploadFile), Encoding.UTF8) & "&idassessment=" & HttpUtility.UrlEncode(poIdAssessment.ToString(), Encoding.UTF8))
+        Dim loUri As Uri = New Uri(GetURI().ToString() & "&filename=" & HttpUtility.UrlEncode(Path.GetFileName(psFQUploadFile), Encoding.UTF8) & "&idassessment=" & HttpUtility.UrlEncode(poIdAssessment.ToString(), Encoding.UTF8) & "&issystemfile=" & pbIsSystemFile.ToString())
         loWC.UploadData(loUri, "POST", lyFile)
       Catch ex As WebException When ex.Status = WebExceptionStatus.ProtocolError
         Dim rsp As HttpWebResponse = CType(ex.Response, HttpWebResponse)
