@@ -172,6 +172,32 @@ public class EngineTests
         Assert.Null(moEngine.DAOReadDataset(loDataset.ID));
     }
 
+    [Fact]
+    public void ArchiveAssessment_KeepsTheContainerAsSystemFile_AndAttachedFilesAreDeleted()
+    {
+        AssessmentsRecord loAR = NewAssessment("Prüfung Archiv");
+        moEngine.LockAssessment(loAR);
+        moEngine.StartOrRefreshLock(Engine.LockTarget.Assessment, loAR.ID, 1);
+        moEngine.ArchiveAssessment(loAR);
+        Assert.Null(moEngine.DAOReadAssessmentById(loAR.ID));
+        Assert.Equal("Prüfung Archiv", moEngine.DAOReadArchive(loAR.ID).Name);
+        string lsSystemFile = loAR.ID + ".aec";
+        Assert.Equal(lsSystemFile, moEngine.GetAdditionalArchiveFiles(loAR.ID));
+
+        string lsDownload = Path.Combine(moFixture.Folder, "archive");
+        Directory.CreateDirectory(lsDownload);
+        moEngine.DownloadOrDeleteArchiveFile(loAR.ID, lsSystemFile, "Prüfung Archiv.aec", lsDownload, true);
+        using (var loContainer = new Container())
+            loContainer.LoadContainer(false, Path.Combine(lsDownload, "Prüfung Archiv.aec"), true, null);
+
+        string lsAttached = Path.Combine(lsDownload, "Bericht.txt");
+        File.WriteAllText(lsAttached, "Bericht");
+        moEngine.UploadArchiveFile(lsAttached, loAR.ID);
+        Assert.Equal(lsSystemFile + "|Bericht.txt", moEngine.GetAdditionalArchiveFiles(loAR.ID));
+        moEngine.DownloadOrDeleteArchiveFile(loAR.ID, "Bericht.txt", "", "", false, true);
+        Assert.Equal(lsSystemFile, moEngine.GetAdditionalArchiveFiles(loAR.ID));
+    }
+
     /// <summary>
     /// A new assessment of a new subject from a template the editor made and the engine installed.
     /// </summary>

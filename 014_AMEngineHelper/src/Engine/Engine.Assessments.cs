@@ -50,7 +50,8 @@ namespace AMEngine
         /// <summary>
         /// Moves a completed assessment into the archive: an archive entry keeps its data (dates,
         /// subject, template, counters, and per user the name, login, assigned questions and
-        /// booked hours), then the assessment is deleted on the service.
+        /// booked hours) and its container as the archive's system file "&lt;id&gt;.aec", then the
+        /// assessment is deleted on the service.
         /// </summary>
         public void ArchiveAssessment(AssessmentsRecord poAR)
         {
@@ -97,7 +98,19 @@ namespace AMEngine
                 ActiveAdaptionNodesCount = loAR.ActiveAdaptionNodesCount,
                 ActiveAdaptionFlagsCount = loAR.ActiveAdaptionFlagsCount
             };
-            new DAOCreateArchiveRecord().SendRequest(new List<ArchivesRecord> { loArchive });
+            string lsTempDir = AppHandler.SystemSettings.ResolvedApplicationTempDir;
+            Directory.CreateDirectory(lsTempDir);
+            string lsContainerFile = Path.Combine(lsTempDir, loAR.ID + "." + AppHandler.BrandingSettings.ApplicationsFileExtension);
+            CheckOutAssessmentContainer(loAR.ID, lsContainerFile);
+            try
+            {
+                new DAOCreateArchiveRecord().SendRequest(new List<ArchivesRecord> { loArchive });
+                new ServiceInterchanger.Interchangers.Files.Posts.UploadArchiveFile().SendRequest(lsContainerFile, loArchive.ID, true);
+            }
+            finally
+            {
+                File.Delete(lsContainerFile);
+            }
             DeleteAssessment(loAR.ID);
             Logging.TraceLeaveMethods(this);
         }

@@ -139,14 +139,16 @@ namespace AMEngine
 
         /// <summary>
         /// Saves the archive's file psStoredFilename (a system or a customer file) as psTargetFilename
-        /// in psTargetFolder. Removing a file (pbDelete) is no job the service offers: it is refused.
+        /// in psTargetFolder, or removes it from the archive (pbDelete).
         /// </summary>
         public void DownloadOrDeleteArchiveFile(Guid poArchiveID, string psStoredFilename, string psTargetFilename, string psTargetFolder, bool pbIsSystemFile, bool pbDelete = false)
         {
             Logging.TraceEnterMethods(this);
             if (pbDelete)
             {
-                throw new NotSupportedException(string.Format("Der Dienst bietet das Löschen der Archivdatei '{0}' nicht an.", psStoredFilename));
+                new DeleteArchiveFile().SendRequest(psStoredFilename, poArchiveID, pbIsSystemFile);
+                Logging.TraceLeaveMethods(this);
+                return;
             }
             // The service hands out files below its file root; the archives lie in its archive
             // folder as <archive id>\system\ or \customer\<file>.

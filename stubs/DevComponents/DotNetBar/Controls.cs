@@ -133,6 +133,23 @@ namespace DevComponents.DotNetBar
 
         private readonly ToolTip _Tip = new ToolTip();
         private bool _Checked;
+        private SubItemsCollection _SubItems;
+
+        // The items of the button's drop-down. With items, a click on the right 16 pixels (the
+        // arrow) shows them as a menu instead of clicking the button.
+        public SubItemsCollection SubItems => _SubItems ?? (_SubItems = new SubItemsCollection(null));
+
+        protected override void OnClick(EventArgs e)
+        {
+            if (_SubItems != null && _SubItems.Count > 0 && PointToClient(Cursor.Position).X >= Width - 16)
+            {
+                var loMenu = new ContextMenuStrip();
+                foreach (BaseItem loItem in _SubItems) ItemViews.Add(loItem, loMenu.Items, true);
+                loMenu.Show(this, new Point(0, Height));
+                return;
+            }
+            base.OnClick(e);
+        }
 
         // A checked button stays pressed (drawn in the highlight colour).
         public bool Checked
