@@ -5,8 +5,7 @@ using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using PritaNex;
-using PritaNex.IconHandler;
-using PritaNex.LanguageHandler;
+using static PritaNex.IconHandler;
 using RenviVik;
 using AMEngine;
 using AMEngine.Helper;
@@ -90,14 +89,14 @@ public partial class frmMain : Office2007RibbonForm
                     var assessmentRecord = (AssessmentsRecord)schedulerControl.SelectedAppointments[0].CustomFields["ASSESSMENT"];
                     // State rules: Active allows edit, time entries and deactivate. Inactive also
                     // allows delete, copy, activate and lock. Locked allows only archive and copy.
-                    if (assessmentRecord.State == AssessmentsRecord.AssessmentState.Active)
+                    if (assessmentRecord.State == AssessmentsRecord.AssessmentState.Activated)
                     {
                         biEditAssessment.Enabled = true;
                         // Time entries need both a suitable state and a licence.
                         biAssessmentTimeEntries.Enabled = TimeEntriesAreLicensed;
                         biAssessmentDeactivate.Enabled = true;
                     }
-                    else if (assessmentRecord.State == AssessmentsRecord.AssessmentState.Inactive)
+                    else if (assessmentRecord.State == AssessmentsRecord.AssessmentState.Stopped)
                     {
                         biEditAssessment.Enabled = true;
                         biAssessmentTimeEntries.Enabled = TimeEntriesAreLicensed;
@@ -107,7 +106,7 @@ public partial class frmMain : Office2007RibbonForm
                         biAssessmentLock.Enabled = true;
                         biDeleteAssessment.Enabled = true;
                     }
-                    else if (assessmentRecord.State == AssessmentsRecord.AssessmentState.Locked)
+                    else if (assessmentRecord.State == AssessmentsRecord.AssessmentState.Completed)
                     {
                         biAssessmentArchive.Enabled = true;
                         biAssessmentCopy.Enabled = true;
@@ -143,17 +142,17 @@ public partial class frmMain : Office2007RibbonForm
                                 // Selected rows with no record in Tag are skipped.
                                 if (primaryGridSelectedRow.Tag != null)
                                 {
-                                    if (((AssessmentsRecord)primaryGridSelectedRow.Tag).State == AssessmentsRecord.AssessmentState.Active)
+                                    if (((AssessmentsRecord)primaryGridSelectedRow.Tag).State == AssessmentsRecord.AssessmentState.Activated)
                                     {
                                         biAssessmentDeactivate.Enabled = true;
                                     }
-                                    else if (((AssessmentsRecord)primaryGridSelectedRow.Tag).State == AssessmentsRecord.AssessmentState.Inactive)
+                                    else if (((AssessmentsRecord)primaryGridSelectedRow.Tag).State == AssessmentsRecord.AssessmentState.Stopped)
                                     {
                                         biAssessmentActivate.Enabled = true;
                                         biDeleteAssessment.Enabled = true;
                                         biAssessmentLock.Enabled = true;
                                     }
-                                    else if (((AssessmentsRecord)primaryGridSelectedRow.Tag).State == AssessmentsRecord.AssessmentState.Locked)
+                                    else if (((AssessmentsRecord)primaryGridSelectedRow.Tag).State == AssessmentsRecord.AssessmentState.Completed)
                                     {
                                         biAssessmentArchive.Enabled = true;
                                     }
@@ -166,13 +165,13 @@ public partial class frmMain : Office2007RibbonForm
                             // The single-selection case reads the active row, not the selected
                             // row.
                             var assessmentRecord2 = (AssessmentsRecord)primaryGrid.ActiveRow.Tag;
-                            if (assessmentRecord2.State == AssessmentsRecord.AssessmentState.Active)
+                            if (assessmentRecord2.State == AssessmentsRecord.AssessmentState.Activated)
                             {
                                 biEditAssessment.Enabled = true;
                                 biAssessmentTimeEntries.Enabled = TimeEntriesAreLicensed;
                                 biAssessmentDeactivate.Enabled = true;
                             }
-                            else if (assessmentRecord2.State == AssessmentsRecord.AssessmentState.Inactive)
+                            else if (assessmentRecord2.State == AssessmentsRecord.AssessmentState.Stopped)
                             {
                                 biEditAssessment.Enabled = true;
                                 biAssessmentTimeEntries.Enabled = TimeEntriesAreLicensed;
@@ -181,7 +180,7 @@ public partial class frmMain : Office2007RibbonForm
                                 biAssessmentActivate.Enabled = true;
                                 biDeleteAssessment.Enabled = true;
                             }
-                            else if (assessmentRecord2.State == AssessmentsRecord.AssessmentState.Locked)
+                            else if (assessmentRecord2.State == AssessmentsRecord.AssessmentState.Completed)
                             {
                                 biAssessmentArchive.Enabled = true;
                                 biAssessmentCopy.Enabled = true;
@@ -317,7 +316,7 @@ public partial class frmMain : Office2007RibbonForm
                     {
                         var labelItem = lblServerStatus;
                         labelItem.Text = labelItem.Text + " - " + Handler.LanguageHandler.AllText.Labels.T_User + ": " + rsLicenseMsg;
-                        lblServerStatus.Image = moAMEngine.AppHandler.IconHandler.GetImage("network_server_ok", ImageSizes.px16);
+                        lblServerStatus.Image = moAMEngine.AppHandler.IconHandler.GetImage("network_server_ok", ImageSizes.Size16x16);
                         lblServerStatus.Tooltip = moAMEngine.AppHandler.SystemSettings.ServerListenerPrefix;
                     }
                     else
@@ -361,7 +360,7 @@ public partial class frmMain : Office2007RibbonForm
                     moApplicationLogger.Error("DisplayServerStatus: auditDB not available");
                     rbExitApp = true;
                     rsLicenseMsg = Handler.LanguageHandler.AllText.Messages.Informations.T_DBUnavailable;
-                    lblServerStatus.Image = moAMEngine.AppHandler.IconHandler.GetImage("network_server_warning", ImageSizes.px16);
+                    lblServerStatus.Image = moAMEngine.AppHandler.IconHandler.GetImage("network_server_warning", ImageSizes.Size16x16);
                     lblServerStatus.Text = Handler.LanguageHandler.AllText.Labels.T_Offline;
                 }
             }
@@ -371,7 +370,7 @@ public partial class frmMain : Office2007RibbonForm
                 rbExitApp = true;
                 // The message template takes three line breaks.
                 rsLicenseMsg = string.Format(Handler.LanguageHandler.AllText.Messages.Informations.T3_ServerUnavailable, Environment.NewLine, Environment.NewLine, Environment.NewLine);
-                lblServerStatus.Image = moAMEngine.AppHandler.IconHandler.GetImage("network_server_error", ImageSizes.px16);
+                lblServerStatus.Image = moAMEngine.AppHandler.IconHandler.GetImage("network_server_error", ImageSizes.Size16x16);
                 lblServerStatus.Text = Handler.LanguageHandler.AllText.Labels.T_Offline;
             }
         }

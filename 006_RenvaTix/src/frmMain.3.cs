@@ -3,22 +3,15 @@ using System.IO;
 using CefSharp;
 using RenviVik;
 using System.Drawing;
-using AMWinControls;
-using ValbeTo.Const;
 using NLog.Targets;
 using CefSharp.WinForms;
 using ServiceInterchanger;
-using PritaNex.Update;
 using System.Windows.Forms;
 using System.Data.SqlClient;
-using AMReport.Interchanger;
-using CefSharp.DevTools.Debugger;
 using DevExpress.XtraScheduler;
 using DevExpress.XtraScheduler.Services.Implementation;
 using ServiceInterchanger.Interchangers.Net.Complex;
 using DevExpress.XtraScheduler.Outlook;
-using RenvaTix.Controls.User;
-using RenvaTix.Controls.GridsTrees;
 
 namespace RenvaTix {
 	///<summary>
@@ -109,50 +102,50 @@ namespace RenvaTix {
 			dciUsergroups.Image = poIconHandler.GetImage("user_group");
 			dciArchive.Image = poIconHandler.GetImage("archive");
 			//Ribbon Icons
-			biReconnect.Image = poIconHandler.GetImage("network_server_ok", PritaNex.IconHandler.ImageSizes.Big32);
+			biReconnect.Image = poIconHandler.GetImage("network_server_ok", PritaNex.IconHandler.ImageSizes.Size32x32);
 
-			biCreateAssessment.Image = poIconHandler.GetImage("assessment_add", PritaNex.IconHandler.ImageSizes.Big32);
-			biAssessmentCopy.Image = poIconHandler.GetImage("assessment_copy", PritaNex.IconHandler.ImageSizes.Big32);
-			biEditAssessment.Image = poIconHandler.GetImage("assessment_edit", PritaNex.IconHandler.ImageSizes.Big32);
-			biAssessmentTimeEntries.Image = poIconHandler.GetImage("time-table", PritaNex.IconHandler.ImageSizes.Big32);
-			biDeleteAssessment.Image = poIconHandler.GetImage("assessment_delete", PritaNex.IconHandler.ImageSizes.Big32);
-			biAssessmentActivate.Image = poIconHandler.GetImage("assessment_activate", PritaNex.IconHandler.ImageSizes.Big32);
-			biAssessmentDeactivate.Image = poIconHandler.GetImage("assessment_deactivate", PritaNex.IconHandler.ImageSizes.Big32);
-			biAssessmentLock.Image = poIconHandler.GetImage("assessment_lock", PritaNex.IconHandler.ImageSizes.Big32);
-			biAssessmentArchive.Image = poIconHandler.GetImage("assessment_archive", PritaNex.IconHandler.ImageSizes.Big32);
+			biCreateAssessment.Image = poIconHandler.GetImage("assessment_add", PritaNex.IconHandler.ImageSizes.Size32x32);
+			biAssessmentCopy.Image = poIconHandler.GetImage("assessment_copy", PritaNex.IconHandler.ImageSizes.Size32x32);
+			biEditAssessment.Image = poIconHandler.GetImage("assessment_edit", PritaNex.IconHandler.ImageSizes.Size32x32);
+			biAssessmentTimeEntries.Image = poIconHandler.GetImage("time-table", PritaNex.IconHandler.ImageSizes.Size32x32);
+			biDeleteAssessment.Image = poIconHandler.GetImage("assessment_delete", PritaNex.IconHandler.ImageSizes.Size32x32);
+			biAssessmentActivate.Image = poIconHandler.GetImage("assessment_activate", PritaNex.IconHandler.ImageSizes.Size32x32);
+			biAssessmentDeactivate.Image = poIconHandler.GetImage("assessment_deactivate", PritaNex.IconHandler.ImageSizes.Size32x32);
+			biAssessmentLock.Image = poIconHandler.GetImage("assessment_lock", PritaNex.IconHandler.ImageSizes.Size32x32);
+			biAssessmentArchive.Image = poIconHandler.GetImage("assessment_archive", PritaNex.IconHandler.ImageSizes.Size32x32);
 
-			btnRessourcePlanningRibbon.Image = poIconHandler.GetImage("ressources", PritaNex.IconHandler.ImageSizes.Big32);
+			btnRessourcePlanningRibbon.Image = poIconHandler.GetImage("ressources", PritaNex.IconHandler.ImageSizes.Size32x32);
 
-			biTimeLineView.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_view_timeline", PritaNex.IconHandler.ImageSizes.Medium24);
-			biYearView.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_view_year", PritaNex.IconHandler.ImageSizes.Medium24);
-			biMonthView.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_view_month", PritaNex.IconHandler.ImageSizes.Medium24);
-			biListView.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_view_list", PritaNex.IconHandler.ImageSizes.Medium24);
-			biBuildFinalReport.Image = poIconHandler.GetImage("word_build", PritaNex.IconHandler.ImageSizes.Big32);
-			biViews.Image = poIconHandler.GetImage("assessment_view_month", PritaNex.IconHandler.ImageSizes.Big32);
+			biTimeLineView.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_view_timeline", PritaNex.IconHandler.ImageSizes.Size24x24);
+			biYearView.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_view_year", PritaNex.IconHandler.ImageSizes.Size24x24);
+			biMonthView.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_view_month", PritaNex.IconHandler.ImageSizes.Size24x24);
+			biListView.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_view_list", PritaNex.IconHandler.ImageSizes.Size24x24);
+			biBuildFinalReport.Image = poIconHandler.GetImage("word_build", PritaNex.IconHandler.ImageSizes.Size32x32);
+			biViews.Image = poIconHandler.GetImage("assessment_view_month", PritaNex.IconHandler.ImageSizes.Size32x32);
 
-			biShowMaintanance.Image = poIconHandler.GetImage("assessment_tools", PritaNex.IconHandler.ImageSizes.Big32);
+			biShowMaintanance.Image = poIconHandler.GetImage("assessment_tools", PritaNex.IconHandler.ImageSizes.Size32x32);
 
 			//Workspaces
-			biWorkspaces.Image = moAMEngine.AppHandler.IconHandler.GetImage("layout_window_show", PritaNex.IconHandler.ImageSizes.Big32);
-			biRefreshWS.Image = moAMEngine.AppHandler.IconHandler.GetImage("refresh", PritaNex.IconHandler.ImageSizes.Big32);
+			biWorkspaces.Image = moAMEngine.AppHandler.IconHandler.GetImage("layout_window_show", PritaNex.IconHandler.ImageSizes.Size32x32);
+			biRefreshWS.Image = moAMEngine.AppHandler.IconHandler.GetImage("refresh", PritaNex.IconHandler.ImageSizes.Size32x32);
 
-			rmAssessmentView.Image = poIconHandler.GetImage("assessment_view_month", PritaNex.IconHandler.ImageSizes.Big32);
-			rmiAssessmentMonthView.Image = poIconHandler.GetImage("assessment_view_month", PritaNex.IconHandler.ImageSizes.Big32);
-			rmiAssessmentYearView.Image = poIconHandler.GetImage("assessment_view_year", PritaNex.IconHandler.ImageSizes.Big32);
-			rmiAssessmentTimelineView.Image = poIconHandler.GetImage("assessment_view_timeline", PritaNex.IconHandler.ImageSizes.Big32);
-			rmiAssessmentListView.Image = poIconHandler.GetImage("assessment_view_list", PritaNex.IconHandler.ImageSizes.Big32);
+			rmAssessmentView.Image = poIconHandler.GetImage("assessment_view_month", PritaNex.IconHandler.ImageSizes.Size32x32);
+			rmiAssessmentMonthView.Image = poIconHandler.GetImage("assessment_view_month", PritaNex.IconHandler.ImageSizes.Size32x32);
+			rmiAssessmentYearView.Image = poIconHandler.GetImage("assessment_view_year", PritaNex.IconHandler.ImageSizes.Size32x32);
+			rmiAssessmentTimelineView.Image = poIconHandler.GetImage("assessment_view_timeline", PritaNex.IconHandler.ImageSizes.Size32x32);
+			rmiAssessmentListView.Image = poIconHandler.GetImage("assessment_view_list", PritaNex.IconHandler.ImageSizes.Size32x32);
             
-			biShowWorkspaceTemplates.Image = moAMEngine.AppHandler.IconHandler.GetImage("template", PritaNex.IconHandler.ImageSizes.Medium24);
-            biShowWorkspaceSubjects.Image = moAMEngine.AppHandler.IconHandler.GetImage("subject", PritaNex.IconHandler.ImageSizes.Medium24);
-            biShowWorkspaceAssessments.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment", PritaNex.IconHandler.ImageSizes.Medium24);
-			biShowWorkspaceDetails.Image = moAMEngine.AppHandler.IconHandler.GetImage("details", PritaNex.IconHandler.ImageSizes.Medium24);
-            biShowWorkspaceDatasets.Image = moAMEngine.AppHandler.IconHandler.GetImage("data_structure", PritaNex.IconHandler.ImageSizes.Medium24);
-            biShowWorkspaceUsers.Image = moAMEngine.AppHandler.IconHandler.GetImage("user", PritaNex.IconHandler.ImageSizes.Medium24);
-            biShowWorkspaceUsergroups.Image = moAMEngine.AppHandler.IconHandler.GetImage("user_group", PritaNex.IconHandler.ImageSizes.Medium24);
-			biShowWorkspaceArchive.Image = moAMEngine.AppHandler.IconHandler.GetImage("archive", PritaNex.IconHandler.ImageSizes.Medium24);
+			biShowWorkspaceTemplates.Image = moAMEngine.AppHandler.IconHandler.GetImage("template", PritaNex.IconHandler.ImageSizes.Size24x24);
+            biShowWorkspaceSubjects.Image = moAMEngine.AppHandler.IconHandler.GetImage("subject", PritaNex.IconHandler.ImageSizes.Size24x24);
+            biShowWorkspaceAssessments.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment", PritaNex.IconHandler.ImageSizes.Size24x24);
+			biShowWorkspaceDetails.Image = moAMEngine.AppHandler.IconHandler.GetImage("details", PritaNex.IconHandler.ImageSizes.Size24x24);
+            biShowWorkspaceDatasets.Image = moAMEngine.AppHandler.IconHandler.GetImage("data_structure", PritaNex.IconHandler.ImageSizes.Size24x24);
+            biShowWorkspaceUsers.Image = moAMEngine.AppHandler.IconHandler.GetImage("user", PritaNex.IconHandler.ImageSizes.Size24x24);
+            biShowWorkspaceUsergroups.Image = moAMEngine.AppHandler.IconHandler.GetImage("user_group", PritaNex.IconHandler.ImageSizes.Size24x24);
+			biShowWorkspaceArchive.Image = moAMEngine.AppHandler.IconHandler.GetImage("archive", PritaNex.IconHandler.ImageSizes.Size24x24);
 
-			biLoadWorkspaceLayout.Image = poIconHandler.GetImage("layout_load", PritaNex.IconHandler.ImageSizes.Big32);
-			biSaveWorkspaceLayout.Image = poIconHandler.GetImage("layout_save", PritaNex.IconHandler.ImageSizes.Big32);
+			biLoadWorkspaceLayout.Image = poIconHandler.GetImage("layout_load", PritaNex.IconHandler.ImageSizes.Size32x32);
+			biSaveWorkspaceLayout.Image = poIconHandler.GetImage("layout_save", PritaNex.IconHandler.ImageSizes.Size32x32);
 
 			btnClearFilter.Image = poIconHandler.GetImage("clear");
 
@@ -160,7 +153,7 @@ namespace RenvaTix {
 			var allText = PritaNex.Handler.LanguageHandler.AllText;
 
 			// The labels object is read once here and reused for most captions below.
-			PritaNex.LanguageHandler.C_AllText.C_Labels ol = PritaNex.Handler.LanguageHandler.AllText.Labels;
+			PritaNex.LanguageHandler.C_AllText.C_AllLabels ol = PritaNex.Handler.LanguageHandler.AllText.Labels;
 
 			OfficeDBButton.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.TS_File;
 
@@ -234,10 +227,10 @@ namespace RenvaTix {
 
 			biShowMaintanance.Text = ol.T_Maintenance + "...";
 			biShowMaintanance.Tooltip = string.Format(PritaNex.Handler.LanguageHandler.AllText.ToolTips.T1_ShowMaintanance, Environment.NewLine);
-			biMaintenance.Image = moAMEngine.AppHandler.IconHandler.GetImage("tools", PritaNex.IconHandler.ImageSizes.Big32);
+			biMaintenance.Image = moAMEngine.AppHandler.IconHandler.GetImage("tools", PritaNex.IconHandler.ImageSizes.Size32x32);
 			biMaintenance.Tooltip = string.Format(PritaNex.Handler.LanguageHandler.AllText.ToolTips.T1_ShowMaintanance, Environment.NewLine);
 
-			btnUpdateImg.Image = moAMEngine.AppHandler.IconHandler.GetImage("update_info", PritaNex.IconHandler.ImageSizes.Big32);
+			btnUpdateImg.Image = moAMEngine.AppHandler.IconHandler.GetImage("update_info", PritaNex.IconHandler.ImageSizes.Size32x32);
 			btnUpdateImg.Tooltip = string.Format(PritaNex.Handler.LanguageHandler.AllText.ToolTips.T1_UpdatesAvailable, Environment.NewLine);
 
 			// The caption breaks over two lines, matching the two-line ribbon button.

@@ -13,9 +13,6 @@ using DevExpress.XtraEditors;
 using System.Collections.Generic;
 using System.Diagnostics;
 using RenviVik;
-using static RenviVik.SharedForms;
-using auditDAO.DAO;
-using RenviVik.Enumerations;
 using static RenviVik.Logging;
 
 namespace RenvaTix
@@ -288,7 +285,7 @@ namespace RenvaTix
             // Start is captured before the view type changes and restored afterwards, so the
             // full-year view stays anchored to the date shown before the switch.
             DateTime ldStart = scAssessments.Start;
-            scAssessments.ActiveViewType = SchedulerViewType.FullYear;
+            scAssessments.ActiveViewType = SchedulerViewType.Year;
             scAssessments.Start = ldStart;
             pnlScheduleControl.Visible = true;
             pnlListView.Visible = false;
@@ -462,11 +459,6 @@ namespace RenvaTix
             }
         }
 
-        /// <summary>
-        /// Delegate matching the grid reload handler, so the handler can re-invoke itself on the UI
-        /// thread.
-        /// </summary>
-        private delegate void moGridAssessmentCtl_OnReloadAssessmentsD(List<AssessmentsRecord> poARL, AssessmentsRecord poAR, bool pbIsAutorefresh);
         private void moGridAssessmentCtl_AssessmentsReloaded(List<AssessmentsRecord> poARL, AssessmentsRecord poAR, bool pbIsAutorefresh)
         {
             try
@@ -499,8 +491,6 @@ namespace RenvaTix
             }
 
         }
-
-        private delegate void moScheduleAssessmentCtl_AssessmentsReloadedD(List<AssessmentsRecord> poARL, AssessmentsRecord poAR);
 
         private void moScheduleAssessmentCtl_AssessmentsReloaded(List<AssessmentsRecord> poARL, AssessmentsRecord poAR)
         {
@@ -872,9 +862,9 @@ namespace RenvaTix
                 SuspendAssessmentsAutoRefresh();
                 ShowActivatedAssessments = !chkShowHideActivatedAssessments.Checked;
                 if (chkShowHideActivatedAssessments.Checked)
-                    HideAssessmentRecordType(AssessmentsRecord.AssessmentState.activated);
+                    HideAssessmentRecordType(AssessmentsRecord.AssessmentState.Activated);
                 else
-                    ShowAssessmentRecordType(AssessmentsRecord.AssessmentState.activated);
+                    ShowAssessmentRecordType(AssessmentsRecord.AssessmentState.Activated);
             }
             catch (Exception exc)
             {
@@ -899,9 +889,9 @@ namespace RenvaTix
                 SuspendAssessmentsAutoRefresh();
                 ShowDeactivatedAssessments = !chkShowHideDeactivatedAssessments.Checked;
                 if (chkShowHideDeactivatedAssessments.Checked)
-                    HideAssessmentRecordType(AssessmentsRecord.AssessmentState.deactivated);
+                    HideAssessmentRecordType(AssessmentsRecord.AssessmentState.Stopped);
                 else
-                    ShowAssessmentRecordType(AssessmentsRecord.AssessmentState.deactivated);
+                    ShowAssessmentRecordType(AssessmentsRecord.AssessmentState.Stopped);
             }
             catch (Exception exc)
             {
@@ -925,9 +915,9 @@ namespace RenvaTix
                 SuspendAssessmentsAutoRefresh();
                 ShowLockedAssessments = !chkShowHideLockedAssessments.Checked;
                 if (chkShowHideLockedAssessments.Checked)
-                    HideAssessmentRecordType(AssessmentsRecord.AssessmentState.locked);
+                    HideAssessmentRecordType(AssessmentsRecord.AssessmentState.Completed);
                 else
-                    ShowAssessmentRecordType(AssessmentsRecord.AssessmentState.locked);
+                    ShowAssessmentRecordType(AssessmentsRecord.AssessmentState.Completed);
             }
             catch (Exception exc)
             {

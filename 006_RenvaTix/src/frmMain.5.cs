@@ -11,12 +11,9 @@ using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.SuperGrid;
 using DevComponents.DotNetBar.Charts;
 using DevComponents.AdvTree;
-using AuditBuilder;
 using PritaNex;
 using auditDAO;
 using AMEngine;
-using AMEngine.Actions;
-using AMEngine.ClientServer;
 using AMEngine.Helper;
 using RenviVik;
 using RenviVik.Helper;
@@ -93,7 +90,7 @@ namespace RenvaTix
                     scAssessments.SelectedAppointments.Clear();
                     moScheduleAssessmentCtl.SetSelectedAppointmentByRecordID(poAR);
                     if (scAssessments.SelectedAppointments.Count > 0)
-                        moScheduleAssessmentCtl.DeleteAssessment(bShowQuestion: false);
+                        moScheduleAssessmentCtl.DeleteAssessment(pbShowDeleteQuestion: false);
                 }
                 else if (sgAssessments.Visible)
                 {
@@ -121,7 +118,7 @@ namespace RenvaTix
                 SuspendAssessmentsAutoRefresh();
                 // Take the lock first, then record its ID. If StartOrRefreshLock throws, the
                 // finally block still calls UnLock for this ID.
-                moAMEngine.StartOrRefreshLock(Engine.LockTarget.Assessments, poAR.ID, RecordLockDuration);
+                moAMEngine.StartOrRefreshLock(Engine.LockTarget.Assessment, poAR.ID, RecordLockDuration);
                 moLockedAssessmentID = poAR.ID;
                 // A new timer is made on every build and disposed in finally. The interval comes
                 // from RecordLockTimerInterval, kept apart from RecordLockDuration.
@@ -177,7 +174,7 @@ namespace RenvaTix
                 }
                 moLockTimer = null;
                 // release lock of Assessment 
-                moAMEngine.UnLock(Engine.LockTarget.Assessments, poAR.ID);
+                moAMEngine.UnLock(Engine.LockTarget.Assessment, poAR.ID);
 
                 // Re-enable the autorefresh timer
                 ResumeAssessmentsAutoRefresh();
@@ -231,7 +228,7 @@ namespace RenvaTix
                 DevExpress.XtraScheduler.SchedulerViewType eSVT = scAssessments.ActiveViewType;
                 if (eSVT == DevExpress.XtraScheduler.SchedulerViewType.Month)
                 {
-                    biViews.Image = oIH.GetImage("assessment_view_month", PritaNex.IconHandler.ImageSizes.Size032);
+                    biViews.Image = oIH.GetImage("assessment_view_month", PritaNex.IconHandler.ImageSizes.Size32x32);
                     biMonthView.Visible = false;
                     // "LastView" stores the numeric value of the scheduler view type, or -1 for
                     // the list.
@@ -239,7 +236,7 @@ namespace RenvaTix
                 }
                 else if (eSVT == DevExpress.XtraScheduler.SchedulerViewType.Year)
                 {
-                    biViews.Image = oIH.GetImage("assessment_view_year", PritaNex.IconHandler.ImageSizes.Size032);
+                    biViews.Image = oIH.GetImage("assessment_view_year", PritaNex.IconHandler.ImageSizes.Size32x32);
                     biYearView.Visible = false;
                     moAMEngine.AppHandler.DynamicSettings.SetNumericValue("LastView", (long)DevExpress.XtraScheduler.SchedulerViewType.Year);
                 }
@@ -247,14 +244,14 @@ namespace RenvaTix
                 {
                     // Any other scheduler view type keeps the previous icon and does not update
                     // "LastView".
-                    biViews.Image = oIH.GetImage("assessment_view_timeline", PritaNex.IconHandler.ImageSizes.Size032);
+                    biViews.Image = oIH.GetImage("assessment_view_timeline", PritaNex.IconHandler.ImageSizes.Size32x32);
                     biTimeLineView.Visible = false;
                     moAMEngine.AppHandler.DynamicSettings.SetNumericValue("LastView", (long)DevExpress.XtraScheduler.SchedulerViewType.Timeline);
                 }
             }
             else
             {
-                biViews.Image = oIH.GetImage("assessment_view_list", PritaNex.IconHandler.ImageSizes.Size032);
+                biViews.Image = oIH.GetImage("assessment_view_list", PritaNex.IconHandler.ImageSizes.Size32x32);
                 biListView.Visible = false;
                 moAMEngine.AppHandler.DynamicSettings.SetNumericValue("LastView", -1);
             }

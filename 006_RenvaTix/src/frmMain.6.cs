@@ -115,7 +115,7 @@ namespace RenvaTix
       {
         Logging.TraceEnterMethods(this);
         this.SuspendAssessmentsAutoRefresh();
-        this.moTreeDatasetCtl.InstallDatasetFromAssessment((DatasetsRecord) null);
+        this.moTreeDatasetCtl.InstallDatasetFromAssessment((AssessmentsRecord) null);
       }
       catch (Exception ex)
       {
@@ -370,7 +370,7 @@ namespace RenvaTix
       try
       {
         Logging.TraceEnterMethods(this);
-        new FrmResourcesGrid().ShowEditDialog(this.moAMEngine, this, (IWin32Window) this, DateTime.Now);
+        new FrmResourcesGrid().ShowEditDialog(this.moAMEngine, this, this, DateTime.Now);
       }
       catch (Exception ex)
       {
@@ -747,7 +747,7 @@ namespace RenvaTix
       try
       {
         Logging.TraceEnterMethods(this);
-        new FrmResourcesGrid().ShowEditDialog(this.moAMEngine, this, (IWin32Window) this, DateTime.Now);
+        new FrmResourcesGrid().ShowEditDialog(this.moAMEngine, this, this, DateTime.Now);
       }
       catch (Exception ex)
       {

@@ -10,16 +10,13 @@ using System.Security.Permissions;
 using DevComponents.AdvTree;
 using DevComponents.DotNetBar;
 using RenviVik;
+using Logging = RenviVik.Logging;
 using TorroBex;
 using AEZip;
-using dorvitecSharpZip;
 using ValbeTo;
-using AEApp;
 using auditDAO;
 using auditDAO.Records;
 using ServiceInterchanger;
-using MANSvcs;
-using ValbeTo.Records;
 
 using miteDex;
 

@@ -5,18 +5,7 @@ using System.Windows.Forms;
 using PritaNex;
 using RenviVik;
 using AMEngine;
-using AMEngine.DAO;
 using AMEngine.Helper;
-using AMEngine.Helper.Planning;
-using RenvaTix.FormObjects;
-using RenvaTix.Helper.Utils;
-using RenvaTix.Helper.Utils.DORVITECHelpers;
-using RenvaTix.Helper.Utils.Permission;
-using RenvaTix.Helper.Utils.Update;
-using RenvaTix.Hub;
-using RenvaTix.Scheduler;
-using AMReport.Controls;
-using AMReport.DORVITECStyle;
 using MiveDor;
 using CefSharp;
 using CefSharp.WinForms;
@@ -24,8 +13,6 @@ using DevComponents.AdvTree;
 using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.SuperGrid;
 using DevExpress.XtraScheduler;
-using dorvitecSharpZip;
-using dorvitecSharpZip.Zip;
 using NLog;
 
 namespace RenvaTix
@@ -430,8 +417,8 @@ namespace RenvaTix
         /// computed once, before the constructor body runs, for each form instance. Installing or
         /// removing the application later does not change them for an open form.
         /// </summary>
-        internal readonly bool ExcelIsAvailable = (System.Type.GetTypeFromProgID("Excel.Application") == null) == false;
-        internal readonly bool WordIsAvailable = (System.Type.GetTypeFromProgID("Word.Application") == null) == false;
+        internal readonly bool ExcelIsAvailable = ProgIDIsRegistered("Excel.Application");
+        internal readonly bool WordIsAvailable = ProgIDIsRegistered("Word.Application");
 
         internal string aEVersionInstalled = "";
         internal string aSVersionInstalled = "";
@@ -530,7 +517,7 @@ namespace RenvaTix
         /// redraws.
         /// </summary>
         [System.Runtime.InteropServices.DllImport("user32", EntryPoint = "LockWindowUpdate")]
-        private static extern System.IntPtr LockWindowUpdate(System.IntPtr hWnd);
+        private static extern System.IntPtr LockWindowUpdateNative(System.IntPtr hWnd);
 
         #endregion
 

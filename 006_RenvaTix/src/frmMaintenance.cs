@@ -692,13 +692,13 @@ namespace RenvaTix
                 {
                     try
                     {
-                        PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_DownloadTV + "...", "", pbIndeterminate: true, 2, this);
-                        PritaNex.Handler.NextProgressStep();
+                        PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_DownloadTV + "...", "", pbDelayed: true, 2, this);
+                        PritaNex.Handler.NextProgressStep("");
                         using (var loWebClient = new WebClient())
                         {
                             loWebClient.DownloadFile(moAMEngine.AppHandler.SystemSettings.UpdateBaseURL + "/TeamViewerQS.exe", tvFile + ".download");
                         }
-                        PritaNex.Handler.NextProgressStep();
+                        PritaNex.Handler.NextProgressStep("");
                         Thread.Sleep(1000);
                         var loFileInfo = new FileInfo(tvFile + ".download");
                         if (loFileInfo.Length > 1000000)
@@ -727,11 +727,11 @@ namespace RenvaTix
                 }
                 if (File.Exists(tvFile) == true)
                 {
-                    PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_StartTV + "...", "", pbIndeterminate: true, 3, this);
+                    PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_StartTV + "...", "", pbDelayed: true, 3, this);
                     Process.Start(tvFile);
-                    PritaNex.Handler.NextProgressStep();
+                    PritaNex.Handler.NextProgressStep("");
                     Thread.Sleep(2400);
-                    PritaNex.Handler.NextProgressStep();
+                    PritaNex.Handler.NextProgressStep("");
                     Thread.Sleep(2400);
                 }
                 else
@@ -898,7 +898,7 @@ namespace RenvaTix
                         if (oSaveFileDialog.ShowDialog() == DialogResult.OK)
                         {
                             Cursor.Current = Cursors.WaitCursor;
-                            PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingLogfiles, $"{PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_PrepareUC}...", pbIndeterminate: true, 2, this);
+                            PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingLogfiles, $"{PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_PrepareUC}...", pbDelayed: true, 2, this);
                             PritaNex.Handler.NextProgressStep($"{PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingFile}...");
                             moAMEngine.ReceiveZippedLogFiles(oSaveFileDialog.FileName);
                             PritaNex.Handler.NextProgressStep($"{PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingFile}...");
@@ -1212,7 +1212,7 @@ namespace RenvaTix
                     if (oSaveFileDialog.ShowDialog() == DialogResult.OK)
                     {
                         Cursor.Current = Cursors.WaitCursor;
-                        PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingLogfiles, $"{PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_PrepareUC}...", pbIndeterminate: true, 2, this);
+                        PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingLogfiles, $"{PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_PrepareUC}...", pbDelayed: true, 2, this);
                         PritaNex.Handler.NextProgressStep($"{PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingFile}...");
                         string
                             lsLogDir = Path.GetDirectoryName(RenviVik.Logging.GetLogFilename("auditManagerLog"));

@@ -10,8 +10,7 @@ using System.Reflection;
 using System.Windows.Forms;
 using AEZip;
 using PritaNex;
-using PritaNex.Handler;
-using PritaNex.IconHandler;
+using static PritaNex.IconHandler;
 using RenviVik;
 using auditDAO.Queries;
 using auditDAO.Records;
@@ -26,12 +25,12 @@ using static System.Enum;
 using Cursor = System.Windows.Forms.Cursor;
 using Logger = NLog.Logger;
 using Control = System.Windows.Forms.Control;
-using ApplicationLicense = PritaNex.Handler.ApplicationLicense;
 
 #endregion
 
 namespace RenvaTix.GUIControllers
 {
+    using static PritaNex.Handler;
     /// <summary>
     /// Grid controller for installed templates, including installing, replacing and uninstalling
     /// them.
@@ -85,7 +84,7 @@ namespace RenvaTix.GUIControllers
 
         protected override Image GetStatusImage(TemplatesRecord poRecord)
         {
-            return moAMEngine.AppHandler.IconHandler.GetImage("ok", ImageSizes._16);
+            return moAMEngine.AppHandler.IconHandler.GetImage("ok", ImageSizes.Size16x16);
         }
 
         protected override void SetupControls()
@@ -108,7 +107,7 @@ namespace RenvaTix.GUIControllers
             );
             oCol.AllowEdit = false;
             oCol.InfoImageAlignment = Alignment.MiddleCenter;
-            oCol.InfoImage = moAMEngine.AppHandler.IconHandler.GetImage("template", ImageSizes._16);
+            oCol.InfoImage = moAMEngine.AppHandler.IconHandler.GetImage("template", ImageSizes.Size16x16);
 
             #endregion
 
@@ -383,7 +382,7 @@ namespace RenvaTix.GUIControllers
                         // the full load below. The zip is closed again before the container is
                         // reopened.
                         if (!ContainerStructure.SpecialEntryExists(loAuxZipFile,
-                            ContainerStructure.SpecialEntries.TemplateRecord))
+                            ContainerStructure.SpecialEntries.AM_TemplateRecord))
                         {
                             throw new Exception(LanguageHandler.AllText.Messages.Informations.T_NoTemplateRecord);
                         }
@@ -682,7 +681,7 @@ namespace RenvaTix.GUIControllers
             var loQuery = new Query();
             var poCondition1 = new WhereCondition("id_vorlage", ConditionOperators.Equal, poTemplateID);
             var poCondition2 = new WhereCondition("status", ConditionOperators.NotEqual,
-                AssessmentsRecord.AssessmentState.Inactiv)
+                AssessmentsRecord.AssessmentState.Completed)
             {
                 AndCondition = null
             };

@@ -1,8 +1,8 @@
 using ValbeTo;
-using PritaNex;
-using PritaNex.Handler;
-using PritaNex.IconHandler;
+using static PritaNex.Handler;
+using static PritaNex.IconHandler;
 using RenviVik;
+using Logging = RenviVik.Logging;
 using AMEngine;
 using auditDAO.Records;
 using DevComponents.DotNetBar.SuperGrid;
@@ -98,8 +98,8 @@ namespace RenvaTix.GUIControllers
         {
             Logging.TraceEnterMethods(this);
             var result = poRecord.Active
-                ? moAMEngine.AppHandler.IconHandler.GetImage("ok", ImageSizes.SIZE16)
-                : moAMEngine.AppHandler.IconHandler.GetImage("excluded", ImageSizes.SIZE16);
+                ? moAMEngine.AppHandler.IconHandler.GetImage("ok", ImageSizes.Size16x16)
+                : moAMEngine.AppHandler.IconHandler.GetImage("excluded", ImageSizes.Size16x16);
 
             Logging.TraceLeaveMethods(this);
             return result;
@@ -116,10 +116,10 @@ namespace RenvaTix.GUIControllers
             {
                 switch (poRecord.UserLevelAE)
                 {
-                    case UserLevelAE.charge:
+                    case UserLevelAE.Manager:
                         result = LanguageHandler.AllText.Labels.T_AE_Manager;
                         break;
-                    case UserLevelAE.developer:
+                    case UserLevelAE.Developer:
                         result = LanguageHandler.AllText.Labels.T_AE_Developer;
                         break;
                     default:
@@ -138,7 +138,7 @@ namespace RenvaTix.GUIControllers
             moGrid.PrimaryGrid.Rows.Clear();
             moGrid.PrimaryGrid.Columns.Clear();
             moGrid.PrimaryGrid.Columns.Add(new GridColumn(LanguageHandler.AllText.Labels.T_Status) { Width = 20, AllowSelection = false, InfoImageAlignment = DevComponents.DotNetBar.SuperGrid.Style.Alignment.MiddleCenter });
-            moGrid.PrimaryGrid.Columns.Add(new GridColumn(LanguageHandler.AllText.Labels.T_Type) { Width = 34, AllowSelection = false, InfoImageAlignment = DevComponents.DotNetBar.SuperGrid.Style.Alignment.MiddleCenter, InfoImage = moAMEngine.AppHandler.IconHandler.GetImage("user", ImageSizes.SIZE16) });
+            moGrid.PrimaryGrid.Columns.Add(new GridColumn(LanguageHandler.AllText.Labels.T_Type) { Width = 34, AllowSelection = false, InfoImageAlignment = DevComponents.DotNetBar.SuperGrid.Style.Alignment.MiddleCenter, InfoImage = moAMEngine.AppHandler.IconHandler.GetImage("user", ImageSizes.Size16x16) });
 
             // The Tag holds the record field that UpdateGridRowByRecord reads into this column.
             // Renaming a UsersRecord field without updating the name here leaves the column empty.

@@ -148,6 +148,22 @@ namespace RenvaTix.GUIControllers
 
 		private meLockType meCurrentLockType;
 
+		// Whether the Delete key is down on the scheduler; kept by its KeyDown/KeyUp, since the
+		// WPF keyboard state is not there under Mono.
+		private bool mbDeleteKeyDown;
+
+		private void moScheduler_KeyDown(object sender, KeyEventArgs e) => mbDeleteKeyDown = e.KeyCode == Keys.Delete;
+
+		private void moScheduler_KeyUp(object sender, KeyEventArgs e) => mbDeleteKeyDown = mbDeleteKeyDown && e.KeyCode != Keys.Delete;
+
+		// A key press deletes once: the delete that follows from it in code passes through.
+		private bool ConsumeDeleteKey()
+		{
+			bool lbResult = mbDeleteKeyDown;
+			mbDeleteKeyDown = false;
+			return lbResult;
+		}
+
 		private frmAssessmentCUDialog moFrmAssessmentCUDialog
 		{
 			[MethodImpl(MethodImplOptions.Synchronized)]
@@ -202,6 +218,8 @@ namespace RenvaTix.GUIControllers
 					_Scheduler.DeleteRecurrentAppointmentFormShowing -= moScheduler_DeleteRecurrentAppointmentFormShowing;
 					_Scheduler.EditRecurrentAppointmentFormShowing -= moScheduler_EditRecurrentAppointmentFormShowing;
 					_Scheduler.InplaceEditorShowing -= moScheduler_InplaceEditorShowing;
+					_Scheduler.KeyDown -= moScheduler_KeyDown;
+					_Scheduler.KeyUp -= moScheduler_KeyUp;
 				}
 				_Scheduler = value;
 				if (_Scheduler != null)
@@ -226,6 +244,8 @@ namespace RenvaTix.GUIControllers
 					_Scheduler.DeleteRecurrentAppointmentFormShowing += moScheduler_DeleteRecurrentAppointmentFormShowing;
 					_Scheduler.EditRecurrentAppointmentFormShowing += moScheduler_EditRecurrentAppointmentFormShowing;
 					_Scheduler.InplaceEditorShowing += moScheduler_InplaceEditorShowing;
+					_Scheduler.KeyDown += moScheduler_KeyDown;
+					_Scheduler.KeyUp += moScheduler_KeyUp;
 				}
 			}
 		}
@@ -427,7 +447,7 @@ namespace RenvaTix.GUIControllers
 				// The lock is taken before any dialog opens and is kept alive by the timer while
 				// the user picks a file. The finally block always releases it and deletes the
 				// working copy.
-				base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.ASSESSMENT, moAssessmentID, moFrmMain.RecordLockDuration);
+				base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Assessment, moAssessmentID, moFrmMain.RecordLockDuration);
 				meCurrentLockType = meLockType.ASSESSMENT;
 				moLockTimer = new Timer();
 				moLockTimer.Interval = moFrmMain.RecordLockTimerInterval;
@@ -443,7 +463,7 @@ namespace RenvaTix.GUIControllers
 						// A working copy of the current container is made before the replacement.
 						// UnlockRecordAndKillTimer deletes it again through msWorkingCopyFileName.
 						msWorkingCopyFileName = base.moAMEngine.CreateAssessmentWorkingCopy(moAssessmentID);
-						PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_ReplaceAssessmentProgress, PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_PrepareUC + "...", bCancel: true, 5, moFrmMain);
+						PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_ReplaceAssessmentProgress, PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_PrepareUC + "...", pbDelayed: true, 5, moFrmMain);
 						PritaNex.Handler.NextProgressStep(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_CollectingInformations + "...");
 						PritaNex.Handler.NextProgressStep(PritaNex.Handler.LanguageHandler.AllText.Labels.T_UploadAssessment + "...");
 						base.moAMEngine.ReplaceAssessmentContainerWC(fileName, moAssessmentID, msWorkingCopyFileName, true);
@@ -491,10 +511,10 @@ namespace RenvaTix.GUIControllers
 				switch (meCurrentLockType)
 				{
 				case meLockType.ASSESSMENT:
-					base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.ASSESSMENT, moAssessmentID, moFrmMain.RecordLockDuration);
+					base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Assessment, moAssessmentID, moFrmMain.RecordLockDuration);
 					break;
 				case meLockType.APPOINTMENT:
-					base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.APPOINTMENT, moAppointmentID, moFrmMain.RecordLockDuration);
+					base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Appointment, moAppointmentID, moFrmMain.RecordLockDuration);
 					break;
 				}
 			}
@@ -523,10 +543,10 @@ namespace RenvaTix.GUIControllers
 						{
 							base.moAMEngine.DeleteTempFile(msWorkingCopyFileName);
 						}
-						base.moAMEngine.UnLock(AMEngine.Engine.LockTarget.ASSESSMENT, moAssessmentID, "", false);
+						base.moAMEngine.UnLock(AMEngine.Engine.LockTarget.Assessment, moAssessmentID, "", false);
 						break;
 					case meLockType.APPOINTMENT:
-						base.moAMEngine.UnLock(AMEngine.Engine.LockTarget.APPOINTMENT, moAppointmentID, "", false);
+						base.moAMEngine.UnLock(AMEngine.Engine.LockTarget.Appointment, moAppointmentID, "", false);
 						break;
 					}
 				}
@@ -778,7 +798,7 @@ namespace RenvaTix.GUIControllers
 							// EditAppointmentFormShowing, which the scheduler raises for this same
 							// double-click, to skip its form once.
 							mbShowEditForm = false;
-							if (((AssessmentsRecord)appointment.CustomFields["ASSESSMENT"]).State != AssessmentsRecord.AssessmentState.eLocked)
+							if (((AssessmentsRecord)appointment.CustomFields["ASSESSMENT"]).State != AssessmentsRecord.AssessmentState.Completed)
 							{
 								EditAssessment();
 							}
@@ -854,13 +874,13 @@ namespace RenvaTix.GUIControllers
 					return;
 				}
 				moCIBuildFinalReport.Enabled = true;
-				if (activeRecord.State == AssessmentsRecord.AssessmentState.eActivated)
+				if (activeRecord.State == AssessmentsRecord.AssessmentState.Activated)
 				{
 					moCIEdit.Enabled = true;
 					moCITimeEntries.Enabled = moFrmMain.TimeEntriesAreLicensed;
 					moCIDeactivate.Enabled = true;
 				}
-				else if (activeRecord.State == AssessmentsRecord.AssessmentState.eDeactivated)
+				else if (activeRecord.State == AssessmentsRecord.AssessmentState.Stopped)
 				{
 					moCIEdit.Enabled = true;
 					moCITimeEntries.Enabled = moFrmMain.TimeEntriesAreLicensed;
@@ -875,7 +895,7 @@ namespace RenvaTix.GUIControllers
 					moCIReplaceAssessment.Enabled = true;
 					moCIMoreMenu.Enabled = true;
 				}
-				else if (activeRecord.State == AssessmentsRecord.AssessmentState.eLocked)
+				else if (activeRecord.State == AssessmentsRecord.AssessmentState.Completed)
 				{
 					moCIArchive.Enabled = true;
 					moCICopy.Enabled = true;
@@ -962,7 +982,7 @@ namespace RenvaTix.GUIControllers
 			{
 				Cursor.Current = Cursors.WaitCursor;
 				RefreshOrReloadCalendarEntries(null, moFrmAssessmentCUDialog.moAR);
-				base.moAMEngine.UnLock(AMEngine.Engine.LockTarget.ASSESSMENT, moFrmAssessmentCUDialog.AssessmentID, "", true);
+				base.moAMEngine.UnLock(AMEngine.Engine.LockTarget.Assessment, moFrmAssessmentCUDialog.AssessmentID, "", true);
 			}
 			Cursor.Current = Cursors.Default;
 			Logging.TraceLeaveMethods(this, "");
@@ -1017,14 +1037,14 @@ namespace RenvaTix.GUIControllers
 			AssessmentsRecord activeRecord = GetActiveRecord();
 			if (activeRecord != null)
 			{
-				if (moFrmMain.AssessmentIsDeleted(activeRecord, bShowMessage: true))
+				if (moFrmMain.AssessmentIsDeleted(activeRecord, pbShowMsg: true))
 				{
 					DeleteAssessment(pbShowDeleteQuestion: false);
 					return;
 				}
 				Cursor.Current = Cursors.WaitCursor;
 				moFrmMain.SuspendAssessmentsAutoRefresh();
-				PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_CopyingAssessment, "", bCancel: true, 3, moFrmMain);
+				PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_CopyingAssessment, "", pbDelayed: true, 3, moFrmMain);
 				PritaNex.Handler.NextProgressStep("");
 				string text = activeRecord.Name + " - " + PritaNex.Handler.LanguageHandler.AllText.Labels.T_IsCopy;
 				int nextFileNumber4Name = GetNextFileNumber4Name(text, pbIncludeParentheses: true);
@@ -1071,7 +1091,7 @@ namespace RenvaTix.GUIControllers
 			AssessmentsRecord activeRecord = GetActiveRecord();
 			if (activeRecord != null)
 			{
-				if (moFrmMain.AssessmentIsDeleted(activeRecord, bShowMessage: true))
+				if (moFrmMain.AssessmentIsDeleted(activeRecord, pbShowMsg: true))
 				{
 					DeleteAssessment(pbShowDeleteQuestion: false);
 					return;
@@ -1092,7 +1112,7 @@ namespace RenvaTix.GUIControllers
 			AssessmentsRecord activeRecord = GetActiveRecord();
 			if (activeRecord != null)
 			{
-				if (moFrmMain.AssessmentIsDeleted(activeRecord, bShowMessage: true))
+				if (moFrmMain.AssessmentIsDeleted(activeRecord, pbShowMsg: true))
 				{
 					DeleteAssessment(pbShowDeleteQuestion: false);
 					return;
@@ -1148,7 +1168,7 @@ namespace RenvaTix.GUIControllers
 					}
 					finally
 					{
-						base.moAMEngine.UnLock(AMEngine.Engine.LockTarget.ASSESSMENT, activeRecord.ID, "", true);
+						base.moAMEngine.UnLock(AMEngine.Engine.LockTarget.Assessment, activeRecord.ID, "", true);
 					}
 				}
 			}
@@ -1195,17 +1215,17 @@ namespace RenvaTix.GUIControllers
 					{
 						aSS = assessmentsRecord.State;
 						RefreshCalendarAssessment(moScheduler.SelectedAppointments[0], assessmentsRecord);
-						if (aSS == AssessmentsRecord.AssessmentState.eDeactivated)
+						if (aSS == AssessmentsRecord.AssessmentState.Stopped)
 						{
 							moFrmMain.InfoMsgDialog(moFrmMain, string.Format(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T1_AssessmentUserBlocked + "{1}{2}", assessmentsRecord.Name, Environment.NewLine, PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_AssessmentWontBeDeleted2));
 							return;
 						}
-						if (aSS == AssessmentsRecord.AssessmentState.eActivated)
+						if (aSS == AssessmentsRecord.AssessmentState.Activated)
 						{
 							moFrmMain.InfoMsgDialog(moFrmMain, string.Format(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T1_AssessmentUserUnblocked + "{1}{2}", assessmentsRecord.Name, Environment.NewLine, PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_AssessmentWontBeDeleted1));
 							return;
 						}
-						if (aSS == AssessmentsRecord.AssessmentState.eLocked)
+						if (aSS == AssessmentsRecord.AssessmentState.Completed)
 						{
 							moFrmMain.InfoMsgDialog(moFrmMain, string.Format(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T1_AssessmentUserLocked + "{1}{2}", assessmentsRecord.Name, Environment.NewLine, PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_AssessmentWontBeDeleted1));
 							return;
@@ -1217,7 +1237,7 @@ namespace RenvaTix.GUIControllers
 					// message.
 					if (!pbShowDeleteQuestion || DevComponents.DotNetBar.MessageBoxEx.Show(moFrmMain, string.Format(PritaNex.Handler.LanguageHandler.AllText.Messages.Questions.T1_DeleteSelectedAssessmentYN, Environment.NewLine + Environment.NewLine), PritaNex.Handler.LanguageHandler.AllText.Labels.T_Delete, MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) == DialogResult.Yes)
 					{
-						if (activeRecord.State == AssessmentsRecord.AssessmentState.eDeactivated)
+						if (activeRecord.State == AssessmentsRecord.AssessmentState.Stopped)
 						{
 							base.moAMEngine.DeleteAssessment(activeRecord.ID);
 						}
@@ -1274,7 +1294,7 @@ namespace RenvaTix.GUIControllers
 				Cursor.Current = Cursors.WaitCursor;
 				moFrmMain.SuspendAssessmentsAutoRefresh();
 				LanguageHandler.C_AllText allText = PritaNex.Handler.LanguageHandler.AllText;
-				PritaNex.Handler.ShowProgress(allText.Messages.Informations.T_RecalcAssessment, "", bCancel: true, 3, moFrmMain);
+				PritaNex.Handler.ShowProgress(allText.Messages.Informations.T_RecalcAssessment, "", pbDelayed: true, 3, moFrmMain);
 				AssessmentsRecord activeRecord = GetActiveRecord();
 				PritaNex.Handler.NextProgressStep(allText.Labels.T_AssessmentStatistics);
 				base.moAMEngine.RecalcAssessmentStatistics(activeRecord.ID, true);
@@ -1321,7 +1341,7 @@ namespace RenvaTix.GUIControllers
 						if (saveFileDialog.ShowDialog() == DialogResult.OK)
 						{
 							Cursor.Current = Cursors.WaitCursor;
-							PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingAssessmentContainer, PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_PrepareUC + "...", bCancel: true, 2, moFrmMain);
+							PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingAssessmentContainer, PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_PrepareUC + "...", pbDelayed: true, 2, moFrmMain);
 							PritaNex.Handler.NextProgressStep(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingFile + "...");
 							base.moAMEngine.CheckOutAssessmentContainer(((AssessmentsRecord)moScheduler.SelectedAppointments[0].CustomFields["ASSESSMENT"]).ID, saveFileDialog.FileName);
 							PritaNex.Handler.NextProgressStep(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingFile + "...");
@@ -1368,7 +1388,7 @@ namespace RenvaTix.GUIControllers
 						if (saveFileDialog.ShowDialog() == DialogResult.OK)
 						{
 							Cursor.Current = Cursors.WaitCursor;
-							PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingAssessmentHistory, PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_PrepareUC + "...", bCancel: true, 2, moFrmMain);
+							PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingAssessmentHistory, PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_PrepareUC + "...", pbDelayed: true, 2, moFrmMain);
 							PritaNex.Handler.NextProgressStep(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingFile + "...");
 							base.moAMEngine.DownloadAssessmentHistory(((AssessmentsRecord)moScheduler.SelectedAppointments[0].CustomFields["ASSESSMENT"]).ID, saveFileDialog.FileName, true);
 							PritaNex.Handler.NextProgressStep(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingFile + "...");
@@ -1455,16 +1475,16 @@ namespace RenvaTix.GUIControllers
 			bool result = false;
 			switch (piST)
 			{
-			case AssessmentsRecord.AssessmentState.eCreated:
+			case AssessmentsRecord.AssessmentState.Created:
 				result = moFrmMain.ShowCreatedAssessments;
 				break;
-			case AssessmentsRecord.AssessmentState.eActivated:
+			case AssessmentsRecord.AssessmentState.Activated:
 				result = moFrmMain.ShowActivatedAssessments;
 				break;
-			case AssessmentsRecord.AssessmentState.eDeactivated:
+			case AssessmentsRecord.AssessmentState.Stopped:
 				result = moFrmMain.ShowDeactivatedAssessments;
 				break;
-			case AssessmentsRecord.AssessmentState.eLocked:
+			case AssessmentsRecord.AssessmentState.Completed:
 				result = moFrmMain.ShowLockedAssessments;
 				break;
 			}
@@ -1541,7 +1561,7 @@ namespace RenvaTix.GUIControllers
 					bool flag = false;
 					if (assessmentsRecord != null)
 					{
-						if (moFrmMain.AssessmentIsDeleted(assessmentsRecord, bShowMessage: true))
+						if (moFrmMain.AssessmentIsDeleted(assessmentsRecord, pbShowMsg: true))
 						{
 							DeleteAssessment(pbShowDeleteQuestion: false);
 						}
@@ -1553,16 +1573,16 @@ namespace RenvaTix.GUIControllers
 								// A short lock of duration 1 guards the state change. The fresh
 								// database read decides whether the change applies, not the cached
 								// record.
-								base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.ASSESSMENT, assessmentsRecord.ID, 1);
+								base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Assessment, assessmentsRecord.ID, 1);
 								// Activation is done only from the deactivated state. With pbOnOff
 								// true on an activated record, the else branch still deactivates
 								// it.
-								if (pbOnOff && assessmentsRecord2.State == AssessmentsRecord.AssessmentState.eDeactivated)
+								if (pbOnOff && assessmentsRecord2.State == AssessmentsRecord.AssessmentState.Stopped)
 								{
 									base.moAMEngine.ActivateAssessment(assessmentsRecord);
 									flag = true;
 								}
-								else if (assessmentsRecord2.State == AssessmentsRecord.AssessmentState.eActivated)
+								else if (assessmentsRecord2.State == AssessmentsRecord.AssessmentState.Activated)
 								{
 									base.moAMEngine.DeactivateAssessment(assessmentsRecord);
 									flag = true;
@@ -1614,12 +1634,12 @@ namespace RenvaTix.GUIControllers
 						bool flag = false;
 						try
 						{
-							if (!moFrmMain.AssessmentIsDeleted(assessmentsRecord, bShowMessage: true))
+							if (!moFrmMain.AssessmentIsDeleted(assessmentsRecord, pbShowMsg: true))
 							{
 								AssessmentsRecord assessmentsRecord2 = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
-								if (assessmentsRecord2 != null && assessmentsRecord2.State == AssessmentsRecord.AssessmentState.eDeactivated && moFrmMain.YesNoMsg(moFrmMain, string.Format(PritaNex.Handler.LanguageHandler.AllText.Messages.Questions.T2_LockAssessmentYN, assessmentsRecord2.Name, Environment.NewLine + Environment.NewLine), PritaNex.Handler.LanguageHandler.AllText.Labels.T_LockAssessment) == DialogResult.Yes)
+								if (assessmentsRecord2 != null && assessmentsRecord2.State == AssessmentsRecord.AssessmentState.Stopped && moFrmMain.YesNoMsg(moFrmMain, string.Format(PritaNex.Handler.LanguageHandler.AllText.Messages.Questions.T2_LockAssessmentYN, assessmentsRecord2.Name, Environment.NewLine + Environment.NewLine), PritaNex.Handler.LanguageHandler.AllText.Labels.T_LockAssessment) == DialogResult.Yes)
 								{
-									base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.ASSESSMENT, assessmentsRecord.ID, 1);
+									base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Assessment, assessmentsRecord.ID, 1);
 									Cursor.Current = Cursors.WaitCursor;
 									base.moAMEngine.LockAssessment(assessmentsRecord);
 									flag = true;
@@ -1698,12 +1718,12 @@ namespace RenvaTix.GUIControllers
 						bool flag = false;
 						try
 						{
-							if (!moFrmMain.AssessmentIsDeleted(assessmentsRecord, bShowMessage: true))
+							if (!moFrmMain.AssessmentIsDeleted(assessmentsRecord, pbShowMsg: true))
 							{
 								AssessmentsRecord assessmentsRecord2 = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
-								if (assessmentsRecord2 != null && assessmentsRecord2.State == AssessmentsRecord.AssessmentState.eLocked)
+								if (assessmentsRecord2 != null && assessmentsRecord2.State == AssessmentsRecord.AssessmentState.Completed)
 								{
-									base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.ASSESSMENT, assessmentsRecord.ID, 1);
+									base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Assessment, assessmentsRecord.ID, 1);
 									Cursor.Current = Cursors.WaitCursor;
 									// Reopening a locked assessment is done through
 									// DeactivateAssessment, so it comes back as deactivated.
@@ -1760,14 +1780,14 @@ namespace RenvaTix.GUIControllers
 				{
 					try
 					{
-						if (!moFrmMain.AssessmentIsDeleted(assessmentsRecord, bShowMessage: true))
+						if (!moFrmMain.AssessmentIsDeleted(assessmentsRecord, pbShowMsg: true))
 						{
 							AssessmentsRecord assessmentsRecord2 = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
 							// When the cached state says locked but the database holds activated
 							// or deactivated, only the display is corrected. No archive happens.
-							if (assessmentsRecord.State == AssessmentsRecord.AssessmentState.eLocked)
+							if (assessmentsRecord.State == AssessmentsRecord.AssessmentState.Completed)
 							{
-								if (assessmentsRecord2.State == AssessmentsRecord.AssessmentState.eActivated || assessmentsRecord2.State == AssessmentsRecord.AssessmentState.eDeactivated)
+								if (assessmentsRecord2.State == AssessmentsRecord.AssessmentState.Activated || assessmentsRecord2.State == AssessmentsRecord.AssessmentState.Stopped)
 								{
 									assessmentsRecord.State = assessmentsRecord2.State;
 									RefreshCalendarAssessment(moScheduler.SelectedAppointments[0], assessmentsRecord);
@@ -1776,9 +1796,9 @@ namespace RenvaTix.GUIControllers
 								else if (moFrmMain.YesNoMsg(moFrmMain, string.Format(PritaNex.Handler.LanguageHandler.AllText.Messages.Questions.T1_ArchiveAssessmentYN, Environment.NewLine + Environment.NewLine), PritaNex.Handler.LanguageHandler.AllText.Labels.T_ArchiveAssessment) == DialogResult.Yes)
 								{
 									Cursor.Current = Cursors.WaitCursor;
-									PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_ArchivingAssessment, "", bCancel: true, 2, moFrmMain);
+									PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_ArchivingAssessment, "", pbDelayed: true, 2, moFrmMain);
 									PritaNex.Handler.NextProgressStep("");
-									base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.ASSESSMENT, assessmentsRecord.ID, 1);
+									base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Assessment, assessmentsRecord.ID, 1);
 									base.moAMEngine.ArchiveAssessment(assessmentsRecord);
 									PritaNex.Handler.NextProgressStep("");
 									RefreshOrReloadCalendarEntries(null, null);
@@ -1872,7 +1892,7 @@ namespace RenvaTix.GUIControllers
 			}
 			catch (Exception exception)
 			{
-				moFrmMain.HandleException(moFrmMain, exception, bIsWarning: true);
+				moFrmMain.HandleException(moFrmMain, exception, pbLogException: true);
 			}
 			finally
 			{
@@ -2006,11 +2026,11 @@ namespace RenvaTix.GUIControllers
 			// Label keys 22, 23 and 24 are the fixed assessment labels registered in
 			// SetUpDatastoreAppointmentLabels. Locked is shown as "completed", activated as
 			// "activated", and every other state, created included, as "stopped".
-			if (poAR.State == AssessmentsRecord.AssessmentState.eLocked)
+			if (poAR.State == AssessmentsRecord.AssessmentState.Completed)
 			{
 				poAppointment.LabelKey = 24;
 			}
-			else if (poAR.State == AssessmentsRecord.AssessmentState.eActivated)
+			else if (poAR.State == AssessmentsRecord.AssessmentState.Activated)
 			{
 				poAppointment.LabelKey = 23;
 			}
@@ -2087,12 +2107,12 @@ namespace RenvaTix.GUIControllers
 				{
 					AppointmentImageInfo appointmentImageInfo = new AppointmentImageInfo();
 					AssessmentsRecord assessmentsRecord = (AssessmentsRecord)e.Appointment.CustomFields["ASSESSMENT"];
-					if (assessmentsRecord.State == AssessmentsRecord.AssessmentState.eLocked)
+					if (assessmentsRecord.State == AssessmentsRecord.AssessmentState.Completed)
 					{
 						appointmentImageInfo.Image = base.moAMEngine.AppHandler.IconHandler.GetImage("assessment_locked");
 						e.ImageInfoList.Add(appointmentImageInfo);
 					}
-					else if (assessmentsRecord.State == AssessmentsRecord.AssessmentState.eActivated)
+					else if (assessmentsRecord.State == AssessmentsRecord.AssessmentState.Activated)
 					{
 						appointmentImageInfo.Image = base.moAMEngine.AppHandler.IconHandler.GetImage("assessment_activated");
 						e.ImageInfoList.Add(appointmentImageInfo);
@@ -2149,7 +2169,7 @@ namespace RenvaTix.GUIControllers
 				}
 				else
 				{
-					e.Allow = ((AssessmentsRecord)e.Appointment.CustomFields["ASSESSMENT"]).State == AssessmentsRecord.AssessmentState.eDeactivated;
+					e.Allow = ((AssessmentsRecord)e.Appointment.CustomFields["ASSESSMENT"]).State == AssessmentsRecord.AssessmentState.Stopped;
 				}
 			}
 			catch (Exception exception)
@@ -2174,7 +2194,7 @@ namespace RenvaTix.GUIControllers
 					// DBID is read back through ToString and Guid.Parse, because the stored value
 					// may not be a boxed Guid.
 					Guid guid = Guid.Parse(e.Appointment.CustomFields["DBID"].ToString());
-					base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.APPOINTMENT, guid, moFrmMain.RecordLockDuration, string.Empty);
+					base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Appointment, guid, moFrmMain.RecordLockDuration, string.Empty);
 					e.Allow = !frmCustomAppointmentIsOpen(guid);
 				}
 			}
@@ -2288,7 +2308,7 @@ namespace RenvaTix.GUIControllers
 			Logging.TraceEnterMethods(this, "");
 			try
 			{
-				if (System.Windows.Input.Keyboard.IsKeyDown(System.Windows.Input.Key.LeftAlt))
+				if ((Control.ModifierKeys & Keys.Alt) == Keys.Alt)
 				{
 					if (e.Appointment.CustomFields["ASSESSMENT"] == null)
 					{
@@ -2299,14 +2319,14 @@ namespace RenvaTix.GUIControllers
 							// someone else), the drag stays refused.
 							e.Allow = false;
 							Guid iD = Guid.Parse(e.Appointment.CustomFields["DBID"].ToString());
-							base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.APPOINTMENT, iD, moFrmMain.RecordLockDuration, string.Empty);
+							base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Appointment, iD, moFrmMain.RecordLockDuration, string.Empty);
 							e.Allow = true;
 						}
 					}
-					else if (((AssessmentsRecord)e.Appointment.CustomFields["ASSESSMENT"]).State == AssessmentsRecord.AssessmentState.eDeactivated)
+					else if (((AssessmentsRecord)e.Appointment.CustomFields["ASSESSMENT"]).State == AssessmentsRecord.AssessmentState.Stopped)
 					{
 						e.Allow = false;
-						base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.ASSESSMENT, ((AssessmentsRecord)e.Appointment.CustomFields["ASSESSMENT"]).ID, moFrmMain.RecordLockDuration, string.Empty);
+						base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Assessment, ((AssessmentsRecord)e.Appointment.CustomFields["ASSESSMENT"]).ID, moFrmMain.RecordLockDuration, string.Empty);
 						e.Allow = true;
 					}
 					else
@@ -2686,7 +2706,7 @@ namespace RenvaTix.GUIControllers
 		{
 			Logging.TraceEnterMethods(this, "");
 			Appointment appointment = moScheduler.SelectedAppointments[0];
-			base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.APPOINTMENT, Guid.Parse(appointment.CustomFields["DBID"].ToString()), moFrmMain.RecordLockDuration);
+			base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Appointment, Guid.Parse(appointment.CustomFields["DBID"].ToString()), moFrmMain.RecordLockDuration);
 			if (appointment.Type == AppointmentType.Normal)
 			{
 				if (!pbShowDeleteQuestion || DevComponents.DotNetBar.MessageBoxEx.Show(moFrmMain, PritaNex.Handler.LanguageHandler.AllText.Messages.Questions.T_DeleteSelectedAppointmentYN, PritaNex.Handler.LanguageHandler.AllText.Labels.T_Delete, MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) == DialogResult.Yes)
@@ -2935,7 +2955,7 @@ namespace RenvaTix.GUIControllers
 			Logging.TraceEnterMethods(this, "");
 			try
 			{
-				if (System.Windows.Input.Keyboard.IsKeyDown(System.Windows.Input.Key.Delete))
+				if (ConsumeDeleteKey())
 				{
 					e.Cancel = true;
 					DeleteAppointment();
@@ -2954,7 +2974,7 @@ namespace RenvaTix.GUIControllers
 			Logging.TraceEnterMethods(this, "");
 			try
 			{
-				if (System.Windows.Input.Keyboard.IsKeyDown(System.Windows.Input.Key.Delete))
+				if (ConsumeDeleteKey())
 				{
 					e.Handled = true;
 					DeleteAppointment();
@@ -2980,7 +3000,7 @@ namespace RenvaTix.GUIControllers
 			try
 			{
 				moAppointmentID = Guid.Parse(e.Appointment.CustomFields["DBID"].ToString());
-				base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.APPOINTMENT, moAppointmentID, moFrmMain.RecordLockDuration);
+				base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Appointment, moAppointmentID, moFrmMain.RecordLockDuration);
 				meCurrentLockType = meLockType.APPOINTMENT;
 				moLockTimer = new Timer
 				{

@@ -1,5 +1,4 @@
-using PritaNex;
-using PritaNex.Handler;
+using static PritaNex.Handler;
 using AMEngine;
 using RenvaTix.GUI.ModalForms;
 using auditDAO.Records;
@@ -9,6 +8,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
+using ColumnHeader = DevComponents.AdvTree.ColumnHeader;
 
 namespace RenvaTix.GUIControllers
 {

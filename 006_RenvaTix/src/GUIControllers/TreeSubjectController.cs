@@ -5,14 +5,13 @@ using System.Linq;
 using DevComponents.AdvTree;
 using DevComponents.DotNetBar;
 
-using PritaNex.Handler;
+using static PritaNex.Handler;
 using AMEngine.Helper;
 using RenvaTix.GUI.ModalForms;
 using RenvaTix.GUIControllers;
 using auditDAO.Records;
 using auditDAO.Queries;
 using RenviVik;
-using PritaNex;
 
 
 namespace RenvaTix.GUIControllers
@@ -93,7 +92,7 @@ namespace RenvaTix.GUIControllers
     {
       Logging.TraceEnterMethods(this, "");
 
-      moTree.ImageList = moAMEngine.AppHandler.IconHandler.ImageList;
+      moTree.ImageList = moAMEngine.AppHandler.IconHandler.ImageList();
       DevComponents.AdvTree.ColumnHeader voCol;
       // Each column's Tag holds the SubjectsRecord field it shows. The base class can use it to
       // fill cells.
@@ -616,7 +615,7 @@ namespace RenvaTix.GUIControllers
       Query voQuery = new Query();
       // This selects the assessments whose subject foreign key equals the given ID. An empty
       // result means the subject is unused.
-      WhereCondition voWhereCond = new WhereCondition("id_gegenstand", ConditionOperators.eq, poSubjectID);
+      WhereCondition voWhereCond = new WhereCondition("id_gegenstand", ConditionOperators.Equal, poSubjectID);
       voQuery.OrConditions.Add(voWhereCond);
 
       Logging.TraceLeaveMethods(this, "");

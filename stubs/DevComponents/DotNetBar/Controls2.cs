@@ -52,11 +52,11 @@ namespace DevComponents.DotNetBar.Controls
         public Image CheckBoxImageUnChecked { get; set; }
         public event CheckBoxXChangeEventHandler CheckedChangedEx;
 
-        // The checked state as a value: true, false, or null when indeterminate.
+        // The checked state as a value: "Y" checked, "N" unchecked, null indeterminate.
         public object CheckValue
         {
-            get => CheckState == CheckState.Indeterminate ? null : (object)Checked;
-            set => CheckState = value == null ? CheckState.Indeterminate : Convert.ToBoolean(value) ? CheckState.Checked : CheckState.Unchecked;
+            get => CheckState == CheckState.Indeterminate ? null : Checked ? "Y" : "N";
+            set => CheckState = value == null ? CheckState.Indeterminate : "Y".Equals(value) || true.Equals(value) ? CheckState.Checked : CheckState.Unchecked;
         }
 
         protected override void OnCheckStateChanged(EventArgs e)

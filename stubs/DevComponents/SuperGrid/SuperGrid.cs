@@ -148,6 +148,7 @@ namespace DevComponents.DotNetBar.SuperGrid
         private bool _Visible = true;
 
         public GridCellCollection Cells { get; }
+        public GridCell this[string columnName] => Cells[columnName];
         public CellVisualStyles CellStyles { get; } = new CellVisualStyles();
         public int RowHeight { get; set; }
         public bool AllowSelection { get; set; } = true;

@@ -5,10 +5,9 @@ using System.Collections.Generic;
 using RenviVik;
 using AMEngine;
 using auditDAO.Records;
-using static AMEngine.Convert;
 using DevComponents.Editors;
 using DevComponents.DotNetBar.Controls;
-using PritaNex.Handler;
+using static PritaNex.Handler;
 using System.ComponentModel.Design;
 using miteDex;
 using DevComponents.DotNetBar.SuperGrid.Style;
@@ -16,7 +15,6 @@ using System.ComponentModel;
 using System.Collections;
 using System.Drawing.Design;
 using System.Windows.Forms;
-using RenviVik.Utilities;
 using NLog;
 
 namespace RenvaTix.GUI.ModalForms
@@ -145,6 +143,100 @@ namespace RenvaTix.GUI.ModalForms
                 // Any exception is logged and handed to the main form. The dialog then closes
                 // unless Cancel was already set.
                 moLogger.Error("FormClosing: {0}", ex);
+                moFrmMain.HandleException(this, ex);
+            }
+            Logging.TraceLeaveMethods(this);
+        }
+
+        /// <summary>
+        /// Fills the three property grids: the read-only system facts (versions, service address,
+        /// directories), the user's own settings (written back through PropertyContainer's
+        /// indexer) and the server licence with the licensed users.
+        /// </summary>
+        private void frmApplicationSettings_Load(object sender, EventArgs e)
+        {
+            Logging.TraceEnterMethods(this);
+            try
+            {
+                var loLabels = LanguageHandler.AllText.Labels;
+                var loReadOnly = new Attribute[] { ReadOnlyAttribute.Yes };
+                moAMEngine.AppHandler.DynamicSettings.RestoreFormSettings(this);
+                Text = moAMEngine.AppHandler.BrandingSettings.ApplicationName + " - " + loLabels.T_Settings;
+                Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application");
+                btnClose.Text = loLabels.T_Close;
+                stiSystem.Text = loLabels.T_System;
+                stiSettings.Text = loLabels.T_Settings;
+                stiServerLicense.Text = loLabels.T_License;
+                GetDBInfoRecord();
+                FillUserInfoList();
+
+                var loSystem = new PropertyContainer(moAMEngine, moFrmMain);
+                var loSystemSettings = moAMEngine.AppHandler.SystemSettings;
+                loSystem.AddProperty(loLabels.T_Applicationversion, typeof(string), loLabels.T_Version, loLabels.T_ApplicationversionDescription, loReadOnly);
+                loSystem[loLabels.T_Applicationversion] = PritaNex.Handler.AppVersion;
+                loSystem.AddProperty(loLabels.T_Architecture, typeof(string), loLabels.T_Version, loLabels.T_ArchitectureDescription, loReadOnly);
+                loSystem[loLabels.T_Architecture] = Environment.Is64BitProcess ? "64 Bit" : "32 Bit";
+                loSystem.AddProperty(loLabels.T_VersionDB, typeof(string), loLabels.T_Version, loLabels.T_VersionDB, loReadOnly);
+                loSystem[loLabels.T_VersionDB] = _VersionDB;
+                loSystem.AddProperty(loLabels.T_ServiceURL, typeof(string), loLabels.T_General, loLabels.T_ServiceURLDescription, loReadOnly);
+                loSystem[loLabels.T_ServiceURL] = loSystemSettings.ServerListenerPrefix;
+                var loDirectories = new Dictionary<string, string>
+                {
+                    { loLabels.T_StartupDir, PritaNex.Handler.ApplicationStartupDir },
+                    { loLabels.T_UserDir, loSystemSettings.ResolvedUserDir },
+                    { loLabels.T_TempDir, loSystemSettings.ResolvedApplicationTempDir },
+                    { loLabels.T_LayoutDir, loSystemSettings.ResolvedApplicationLayoutDir },
+                    { loLabels.T_DownloadDir, loSystemSettings.ResolvedApplicationDownloadDir },
+                    { loLabels.T_LicenseDir, loSystemSettings.ResolvedApplicationLicenseDir },
+                    { loLabels.T_AppTemplatesDir, loSystemSettings.ResolvedApplicationTemplatesDir },
+                    { loLabels.T_CustomTemplatesDir, loSystemSettings.ResolvedCustomTemplatesDir },
+                    { loLabels.T_AppReportsDir, loSystemSettings.ResolvedApplicationReportDir },
+                    { loLabels.T_ContainerDir, loSystemSettings.ResolvedContainerDir }
+                };
+                foreach (KeyValuePair<string, string> loDirectory in loDirectories)
+                {
+                    loSystem.AddProperty(loDirectory.Key, typeof(string), loLabels.T_Directories, loDirectory.Key, loReadOnly);
+                    loSystem[loDirectory.Key] = loDirectory.Value;
+                }
+                pgSystemSettings.SelectedObject = loSystem;
+
+                // The initial values go through the indexer too; each setter writes only what
+                // differs, so filling the grid changes nothing.
+                var loUser = new PropertyContainer(moAMEngine, moFrmMain);
+                var loUserSettings = moAMEngine.AppHandler.UserSettings;
+                loUser.AddProperty(loLabels.T_Language, typeof(string), loLabels.T_General, loLabels.T_LanguageDescription, null, null, typeof(LanguageFileConverter));
+                loUser[loLabels.T_Language] = loUserSettings.LanguageFile;
+                loUser.AddProperty(loLabels.T_State, typeof(string), loLabels.T_General, loLabels.T_StateDescription, null, null, typeof(StateListConverter));
+                loUser[loLabels.T_State] = State;
+                loUser.AddProperty(loLabels.T_RefreshIntervall, typeof(ushort), loLabels.T_General, loLabels.T_RefreshIntervallDescription);
+                loUser[loLabels.T_RefreshIntervall] = loUserSettings.RefreshIntervall;
+                loUser.AddProperty(loLabels.T_RequestTimeout, typeof(ushort), loLabels.T_General, loLabels.T_RequestTimeoutDescription);
+                loUser[loLabels.T_RequestTimeout] = loUserSettings.RequestTimeout;
+                loUser.AddProperty(loLabels.T_ManagerTraceLog, typeof(bool), loLabels.T_Special, loLabels.T_ManagerTraceLogDescription);
+                loUser[loLabels.T_ManagerTraceLog] = loUserSettings.ActivateManagerTrace;
+                loUser.AddProperty(loLabels.T_ManualProxyAddress, typeof(string), loLabels.T_Proxy, loLabels.T_ManualProxyAddressDescription);
+                loUser[loLabels.T_ManualProxyAddress] = loUserSettings.ManualProxyAddress;
+                loUser.AddProperty(loLabels.T_BypassProxyOnLocal, typeof(bool), loLabels.T_Proxy, loLabels.T_BypassProxyOnLocalDescription);
+                loUser[loLabels.T_BypassProxyOnLocal] = loUserSettings.BypassProxyOnLocal;
+                loUser.DefaultProperty = loLabels.T_Language;
+                pgUserSettings.SelectedObject = loUser;
+
+                var loServer = new PropertyContainer(moAMEngine, moFrmMain);
+                loServer.AddProperty(loLabels.T_LicenseDescription, typeof(string), loLabels.T_License, loLabels.T_LicenseDescription, loReadOnly);
+                loServer[loLabels.T_LicenseDescription] = _ServerLicenseDescription;
+                loServer.AddProperty(loLabels.T_Customer, typeof(string), loLabels.T_License, loLabels.T_CustomerDescription, loReadOnly);
+                loServer[loLabels.T_Customer] = _BindingCustomer;
+                loServer.AddProperty(loLabels.T_Vendor, typeof(string), loLabels.T_License, loLabels.T_VendorDescription, loReadOnly);
+                loServer[loLabels.T_Vendor] = _BindingVendor;
+                loServer.AddProperty(loLabels.T_Date, typeof(DateTime), loLabels.T_License, loLabels.T_LicenseDateDescription, loReadOnly);
+                loServer[loLabels.T_Date] = _ServiceLicenseDate;
+                loServer.AddProperty(loLabels.T_LicensedWinLogins, typeof(List<UserProperties>), loLabels.T_UserInfo, loLabels.T_WinLogins, null, typeof(CustomCollectionEditor), null);
+                loServer[loLabels.T_LicensedWinLogins] = moUserInfoList;
+                pgServerLicenseSettings.SelectedObject = loServer;
+            }
+            catch (Exception ex)
+            {
+                moLogger.Error("frmApplicationSettings_Load: {0}", ex);
                 moFrmMain.HandleException(this, ex);
             }
             Logging.TraceLeaveMethods(this);

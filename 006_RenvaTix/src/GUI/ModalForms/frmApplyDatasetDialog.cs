@@ -573,26 +573,26 @@ namespace RenvaTix.GUI.ModalForms
         private void SetupControl()
             {
             RenviVik.Logging.TraceEnterMethods(this);
-            Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application", PritaNex.IconHandler.ImageSizes.ECGIcon16);
+            Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application", PritaNex.IconHandler.ImageSizes.Size16x16);
             Text = moAMEngine.AppHandler.BrandingSettings.ApplicationName + " - " + PritaNex.Handler.LanguageHandler.AllText.Labels.T_ApplyDataset;
             GroupPanel1.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Datasets;
             GroupPanel2.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_AvailableTargets;
             GroupPanel3.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Options;
-            lblItem.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_import_dataset", PritaNex.IconHandler.ImageSizes.ECGIcon32);
+            lblItem.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_import_dataset", PritaNex.IconHandler.ImageSizes.Size32x32);
             lblItem.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_ActionsetApplyTo + " " + PritaNex.Handler.LanguageHandler.AllText.Labels.T_Assessment + " '" + moAR.Name + "'";
             btnApply.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_ApplyDataset;
             btnClose.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Close;
-            lvDatasetPoints.SmallImageList = moAMEngine.AppHandler.IconHandler.get_ImageList(PritaNex.IconHandler.ImageSizes.ECGIcon16);
+            lvDatasetPoints.SmallImageList = moAMEngine.AppHandler.IconHandler.get_ImageList(PritaNex.IconHandler.ImageSizes.Size16x16);
             // Apply starts disabled until a dataset and an allowed target are selected.
             btnApply.Enabled = false;
-            chkIgnoreAllTimestamps.CheckBoxImageUnChecked = moAMEngine.AppHandler.IconHandler.GetImage("checkbox_off", PritaNex.IconHandler.ImageSizes.ECGIcon16);
-            chkIgnoreAllTimestamps.CheckBoxImageChecked = moAMEngine.AppHandler.IconHandler.GetImage("checkbox_on", PritaNex.IconHandler.ImageSizes.ECGIcon16);
+            chkIgnoreAllTimestamps.CheckBoxImageUnChecked = moAMEngine.AppHandler.IconHandler.GetImage("checkbox_off", PritaNex.IconHandler.ImageSizes.Size16x16);
+            chkIgnoreAllTimestamps.CheckBoxImageChecked = moAMEngine.AppHandler.IconHandler.GetImage("checkbox_on", PritaNex.IconHandler.ImageSizes.Size16x16);
             chkIgnoreAllTimestamps.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_ReplaceExcistingValues;
-            chkSkipEmptySourceAssignments.CheckBoxImageUnChecked = moAMEngine.AppHandler.IconHandler.GetImage("checkbox_off", PritaNex.IconHandler.ImageSizes.ECGIcon16);
-            chkSkipEmptySourceAssignments.CheckBoxImageChecked = moAMEngine.AppHandler.IconHandler.GetImage("checkbox_on", PritaNex.IconHandler.ImageSizes.ECGIcon16);
+            chkSkipEmptySourceAssignments.CheckBoxImageUnChecked = moAMEngine.AppHandler.IconHandler.GetImage("checkbox_off", PritaNex.IconHandler.ImageSizes.Size16x16);
+            chkSkipEmptySourceAssignments.CheckBoxImageChecked = moAMEngine.AppHandler.IconHandler.GetImage("checkbox_on", PritaNex.IconHandler.ImageSizes.Size16x16);
             chkSkipEmptySourceAssignments.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_IgnoreUnsetValues;
-            chkSetMergeTimeAsTimestamp.CheckBoxImageUnChecked = moAMEngine.AppHandler.IconHandler.GetImage("checkbox_off", PritaNex.IconHandler.ImageSizes.ECGIcon16);
-            chkSetMergeTimeAsTimestamp.CheckBoxImageChecked = moAMEngine.AppHandler.IconHandler.GetImage("checkbox_on", PritaNex.IconHandler.ImageSizes.ECGIcon16);
+            chkSetMergeTimeAsTimestamp.CheckBoxImageUnChecked = moAMEngine.AppHandler.IconHandler.GetImage("checkbox_off", PritaNex.IconHandler.ImageSizes.Size16x16);
+            chkSetMergeTimeAsTimestamp.CheckBoxImageChecked = moAMEngine.AppHandler.IconHandler.GetImage("checkbox_on", PritaNex.IconHandler.ImageSizes.Size16x16);
             // Dictionary.Add throws on a duplicate ID, so the user and usergroup reads must return
             // unique IDs. Each group gets its member list even when it has no members.
             foreach (var loUserRec in moAMEngine.DAOReadAllUsers())
@@ -916,7 +916,7 @@ namespace RenvaTix.GUI.ModalForms
                         using (ZipFile loZipHistoryWriter = dorvitec.SharpZip.LoadFile(FQLocalWorkingCopyHistoryFile, "", UseZip64.On))
                             {
                             AMEngine.Helper.ContainerFunctions.HistoryWriter.Merge.WriteAdaptionNodesLog(loZipHistoryWriter, moResults, loDatasetAdaptionNodes.Name, moAMEngine.CurrentWinUser);
-                            AMEngine.Helper.ContainerFunctions.HistoryWriter.CSV.WriteAdaptionNodesLog(loZipHistoryWriter, moResults);
+                            AMEngine.Helper.ContainerFunctions.HistoryWriter.CSV.WriteAdaptionNodesLog(loZipHistoryWriter, moResults, null);
                             loZipHistoryWriter.Close();
                             }
                         break;
@@ -1069,7 +1069,7 @@ namespace RenvaTix.GUI.ModalForms
                     Width = MinimumSize.Width,
                     Height = MinimumSize.Height,
                     Text = moAMEngine.AppHandler.BrandingSettings.ApplicationName + " - " + lcLabels.Labels.T_Result,
-                    Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application", PritaNex.IconHandler.ImageSizes.ECGIcon16),
+                    Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application", PritaNex.IconHandler.ImageSizes.Size16x16),
                     EditString = moResults.BuildTextLog(),
                     };
                         loDlg.txtString.Font = new System.Drawing.Font("Arial", 10);

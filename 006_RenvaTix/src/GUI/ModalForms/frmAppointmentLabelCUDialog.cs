@@ -6,7 +6,6 @@ using RenviVik;
 using AMEngine;
 
 using PritaNex;
-using PritaNex.Handler;
 
 using AMEngine.Helper;
 
@@ -14,6 +13,7 @@ using NLog;
 
 namespace RenvaTix.GUI.ModalForms
 {
+    using static PritaNex.Handler;
     public partial class frmAppointmentLabelCUDialog : Form
     {
         private readonly NLog.Logger moLogger = 

@@ -76,7 +76,7 @@ namespace RenvaTix.GUI.ModalForms
             Logging.TraceEnterMethods(this);
             Text = moAMEngine.AppHandler.BrandingSettings.ApplicationName + " - " + msMsgBoxTitle;
             Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application");
-            lvArchiveFiles.SmallImageList = moAMEngine.AppHandler.IconHandler.get_ImageList(IconHandler.ImageSizes.IL16x16);
+            lvArchiveFiles.SmallImageList = moAMEngine.AppHandler.IconHandler.get_ImageList(IconHandler.ImageSizes.Size16x16);
             gpFiles.Text = moLabels.T_IncludedFiles;
             lblItem.Text = msMsgBoxTitle;
             lblItem.Image = moLblItemImage;
@@ -132,7 +132,7 @@ namespace RenvaTix.GUI.ModalForms
             mbEditMode = true;
             btnOK.Text = moLabels.T_Save;
             msMsgBoxTitle = moLabels.T_EditArchivedAssessment;
-            moLblItemImage = moAMEngine.AppHandler.IconHandler.GetImage("archive", IconHandler.ImageSizes.IL48x48);
+            moLblItemImage = moAMEngine.AppHandler.IconHandler.GetImage("archive", IconHandler.ImageSizes.Size48x48);
             msDownloadFolder = moAMEngine.AppHandler.SystemSettings.ResolvedApplicationDownloadDir;
             SetupControls();
             // The lock is taken before the dialog shows and then renewed by the timer every
@@ -471,7 +471,7 @@ namespace RenvaTix.GUI.ModalForms
                     {
                         Cursor.Current = Cursors.WaitCursor;
                         var oHandler = Handler.LanguageHandler.AllText;
-                        Handler.ShowProgress(oHandler.Labels.T_Upload, "", iSteps: 2, oOwner: this);
+                        Handler.ShowProgress(oHandler.Labels.T_Upload, "", true, piMaxSteps: 2, poOwner: this);
                         // The "..." is appended before GetFileName, so it ends up as part of the
                         // shown file name.
                         Handler.NextProgressStep(string.Format(oHandler.Labels.T1_File, Path.GetFileName(opfd.FileName + @"...")));
@@ -589,7 +589,7 @@ namespace RenvaTix.GUI.ModalForms
                                 }
                             }
 
-                            Handler.ShowProgress(oLabels.Labels.T_Download, oLabels.Messages.Informations.T_PrepareUC + @"...", iSteps: 3, oOwner: this);
+                            Handler.ShowProgress(oLabels.Labels.T_Download, oLabels.Messages.Informations.T_PrepareUC + @"...", true, piMaxSteps: 3, poOwner: this);
                             Handler.NextProgressStep(string.Format(oLabels.Labels.T1_File, oLI.SubItems[0].Text + @"..."));
                             moAMEngine.DownloadOrDeleteArchiveFile(IdArchivesRecord, sAttachedFilename, AMEngine.Helper.StringExtensions.CleanInvalidFilenameChars(oLI.SubItems[0].Text, '_'), msDownloadFolder, oLI.SubItems[1].Text == oLabels.Labels.T_System);
                             Handler.NextProgressStep(string.Format(oLabels.Labels.T1_File, oLI.SubItems[0].Text + @"..."));
@@ -623,7 +623,7 @@ namespace RenvaTix.GUI.ModalForms
                         if (moFrmMain.YesNoMsg(this, string.Format(oLabels.Messages.Questions.T1_DeleteFile, oLI.SubItems[0].Text)) == DialogResult.Yes)
                         {
                             Cursor.Current = Cursors.WaitCursor;
-                            Handler.ShowProgress(oLabels.Messages.Informations.T_DeleteFileFromArchive, oLabels.Messages.Informations.T_PrepareUC + @"...", iSteps: 3, oOwner: this);
+                            Handler.ShowProgress(oLabels.Messages.Informations.T_DeleteFileFromArchive, oLabels.Messages.Informations.T_PrepareUC + @"...", true, piMaxSteps: 3, poOwner: this);
                             Handler.NextProgressStep(string.Format(oLabels.Labels.T1_File, oLI.SubItems[0].Text + @"..."));
                             moAMEngine.DownloadOrDeleteArchiveFile(IdArchivesRecord, oLI.SubItems[0].Text, "", "", false, true);
                             bRefresh = true;

@@ -5,17 +5,15 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
 using AEZip;
-using AMApp.Prim;
 using PritaNex;
 using RenviVik;
 using AMEngine;
-using AMEngine.DAO;
 using auditDAO.Records;
 using AuditHandler;
 using AuditHandler.Archive;
 using AuditData.DatastoreItems.ClassElements;
 using AuditData.DatastoreItems;
-using AMEngine.Helper.ContainerFunctions;
+using static AMEngine.Helper.ContainerFunctions;
 using AuditData.Merge;
 using System.Threading;
 using DevComponents.DotNetBar;
@@ -386,7 +384,7 @@ namespace RenvaTix.GUI.ModalForms
           // The progress window is opened with three steps, matching the three NextProgressStep
           // calls below: start, history written, content cleared.
           PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_ClearingAssessmentValues + "...", "", true, 3, this);
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
 
           // AssessmentContainer is never assigned in this form, so the caller must set it before
           // showing the dialog or every clear action throws and goes to HandleException.
@@ -401,12 +399,12 @@ namespace RenvaTix.GUI.ModalForms
             // cleared.
             HistoryWriter.CSV.WriteValuesLog(loWorkingCopyHistoryZipFile, null, ploArchiveRecords.OfType<ArchiveValueRecord>().ToList(), moAMEngine.CurrentWinUser);
           }
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
 
           AssessmentContainer.ClearAllValues(moAMEngine.CurrentWinUser, true, false);
           moLogger.Debug("btnClearValues_Click.VALUES CLEARED: '{0}' ({1})", moAR.Name, moAR.ID.ToString());
 
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
           // ContentWasCleared is only set after the clear call returned without throwing, so the
           // caller can tell whether anything changed; it is never reset to false once set.
           ContentWasCleared = true;
@@ -440,19 +438,19 @@ namespace RenvaTix.GUI.ModalForms
         {
           Cursor.Current = Cursors.WaitCursor;
           PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_ClearAssessmentReferences + "...", "", true, 3, this);
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
 
           List<BaseArchiveRecord> ploArchiveRecords = AssessmentContainer.GetArchiveRecords();
           using (ICSharpCode.SharpZipLib.Zip.ZipFile loWorkingCopyHistoryZipFile = dorvitec.SharpZip.LoadFile(FQLocalWorkingCopyHistoryFile))
           {
             HistoryWriter.CSV.WriteExternalReferencesLog(loWorkingCopyHistoryZipFile, null, ploArchiveRecords.OfType<ArchiveExternalReferenceRecord>().ToList(), moAMEngine.CurrentWinUser);
           }
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
 
           AssessmentContainer.ClearAllExternalReferences(moAMEngine.CurrentWinUser, true);
           moLogger.Debug("btnClearExternalReferences_Click.EXTERNAL REFERENCES CLEARED: '{0}' ({1})", moAR.Name, moAR.ID.ToString());
 
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
           ContentWasCleared = true;
         }
       }
@@ -480,19 +478,19 @@ namespace RenvaTix.GUI.ModalForms
         {
           Cursor.Current = Cursors.WaitCursor;
           PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_ClearingAssessmentNotes + "...", "", true, 3, this);
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
 
           List<BaseArchiveRecord> ploArchiveRecords = AssessmentContainer.GetArchiveRecords();
           using (ICSharpCode.SharpZipLib.Zip.ZipFile loWorkingCopyHistoryZipFile = dorvitec.SharpZip.LoadFile(FQLocalWorkingCopyHistoryFile))
           {
             HistoryWriter.CSV.WriteNotesLog(loWorkingCopyHistoryZipFile, null, ploArchiveRecords.OfType<ArchiveNoteRecord>().ToList(), moAMEngine.CurrentWinUser);
           }
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
 
           AssessmentContainer.ClearAllNotes(moAMEngine.CurrentWinUser, true);
           moLogger.Debug("btnClearNotes_Click.NOTES CLEARED: '{0}' ({1})", moAR.Name, moAR.ID.ToString());
 
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
           ContentWasCleared = true;
         }
       }
@@ -520,7 +518,7 @@ namespace RenvaTix.GUI.ModalForms
         {
           Cursor.Current = Cursors.WaitCursor;
           PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_ClearingAdaptionNodes + "...", "", true, 3, this);
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
 
           List<BaseArchiveRecord> ploArchiveRecords = AssessmentContainer.GetArchiveRecords();
           using (ICSharpCode.SharpZipLib.Zip.ZipFile loWorkingCopyHistoryZipFile = dorvitec.SharpZip.LoadFile(FQLocalWorkingCopyHistoryFile))
@@ -529,12 +527,12 @@ namespace RenvaTix.GUI.ModalForms
             // writers, and RemoveAllAdaptions below takes no user either.
             HistoryWriter.CSV.WriteAdaptionNodesLog(loWorkingCopyHistoryZipFile, null, ploArchiveRecords.OfType<ArchiveAdaptionNodeRecord>().ToList());
           }
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
 
           AssessmentContainer.RemoveAllAdaptions();
           moLogger.Debug("btnClearAdaptionNodes_Click.ADAPTIONNODES CLEARED: '{0}' ({1})", moAR.Name, moAR.ID.ToString());
 
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
           ContentWasCleared = true;
         }
       }
@@ -564,7 +562,7 @@ namespace RenvaTix.GUI.ModalForms
         {
           Cursor.Current = Cursors.WaitCursor;
           PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_ClearingAssessmentPermissions + "...", "", true, 3, this);
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
 
           // Only variable items that carry a non-null Permissions object are collected, so the
           // history log lists just the items whose assignments are about to be removed.
@@ -590,7 +588,7 @@ namespace RenvaTix.GUI.ModalForms
               HistoryWriter.CSV.WritePermissionsLog(loWorkingCopyHistoryZipFile, null, ploItems);
             }
           }
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
 
           AssessmentContainer.ClearAllPermissions();
 
@@ -612,7 +610,7 @@ namespace RenvaTix.GUI.ModalForms
 
           moLogger.Debug("btnClearPermissions_Click.PERMISSIONS CLEARED: '{0}' ({1})", moAR.Name, moAR.ID.ToString());
 
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
           ContentWasCleared = true;
         }
       }
@@ -661,7 +659,7 @@ namespace RenvaTix.GUI.ModalForms
         {
           Cursor.Current = Cursors.WaitCursor;
           PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_ClearingAdaptionFlags + "...", "", true, 3, this);
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
 
           List<BaseArchiveRecord> ploArchiveRecords = AssessmentContainer.GetArchiveRecords();
           using (ICSharpCode.SharpZipLib.Zip.ZipFile loWorkingCopyHistoryZipFile = dorvitec.SharpZip.LoadFile(FQLocalWorkingCopyHistoryFile))
@@ -670,12 +668,12 @@ namespace RenvaTix.GUI.ModalForms
             // so the log keeps the flags as they were.
             HistoryWriter.CSV.WriteAdaptionFlagsLog(loWorkingCopyHistoryZipFile, null, ploArchiveRecords.OfType<ArchiveAdaptionFlagRecord>().ToList(), moAMEngine.CurrentWinUser);
           }
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
 
           AssessmentContainer.ClearAllAdaptionFlags(moAMEngine.CurrentWinUser, true);
           moLogger.Debug("btnClearAdaptionFlags_Click.ADAPTIONFLAGS CLEARED: '{0}' ({1})", moAR.Name, moAR.ID.ToString());
 
-          PritaNex.Handler.NextProgressStep();
+          PritaNex.Handler.NextProgressStep("");
           ContentWasCleared = true;
         }
       }

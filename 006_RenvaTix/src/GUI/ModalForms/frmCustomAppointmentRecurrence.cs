@@ -2,7 +2,7 @@ using System;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-using PritaNex.Handler;
+using static PritaNex.Handler;
 using RenviVik;
 using AMEngine;
 using DevExpress.Utils;
@@ -868,10 +868,10 @@ namespace RenvaTix.GUI.ModalForms
             moFrmMain = poFrmMain;
 
             // Define icons
-            this.Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application", PritaNex.IconHandler.ImageSizes.Original);
+            this.Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application", PritaNex.IconHandler.ImageSizes.Size48x48);
             this.Text = moAMEngine.AppHandler.BrandingSettings.ApplicationName + " - " + LanguageHandler.AllText.Labels.T_AppointmentSeries;
             this.lblItem.Text = LanguageHandler.AllText.Labels.T_AppointmentSeries;
-            this.lblItem.ImageOptions.Image = moAMEngine.AppHandler.IconHandler.GetImage("date_serial", PritaNex.IconHandler.ImageSizes.Large);
+            this.lblItem.ImageOptions.Image = moAMEngine.AppHandler.IconHandler.GetImage("date_serial", PritaNex.IconHandler.ImageSizes.Size32x32);
 
             // Define texts
             this.MyBtnOk.Text = LanguageHandler.AllText.Labels.T_OK;

@@ -253,14 +253,14 @@ namespace RenvaTix.GUI.ModalForms
         {
             Logging.TraceEnterMethods(this, "");
             lblItem.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_DeleteAppointmentSeriesDialog;
-            Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application", PritaNex.IconHandler.ImageSizes.size16);
+            Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application", PritaNex.IconHandler.ImageSizes.Size16x16);
             // The title is the brand name plus the localized heading, so lblItem.Text must be set
             // first.
             Text = moAMEngine.AppHandler.BrandingSettings.ApplicationName + " - " + lblItem.Text;
             // Preselects the first item, whose value is "termin", so OK with no change means only
             // this occurrence.
             rg.SelectedIndex = 0;
-            lblItem.ImageOptions.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_view_day", PritaNex.IconHandler.ImageSizes.size24);
+            lblItem.ImageOptions.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_view_day", PritaNex.IconHandler.ImageSizes.Size24x24);
             lblQuestion.Text = PritaNex.Handler.LanguageHandler.AllText.Messages.Questions.T_DeleteAptSeries;
             btnOk.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Delete;
             btnCancel.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Cancel;

@@ -1,5 +1,4 @@
-using PritaNex.Classes;
-using PritaNex.Handler;
+using static PritaNex.Handler;
 using RenviVik;
 using System;
 using System.Windows.Forms;
@@ -31,13 +30,13 @@ namespace RenvaTix.GUI.ModalForms
             RenviVik.Logging.TraceEnterMethods(this);
 
             lblItem.Text = LanguageHandler.AllText.Labels.T_EditAppointmentSeriesDialog;
-            this.Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application", PritaNex.IconHandler.ImageSizes.I32x32);
+            this.Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application", PritaNex.IconHandler.ImageSizes.Size32x32);
             this.Text = moAMEngine.AppHandler.BrandingSettings.ApplicationName + " - " + lblItem.Text;
 
             // Serie value
             rg.SelectedIndex = 0;
             // The localized image replaces the designer's default label image.
-            lblItem.ImageOptions.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_view_day", PritaNex.IconHandler.ImageSizes.I64x64);
+            lblItem.ImageOptions.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_view_day", PritaNex.IconHandler.ImageSizes.Size48x48);
             lblQuestion.Text = LanguageHandler.AllText.Messages.Questions.T_EditAptSeries;
             btnOk.Text = LanguageHandler.AllText.Labels.T_Next;
             btnCancel.Text = LanguageHandler.AllText.Labels.T_Cancel;
@@ -56,8 +55,8 @@ namespace RenvaTix.GUI.ModalForms
             RenviVik.Logging.TraceEnterMethods(this);
             moAMEngine = poAMEngine;
             this.moFrmMain = poFrmMain;
-            // Locks the person record for the main form's lock duration before the dialog opens.
-            moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.T_Person, poID, moFrmMain.RecordLockDuration, "");
+            // Locks the appointment record for the main form's lock duration before the dialog opens.
+            moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Appointment, poID, moFrmMain.RecordLockDuration, "");
             SetupControls();
             // Resets the cursor so the modal dialog does not show a wait cursor.
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default;

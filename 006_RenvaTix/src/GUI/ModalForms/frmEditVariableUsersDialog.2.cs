@@ -3,17 +3,15 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
-using PritaNex.Handler.LanguageHandler;
-using PritaNex.Handler.LanguageHandler.AllText;
+using static PritaNex.Handler;
 using RenviVik;
-using AMEngine.Helper.Planning;
+using static AMEngine.Helper.Planning;
 using AuditData;
 using AuditData.DatastoreItems;
 using AuditData.DatastoreItems.ClassElements;
 using AuditData.Merge.Actions;
 using AuditData.Merge.Series;
 using AuditData.Permissions;
-using AuditData.Tools;
 using auditDAO;
 using auditDAO.Records;
 using AdvTree = DevComponents.AdvTree;
@@ -135,21 +133,21 @@ namespace RenvaTix.GUI.ModalForms
 			}
 			CapacityChart.ChartPanel.EmptyText = "Keine Daten";
 			// Titles[0] is the title added in InitializeChart, so that method must run first.
-			CapacityChart.ChartPanel.Titles[0].Text = string.Concat(string.Format(Messages.Informations.T1_CapacityChartTitle, moAR.Workdays.ToString()));
+			CapacityChart.ChartPanel.Titles[0].Text = string.Concat(string.Format(LanguageHandler.AllText.Messages.Informations.T1_CapacityChartTitle, moAR.Workdays.ToString()));
 			var oXyChart = (ChartXy) CapacityChart.ChartPanel.ChartContainers[0];
 			// Series are cleared and added again, so the drawing order and the legend stay free,
 			// assigned, occupied.
 			oXyChart.ChartSeries.Clear();
 			oXyChart.ChartSeries.Add(moChartSeriesAvailabilities);
-			oXyChart.ChartSeries[moChartSeriesAvailabilities.Name].LegendText = Labels.T_Free;
+			oXyChart.ChartSeries[moChartSeriesAvailabilities.Name].LegendText = LanguageHandler.AllText.Labels.T_Free;
 			oXyChart.ChartSeries.Add(moChartSeriesEfforts);
-			oXyChart.ChartSeries[moChartSeriesEfforts.Name].LegendText = Labels.T_Assigned;
+			oXyChart.ChartSeries[moChartSeriesEfforts.Name].LegendText = LanguageHandler.AllText.Labels.T_Assigned;
 			// The overlapping series and its legend entry appear only if at least one day had
 			// overlap.
 			if (overlapExists)
 			{
 				oXyChart.ChartSeries.Add(moChartSeriesOverlappingEfforts);
-				oXyChart.ChartSeries[moChartSeriesOverlappingEfforts.Name].LegendText = Labels.T_Occupied;
+				oXyChart.ChartSeries[moChartSeriesOverlappingEfforts.Name].LegendText = LanguageHandler.AllText.Labels.T_Occupied;
 			}
 			oXyChart.AxisY.Visible = true;
 			Logging.TraceLeaveMethods(this);
@@ -247,7 +245,7 @@ namespace RenvaTix.GUI.ModalForms
 				poAdvTree.ImageList = moAMEngine.AppHandler.IconHandler.get_ImageList();
 #region Constructing the tree
 				var oRootAdvNode = GetEmptyAdvNode();
-				oRootAdvNode.Text = Labels.T_RootElement;
+				oRootAdvNode.Text = LanguageHandler.AllText.Labels.T_RootElement;
 				oRootAdvNode.ImageKey = "root";
 				poAdvTree.Nodes.Add(oRootAdvNode);
 				var loActionIndex = -1;
@@ -335,7 +333,7 @@ namespace RenvaTix.GUI.ModalForms
 					{
 						try
 						{
-							if (loPM is EditVariablePermission loEVPM && loPM.LegitimationType == LegitimationTypes.User
+							if (loPM is EditVariablePermission loEVPM && loPM.LegitimationType == LegitimationTypes.ByUser
 							                                          && mDictUserAndGroupsPermissionCounter.ContainsKey(
 								                                          loEVPM.LegitimatedID))
 							{
@@ -354,7 +352,7 @@ namespace RenvaTix.GUI.ModalForms
 					{
 						try
 						{
-							if (loPM is EditVariablePermission loEVPM && loPM.LegitimationType == LegitimationTypes.UserGroup)
+							if (loPM is EditVariablePermission loEVPM && loPM.LegitimationType == LegitimationTypes.ByUsergroup)
 							{
 								if (mDictUserAndGroupsPermissionCounter.ContainsKey(loEVPM.LegitimatedID))
 								{ // Считаем, не совпадает ли группа с одним из явных разрешений
@@ -398,7 +396,7 @@ namespace RenvaTix.GUI.ModalForms
 			}
 			else
 			{
-				var lsErrMsg = Messages.Informations.T_ErrGetPermissionSet;
+				var lsErrMsg = LanguageHandler.AllText.Messages.Informations.T_ErrGetPermissionSet;
 				moLogger.Error("BuildAdvTreeFromDataset: {0}", lsErrMsg);
 				throw new Exception(string.Format("BuildAdvTreeFromDataset: {0}", lsErrMsg));
 			}

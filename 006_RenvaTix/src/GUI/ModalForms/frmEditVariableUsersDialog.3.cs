@@ -5,8 +5,7 @@ using System.Linq;
 using System.Windows.Forms;
 using DevComponents.AdvTree;
 using DevComponents.DotNetBar;
-using PritaNex.Handler;
-using LanguageHandler = PritaNex.Handler.LanguageHandler;
+using static PritaNex.Handler;
 using auditDAO.Records;
 using AuditData.Merge.Actions;
 using AuditData.Permissions;
@@ -102,7 +101,7 @@ namespace RenvaTix.GUI.ModalForms
                 // an assigned group then gets this variable's hours only once.
                 foreach (var item in loPermActn.Item.Permissions)
                 {
-                    if (item.LegitimationType == LegitimationTypes.user && mDictUsersTotalEffortCA.ContainsKey(item.LegitimatedID) == true)
+                    if (item.LegitimationType == LegitimationTypes.ByUser && mDictUsersTotalEffortCA.ContainsKey(item.LegitimatedID) == true)
                     {
                         // Direct users are credited only when RecalcUsers is true. They still go
                         // on the list either way, so group members are not credited in their
@@ -114,7 +113,7 @@ namespace RenvaTix.GUI.ModalForms
                 }
                 foreach (var item in loPermActn.Item.Permissions)
                 {
-                    if (item.LegitimationType == LegitimationTypes.usergroup)
+                    if (item.LegitimationType == LegitimationTypes.ByUsergroup)
                     {
                         // A group's total grows once per member. For a 3 h variable and a group of
                         // 2 members, the group gets +6 h, and each member who is not already
@@ -498,7 +497,7 @@ namespace RenvaTix.GUI.ModalForms
                 {
                     // Row mode matches the assigned-names column (Cells[1]) of variables only, and
                     // reveals the match and its ancestors.
-                    if (peFilterMode == FilterMode.Row)
+                    if (peFilterMode == FilterMode.UserName)
                     {
                         if (poNode.ImageKey == "variable" && lcCellText.ToLower().Contains(psFilterText.Trim().ToLower()))
                         {
@@ -704,7 +703,7 @@ namespace RenvaTix.GUI.ModalForms
                     if (lstAssignedUserAndGroupNames.Contains(record.Name) == false)
                     {
                         lstAssignedUserAndGroupNames.Add(record.Name);
-                        loBaseItem.Permissions.Add(new EditVariablePermission() { AccessType = AccessTypes.READWRITE, LegitimatedID = record.ID, LegitimationType = LegitimationTypes.usergroup });
+                        loBaseItem.Permissions.Add(new EditVariablePermission() { AccessType = AccessTypes.ReadWriteAccess, LegitimatedID = record.ID, LegitimationType = LegitimationTypes.ByUsergroup });
                         bool lbFirst = true;
                         // raise permissions of users
                         foreach (var item in mDictUsergroupUser[record.ID])
@@ -751,7 +750,7 @@ namespace RenvaTix.GUI.ModalForms
                     if (lstAssignedUserAndGroupNames.Contains(record.Name) == false)
                     {
                         lstAssignedUserAndGroupNames.Add(record.Name);
-                        loBaseItem.Permissions.Add(new EditVariablePermission() { AccessType = AccessTypes.READWRITE, LegitimatedID = record.ID, LegitimationType = LegitimationTypes.user });
+                        loBaseItem.Permissions.Add(new EditVariablePermission() { AccessType = AccessTypes.ReadWriteAccess, LegitimatedID = record.ID, LegitimationType = LegitimationTypes.ByUser });
                         bool lbApply = true;
                         // A user who is already covered by an assigned group gets the permission
                         // entry, but the counter and hours are not raised again.

@@ -33,7 +33,7 @@ namespace RenvaTix.GUI.ModalForms
             if (poNode.Tag is PermissionAction)
             {
                 List<string> lsUsersAndGroupsAssigned = new List<string>();
-                string lsUsersAndGroups = poNode.Cells[(int)ePermissionsTreeColumn.Users].Text;
+                string lsUsersAndGroups = poNode.Cells[(int)eTreeColNumbers.PERMISSIONUSERSANDGROUPS].Text;
                 // The Users cell holds names joined by "; ", so "A; B" becomes two entries. A
                 // single name has no separator, and an empty or blank cell yields an empty list.
                 if (lsUsersAndGroups.IndexOf(";") > -1)
@@ -59,7 +59,7 @@ namespace RenvaTix.GUI.ModalForms
                 // The effort subtracted per permission is the variable's current
                 // PredictedEffortHours, read from the Tag of the PredictedEffort cell. That Tag
                 // must be a BaseAction whose Item is a BaseClassVariableItem, or the casts throw.
-                double lPredictedEffort = ((BaseClassVariableItem)((BaseAction)poNode.Cells[(int)ePermissionsTreeColumn.PredictedEffort].Tag).Item).PredictedEffortHours;
+                double lPredictedEffort = ((BaseClassVariableItem)((BaseAction)poNode.Cells[(int)eTreeColNumbers.PREDICTEDEFFORTS].Tag).Item).PredictedEffortHours;
 
                 if (poRecord is null)
                 {
@@ -268,7 +268,7 @@ namespace RenvaTix.GUI.ModalForms
                 moLogger.Debug("btnAdd_Click: Before AssignUsersAndGroups");
                 AssignUsersAndGroups();
                 moLogger.Debug("btnAdd_Click: Before UpdateUserCounter");
-                UpdateUserCounter();
+                UpdateUserCounter(true);
             }
             catch (Exception loEx)
             {
@@ -304,7 +304,7 @@ namespace RenvaTix.GUI.ModalForms
                 if (lbRemovePermission)
                     SetVarUnassignedCountRec(advPermissionsTree.FindNodeByText(Handler.LanguageHandler.AllText.Labels.T_RootElement));
 
-                UpdateUserCounter();
+                UpdateUserCounter(true);
                 Cursor.Current = Cursors.Default;
                 advPermissionsTree.EndUpdate();
             }
@@ -344,11 +344,11 @@ namespace RenvaTix.GUI.ModalForms
             psAssignedUsersAndGroups.Sort();
 
             if (psAssignedUsersAndGroups.Count > 1)
-                poNode.Cells[(int)ePermissionsTreeColumn.Users].Text = string.Join("; ", psAssignedUsersAndGroups);
+                poNode.Cells[(int)eTreeColNumbers.PERMISSIONUSERSANDGROUPS].Text = string.Join("; ", psAssignedUsersAndGroups);
             else if (psAssignedUsersAndGroups.Count == 1)
-                poNode.Cells[(int)ePermissionsTreeColumn.Users].Text = psAssignedUsersAndGroups[0];
+                poNode.Cells[(int)eTreeColNumbers.PERMISSIONUSERSANDGROUPS].Text = psAssignedUsersAndGroups[0];
             else
-                poNode.Cells[(int)ePermissionsTreeColumn.Users].Text = "";
+                poNode.Cells[(int)eTreeColNumbers.PERMISSIONUSERSANDGROUPS].Text = "";
 
             bool lbUpdateParent = false;
 
@@ -373,12 +373,12 @@ namespace RenvaTix.GUI.ModalForms
                     {
                         // Splitting an empty cell gives one empty string, which the RemoveAll
                         // below discards.
-                        lsUsersAndGroupsPermissionList.AddRange(poChildNode.Cells[(int)ePermissionsTreeColumn.Users].Text.Split(new string[] { "; " },  StringSplitOptions.None).ToList());
+                        lsUsersAndGroupsPermissionList.AddRange(poChildNode.Cells[(int)eTreeColNumbers.PERMISSIONUSERSANDGROUPS].Text.Split(new string[] { "; " },  StringSplitOptions.None).ToList());
                     }
 
                     lsUsersAndGroupsPermissionList.RemoveAll(x => String.IsNullOrWhiteSpace(x));
 
-                    poNode.Parent.Cells[(int)ePermissionsTreeColumn.Users].Text = string.Join("; ", lsUsersAndGroupsPermissionList.Distinct().OrderBy(s => s));
+                    poNode.Parent.Cells[(int)eTreeColNumbers.PERMISSIONUSERSANDGROUPS].Text = string.Join("; ", lsUsersAndGroupsPermissionList.Distinct().OrderBy(s => s));
 
                     poNode = poNode.Parent;
                 } while (poNode.Parent.ImageKey != "root");
@@ -618,7 +618,7 @@ namespace RenvaTix.GUI.ModalForms
                     if (lbRemovePermission)
                         SetVarUnassignedCountRec(advPermissionsTree.FindNodeByText(Handler.LanguageHandler.AllText.Labels.T_RootElement));
 
-                    UpdateUserCounter();
+                    UpdateUserCounter(true);
                     Cursor.Current = Cursors.Default;
                     advPermissionsTree.EndUpdate();
                 }
@@ -683,7 +683,7 @@ namespace RenvaTix.GUI.ModalForms
 
                         foreach (Node poSelectedNode in loVariableNodes)
                         {
-                            BaseClassVariableItem Item = (BaseClassVariableItem)((BaseAction)poSelectedNode.Cells[(int) ePermissionsTreeColumn.PredictedEffort].Tag).Item;
+                            BaseClassVariableItem Item = (BaseClassVariableItem)((BaseAction)poSelectedNode.Cells[(int) eTreeColNumbers.PREDICTEDEFFORTS].Tag).Item;
 
                             if (poEffortDialog.SplitEffort)
                                 Item.PredictedEffortHours = poEffortDialog.Value/loVariableNodes.Count;
@@ -692,7 +692,7 @@ namespace RenvaTix.GUI.ModalForms
 
                             // The cell shows the value rounded to two decimals, while the item
                             // keeps full precision.
-                            poSelectedNode.Cells[(int) ePermissionsTreeColumn.PredictedEffort].Text =
+                            poSelectedNode.Cells[(int) eTreeColNumbers.PREDICTEDEFFORTS].Text =
                                 Math.Round(Item.PredictedEffortHours, 2).ToString();
                         }
                     }
@@ -706,9 +706,9 @@ namespace RenvaTix.GUI.ModalForms
                     foreach (Guid loUserGroupID in loUserGroupsList)
                         mDictUserGroupsTotalEffortCA[loUserGroupID] = 0.0;
 
-                    SetPredictedEffort(advPermissionsTree.FindNodeByText(Handler.LanguageHandler.AllText.Labels.T_RootElement));
+                    SetPredictedEffort(advPermissionsTree.FindNodeByText(Handler.LanguageHandler.AllText.Labels.T_RootElement), true);
 
-                    UpdateUserCounter();
+                    UpdateUserCounter(true);
                     mbFormValuesChanged = true;
                     btnReset.Enabled = true;
                     advPermissionsTree.EndUpdate();

@@ -95,12 +95,12 @@ namespace RenvaTix.GUI.ModalForms
 			{
 				AssignUsersAndGroups();
 				// After assigning, the counter refresh also removes the tree filter.
-				UpdateUserCounter(fb_RemoveTreeFilter: true);
+				UpdateUserCounter(pbRebuildPlan: true);
 			}
 			catch (Exception exception)
 			{
 				moLogger.Error<Exception>("lvUsersAndGroups_MouseDoubleClick: {0}", exception);
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: true);
+				moFrmMain.HandleException(this, exception, pbLogException: true);
 			}
 			Logging.TraceLeaveMethods((object)this, "");
 		}
@@ -118,7 +118,7 @@ namespace RenvaTix.GUI.ModalForms
 			catch (Exception exception)
 			{
 				moLogger.Error<Exception>("btnPredictedEffort_Click: {0}", exception);
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 			Logging.TraceLeaveMethods((object)this, "");
 		}
@@ -144,7 +144,7 @@ namespace RenvaTix.GUI.ModalForms
 			catch (Exception exception)
 			{
 				moLogger.Error<Exception>("dtpStart_ValueChanged: {0}", exception);
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 			Logging.TraceLeaveMethods((object)this, "");
 		}
@@ -160,7 +160,7 @@ namespace RenvaTix.GUI.ModalForms
 			catch (Exception exception)
 			{
 				moLogger.Error<Exception>("dtpEnd_ValueChanged: {0}", exception);
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 			Logging.TraceLeaveMethods((object)this, "");
 		}
@@ -182,13 +182,13 @@ namespace RenvaTix.GUI.ModalForms
 						// new ones added; users no longer active stay.
 						mDictUsers[item.ID] = item;
 					}
-					UpdateUserCounter(fb_RemoveTreeFilter: true);
+					UpdateUserCounter(pbRebuildPlan: true);
 				}
 			}
 			catch (Exception exception)
 			{
 				moLogger.Error<Exception>("btnResourceplanning_Click: {0}", exception);
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 			Logging.TraceLeaveMethods((object)this, "");
 		}
@@ -213,7 +213,7 @@ namespace RenvaTix.GUI.ModalForms
 			catch (Exception exception)
 			{
 				moLogger.Error<Exception>("lvUsersAndGroups_SelectedIndexChanged: {0}", exception);
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 			Logging.TraceLeaveMethods((object)this, "");
 		}
@@ -230,13 +230,13 @@ namespace RenvaTix.GUI.ModalForms
 					lvChangeDelayTimer.Enabled = false;
 					lvChangeDelayTimer.Dispose();
 					lvChangeDelayTimer = null;
-					UpdateUserCounter(fb_RemoveTreeFilter: false);
+					UpdateUserCounter(pbRebuildPlan: false);
 				}
 			}
 			catch (Exception exception)
 			{
 				moLogger.Error<Exception>("lvChangeDelayTimer_Tick_Tick: {0}", exception);
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 			Logging.TraceLeaveMethods((object)this, "");
 		}
@@ -354,7 +354,7 @@ namespace RenvaTix.GUI.ModalForms
 			catch (Exception exception)
 			{
 				moLogger.Error<Exception>("CapacityChart_GetCrosshairLabelItem: {0}", exception);
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 			Logging.TraceLeaveMethods((object)this, "");
 		}
@@ -379,7 +379,7 @@ namespace RenvaTix.GUI.ModalForms
 			catch (Exception exception)
 			{
 				moLogger.Error<Exception>("SplitContainer1_SplitterMoved: {0}", exception);
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 			Logging.TraceLeaveMethods((object)this, "");
 		}
@@ -397,7 +397,7 @@ namespace RenvaTix.GUI.ModalForms
 			catch (Exception exception)
 			{
 				moLogger.Error<Exception>("btnReset_Click: {0}", exception);
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 			Logging.TraceLeaveMethods((object)this, "");
 		}
@@ -415,7 +415,7 @@ namespace RenvaTix.GUI.ModalForms
 			catch (Exception exception)
 			{
 				moLogger.Error<Exception>("cmiRemoveFromTree_Click: {0}", exception);
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 			Logging.TraceLeaveMethods((object)this, "");
 		}
@@ -540,7 +540,7 @@ namespace RenvaTix.GUI.ModalForms
 			catch (Exception exception)
 			{
 				moLogger.Error<Exception>("lvUsersAndGroups_ColumnWidthChanging: {0}", exception);
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 			Logging.TraceLeaveMethods((object)this, "");
 		}
@@ -560,7 +560,7 @@ namespace RenvaTix.GUI.ModalForms
 			catch (Exception exception)
 			{
 				moLogger.Error<Exception>("lvUsersAndGroups_ColumnWidthChanging: {0}", exception);
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 			Logging.TraceLeaveMethods((object)this, "");
 		}
@@ -578,7 +578,7 @@ namespace RenvaTix.GUI.ModalForms
 			catch (Exception exception)
 			{
 				moLogger.Error<Exception>("lvUsersAndGroups_ApplyTreeFilter: {0}", exception);
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 			Logging.TraceLeaveMethods((object)this, "");
 		}
@@ -595,7 +595,7 @@ namespace RenvaTix.GUI.ModalForms
 			}
 			catch (Exception exception)
 			{
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 			Logging.TraceLeaveMethods((object)this, "");
 		}
@@ -612,7 +612,7 @@ namespace RenvaTix.GUI.ModalForms
 			}
 			catch (Exception exception)
 			{
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 		}
 
@@ -628,7 +628,7 @@ namespace RenvaTix.GUI.ModalForms
 			}
 			catch (Exception exception)
 			{
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 		}
 
@@ -641,7 +641,7 @@ namespace RenvaTix.GUI.ModalForms
 			}
 			catch (Exception exception)
 			{
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 		}
 
@@ -655,7 +655,7 @@ namespace RenvaTix.GUI.ModalForms
 			}
 			catch (Exception exception)
 			{
-				moFrmMain.HandleException(this, exception, ab_CatchTimeoutsOnly: false);
+				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
 		}
 

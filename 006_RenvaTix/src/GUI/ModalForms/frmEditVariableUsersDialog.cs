@@ -11,11 +11,9 @@ namespace RenvaTix.GUI.ModalForms
 	using RenviVik;
 	using AMEngine;
 	using AMEngine.Helper;
-	using AMEngine.Helper.Planning;
+	using static AMEngine.Helper.Planning;
 	using AuditData.Merge;
-	using AuditData.Merge.DataSets;
 	using AuditData.Merge.Series;
-	using CefSharp.DevTools.Debugger;
 	using DevComponents.AdvTree;
 	using DevComponents.DotNetBar;
 	using DevComponents.DotNetBar.Charts;
@@ -23,7 +21,6 @@ namespace RenvaTix.GUI.ModalForms
 	using DevComponents.DotNetBar.SuperGrid;
 	using DevComponents.DotNetBar.SuperGrid.Style;
 	using NLog;
-	using PermissionsCAStates = AMEngine.Helper.Planning.EffortCUStates<AuditData.Merge.DataSets.WebIPDataSet.EffortsDataTable>;
 	using UsergroupUserRecord = auditDAO.Records.UsergroupUserRecord;
 	using RiskSequence = System.Collections.Generic.Dictionary<short, auditDAO.Records.VariableRiskmatrixRecord>;
 
@@ -99,14 +96,14 @@ namespace RenvaTix.GUI.ModalForms
 			{
 				return eDResult;
 			}
-			if (moFrmMain.eVacationCode == AMEngine.Helper.Planning.eBL.NULL)
+			if (moFrmMain.eVacationCode == AMEngine.Helper.Planning.eBL.NONE)
 			{
 				// The vacation code is taken from the two characters that follow the first "(" in
 				// the state text, parsed by name into eBL and cast back through Int32. If the
 				// state has no "(", IndexOf returns -1 and parsing starts at index 0. A state with
 				// fewer than two characters after that point makes Substring throw, and text that
 				// is not an eBL name makes Enum.Parse throw. It only runs while the main form
-				// still holds eBL.NULL, so a code chosen earlier is kept.
+				// still holds eBL.NONE, so a code chosen earlier is kept.
 				moFrmMain.eVacationCode = (AMEngine.Helper.Planning.eBL)System.Convert.ToInt32(Enum.Parse(typeof(AMEngine.Helper.Planning.eBL), msState.Substring(msState.IndexOf("(") + 1).Substring(0, 2)));
 			}
 

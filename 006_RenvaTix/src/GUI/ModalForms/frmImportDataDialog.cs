@@ -12,7 +12,8 @@ using auditDAO.Records;
 using PritaNex;
 using RenviVik;
 using TorroBex;
-using dorvitecSharpZip;
+using Handler = PritaNex.Handler;
+using IconHandler = PritaNex.IconHandler;
 using AEZip;
 using System.IO;
 using System.Text;
@@ -67,24 +68,24 @@ namespace RenvaTix.GUI.ModalForms
 			Text = moAMEngine.AppHandler.BrandingSettings.ApplicationName + " - " + Handler.LanguageHandler.AllText.Labels.T_InstallActionsetFromBookings;
 			Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application");
 
-			lblItem.Image = moAMEngine.AppHandler.IconHandler.GetImage("B_Import", IconHandler.ImageSizes.Size32);
+			lblItem.Image = moAMEngine.AppHandler.IconHandler.GetImage("B_Import", IconHandler.ImageSizes.Size32x32);
 			lblItem.Text = Handler.LanguageHandler.AllText.Labels.T_InstallActionsetFromBookings;
 
 			lblBookingFile.Text = Handler.LanguageHandler.AllText.Labels.T_Bookings;
-			lblBookingFile.Image = moAMEngine.AppHandler.IconHandler.GetImage("B", IconHandler.ImageSizes.Size16);
+			lblBookingFile.Image = moAMEngine.AppHandler.IconHandler.GetImage("B", IconHandler.ImageSizes.Size16x16);
 			lblAccountsChartFile.Text = Handler.LanguageHandler.AllText.Labels.T_AccountingChart;
-			lblAccountsChartFile.Image = moAMEngine.AppHandler.IconHandler.GetImage("K", IconHandler.ImageSizes.Size16);
+			lblAccountsChartFile.Image = moAMEngine.AppHandler.IconHandler.GetImage("K", IconHandler.ImageSizes.Size16x16);
 			lblCalcFile.Text = Handler.LanguageHandler.AllText.Labels.T_PositionCalculations;
-			lblCalcFile.Image = moAMEngine.AppHandler.IconHandler.GetImage("P", IconHandler.ImageSizes.Size16);
-			btnSelectBookingFile.Image = moAMEngine.AppHandler.IconHandler.GetImage("folder", IconHandler.ImageSizes.Size16);
-			btnSelectAccountsChartFile.Image = moAMEngine.AppHandler.IconHandler.GetImage("folder", IconHandler.ImageSizes.Size16);
-			btnSelectCalcFile.Image = moAMEngine.AppHandler.IconHandler.GetImage("folder", IconHandler.ImageSizes.Size16);
+			lblCalcFile.Image = moAMEngine.AppHandler.IconHandler.GetImage("P", IconHandler.ImageSizes.Size16x16);
+			btnSelectBookingFile.Image = moAMEngine.AppHandler.IconHandler.GetImage("folder", IconHandler.ImageSizes.Size16x16);
+			btnSelectAccountsChartFile.Image = moAMEngine.AppHandler.IconHandler.GetImage("folder", IconHandler.ImageSizes.Size16x16);
+			btnSelectCalcFile.Image = moAMEngine.AppHandler.IconHandler.GetImage("folder", IconHandler.ImageSizes.Size16x16);
 			
 			// get the files from last time
 			TryGetLastFiles();
 
 			btnPrepare.Text = Handler.LanguageHandler.AllText.Messages.Informations.T_PrepareUC;
-			btnPrepare.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_activated", IconHandler.ImageSizes.Size16);
+			btnPrepare.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_activated", IconHandler.ImageSizes.Size16x16);
 
 			GroupPanel1.Text = Handler.LanguageHandler.AllText.Labels.T_ImportFiles;
 
@@ -92,15 +93,15 @@ namespace RenvaTix.GUI.ModalForms
 
 			GroupPanel3.Text = Handler.LanguageHandler.AllText.Labels.T_Dataset;
 
-			ASImage.Image = moAMEngine.AppHandler.IconHandler.GetImage("variable", IconHandler.ImageSizes.Size20);
+			ASImage.Image = moAMEngine.AppHandler.IconHandler.GetImage("variable", IconHandler.ImageSizes.Size24x24);
 			lblASName.Text = Handler.LanguageHandler.AllText.Labels.T_Name + ":";
 			lblASDescription.Text = Handler.LanguageHandler.AllText.Labels.T_Description + ":";
 
 			btnInstallActionset.Text = Handler.LanguageHandler.AllText.Labels.T_InstallUC;
 			btnClose.Text = Handler.LanguageHandler.AllText.Labels.T_Close;
-			tiKonten.Image = moAMEngine.AppHandler.IconHandler.GetImage("K", IconHandler.ImageSizes.Size16);
+			tiKonten.Image = moAMEngine.AppHandler.IconHandler.GetImage("K", IconHandler.ImageSizes.Size16x16);
 			tiKonten.Text = Handler.LanguageHandler.AllText.Labels.T_AccountingChart;
-			tiPositionen.Image = moAMEngine.AppHandler.IconHandler.GetImage("P", IconHandler.ImageSizes.Size16);
+			tiPositionen.Image = moAMEngine.AppHandler.IconHandler.GetImage("P", IconHandler.ImageSizes.Size16x16);
 			tiPositionen.Text = Handler.LanguageHandler.AllText.Labels.T_Positions;
 
 			RenviVik.Logging.TraceLeaveMethods(this, "");
@@ -385,7 +386,7 @@ namespace RenvaTix.GUI.ModalForms
 
 				ClearForm();
 				
-				AccountingTree2.Node oATRootNode = new AccountingTree2.Node("*", Handler.LanguageHandler.AllText.Labels.T_CalculationPlanRootNodeName, "");
+				AccountingTree2.Node oATRootNode = new AccountingTree2.Node("*", Handler.LanguageHandler.AllText.Labels.T_CalculationPlanRootNodeName, "", null);
 				// The account tree must exist before the bookings are imported, because
 				// ImportValue places each value under the namespace built from its account number.
 				Accounting.LoadAggregationPlan(oATRootNode, lblAccountsChartFile.Tag.ToString());

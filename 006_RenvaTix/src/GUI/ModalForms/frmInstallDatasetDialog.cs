@@ -693,25 +693,25 @@ namespace RenvaTix.GUI.ModalForms
 			Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application");
 			Text = moAMEngine.AppHandler.BrandingSettings.ApplicationName + " - " + PritaNex.Handler.LanguageHandler.AllText.Labels.T_InstallDatasetFromAssessment;
 
-			btnValues.Image = moAMEngine.AppHandler.IconHandler.GetImage("variable", PritaNex.IconHandler.ImageSizes.Size32);
+			btnValues.Image = moAMEngine.AppHandler.IconHandler.GetImage("variable", PritaNex.IconHandler.ImageSizes.Size32x32);
 			btnValues.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Values;
-			btnNotes.Image = moAMEngine.AppHandler.IconHandler.GetImage("note_text", PritaNex.IconHandler.ImageSizes.Size32);
+			btnNotes.Image = moAMEngine.AppHandler.IconHandler.GetImage("note_text", PritaNex.IconHandler.ImageSizes.Size32x32);
 			btnNotes.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Notes;
-			btnAdaptionNodes.Image = moAMEngine.AppHandler.IconHandler.GetImage("keyboard", PritaNex.IconHandler.ImageSizes.Size32);
+			btnAdaptionNodes.Image = moAMEngine.AppHandler.IconHandler.GetImage("keyboard", PritaNex.IconHandler.ImageSizes.Size32x32);
 			btnAdaptionNodes.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_AdaptionNodes;
-			btnReferences.Image = moAMEngine.AppHandler.IconHandler.GetImage("external_reference", PritaNex.IconHandler.ImageSizes.Size32);
+			btnReferences.Image = moAMEngine.AppHandler.IconHandler.GetImage("external_reference", PritaNex.IconHandler.ImageSizes.Size32x32);
 			btnReferences.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_ExternalReferences;
-			btnPermissions.Image = moAMEngine.AppHandler.IconHandler.GetImage("user_group", PritaNex.IconHandler.ImageSizes.Size32);
+			btnPermissions.Image = moAMEngine.AppHandler.IconHandler.GetImage("user_group", PritaNex.IconHandler.ImageSizes.Size32x32);
 			btnPermissions.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Permissions;
-			btnAdaptionFlags.Image = moAMEngine.AppHandler.IconHandler.GetImage("eye-remove", PritaNex.IconHandler.ImageSizes.Size32);
+			btnAdaptionFlags.Image = moAMEngine.AppHandler.IconHandler.GetImage("eye-remove", PritaNex.IconHandler.ImageSizes.Size32x32);
 			btnAdaptionFlags.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_AdaptionFlags;
-			btnRepetitionAnswers.Image = moAMEngine.AppHandler.IconHandler.GetImage("variable-repetition", PritaNex.IconHandler.ImageSizes.Size32);
+			btnRepetitionAnswers.Image = moAMEngine.AppHandler.IconHandler.GetImage("variable-repetition", PritaNex.IconHandler.ImageSizes.Size32x32);
 			btnRepetitionAnswers.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_RepetitionAnswers;
-            btnPredictionEfforts.Image = moAMEngine.AppHandler.IconHandler.GetImage("time-prediction", PritaNex.IconHandler.ImageSizes.Size32);
+            btnPredictionEfforts.Image = moAMEngine.AppHandler.IconHandler.GetImage("time-prediction", PritaNex.IconHandler.ImageSizes.Size32x32);
             btnPredictionEfforts.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_PredictionEfforts;
             
 			lblAssessment.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Assessment + ":";
-			lblAssessment.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment", PritaNex.IconHandler.ImageSizes.Size16);
+			lblAssessment.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment", PritaNex.IconHandler.ImageSizes.Size16x16);
 			lblDSpoint.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_DatasetPoint + ":";
 			lblDSType.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_DatasetType + ":";
 			
@@ -733,7 +733,7 @@ namespace RenvaTix.GUI.ModalForms
                 ctAssessments.Columns.Add(col);
 			}
 
-			lblItem.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_export_dataset", PritaNex.IconHandler.ImageSizes.Size32);
+			lblItem.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_export_dataset", PritaNex.IconHandler.ImageSizes.Size32x32);
 			lblItem.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_InstallDatasetFromAssessment;
 
 			lblDSName.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Name + ":";
@@ -744,7 +744,7 @@ namespace RenvaTix.GUI.ModalForms
 			btnInstall.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_InstallUC;
 			btnClose.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Close;
 
-			lvDatasetPoints.SmallImageList = moAMEngine.AppHandler.IconHandler.get_ImageList(PritaNex.IconHandler.ImageSizes.Size16);
+			lvDatasetPoints.SmallImageList = moAMEngine.AppHandler.IconHandler.get_ImageList(PritaNex.IconHandler.ImageSizes.Size16x16);
 
 			// Install stays disabled until an assessment, a dataset point and a name are all
 			// present (see SetCreateBtnState).
@@ -966,19 +966,19 @@ namespace RenvaTix.GUI.ModalForms
 			{
 
 				auditDAO.Records.AssessmentsRecord oAR = (auditDAO.Records.AssessmentsRecord)oGR.Tag;
-				if (oAR.State == auditDAO.Records.AssessmentsRecord.AssessmentState.Deactivated || oAR.State == auditDAO.Records.AssessmentsRecord.AssessmentState.Locked)
+				if (oAR.State == auditDAO.Records.AssessmentsRecord.AssessmentState.Stopped || oAR.State == auditDAO.Records.AssessmentsRecord.AssessmentState.Completed)
 				{
 					DevComponents.AdvTree.Node oNode = new DevComponents.AdvTree.Node ();
                     oNode.TagString = oAR.ID.ToString();
 
-                    if (oAR.State == auditDAO.Records.AssessmentsRecord.AssessmentState.Deactivated)
+                    if (oAR.State == auditDAO.Records.AssessmentsRecord.AssessmentState.Stopped)
 					{
-						oNode.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_deactivated", PritaNex.IconHandler.ImageSizes.Size16);
+						oNode.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_deactivated", PritaNex.IconHandler.ImageSizes.Size16x16);
 						oNode.Tooltip = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Deactivated;
 					}
 					else
 					{
-						oNode.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_locked", PritaNex.IconHandler.ImageSizes.Size16);
+						oNode.Image = moAMEngine.AppHandler.IconHandler.GetImage("assessment_locked", PritaNex.IconHandler.ImageSizes.Size16x16);
 						oNode.Tooltip = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Locked;
 					}
 
@@ -1159,7 +1159,7 @@ namespace RenvaTix.GUI.ModalForms
 					// shows the new or replaced dataset.
 					if (btnRepetitionAnswers.Checked)
 					{
-						moFrmMain.ReloadDatasets(txtDSName.Text, moParentDSR.ID, ServiceInterchanger.Interchangers.Net.Complex.BaseInterchangerComplex.DatasetContentType.RepetitionAnswers);
+						moFrmMain.ReloadDatasets(txtDSName.Text, moParentDSR.ID, ServiceInterchanger.Interchangers.Net.Complex.BaseInterchangerComplex.DatasetContentType.RepetitionAnswersOnly);
 					}
 					else
 					{
@@ -1529,11 +1529,11 @@ namespace RenvaTix.GUI.ModalForms
 							// The default value-set name is "<point>_<assessment>", for example
 							// "Root_AuditA" for the root element of assessment AuditA.
 							txtDSName.Text = lvDatasetPoints.SelectedItems[0].Text + "_" + ((auditDAO.Records.AssessmentsRecord)ctAssessments.SelectedNode.Tag).Name;
-							lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("variable", PritaNex.IconHandler.ImageSizes.Size24);
+							lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("variable", PritaNex.IconHandler.ImageSizes.Size24x24);
 						}
 						else
 						{
-							lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("variable-repetition", PritaNex.IconHandler.ImageSizes.Size24);
+							lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("variable-repetition", PritaNex.IconHandler.ImageSizes.Size24x24);
 						}
 					}
 					// Greyed rows (every row except the root for non-value types) cannot stay
@@ -1639,7 +1639,7 @@ namespace RenvaTix.GUI.ModalForms
 				btnRepetitionAnswers.Checked = false;
                 btnPredictionEfforts.Checked = false;
                 SelectRootElement();
-				lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("user_group", PritaNex.IconHandler.ImageSizes.Size24);
+				lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("user_group", PritaNex.IconHandler.ImageSizes.Size24x24);
 				// The name is prefilled as "<type label>_<assessment name>" only once an
 				// assessment has been chosen.
 				if ((moAR != null))
@@ -1673,7 +1673,7 @@ namespace RenvaTix.GUI.ModalForms
 				btnRepetitionAnswers.Checked = false;
                 btnPredictionEfforts.Checked = false;
                 SelectRootElement();
-				lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("keyboard", PritaNex.IconHandler.ImageSizes.Size24);
+				lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("keyboard", PritaNex.IconHandler.ImageSizes.Size24x24);
 				if ((moAR != null))
 				{
 					txtDSName.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_AdaptionNodes + "_" + ((auditDAO.Records.AssessmentsRecord)ctAssessments.SelectedNode.Tag).Name;
@@ -1733,7 +1733,7 @@ namespace RenvaTix.GUI.ModalForms
 				btnAdaptionFlags.Checked = false;
 				btnRepetitionAnswers.Checked = false;
                 btnPredictionEfforts.Checked = false;
-                lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("variable", PritaNex.IconHandler.ImageSizes.Size24);
+                lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("variable", PritaNex.IconHandler.ImageSizes.Size24x24);
 				// An empty list with a selected assessment means the points have not been read
 				// yet, so they are loaded first.
 				if ((ctAssessments.SelectedNode != null) && lvDatasetPoints.Items.Count == 0)
@@ -1798,7 +1798,7 @@ namespace RenvaTix.GUI.ModalForms
 				btnRepetitionAnswers.Checked = false;
                 btnPredictionEfforts.Checked = false;
                 SelectRootElement();
-				lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("note_text", PritaNex.IconHandler.ImageSizes.Size24);
+				lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("note_text", PritaNex.IconHandler.ImageSizes.Size24x24);
 				if ((moAR != null))
 				{
 					txtDSName.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Notes + "_" + ((auditDAO.Records.AssessmentsRecord)ctAssessments.SelectedNode.Tag).Name;
@@ -1830,7 +1830,7 @@ namespace RenvaTix.GUI.ModalForms
 				btnRepetitionAnswers.Checked = false;
                 btnPredictionEfforts.Checked = false;
                 SelectRootElement();
-				lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("external_reference", PritaNex.IconHandler.ImageSizes.Size24);
+				lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("external_reference", PritaNex.IconHandler.ImageSizes.Size24x24);
 				if ((moAR != null))
 				{
 					txtDSName.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_ExternalReferences + "_" + ((auditDAO.Records.AssessmentsRecord)ctAssessments.SelectedNode.Tag).Name;
@@ -1957,7 +1957,7 @@ namespace RenvaTix.GUI.ModalForms
 				btnRepetitionAnswers.Checked = false;
                 btnPredictionEfforts.Checked = false;
                 SelectRootElement();
-				lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("eye-remove", PritaNex.IconHandler.ImageSizes.Size24);
+				lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("eye-remove", PritaNex.IconHandler.ImageSizes.Size24x24);
 				if ((moAR != null))
 				{
 					txtDSName.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_AdaptionFlags + "_" + ((auditDAO.Records.AssessmentsRecord)ctAssessments.SelectedNode.Tag).Name;
@@ -1989,7 +1989,7 @@ namespace RenvaTix.GUI.ModalForms
 				btnRepetitionAnswers.Checked = true;
                 btnPredictionEfforts.Checked = false;
                 SelectRootElement();
-				lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("variable-repetition", PritaNex.IconHandler.ImageSizes.Size24);
+				lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("variable-repetition", PritaNex.IconHandler.ImageSizes.Size24x24);
 				if ((moAR != null))
 				{
 					// The repetition-answer name uses its own label, unlike the button text, so it
@@ -2023,7 +2023,7 @@ namespace RenvaTix.GUI.ModalForms
 				btnRepetitionAnswers.Checked = false;
                 btnPredictionEfforts.Checked = true;
                 SelectRootElement();
-                lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("time-prediction", PritaNex.IconHandler.ImageSizes.Size24);
+                lblDSDescription.Image = moAMEngine.AppHandler.IconHandler.GetImage("time-prediction", PritaNex.IconHandler.ImageSizes.Size24x24);
                 if ((moAR != null))
                 {
                     txtDSName.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_PredictionEfforts + "_" + ((auditDAO.Records.AssessmentsRecord)ctAssessments.SelectedNode.Tag).Name;

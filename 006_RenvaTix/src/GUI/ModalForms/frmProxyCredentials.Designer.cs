@@ -1,6 +1,5 @@
 using System.Windows.Forms;
 
-using PritaNex.Handler;
 
 
 namespace RenvaTix.GUI.ModalForms

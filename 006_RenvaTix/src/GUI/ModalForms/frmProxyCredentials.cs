@@ -3,7 +3,7 @@ using System.Drawing;
 using System.Net;
 using System.Windows.Forms;
 
-using PritaNex.Handler;
+using static PritaNex.Handler;
 using RenviVik;
 using AMEngine;
 using miteDex;
@@ -114,8 +114,8 @@ namespace RenvaTix.GUI.ModalForms
             //
             // Main Icon 
             //
-            this.Icon = moAmEngine.AppHandler.IconHandler.GetIcon("application", PritaNex.IconHandler.ImageSizes.ImageSize16);
-            lblItem.Image = moAmEngine.AppHandler.IconHandler.GetImage("proxy-account", PritaNex.IconHandler.ImageSizes.ImageSize24);
+            this.Icon = moAmEngine.AppHandler.IconHandler.GetIcon("application", PritaNex.IconHandler.ImageSizes.Size16x16);
+            lblItem.Image = moAmEngine.AppHandler.IconHandler.GetImage("proxy-account", PritaNex.IconHandler.ImageSizes.Size24x24);
 
 
             //
@@ -161,8 +161,8 @@ namespace RenvaTix.GUI.ModalForms
             //
             // Proxy Credentials
             //
-            chkSaveCredentials.CheckBoxImageUnChecked = moAmEngine.AppHandler.IconHandler.GetImage("checkbox_off", PritaNex.IconHandler.ImageSizes.ImageSize16);
-            chkSaveCredentials.CheckBoxImageChecked = moAmEngine.AppHandler.IconHandler.GetImage("checkbox_on", PritaNex.IconHandler.ImageSizes.ImageSize16);
+            chkSaveCredentials.CheckBoxImageUnChecked = moAmEngine.AppHandler.IconHandler.GetImage("checkbox_off", PritaNex.IconHandler.ImageSizes.Size16x16);
+            chkSaveCredentials.CheckBoxImageChecked = moAmEngine.AppHandler.IconHandler.GetImage("checkbox_on", PritaNex.IconHandler.ImageSizes.Size16x16);
             chkSaveCredentials.Text = LanguageHandler.AllText.Labels.T_SaveCredentials;
             // This reflects the saved preference only. The checkbox stays disabled until a test
             // succeeds.

@@ -9,7 +9,6 @@ using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using System.Drawing;
 using RenviVik;
-using RenviVik.Extensions;
 using PritaNex;
 using AMEngine;
 using auditDAO;
@@ -324,16 +323,16 @@ namespace RenvaTix.GUI.ModalForms
 
       System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor;
 
-      this.Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application", IconHandler.ImageSizes.small16);
+      this.Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application", IconHandler.ImageSizes.Size16x16);
       this.Text = string.Format("{0} - {1}", moAMEngine.AppHandler.BrandingSettings.ApplicationName, Handler.LanguageHandler.AllText.Labels.T_Resources);
       this.lblItem.Text = Handler.LanguageHandler.AllText.Labels.T_Resources;
-      this.lblItem.Image = moAMEngine.AppHandler.IconHandler.GetImage("ressources", IconHandler.ImageSizes.large24);
+      this.lblItem.Image = moAMEngine.AppHandler.IconHandler.GetImage("ressources", IconHandler.ImageSizes.Size24x24);
 
       if (moFrmMain.PlanningIsLicensed == false)
       {
         lblItemLicense.Visible = true;
         lblItemLicense.Text = "Sie verwenden die Schulungslizenz der Ressourcenplanung";
-        lblItemLicense.Image = moAMEngine.AppHandler.IconHandler.GetImage("info2", IconHandler.ImageSizes.large32);
+        lblItemLicense.Image = moAMEngine.AppHandler.IconHandler.GetImage("info2", IconHandler.ImageSizes.Size32x32);
         pnlLblItems.Height = 72;
         pnlOuterSupergrid.Top = 106;
       }
@@ -356,10 +355,10 @@ namespace RenvaTix.GUI.ModalForms
           liSelectedIndex = cboAbsenceReasons.SelectedIndex;
         }
 
-        List<AbsenceReasonsRecord> lcList = moAMEngine.DAOReadAllAbsenceReasons();
+        List<AbsenceReasonsRecord> lcReasonList = moAMEngine.DAOReadAllAbsenceReasons();
         cboAbsenceReasons.Items.Clear();
 
-        foreach (AbsenceReasonsRecord lcRec in lcList)
+        foreach (AbsenceReasonsRecord lcRec in lcReasonList)
         {
           ComboItem lcItem = new ComboItem();
           lcItem.BackColor = Color.FromArgb(lcRec.Color);
@@ -391,13 +390,13 @@ namespace RenvaTix.GUI.ModalForms
         cboDuration.SelectedItem = cboDuration.Items[liSelectedIndex];
 
 
-        btnToday.Image = moAMEngine.AppHandler.IconHandler.GetImage("today", IconHandler.ImageSizes.medium20);
+        btnToday.Image = moAMEngine.AppHandler.IconHandler.GetImage("today", IconHandler.ImageSizes.Size24x24);
         btnToday.Tooltip = Handler.LanguageHandler.AllText.Labels.T_Today;
-        btnEditAbsenceReasons.Image = moAMEngine.AppHandler.IconHandler.GetImage("edit", IconHandler.ImageSizes.small16);
+        btnEditAbsenceReasons.Image = moAMEngine.AppHandler.IconHandler.GetImage("edit", IconHandler.ImageSizes.Size16x16);
         btnEditAbsenceReasons.Tooltip = Handler.LanguageHandler.AllText.ToolTips.T_EditAbsenceReasons;
-        btnSetAbsence.Image = moAMEngine.AppHandler.IconHandler.GetImage("set_ressource", IconHandler.ImageSizes.small16);
+        btnSetAbsence.Image = moAMEngine.AppHandler.IconHandler.GetImage("set_ressource", IconHandler.ImageSizes.Size16x16);
         btnSetAbsence.Tooltip = Handler.LanguageHandler.AllText.ToolTips.T_SetAbsence;
-        btnDeleteAbsence.Image = moAMEngine.AppHandler.IconHandler.GetImage("delete", IconHandler.ImageSizes.small16);
+        btnDeleteAbsence.Image = moAMEngine.AppHandler.IconHandler.GetImage("delete", IconHandler.ImageSizes.Size16x16);
         btnDeleteAbsence.Tooltip = Handler.LanguageHandler.AllText.ToolTips.T_DeleteAbsence;
 
         lblHours.Text = Handler.LanguageHandler.AllText.Labels.T_Hours + ":";
@@ -406,13 +405,13 @@ namespace RenvaTix.GUI.ModalForms
 
         btnClose.Text = Handler.LanguageHandler.AllText.Labels.T_Close;
 
-        miCopySelectedCells.Image = moAMEngine.AppHandler.IconHandler.GetImage("clipboard_copy", IconHandler.ImageSizes.small16);
+        miCopySelectedCells.Image = moAMEngine.AppHandler.IconHandler.GetImage("clipboard_copy", IconHandler.ImageSizes.Size16x16);
         miCopySelectedCells.Text = Handler.LanguageHandler.AllText.Labels.T_Copy;
-        miPasteSelectedCells.Image = moAMEngine.AppHandler.IconHandler.GetImage("clipboard_paste", IconHandler.ImageSizes.small16);
+        miPasteSelectedCells.Image = moAMEngine.AppHandler.IconHandler.GetImage("clipboard_paste", IconHandler.ImageSizes.Size16x16);
         miPasteSelectedCells.Text = Handler.LanguageHandler.AllText.Labels.T_Paste;
-        miDeleteAbsence.Image = moAMEngine.AppHandler.IconHandler.GetImage("delete", IconHandler.ImageSizes.small16);
+        miDeleteAbsence.Image = moAMEngine.AppHandler.IconHandler.GetImage("delete", IconHandler.ImageSizes.Size16x16);
         miDeleteAbsence.Text = Handler.LanguageHandler.AllText.Labels.T_Delete;
-        miSetAbsence.Image = moAMEngine.AppHandler.IconHandler.GetImage("set_ressource", IconHandler.ImageSizes.small16);
+        miSetAbsence.Image = moAMEngine.AppHandler.IconHandler.GetImage("set_ressource", IconHandler.ImageSizes.Size16x16);
         miSetAbsence.Text = Handler.LanguageHandler.AllText.Labels.T_Set;
 
 
@@ -593,14 +592,14 @@ namespace RenvaTix.GUI.ModalForms
             SuperTooltip.SetSuperTooltip(moSTP, new SuperTooltipInfo
             {
               HeaderText = GetTooltipHeaderText(liDisplay) + ": ", 
-              BodyImage = moAMEngine.AppHandler.IconHandler.GetImage("user", IconHandler.ImageSizes.medium20), 
+              BodyImage = moAMEngine.AppHandler.IconHandler.GetImage("user", IconHandler.ImageSizes.Size24x24), 
               BodyText = poUR.Name + " - " + lcUAR.Reason
             });
           }
         }
       }
       
-      lcRow.Cells[0].InfoImage = moAMEngine.AppHandler.IconHandler.GetImage("user", IconHandler.ImageSizes.small16);
+      lcRow.Cells[0].InfoImage = moAMEngine.AppHandler.IconHandler.GetImage("user", IconHandler.ImageSizes.Size16x16);
       lcRow.Cells[0].InfoText = Handler.LanguageHandler.AllText.Labels.T_Users;
       lcRow.Cells[1].Value = poUR.Name;
 
@@ -666,7 +665,7 @@ namespace RenvaTix.GUI.ModalForms
           return;
         }
 
-        if (this.moFrmMain.eVacationCode == AMEngine.Helper.Planning.eBL.UNDEFINED)
+        if (this.moFrmMain.eVacationCode == AMEngine.Helper.Planning.eBL.NONE)
         {
           this.moFrmMain.eVacationCode = (AMEngine.Helper.Planning.eBL)(int)Enum.Parse(typeof(AMEngine.Helper.Planning.eBL), this.msState.Substring(this.msState.IndexOf("(") + 1).Substring(0, 2));
         }
@@ -820,7 +819,7 @@ namespace RenvaTix.GUI.ModalForms
               SuperTooltip.SetSuperTooltip(moSTP, new SuperTooltipInfo
               {
                 HeaderText = GetTooltipHeaderText(lcGC) + ": ", 
-                BodyImage = moAMEngine.AppHandler.IconHandler.GetImage("user", IconHandler.ImageSizes.medium20), 
+                BodyImage = moAMEngine.AppHandler.IconHandler.GetImage("user", IconHandler.ImageSizes.Size24x24), 
                 BodyText = lcGC.GridRow.Cells[1].Value.ToString() + " - " + lcUAR.Reason
               });
             }
@@ -1213,7 +1212,7 @@ namespace RenvaTix.GUI.ModalForms
       }
       this.moLockTimer = null; // Clear timer reference
 
-      this.moAMEngine.UnLock(AMEngine.Engine.LockTarget.UTILITY, Guid.Empty, this.msLockName, false);
+      this.moAMEngine.UnLock(AMEngine.Engine.LockTarget.Utility, Guid.Empty, this.msLockName, false);
 
       Logging.TraceLeaveMethods(this);
     }
@@ -1305,7 +1304,7 @@ namespace RenvaTix.GUI.ModalForms
         RowHeight = 22
       };
 
-      lcResult.Cells[0].InfoImage = moAMEngine.AppHandler.IconHandler.GetImage("sum", IconHandler.ImageSizes.small16);
+      lcResult.Cells[0].InfoImage = moAMEngine.AppHandler.IconHandler.GetImage("sum", IconHandler.ImageSizes.Size16x16);
       lcResult.Cells[0].InfoText = Handler.LanguageHandler.AllText.Labels.T_Sum;
       lcResult.Cells[1].Value = Handler.LanguageHandler.AllText.Labels.T_Available;
       lcResult.Cells[1].CellStyles.Default.Font = moFontSGbold_larger;
@@ -1486,7 +1485,7 @@ namespace RenvaTix.GUI.ModalForms
       Logging.TraceEnterMethods(this);
       try
       {
-        this.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.UTILITY, Guid.Empty, moFrmMain.RecordLockDuration, this.msLockName);
+        this.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Utility, Guid.Empty, moFrmMain.RecordLockDuration, this.msLockName);
       }
       catch(Exception ex)
       {
@@ -1510,7 +1509,7 @@ namespace RenvaTix.GUI.ModalForms
       Logging.TraceEnterMethods(this);
 
       // Set Lock
-      this.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.UTILITY, Guid.Empty, moFrmMain.RecordLockDuration, this.msLockName);
+      this.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Utility, Guid.Empty, moFrmMain.RecordLockDuration, this.msLockName);
 
       // Set Lock refresher
       this.moLockTimer = new System.Windows.Forms.Timer
@@ -2238,7 +2237,7 @@ namespace RenvaTix.GUI.ModalForms
           SuperTooltip.SetSuperTooltip(moSTP, new SuperTooltipInfo
             {
               HeaderText = GetTooltipHeaderText(poTargetCell) + ": ", 
-              BodyImage = moAMEngine.AppHandler.IconHandler.GetImage("user", IconHandler.ImageSizes.medium20), 
+              BodyImage = moAMEngine.AppHandler.IconHandler.GetImage("user", IconHandler.ImageSizes.Size24x24), 
               BodyText = poTargetCell.GridRow.Cells[1].Value.ToString() + " - " + lcUAR.Reason
             });
         }

@@ -5,7 +5,6 @@ using System.Diagnostics.CodeAnalysis;
 using System.Drawing;
 using System.Runtime.CompilerServices;
 using System.Windows.Forms;
-using PritaNex.Handler;
 using RenvaTix.Properties;
 using RenviVik;
 using DevExpress.Utils;

@@ -317,7 +317,7 @@ namespace RenvaTix.GUI.ModalForms
 
             Text = $"{moAMEngine.AppHandler.BrandingSettings.ApplicationName} - {AppHandler.LanguageHandler.AllText.Labels.T_Training}";
             this.Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application");
-            lblItem.Image = moAMEngine.AppHandler.IconHandler.GetImage("user", PritaNex.IconHandler.ImageSizes.Size32);
+            lblItem.Image = moAMEngine.AppHandler.IconHandler.GetImage("user", PritaNex.IconHandler.ImageSizes.Size32x32);
             lblItem.Text = AppHandler.LanguageHandler.AllText.Labels.T_Training;
             gpParticipant.Text = AppHandler.LanguageHandler.AllText.Labels.T_TrainingParticipants;
             btnOK.Text = AppHandler.LanguageHandler.AllText.Labels.T_OK;

@@ -4,7 +4,7 @@ using System.Drawing;
 using System.Runtime.CompilerServices;
 using System.Windows.Forms;
 
-using PritaNex.Handler;
+using static PritaNex.Handler;
 using AMEngine.Helper;
 using DevComponents.DotNetBar;
 using Logging = RenviVik.Logging;
@@ -62,7 +62,7 @@ public class frmSubjectCUDialog : System.Windows.Forms.Form
 	{
 		Logging.TraceEnterMethods(this, "");
 		Text = moAMEngine.AppHandler.BrandingSettings.ApplicationName + " - " + msMsgBoxTitle;
-		Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application", PritaNex.IconHandler.ImageSizes.icon16);
+		Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application", PritaNex.IconHandler.ImageSizes.Size16x16);
 		lblItem.Text = msMsgBoxTitle;
 		lblItem.Image = moLblItemImage;
 		btnCancel.Text = LanguageHandler.AllText.Labels.T_Cancel;
@@ -97,7 +97,7 @@ public class frmSubjectCUDialog : System.Windows.Forms.Form
 		try
 		{
 			// Refreshes the lock on the record being edited. Only edit mode starts this timer.
-			moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.ltSubject, IdSubject, moFrmMain.RecordLockDuration, "");
+			moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Subject, IdSubject, moFrmMain.RecordLockDuration, "");
 		}
 		catch (Exception errExc)
 		{
@@ -134,12 +134,12 @@ public class frmSubjectCUDialog : System.Windows.Forms.Form
 		if (IsGroup)
 		{
 			msMsgBoxTitle = LanguageHandler.AllText.Labels.T_EditGroup;
-			moLblItemImage = moAMEngine.AppHandler.IconHandler.GetImage("subject_group", PritaNex.IconHandler.ImageSizes.icon24);
+			moLblItemImage = moAMEngine.AppHandler.IconHandler.GetImage("subject_group", PritaNex.IconHandler.ImageSizes.Size24x24);
 		}
 		else
 		{
 			msMsgBoxTitle = LanguageHandler.AllText.Labels.T_EditSubject;
-			moLblItemImage = moAMEngine.AppHandler.IconHandler.GetImage("subject_edit", PritaNex.IconHandler.ImageSizes.icon24);
+			moLblItemImage = moAMEngine.AppHandler.IconHandler.GetImage("subject_edit", PritaNex.IconHandler.ImageSizes.Size24x24);
 		}
 		SetupControls();
 		// Until something is edited, the dialog offers Close and a disabled Save. The TextChanged
@@ -165,12 +165,12 @@ public class frmSubjectCUDialog : System.Windows.Forms.Form
 		if (IsGroup)
 		{
 			msMsgBoxTitle = LanguageHandler.AllText.Labels.T_CreateGroup;
-			moLblItemImage = moAMEngine.AppHandler.IconHandler.GetImage("subject_group_add", PritaNex.IconHandler.ImageSizes.icon24);
+			moLblItemImage = moAMEngine.AppHandler.IconHandler.GetImage("subject_group_add", PritaNex.IconHandler.ImageSizes.Size24x24);
 		}
 		else
 		{
 			msMsgBoxTitle = LanguageHandler.AllText.Labels.T_CreateSubject;
-			moLblItemImage = moAMEngine.AppHandler.IconHandler.GetImage("subject_add", PritaNex.IconHandler.ImageSizes.icon24);
+			moLblItemImage = moAMEngine.AppHandler.IconHandler.GetImage("subject_add", PritaNex.IconHandler.ImageSizes.Size24x24);
 		}
 		SetupControls();
 		// A count of zero or less leaves the default name without a suffix.

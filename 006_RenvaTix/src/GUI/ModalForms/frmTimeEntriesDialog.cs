@@ -9,7 +9,7 @@ using System.Windows.Forms;
 using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.Controls;
 
-using PritaNex.Handler;
+using static PritaNex.Handler;
 using RenviVik;
 using AMEngine.Helper;
 using auditDAO.Records;
@@ -443,7 +443,7 @@ namespace RenvaTix.GUI.ModalForms
             lblItem.Text = LanguageHandler.AllText.Labels.T_TimeEntries + " (" + AssessmentRecord.Name + ")";
 
             // Listview
-            lvTimeEntries.SmallImageList = moAMEngine.AppHandler.IconHandler.ImageList;
+            lvTimeEntries.SmallImageList = moAMEngine.AppHandler.IconHandler.ImageList();
 
             // Toolbar
             biCreateTimeEntry.Image = moAMEngine.AppHandler.IconHandler.GetImage("add");
@@ -585,11 +585,11 @@ namespace RenvaTix.GUI.ModalForms
 
             // Entries cannot be created, edited, deleted or selected while the assessment is on
             // hold; only export stays available.
-            biCreateTimeEntry.Enabled = AssessmentRecord.State != AssessmentsRecord.AssessmentState.OnHold;
+            biCreateTimeEntry.Enabled = AssessmentRecord.State != AssessmentsRecord.AssessmentState.Stopped;
             if (lvTimeEntries.Items.Count > 0)
             {
-                lvTimeEntries.Enabled = AssessmentRecord.State != AssessmentsRecord.AssessmentState.OnHold;
-                if (AssessmentRecord.State == AssessmentsRecord.AssessmentState.OnHold)
+                lvTimeEntries.Enabled = AssessmentRecord.State != AssessmentsRecord.AssessmentState.Stopped;
+                if (AssessmentRecord.State == AssessmentsRecord.AssessmentState.Stopped)
                 {
                     // On hold, nothing may be selected, so the charge buttons stay disabled.
                     lvTimeEntries.Items[0].Selected = false;
@@ -607,8 +607,8 @@ namespace RenvaTix.GUI.ModalForms
                     lvTimeEntries.Items[0].Selected = !bKeepRow0Selected;
                 }
 
-                biEditTimeEntry.Enabled = AssessmentRecord.State != AssessmentsRecord.AssessmentState.OnHold;
-                biDeleteTimeEntries.Enabled = AssessmentRecord.State != AssessmentsRecord.AssessmentState.OnHold;
+                biEditTimeEntry.Enabled = AssessmentRecord.State != AssessmentsRecord.AssessmentState.Stopped;
+                biDeleteTimeEntries.Enabled = AssessmentRecord.State != AssessmentsRecord.AssessmentState.Stopped;
                 biSaveAs.Enabled = true;
             }
             else

@@ -5,7 +5,6 @@ using System.Windows.Forms;
 using auditDAO.Records;
 using DevComponents.DotNetBar;
 using PritaNex;
-using PritaNex.Handler;
 using AMEngine.Helper;
 using DevComponents.AdvTree;
 using DevComponents.DotNetBar.Controls;
@@ -16,6 +15,7 @@ using System.Collections.Generic;
 
 namespace RenvaTix.GUI.ModalForms
 {
+    using static PritaNex.Handler;
     /// <summary>
     /// Modal dialog for creating or editing an actual-time entry. In edit mode it writes the
     /// changes back into TimeEntry when it closes. In create mode it only collects input: the
@@ -510,7 +510,7 @@ namespace RenvaTix.GUI.ModalForms
             {
                 ref var withBlock = ref lblItem;
                 withBlock.Text = msMsgBoxTitle;
-                withBlock.Image = moAMEngine.AppHandler.IconHandler.GetImage("time", IconHandler.ImageSizes.Image24x24);
+                withBlock.Image = moAMEngine.AppHandler.IconHandler.GetImage("time", IconHandler.ImageSizes.Size24x24);
             }
 
             btnCancel.Text = LanguageHandler.AllText.Labels.T_Cancel;
@@ -521,9 +521,9 @@ namespace RenvaTix.GUI.ModalForms
             lblHours.Text = LanguageHandler.AllText.Labels.T_Hours + @":";
             lblWork.Text = LanguageHandler.AllText.Labels.T_Work + @":";
             chkCharged.Text = LanguageHandler.AllText.Labels.T_Charged + @":";
-            chkCharged.CheckBoxImageUnChecked = moAMEngine.AppHandler.IconHandler.GetImage("checkbox_off", IconHandler.ImageSizes.Image16x16);
-            chkCharged.CheckBoxImageChecked = moAMEngine.AppHandler.IconHandler.GetImage("checkbox_on", IconHandler.ImageSizes.Image16x16);
-            ctTaskUsers.ImageList = moAMEngine.AppHandler.IconHandler.get_ImageList(IconHandler.ImageSizes.Image16x16);
+            chkCharged.CheckBoxImageUnChecked = moAMEngine.AppHandler.IconHandler.GetImage("checkbox_off", IconHandler.ImageSizes.Size16x16);
+            chkCharged.CheckBoxImageChecked = moAMEngine.AppHandler.IconHandler.GetImage("checkbox_on", IconHandler.ImageSizes.Size16x16);
+            ctTaskUsers.ImageList = moAMEngine.AppHandler.IconHandler.get_ImageList(IconHandler.ImageSizes.Size16x16);
             // Columns
             DevComponents.AdvTree.ColumnHeader loColumn = new DevComponents.AdvTree.ColumnHeader(LanguageHandler.AllText.Labels.T_Name);
             loColumn.Width.AutoSize = false;

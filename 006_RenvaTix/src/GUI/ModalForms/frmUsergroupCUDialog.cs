@@ -3,10 +3,9 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Runtime.CompilerServices;
 using System.Windows.Forms;
-using PritaNex;
 using DevComponents.DotNetBar;
 using auditDAO.Records;
-using PritaNex.Handler;
+using PritaNex;
 using RenviVik;
 using AMEngine;
 using AMEngine.Helper;
@@ -15,6 +14,7 @@ using Timer = System.Windows.Forms.Timer;
 
 namespace RenvaTix.GUI.ModalForms
 {
+    using static PritaNex.Handler;
     public partial class frmUsergroupCUDialog
     {
         private Timer _moLockTimer;
@@ -88,7 +88,7 @@ namespace RenvaTix.GUI.ModalForms
         {
             Logging.TraceEnterMethods(this,"");
             Text = moAMEngine.AppHandler.BrandingSettings.ApplicationName + @" - " + msMsgBoxTitle;
-            this.Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application", IconHandler.ImageSizes.SmallIcon);
+            this.Icon = moAMEngine.AppHandler.IconHandler.GetIcon("application", IconHandler.ImageSizes.Size16x16);
 
             lblItem.Text = msMsgBoxTitle;
             btnCancel.Text = LanguageHandler.AllText.Labels.T_Cancel;
@@ -190,7 +190,7 @@ namespace RenvaTix.GUI.ModalForms
             moFrmMain = poFrmMain;
             btnOK.Text = LanguageHandler.AllText.Labels.T_CreateUC;
             msMsgBoxTitle = LanguageHandler.AllText.Labels.T_CreateUsergroup;
-            lblItem.Image = moAMEngine.AppHandler.IconHandler.GetImage("usergroup_add", IconHandler.ImageSizes.LargeIcon);
+            lblItem.Image = moAMEngine.AppHandler.IconHandler.GetImage("usergroup_add", IconHandler.ImageSizes.Size32x32);
             SetupControls();
             // A count such as 3 turns the default name into "<default> (3)", which avoids an
             // immediate clash with earlier new groups.
@@ -222,7 +222,7 @@ namespace RenvaTix.GUI.ModalForms
 
             btnOK.Text = LanguageHandler.AllText.Labels.T_Save;
             msMsgBoxTitle = LanguageHandler.AllText.Labels.T_EditUsergroup;
-            lblItem.Image = moAMEngine.AppHandler.IconHandler.GetImage("usergroup_edit", IconHandler.ImageSizes.LargeIcon);
+            lblItem.Image = moAMEngine.AppHandler.IconHandler.GetImage("usergroup_edit", IconHandler.ImageSizes.Size32x32);
             SetupControls();
             btnCancel.Text = LanguageHandler.AllText.Labels.T_Close;
             // Disabled until a text or membership change re-enables it. This runs after

@@ -2,7 +2,7 @@ using System;
 using System.Runtime.CompilerServices;
 using System.Text.RegularExpressions;
 using System.Windows.Forms;
-using PritaNex.Handler;
+using static PritaNex.Handler;
 using AMEngine.Helper;
 using DevExpress.Utils;
 using DevExpress.XtraEditors;
