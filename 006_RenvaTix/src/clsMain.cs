@@ -35,10 +35,14 @@ namespace RenvaTix
         {
             #region 'HideConsole'
             // Hiding the console only has an effect when the process owns a console window;
-            // without one the handle is zero and the call changes nothing.
-            var handle = GetConsoleWindow();
-            // Hide
-            ShowWindow(handle, SW_HIDE);
+            // without one the handle is zero and the call changes nothing. Elsewhere than on
+            // Windows (Mono) there is neither the console API nor a console window to hide.
+            if (Environment.OSVersion.Platform == PlatformID.Win32NT)
+            {
+                var handle = GetConsoleWindow();
+                // Hide
+                ShowWindow(handle, SW_HIDE);
+            }
             #endregion
 
             Application.EnableVisualStyles();

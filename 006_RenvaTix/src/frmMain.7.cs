@@ -55,7 +55,9 @@ namespace RenvaTix
 
 			public CustomRequestHandler(string psResolvedApplicationReportDir, frmMain poFrmMain)
 			{
-				msResolvedApplicationReportDir = psResolvedApplicationReportDir;
+				// The setting's folders are written with backslashes; a page's local path has the
+				// system's separator (the same on Windows, '/' under Mono).
+				msResolvedApplicationReportDir = psResolvedApplicationReportDir.Replace('\\', System.IO.Path.DirectorySeparatorChar);
 				moFrmMain = poFrmMain;
 			}
 

@@ -86,6 +86,7 @@ namespace RenvaTix
             moTreeArchivesCtl = new TreeArchiveController(moAMEngine, advArchivesTree, this);
             moScheduleAssessmentCtl = new ScheduleAssessmentController(moAMEngine, scAssessments, this);
             moGridAssessmentCtl = new GridAssessmentController(moAMEngine, sgAssessments, this);
+            moGridAssessmentCtl.RefreshOrReloadGridRows(null);
 
             moGridUserCtl.RestoreGridColSizes();
             moGridUsergroupCtl.RestoreGridColSizes();

@@ -136,7 +136,7 @@ namespace PritaNex
 					/// <summary>
 					/// {0} appears twice here, so one argument fills both places.
 					/// </summary>
-					public string T2_LockAssessmentYN="@Möchten Sie die Prüfung '{0}' wirklich abschließen?{0}Damit ist KEINE Bearbeitung der Prüfug mehr möglich!";
+					public string T2_LockAssessmentYN="@Möchten Sie die Prüfung '{0}' wirklich abschließen?{1}Damit ist KEINE Bearbeitung der Prüfug mehr möglich!";
 					public string T1_UpdateNotifierProxyLogin="@Der Proxyserver verlangt eine Anmeldung{0}Möchten Sie nun die Zugangsdaten eingeben?";
 					public string T1_DeleteSelectedAssessmentsYN="@Alle erfassten Daten gehen damit verloren.{0}Möchten Sie die ausgewählten Prüfungen wirklich löschen?";
 					public string T1_DeleteSelectedAssessmentYN="@Alle erfassten Daten gehen damit verloren.{0}Möchten Sie die ausgewählte Prüfung wirklich löschen?";

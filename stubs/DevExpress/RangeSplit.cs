@@ -83,37 +83,66 @@ namespace DevExpress.XtraEditors
 		public void EndInit() { ResumeLayout(); }
 	}
 
-	// A SplitContainer whose two sides each hold a SplitGroupPanel.
-	public class SplitContainerControl : SplitContainer
+	// Two SplitGroupPanels with a Splitter between them on a plain panel: like the library's
+	// control it is no ContainerControl, so a focused control inside stays the form's ActiveControl.
+	public class SplitContainerControl : Panel, ISupportInitialize
 	{
+		private readonly Splitter moSplitter = new Splitter();
+		private bool mbHorizontal = true;
+		private SplitPanelVisibility mePanelVisibility = SplitPanelVisibility.Both;
+
 		public SplitContainerControl()
 		{
-			Panel1 = new SplitGroupPanel { Dock = DockStyle.Fill };
+			Panel1 = new SplitGroupPanel();
 			Panel2 = new SplitGroupPanel { Dock = DockStyle.Fill };
-			base.Panel1.Controls.Add(Panel1);
-			base.Panel2.Controls.Add(Panel2);
+			// The last control docks first: Panel1 at the edge, the splitter beside it, Panel2 fills the rest.
+			Controls.Add(Panel2);
+			Controls.Add(moSplitter);
+			Controls.Add(Panel1);
+			Arrange();
 		}
 
-		public new SplitGroupPanel Panel1 { get; }
-		public new SplitGroupPanel Panel2 { get; }
+		public SplitGroupPanel Panel1 { get; }
+		public SplitGroupPanel Panel2 { get; }
 
 		// Horizontal: the panels stand side by side.
 		public bool Horizontal
 		{
-			get => Orientation == Orientation.Vertical;
-			set => Orientation = value ? Orientation.Vertical : Orientation.Horizontal;
+			get => mbHorizontal;
+			set { mbHorizontal = value; Arrange(); }
 		}
 
+		public bool IsSplitterFixed
+		{
+			get => !moSplitter.Enabled;
+			set => moSplitter.Enabled = !value;
+		}
+
+		// The size of Panel1 across the split.
 		public int SplitterPosition
 		{
-			get => SplitterDistance;
-			set { int max = (Horizontal ? Width : Height) - Panel2MinSize - SplitterWidth; if (max > Panel1MinSize) SplitterDistance = Math.Max(Panel1MinSize, Math.Min(max, value)); }
+			get => Horizontal ? Panel1.Width : Panel1.Height;
+			set { if (Horizontal) Panel1.Width = value; else Panel1.Height = value; }
 		}
 
 		public SplitPanelVisibility PanelVisibility
 		{
-			get => Panel1Collapsed ? SplitPanelVisibility.Panel2 : Panel2Collapsed ? SplitPanelVisibility.Panel1 : SplitPanelVisibility.Both;
-			set { Panel1Collapsed = value == SplitPanelVisibility.Panel2; Panel2Collapsed = value == SplitPanelVisibility.Panel1; }
+			get => mePanelVisibility;
+			set { mePanelVisibility = value; Arrange(); }
 		}
+
+		// A single visible panel fills the control.
+		private void Arrange()
+		{
+			DockStyle leEdge = mbHorizontal ? DockStyle.Left : DockStyle.Top;
+			Panel1.Visible = mePanelVisibility != SplitPanelVisibility.Panel2;
+			Panel2.Visible = mePanelVisibility != SplitPanelVisibility.Panel1;
+			moSplitter.Visible = mePanelVisibility == SplitPanelVisibility.Both;
+			moSplitter.Dock = leEdge;
+			Panel1.Dock = mePanelVisibility == SplitPanelVisibility.Both ? leEdge : DockStyle.Fill;
+		}
+
+		public void BeginInit() { SuspendLayout(); }
+		public void EndInit() { ResumeLayout(); }
 	}
 }

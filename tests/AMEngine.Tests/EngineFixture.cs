@@ -20,7 +20,10 @@ public class EngineFixture : IDisposable
 {
     public const string Customer = "Prüfkunde";
     public const string Vendor = "Prüfhersteller";
-    private const string csDatabase = "amengine_tests";
+    // One database per test run (amengine_tests_<process id> here), so that projects linking this file, and
+    // runs at the same time, keep apart; it is dropped again at the end.
+    private static readonly string csDatabase = typeof(EngineFixture).Assembly.GetName().Name.Replace('.', '_').ToLowerInvariant()
+                                                + "_" + Process.GetCurrentProcess().Id;
 
     public readonly string Folder = Path.Combine(Path.GetTempPath(), "amengine_tests_" + Guid.NewGuid().ToString("N"));
     public readonly string Prefix;
@@ -109,6 +112,8 @@ public class EngineFixture : IDisposable
     public void Dispose()
     {
         moHost.Stop();
+        try { Execute("Host=127.0.0.1;Username=audit;Password=audit;Database=postgres;Pooling=false", "DROP DATABASE IF EXISTS " + csDatabase + " WITH (FORCE)"); }
+        catch (PostgresException) { }
         // The framework makes its ProgramData folder from a Windows path ("...\\dorvitec\\..."), a name
         // that Mono does not remove again.
         try { Directory.Delete(Folder, true); } catch (IOException) { }

@@ -118,7 +118,7 @@ public class EngineTests
     public void Assessment_CreateCopyDelete_AndAnotherSessionsLockRefusesTheDelete()
     {
         AssessmentsRecord loAR = NewAssessment("Prüfung 2024");
-        Assert.Equal(AssessmentsRecord.AssessmentState.Created, moEngine.DAOReadAssessmentById(loAR.ID).State);
+        Assert.Equal(AssessmentsRecord.AssessmentState.Stopped, moEngine.DAOReadAssessmentById(loAR.ID).State);
 
         AssessmentsRecord loCopy = moEngine.CopyAsNewAssessment(loAR.ID, "Prüfung 2025");
         Assert.Equal("Prüfung 2025", moEngine.DAOReadAssessmentById(loCopy.ID).Name);

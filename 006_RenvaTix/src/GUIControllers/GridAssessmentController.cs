@@ -318,8 +318,8 @@ namespace RenvaTix.GUIControllers
             moGrid.PrimaryGrid.Columns.Add(loModifyCol);
             moGrid.PrimaryGrid.AllowRowResize = true;
             moGrid.PrimaryGrid.ShowColumnHeader = true;
-
-            RefreshOrReloadGridRows(null);
+            // The rows are loaded by the main window once it holds this controller (selecting a
+            // row raises the grid's SelectionChanged, whose handler asks the controller).
             Logging.TraceLeaveMethods(this);
         }
 

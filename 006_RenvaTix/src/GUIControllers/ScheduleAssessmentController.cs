@@ -2045,6 +2045,25 @@ namespace RenvaTix.GUIControllers
 		internal void HideShowAppointmentByFilter(AssessmentsRecord poRecord, bool pbShow)
 		{
 			Logging.TraceEnterMethods(this, "");
+			// The assessment's entry follows its row in the list: taken out while the text filter
+			// hides the row, put back (if its state is shown) when the row is shown again.
+			Appointment loAppointment = null;
+			foreach (Appointment item in moScheduler.DataStorage.Appointments.Items)
+			{
+				if (item.CustomFields["ASSESSMENT"] != null && ((AssessmentsRecord)item.CustomFields["ASSESSMENT"]).ID == poRecord.ID)
+				{
+					loAppointment = item;
+					break;
+				}
+			}
+			if (!pbShow && loAppointment != null)
+			{
+				moScheduler.DataStorage.Appointments.Remove(loAppointment);
+			}
+			else if (pbShow && loAppointment == null)
+			{
+				AddAssessment(poRecord, pbSetActive: false);
+			}
 			Logging.TraceLeaveMethods(this, "");
 		}
 
@@ -2571,6 +2590,7 @@ namespace RenvaTix.GUIControllers
 		internal void RestoreSplitterPosition(SplitContainerControl poSCC)
 		{
 			Logging.TraceEnterMethods(this, "");
+			poSCC.SplitterPosition = (int)base.moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(poSCC.Name, poSCC.SplitterPosition);
 			Logging.TraceLeaveMethods(this, "");
 		}
 

@@ -121,12 +121,12 @@ namespace RenvaTix.GUIControllers
             moTree.Columns.Add(oClmHdr);
 
             oClmHdr = new ColumnHeader(LanguageHandler.AllText.Labels.T_ArchiveDate);
-            oClmHdr.Tag = typeof(ArchivesRecord).GetField("ArchiveDate");
+            oClmHdr.Tag = typeof(ArchivesRecord).GetField("CreateDate");
             oClmHdr.Width.Absolute = 115;
             moTree.Columns.Add(oClmHdr);
 
             oClmHdr = new ColumnHeader(LanguageHandler.AllText.Labels.T_ArchivedBy);
-            oClmHdr.Tag = typeof(ArchivesRecord).GetField("ArchivedBy");
+            oClmHdr.Tag = typeof(ArchivesRecord).GetField("CreatedBy");
             oClmHdr.Width.Absolute = 115;
             moTree.Columns.Add(oClmHdr);
 

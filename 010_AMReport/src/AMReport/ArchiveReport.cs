@@ -225,7 +225,9 @@ namespace AMReport
             {
                 image = moAMEngine.AppHandler.IconHandler.GetImage("file_unknown", IconHandler.ImageSizes.Size16x16);
             }
-            image.Save(lsFQFile2Save, ImageFormat.Png);
+            // Through a managed stream: under Mono, GDI+ (libgdiplus) opens no backslash path itself.
+            using (FileStream loFile = File.Create(lsFQFile2Save))
+                image.Save(loFile, ImageFormat.Png);
         }
     }
 }

@@ -230,7 +230,9 @@ namespace AMReport
                     loGraphics.DrawString(Math.Round(loUser.Value[0], 2) + " / " + Math.Round(loUser.Value[1], 2), moTahoma18Regular, Brushes.Black, new RectangleF(piWidth - liMargin - liValueWidth, liTop, liValueWidth, liRowHeight), loRight);
                     liTop += liRowHeight;
                 }
-                loBitmap.Save(lsFile, System.Drawing.Imaging.ImageFormat.Png);
+                // Through a managed stream: under Mono, GDI+ (libgdiplus) opens no backslash path itself.
+                using (System.IO.FileStream loFile = System.IO.File.Create(lsFile))
+                    loBitmap.Save(loFile, System.Drawing.Imaging.ImageFormat.Png);
             }
             return new HTMLReport.Image(moLabels.T_TimeEntries, lsFile, piWidth, liHeight);
         }

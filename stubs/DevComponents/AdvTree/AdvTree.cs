@@ -362,7 +362,12 @@ namespace DevComponents.AdvTree
             _SelectedNodes.Clear();
             if (node != null) _SelectedNodes.Add(node);
             if (base.SelectedNode == node) { Invalidate(); SelectionChanged?.Invoke(this, EventArgs.Empty); }
-            else base.SelectedNode = node;
+            else
+            {
+                base.SelectedNode = node;
+                // A tree without a window (the list of a ComboTree) gets no AfterSelect.
+                if (!IsHandleCreated) SelectionChanged?.Invoke(this, EventArgs.Empty);
+            }
         }
 
         public Node FindNodeByText(string text) => FindNodeByText(text, null, false);

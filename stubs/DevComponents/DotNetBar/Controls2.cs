@@ -59,6 +59,16 @@ namespace DevComponents.DotNetBar.Controls
             set => CheckState = value == null ? CheckState.Indeterminate : "Y".Equals(value) || true.Equals(value) ? CheckState.Checked : CheckState.Unchecked;
         }
 
+        // As in the real control, Click comes before the check state changes: its handlers read the old state.
+        protected override void OnClick(EventArgs e)
+        {
+            bool lbAutoCheck = AutoCheck;
+            AutoCheck = false;
+            base.OnClick(e);
+            AutoCheck = lbAutoCheck;
+            if (lbAutoCheck) Checked = !Checked;
+        }
+
         protected override void OnCheckStateChanged(EventArgs e)
         {
             base.OnCheckStateChanged(e);
@@ -277,9 +287,11 @@ namespace DevComponents.DotNetBar
         }
     }
 
-    public class AdvPropertyGrid : PropertyGrid
+    public class AdvPropertyGrid : PropertyGrid, ISupportInitialize
     {
-        public Color GridLinesColor { get => ViewBorderColor; set => ViewBorderColor = value; }
+        public void BeginInit() { }
+        public void EndInit() { }
+        public Color GridLinesColor { get => LineColor; set => LineColor = value; }
         public ePropertySort SubPropertiesDefaultSort { get; set; }
         public new bool ToolbarVisible { get => base.ToolbarVisible; set => base.ToolbarVisible = value; }
     }
@@ -318,9 +330,12 @@ namespace DevComponents.DotNetBar
     }
 
     // A TabControl whose pages are the panels attached to its tabs, in the order of Tabs.
-    public class SuperTabControl : TabControl
+    public class SuperTabControl : TabControl, ISupportInitialize
     {
         public SuperTabControl() { Tabs = new SubItemsCollection(OrderPages); }
+
+        public void BeginInit() { }
+        public void EndInit() { }
 
         public SubItemsCollection Tabs { get; }
         public SuperTabControlBox ControlBox { get; } = new SuperTabControlBox();

@@ -229,10 +229,11 @@ namespace DevComponents.DotNetBar
             else if (View is ToolStripMenuItem m) m.Checked = _Checked;
         }
 
+        // As in the real control, Click comes before the check state changes: its handlers read the old state.
         protected override void OnClick()
         {
-            Checked = !Checked;
             base.OnClick();
+            Checked = !Checked;
         }
 
         internal override ToolStripItem CreateView(bool inMenu)

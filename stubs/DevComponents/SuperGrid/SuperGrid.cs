@@ -372,7 +372,7 @@ namespace DevComponents.DotNetBar.SuperGrid
                 if (GetRowFromIndex(i) is GridRow r) SelectRow(r, selected);
         }
 
-        public void ClearSelectedRows() { foreach (var r in Rows.OfType<GridRow>()) SelectRow(r, false); }
+        public void ClearSelectedRows() { foreach (var r in Rows.OfType<GridRow>().ToList()) SelectRow(r, false); }
         public void ClearSelectedCells() => Control?.ClearSelection();
         public bool SetActiveRow(GridElement row) => Control?.SetActiveRow(row as GridRow) ?? false;
         public int VisibleRowCount => Rows.OfType<GridRow>().Count(r => r.Visible);
@@ -694,7 +694,16 @@ namespace DevComponents.DotNetBar.SuperGrid
         protected override void OnSelectionChanged(EventArgs e)
         {
             base.OnSelectionChanged(e);
-            if (!_Syncing) SelectionChanged?.Invoke(this, new GridEventArgs(PrimaryGrid));
+            // The selection DataGridView drops while it is disposed is no selection change of the real control.
+            if (!_Syncing && !_Disposing) SelectionChanged?.Invoke(this, new GridEventArgs(PrimaryGrid));
+        }
+
+        private bool _Disposing;
+
+        protected override void Dispose(bool disposing)
+        {
+            _Disposing = true;
+            base.Dispose(disposing);
         }
 
         private int ViewIndex(GridRow row) { Sync(); return _View.IndexOf(row); }

@@ -33,7 +33,14 @@ namespace RenvaTix.GUI.ModalForms
     #region Fields
 
     [DllImport("user32", EntryPoint = "LockWindowUpdate")]
-    private static extern IntPtr LockWindowUpdate(IntPtr hWnd);
+    private static extern IntPtr LockWindowUpdateNative(IntPtr hWnd);
+
+    // Mono's user32 has no LockWindowUpdate: there the grid simply redraws as it changes.
+    private static IntPtr LockWindowUpdate(IntPtr hWnd)
+    {
+      try { return LockWindowUpdateNative(hWnd); }
+      catch (EntryPointNotFoundException) { return IntPtr.Zero; }
+    }
 
     private int miYear = DateTime.Now.Year;
     private int miMonth = DateTime.Now.Month;
@@ -434,8 +441,10 @@ namespace RenvaTix.GUI.ModalForms
       GridPanel lcPanel = SuperGrid.PrimaryGrid;
 
       // Window painting is suspended only around clearing the grid, to avoid flicker while
-      // thousands of cells are removed.
-      LockWindowUpdate(this.SuperGrid.Handle);
+      // thousands of cells are removed. Before the dialog is shown the grid has no window yet and
+      // nothing to keep from redrawing; reading Handle then would make the window outside its
+      // parent under Mono, where it never shows.
+      LockWindowUpdate(this.SuperGrid.IsHandleCreated ? this.SuperGrid.Handle : IntPtr.Zero);
       lcPanel.Rows.Clear();
       lcPanel.Columns.Clear();
       lcPanel.ColumnHeader.GroupHeaders.Clear();

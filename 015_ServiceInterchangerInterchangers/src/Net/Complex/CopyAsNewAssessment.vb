@@ -115,7 +115,7 @@ Namespace Net.Complex
                     Throw New Exception(String.Format("ERR_Zu kopierenden Prüfungsdatensatz '{0}' nicht gefunden; ev. wurde die Prüfung archiviert / gelöscht", lsAssessmentID))
                 Else
                     ' The fetched record is reused as the new record. From here on it carries the
-                    ' new ID, name and Created state, and lsAssessmentName is the only place the
+                    ' new ID, name and Stopped (deactivated) state, and lsAssessmentName is the only place the
                     ' source name survives.
                     With loAssessmentRecord
                         lsAssessmentName = .Name
@@ -123,7 +123,7 @@ Namespace Net.Complex
                         .Name = lsTargetAssessmentName
                         .CreateDate = DateTime.Now
                         .ModifyDate = .CreateDate
-                        .State = AuditDAO.Records.AssessmentsRecord.AssessmentState.Created
+                        .State = AuditDAO.Records.AssessmentsRecord.AssessmentState.Stopped
                         .ModifiedBy = lsWinUser
                         .SyncChangesTotal = 0
                     End With

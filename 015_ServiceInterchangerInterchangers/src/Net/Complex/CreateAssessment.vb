@@ -229,7 +229,7 @@ Namespace Net.Complex
                 ' reaches the caller unchanged.
                 loAssessment.IdTemplate = Guid.Parse(psIdTemplate)
                 loAssessment.IdSubject = Guid.Parse(psIdSubject)
-                loAssessment.State = AuditDAO.Records.AssessmentsRecord.AssessmentState.Created
+                loAssessment.State = AuditDAO.Records.AssessmentsRecord.AssessmentState.Stopped
                 loAssessment.CreatedBy = Interchanger.WinUser
                 loAssessment.ModifiedBy = Interchanger.WinUser
 

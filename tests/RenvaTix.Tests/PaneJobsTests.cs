@@ -1,0 +1,467 @@
+using System;
+using System.ComponentModel;
+using System.Drawing;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Threading.Tasks;
+using System.Windows.Forms;
+using auditDAO.Records;
+using DevComponents.AdvTree;
+using DevComponents.DotNetBar;
+using DevComponents.DotNetBar.SuperGrid;
+using Npgsql;
+using RenvaTix;
+using RenvaTix.GUI.ModalForms;
+using RenvaTix.GUIControllers;
+using ServiceInterchanger.Interchangers.Net.Complex;
+using Xunit;
+using Labels = PritaNex.LanguageHandler.C_AllText.C_AllLabels;
+
+/// <summary>
+/// The jobs of the manager's dock panes and application menu, each started as its user starts it
+/// (tool bar button, selection, drag, dialog fields and buttons, file dialog) on the window of
+/// ManagerFixture, and checked in the service's data.
+/// </summary>
+[Collection("manager")]
+public class PaneJobsTests : IDisposable
+{
+    private readonly ManagerFixture F;
+    private frmMain M => F.Main;
+    private static Labels L => PritaNex.Handler.LanguageHandler.AllText.Labels;
+
+    public PaneJobsTests(ManagerFixture poFixture)
+    {
+        F = poFixture;
+        Dispose();
+    }
+
+    [Fact]
+    public void Subjects_GroupAndSubjectCreated_SubjectDraggedToTheRoot_AndDeleted()
+    {
+        Pane(M.dciSubjects);
+        CreateSubject("biCreateSubjectsGroup", "Gruppe Nord");
+        Select(M.advSubjectsTree, "Gruppe Nord");
+        CreateSubject("biCreateSubject", "Firma Nord");
+        SubjectsRecord loGroup = F.Engine.DAOReadSubjectsGroup("Gruppe Nord", Guid.Empty);
+        Assert.Equal(loGroup.ID, F.Engine.DAOReadSubject("Firma Nord").Parent);
+
+        Drag(M.advSubjectsTree, "Firma Nord");
+        Assert.Equal(Guid.Empty, F.Engine.DAOReadSubject("Firma Nord").Parent);
+
+        Select(M.advSubjectsTree, "Firma Nord");
+        Task loDelete = F.Begin(() => F.Click("biDeleteSubjectOrGroup"));
+        F.WaitForMessage(DialogResult.Yes);
+        Done(loDelete);
+        Assert.Null(F.Engine.DAOReadSubject("Firma Nord"));
+    }
+
+    [Fact]
+    public void SubjectDialog_RefusesAnEmptyName_AndStaysOpen()
+    {
+        Pane(M.dciSubjects);
+        Task loCreate = F.Begin(() => F.Click("biCreateSubject"));
+        frmSubjectCUDialog loDialog = F.WaitForForm<frmSubjectCUDialog>();
+        F.Ui(() => loDialog.txtName.Text = "");
+        F.Begin(() => F.Click("btnOK", loDialog));
+        Assert.Equal(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_NameMustBeEntered, F.WaitForMessage());
+        Assert.True(F.Ui(() => loDialog.Visible));
+        F.Ui(() => F.Click("btnCancel", loDialog));
+        Done(loCreate);
+    }
+
+    [Fact]
+    public void Usergroup_AddedWithAMember_AndDeleted()
+    {
+        Pane(M.dciUsergroups);
+        Task loAdd = F.Begin(() => F.Click("biAddUsergroup"));
+        frmUsergroupCUDialog loDialog = F.WaitForForm<frmUsergroupCUDialog>();
+        F.Ui(() =>
+        {
+            loDialog.txtName.Text = "Prüfteam";
+            Mouse(loDialog.lbUsers, "OnMouseDown");
+            loDialog.lbUsers.ClearSelected();
+            loDialog.lbUsers.SetSelected(loDialog.lbUsers.Items.Cast<ListBoxItem>().ToList().FindIndex(i => ((UsersRecord)i.Tag).WinLogin == "OTHER"), true);
+            F.Click("btnAdd2Group", loDialog);
+            F.Click("btnOK", loDialog);
+        });
+        Done(loAdd);
+        UsergroupsRecord loGroup = F.Engine.DAOReadUsergroup("Prüfteam");
+        Assert.Equal(new[] { "OTHER" }, F.Engine.DAOReadUsergroupUsers(loGroup.ID).Select(u => F.Engine.DAOReadUser(u.idUser).WinLogin));
+
+        SelectRow<UsergroupsRecord>(M.sgUsergroups, g => g.ID == loGroup.ID);
+        Task loDelete = F.Begin(() => F.Click("biDeleteUsergroup"));
+        F.WaitForMessage(DialogResult.Yes);
+        Done(loDelete);
+        Assert.Null(F.Engine.DAOReadUsergroup("Prüfteam"));
+    }
+
+    /// <summary>
+    /// The box's Click handler reads the state before the click; an inactive user shows only
+    /// while it is checked, and only then can be deleted.
+    /// </summary>
+    [Fact]
+    public void Users_ShowInactive_ListsTheInactiveUser_WhomDeleteInactiveRemoves()
+    {
+        var loUsers = new auditDAL.Handlers.MSSQLDataHandler<UsersRecord>(ServiceInterchanger.Interchangers.Interchanger.MSSQLConnectionString);
+        loUsers.BeginTransaction();
+        loUsers.InsertObjects(new[] { new UsersRecord { ID = Guid.NewGuid(), Name = "Ehemalig", Identity = "0|GONE|M" } });
+        loUsers.CommitTransaction();
+        Pane(M.dciUsers);
+        F.Ui(() => F.Click("biRefreshUsers"));
+        Assert.DoesNotContain(Rows<UsersRecord>(M.sgUsers), u => u.WinLogin == "GONE");
+
+        F.Ui(() => F.Click("chkShowInactiveUsers"));
+        Assert.Contains(Rows<UsersRecord>(M.sgUsers), u => u.WinLogin == "GONE");
+        SelectRow<UsersRecord>(M.sgUsers, u => u.WinLogin == "GONE");
+        Assert.True(F.Ui(() => M.biDeleteInactiveUsers.Enabled));
+        Task loDelete = F.Begin(() => F.Click("biDeleteInactiveUsers"));
+        F.WaitForMessage(DialogResult.Yes);
+        Done(loDelete);
+        Assert.Null(F.Engine.DAOReadUser("GONE"));
+
+        F.Ui(() => F.Click("chkShowInactiveUsers"));
+        Assert.False(F.Ui(() => M.chkShowInactiveUsers.Checked));
+    }
+
+    /// <summary>
+    /// A template of the customer's own installs; one of another vendor without a vendor template
+    /// licence is refused (the licence check stays in force).
+    /// </summary>
+    [Fact]
+    public void Template_OfTheCustomerInstalledFromFile_AnotherVendorsRefused_AndUninstalled()
+    {
+        string lsOwn = TemplateFile("Vorlage Kunde", EngineFixture.Customer);
+        string lsForeign = TemplateFile("Vorlage Fremd", null);
+        Pane(M.dciTemplates);
+        Task loInstall = F.Begin(() => F.Click("biInstallTemplate"));
+        AnswerFileDialog(lsOwn);
+        Assert.Contains("Vorlage Kunde", F.WaitForMessage());
+        Done(loInstall);
+        TemplatesRecord loTemplate = F.Engine.DAOReadAllTemplates().Single(t => t.Name == "Vorlage Kunde");
+        Assert.Contains(Rows<TemplatesRecord>(M.sgTemplates), t => t.ID == loTemplate.ID);
+
+        loInstall = F.Begin(() => F.Click("biInstallTemplate"));
+        AnswerFileDialog(lsForeign);
+        Assert.Contains("Prüfgesellschaft", F.WaitForMessage());
+        Done(loInstall);
+        Assert.DoesNotContain(F.Engine.DAOReadAllTemplates(), t => t.Name == "Vorlage Fremd");
+
+        SelectRow<TemplatesRecord>(M.sgTemplates, t => t.ID == loTemplate.ID);
+        Task loUninstall = F.Begin(() => F.Click("biDeleteTemplate"));
+        F.WaitForMessage(DialogResult.Yes);
+        Done(loUninstall);
+        Assert.DoesNotContain(F.Engine.DAOReadAllTemplates(), t => t.ID == loTemplate.ID);
+    }
+
+    [Fact]
+    public void Dataset_GroupCreated_AndValuesInstalledFromFileIntoIt()
+    {
+        Pane(M.dciDatasets);
+        Select(M.advDatasetsTree, null);
+        Task loCreate = F.Begin(() => F.Click("biCreateDatasetsGroup"));
+        frmDatasetCUDialog loDialog = F.WaitForForm<frmDatasetCUDialog>();
+        F.Ui(() => { loDialog.txtName.Text = "Werte 2024"; F.Click("btnOK", loDialog); });
+        Done(loCreate);
+
+        var loSeries = new AuditData.Merge.Series.ValuesSeries { Name = "Bilanz", Description = "aus Datei" };
+        loSeries.Actions.Add(new AuditData.Merge.Actions.ValueAction());
+        string lsFile = Path.Combine(F.Service.Folder, "Bilanz." + F.Engine.AppHandler.BrandingSettings.ValueSetFileExtension);
+        File.WriteAllText(lsFile, AMEngine.Helper.StringFunctions.ObjectToString(loSeries));
+        Select(M.advDatasetsTree, "Werte 2024");
+        Task loInstall = F.Begin(() => F.Click("biInstallDatasetFromFile"));
+        AnswerFileDialog(lsFile);
+        Assert.Contains("Bilanz", F.WaitForMessage());
+        Done(loInstall);
+
+        DatasetsRecord loGroup = F.Engine.DAOReadAllDatasets().Single(d => d.Name == "Werte 2024" && d.IsGroup);
+        DatasetsRecord loValues = F.Engine.DAOReadDataset("Bilanz", loGroup.ID, F.Engine.AppHandler.BrandingSettings.ValueSetFileExtension, false);
+        Assert.Equal((int)BaseInterchangerComplex.DatasetContentType.Values, loValues.Type);
+        Assert.Equal("Bilanz", F.Ui(() => M.advDatasetsTree.SelectedNode.Text));
+    }
+
+    /// <summary>
+    /// The import dialog reads bookings, chart of accounts and positions, proposes the dataset's
+    /// name by the bookings' year and installs the positions as values.
+    /// </summary>
+    [Fact]
+    public void DatasetFromBookings_PreparesThePositionsOfTheYear_AndInstallsThem()
+    {
+        string lsPad = new string(';', 18);
+        string lsBookings = WriteLines("Buchungen.hfpf", "Buchungen;Mandant;2023;Bilanzkonten:1", "HAUSHALTSJAHR;KONTO;WERT;VORTRAG;ABSCHLUSSBUCHUNG" + lsPad,
+                                       "2023;1200;1.000,00;false;false" + lsPad, "2023;4000;-700,00;false;false" + lsPad);
+        string lsChart = WriteLines("Konten.hfpkp", "' Kontenplan", "1;1;Aktiva", "1200;1200;Bank", "4;4;Erträge", "4000;4000;Umsatz");
+        string lsPositions = WriteLines("Positionen.hfpcalc", "A;A;Bank;[1200]", "B;B;Umsatz;[4000]", "C;C;Ergebnis;{A}-{B}");
+        Pane(M.dciDatasets);
+        Select(M.advDatasetsTree, null);
+        Task loImport = F.Begin(() => F.Click("biInstallDatasetFromBookings"));
+        frmImportDataDialog loDialog = F.WaitForForm<frmImportDataDialog>();
+        foreach (var loFile in new[] { ("btnSelectBookingFile", lsBookings), ("btnSelectAccountsChartFile", lsChart), ("btnSelectCalcFile", lsPositions) })
+        {
+            Task loSelect = F.Begin(() => F.Click(loFile.Item1, loDialog));
+            AnswerFileDialog(loFile.Item2);
+            Done(loSelect);
+        }
+        F.Ui(() => F.Click("btnPrepare", loDialog));
+        string lsName = L.T_BookingsDatasetRootPoint + "_2023";
+        Assert.Equal(lsName, F.Ui(() => loDialog.tbASName.Text));
+
+        Task loInstall = F.Begin(() => F.Click("btnInstallActionset", loDialog));
+        Assert.Contains(lsName, F.WaitForMessage());
+        Done(loInstall);
+        F.Ui(() => loDialog.Close());
+        Done(loImport);
+        Assert.Equal((int)BaseInterchangerComplex.DatasetContentType.Values,
+            F.Engine.DAOReadDataset(lsName, Guid.Empty, F.Engine.AppHandler.BrandingSettings.ValueSetFileExtension, false).Type);
+    }
+
+    /// <summary>
+    /// Opened for an assessment (as the calendar's context menu does), the dialog shows it chosen
+    /// with its dataset points; the service refuses to compile the unsigned container the test's
+    /// template gives (the signature check stays in force).
+    /// </summary>
+    [Fact]
+    public void DatasetFromAssessment_ShowsThePointsOfTheChosenAssessment_AndTheUnsignedContainerIsRefused()
+    {
+        AssessmentsRecord loAssessment = F.NewAssessment("Prüfung Datenset", DateTime.Today, DateTime.Today.AddDays(1));
+        F.Engine.DeactivateAssessment(F.Engine.DAOReadAssessmentById(loAssessment.ID));
+        Pane(M.dciAssessments);
+        F.Ui(() => F.Click("biRefreshWS"));
+        Pane(M.dciDatasets);
+        TreeDatasetController loController = F.Field<TreeDatasetController>("moTreeDatasetCtl");
+        Task loOpen = F.Begin(() => loController.InstallDatasetFromAssessment(loAssessment));
+        frmInstallDatasetDialog loDialog = F.WaitForForm<frmInstallDatasetDialog>();
+        F.WaitUntil(() => F.Ui(() => loDialog.lvDatasetPoints.Items.Count > 0), "the dataset points");
+        Assert.Equal(loAssessment.ID, F.Ui(() => ((AssessmentsRecord)loDialog.ctAssessments.SelectedNode.Tag).ID));
+
+        Task loInstall = F.Begin(() => F.Click("btnInstall", loDialog));
+        F.WaitForMessage(DialogResult.Yes);
+        Assert.Contains("nicht signiert", F.WaitForMessage());
+        Done(loInstall);
+        F.Ui(() => loDialog.Close());
+        Done(loOpen);
+        Assert.DoesNotContain(F.Engine.DAOReadAllDatasets(), d => d.Name.EndsWith(loAssessment.Name));
+    }
+
+    [Fact]
+    public void Archive_FileAttachedToTheArchivedAssessment_AndDeletedAgain()
+    {
+        AssessmentsRecord loAssessment = F.NewAssessment("Prüfung Ablage", DateTime.Today, DateTime.Today.AddDays(1));
+        F.Engine.LockAssessment(F.Engine.DAOReadAssessmentById(loAssessment.ID));
+        F.Engine.ArchiveAssessment(F.Engine.DAOReadAssessmentById(loAssessment.ID));
+        ArchivesRecord loArchive = F.Engine.DAOReadAllArchives().Single(a => a.Name == "Prüfung Ablage");
+        string lsReport = WriteLines("Bericht.txt", "Bericht");
+        Pane(M.dciArchive);
+        F.Ui(() => F.Click("biRefreshArchives"));
+        Select(M.advArchivesTree, "Prüfung Ablage");
+        Task loEdit = F.Begin(() => F.Click("biEditArchiveOrGroup"));
+        frmArchiveCUDialog loDialog = F.WaitForForm<frmArchiveCUDialog>();
+
+        Task loAttach = F.Begin(() => loDialog.biAddFile.RaiseClick());
+        AnswerFileDialog(lsReport);
+        Done(loAttach);
+        Assert.EndsWith("|Bericht.txt", F.Engine.GetAdditionalArchiveFiles(loArchive.ID));
+        Assert.Equal("Bericht.txt", F.Ui(() => loDialog.lvArchiveFiles.SelectedItems[0].Text));
+
+        Task loDelete = F.Begin(() => loDialog.biDeleteFiles.RaiseClick());
+        F.WaitForMessage(DialogResult.Yes);
+        Done(loDelete);
+        Assert.DoesNotContain("Bericht.txt", F.Engine.GetAdditionalArchiveFiles(loArchive.ID));
+        F.Ui(() => F.Click("btnCancel", loDialog));
+        Done(loEdit);
+    }
+
+    [Fact]
+    public void Details_ShowTheReportOfTheSelectedSubject()
+    {
+        F.Engine.DAOCreateSubject("Firma Bericht", "", Guid.Empty, false);
+        Pane(M.dciSubjects);
+        F.Ui(() => F.Click("biRefreshSubjects"));
+        Select(M.advSubjectsTree, "Firma Bericht");
+        F.WaitUntil(() => F.Ui(() => F.Field<Control>("moBrowser").Text).StartsWith("Firma Bericht"), "the subject's report in the details");
+    }
+
+    /// <summary>
+    /// The property grids of the settings dialog: a malformed proxy keeps the dialog open; a
+    /// refresh interval below 30 s is raised to 30 s and the auto refresh runs at it.
+    /// </summary>
+    [Fact]
+    public void Settings_RefuseAMalformedProxy_AndRaiseTheRefreshIntervalTo30Seconds()
+    {
+        // An installed database carries its licence date and version (shown read-only).
+        using (var loConnection = new NpgsqlConnection(ServiceInterchanger.Interchangers.Interchanger.MSSQLConnectionString))
+        using (var loCommand = new NpgsqlCommand("UPDATE datenbankinfo SET lizenzdatum = @date, version = @version", loConnection))
+        {
+            loConnection.Open();
+            loCommand.Parameters.AddWithValue("date", "01.01.2024 00:00:00");
+            loCommand.Parameters.AddWithValue("version", "1.0");
+            loCommand.ExecuteNonQuery();
+        }
+        // The loaded licence's description (none in the test's licence) is shown in the dialog.
+        FieldInfo loDescription = typeof(PritaNex.ApplicationLicenseHandler).GetField("_Description", BindingFlags.NonPublic | BindingFlags.Instance);
+        loDescription.SetValue(PritaNex.Handler.ApplicationLicense, loDescription.GetValue(PritaNex.Handler.ApplicationLicense) ?? "");
+        try
+        {
+            Task loSettings = F.Begin(() => F.Click("biApplicationSettings"));
+            frmApplicationSettings loDialog = F.WaitForForm<frmApplicationSettings>();
+            F.Ui(() =>
+            {
+                SetProperty(loDialog.pgUserSettings, L.T_RefreshIntervall, (ushort)10);
+                SetProperty(loDialog.pgUserSettings, L.T_ManualProxyAddress, "proxy:8080");
+            });
+            F.Begin(() => F.Click("btnClose", loDialog));
+            Assert.Contains("'proxy:8080'", F.WaitForMessage());
+            // Mono's Close() of a modal dialog runs FormClosing a second time: the same refusal.
+            System.Threading.Thread.Sleep(1000);
+            if (F.Ui(() => ManagerFixture.OpenMessageBoxes().Any())) Assert.Contains("'proxy:8080'", F.WaitForMessage());
+            Assert.True(F.Ui(() => loDialog.Visible));
+
+            F.Ui(() => { SetProperty(loDialog.pgUserSettings, L.T_ManualProxyAddress, ""); F.Click("btnClose", loDialog); });
+            Done(loSettings);
+            Assert.Equal(30, F.Engine.AppHandler.UserSettings.RefreshIntervall);
+            Assert.Equal(30000, F.Ui(() => M.moRefreshTimer.Interval));
+        }
+        finally
+        {
+            F.Ui(() => { F.Engine.AppHandler.UserSettings.RefreshIntervall = 0; M.DisableAssessmentsAutoRefresh(); });
+        }
+    }
+
+    /// <summary>
+    /// The box's Click handler reads the state before the click: freezing turns mouse docking off.
+    /// </summary>
+    [Fact]
+    public void FreezeLayout_TurnsMouseDockingOff_AndUnfreezingOn()
+    {
+        F.Ui(() => F.Click("chkFreezeLayout"));
+        Assert.True(F.Ui(() => M.chkFreezeLayout.Checked));
+        Assert.False(DotNetBarManager.MouseDockingEnabled);
+        F.Ui(() => F.Click("chkFreezeLayout"));
+        Assert.True(DotNetBarManager.MouseDockingEnabled);
+    }
+
+    /// <summary>
+    /// The window as the fixture left it (before and after each test): no dialog or message box
+    /// open after a failure, the assessments pane in front.
+    /// </summary>
+    public void Dispose()
+    {
+        for (int i = 0; i < 10 && F.Ui(() => Application.OpenForms.Cast<Form>().Any(f => f != M && f.Visible && f.Modal)); i++)
+        {
+            F.Ui(() => Application.OpenForms.Cast<Form>().Last(f => f != M && f.Visible && f.Modal).Close());
+            System.Threading.Thread.Sleep(200);
+        }
+        Pane(M.dciAssessments);
+    }
+
+    #region Helpers
+
+    /// <summary>
+    /// Waits for a command started with Begin to end (failing with the open message box's text).
+    /// </summary>
+    private void Done(Task poTask)
+    {
+        F.WaitUntil(() => poTask.IsCompleted, "the command to end");
+        poTask.Wait();
+    }
+
+    private void Pane(DockContainerItem poPane) => F.Ui(() => poPane.Selected = true);
+
+    private static void Mouse(Control poControl, string psEvent) =>
+        typeof(Control).GetMethod(psEvent, BindingFlags.NonPublic | BindingFlags.Instance)
+            .Invoke(poControl, new object[] { new MouseEventArgs(MouseButtons.Left, 1, 5, 40, 0) });
+
+    private static Node Find(NodeCollection poNodes, string psText)
+    {
+        foreach (Node loNode in poNodes)
+        {
+            Node loFound = loNode.Text == psText ? loNode : Find(loNode.Nodes, psText);
+            if (loFound != null) return loFound;
+        }
+        return null;
+    }
+
+    /// <summary>
+    /// A click on the node (null: the root): it is selected and the tree's mouse-up sets the
+    /// buttons and details.
+    /// </summary>
+    private void Select(AdvTree poTree, string psText) => F.Ui(() =>
+    {
+        poTree.SelectNode(psText == null ? poTree.Nodes[0] : Find(poTree.Nodes, psText), eTreeAction.Mouse);
+        Mouse(poTree, "OnMouseUp");
+    });
+
+    private T[] Rows<T>(SuperGridControl poGrid) => F.Ui(() => poGrid.PrimaryGrid.Rows.Cast<GridRow>().Select(r => (T)r.Tag).ToArray());
+
+    private void SelectRow<T>(SuperGridControl poGrid, Func<T, bool> poWhich) => F.Ui(() =>
+    {
+        poGrid.PrimaryGrid.ClearSelectedRows();
+        GridRow loRow = poGrid.PrimaryGrid.Rows.Cast<GridRow>().First(r => poWhich((T)r.Tag));
+        loRow.IsSelected = true;
+        loRow.SetActive(true);
+        Mouse(poGrid, "OnMouseUp");
+    });
+
+    /// <summary>
+    /// Drags the node onto the root as the mouse does (drag over, then drop there).
+    /// </summary>
+    private void Drag(AdvTree poTree, string psText) => F.Ui(() =>
+    {
+        Node loNode = Find(poTree.Nodes, psText), loRoot = poTree.Nodes[0];
+        poTree.SelectNode(loNode, eTreeAction.Mouse);
+        Point loAt = poTree.PointToScreen(new Point(loRoot.Bounds.X + 5, loRoot.Bounds.Y + loRoot.Bounds.Height / 2));
+        var loDrag = new DragEventArgs(new DataObject(typeof(Node[]).FullName, new[] { loNode }), 0, loAt.X, loAt.Y, DragDropEffects.Move, DragDropEffects.Move);
+        foreach (string lsStep in new[] { "OnDragOver", "OnDragDrop" })
+            typeof(AdvTree).GetMethod(lsStep, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(poTree, new object[] { loDrag });
+    });
+
+    private void CreateSubject(string psButton, string psName)
+    {
+        Task loCreate = F.Begin(() => F.Click(psButton));
+        frmSubjectCUDialog loDialog = F.WaitForForm<frmSubjectCUDialog>();
+        F.Ui(() => { loDialog.txtName.Text = psName; F.Click("btnOK", loDialog); });
+        Done(loCreate);
+    }
+
+    /// <summary>
+    /// Answers the open or save file dialog (Mono's own) with the file psFile.
+    /// </summary>
+    private void AnswerFileDialog(string psFile)
+    {
+        Form loDialog = null;
+        F.WaitUntil(() => (loDialog = F.Ui(() => Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Visible && f.GetType().Name == "DialogForm"))) != null, "a file dialog");
+        F.Ui(() => loDialog.Controls.OfType<ComboBox>().First(c => c.GetType() == typeof(ComboBox) && c.DropDownStyle == ComboBoxStyle.DropDown).Text = psFile);
+        F.Begin(() => ((Button)loDialog.AcceptButton).PerformClick());
+    }
+
+    private static void SetProperty(PropertyGrid poGrid, string psName, object poValue) =>
+        TypeDescriptor.GetProperties(poGrid.SelectedObject)[psName].SetValue(poGrid.SelectedObject, poValue);
+
+    private string WriteLines(string psName, params string[] paLines)
+    {
+        string lsFile = Path.Combine(F.Service.Folder, psName);
+        File.WriteAllLines(lsFile, paLines);
+        return lsFile;
+    }
+
+    /// <summary>
+    /// A template container the editor makes (its checks passed), named psName; psVendor, when
+    /// given, stands for the editor licence's company (the customer's own template).
+    /// </summary>
+    private string TemplateFile(string psName, string psVendor)
+    {
+        Behind.ChecksPassed();
+        string lsFile = Path.Combine(F.Service.Folder, psName + "." + F.Engine.AppHandler.BrandingSettings.TemplateFileExtension);
+        using (var loContainer = new AuditHandler.Container())
+        {
+            loContainer.CreateContainer("1.0.0");
+            loContainer.TemplateRecord.Name = psName;
+            loContainer.TemplateRecord.Identity = psName;
+            if (psVendor != null) loContainer.TemplateRecord.BindingVendor = psVendor;
+            loContainer.SaveContainerAs(false, lsFile, null, true, true, false);
+        }
+        return lsFile;
+    }
+
+    #endregion
+}
