@@ -15,5 +15,5 @@ cd "$(dirname "$exe")"
 if [ -n "${DISPLAY:-}" ]; then
   exec mono auditManager.exe "$@"
 else
-  exec xvfb-run -a -s "-screen 0 1600x1000x24" mono auditManager.exe "$@"
+  exec xvfb-run -a -s "-screen 0 1600x1000x24 -noreset" mono auditManager.exe "$@"
 fi

@@ -88,8 +88,9 @@ public class AssessmentJobsTests
         Task loCreate = F.Begin(() => F.Click("biCreateAssessment"));
         frmAssessmentCUDialog loDialog = F.WaitForForm<frmAssessmentCUDialog>();
         F.Ui(() => Fill(loDialog, " ", loSubject, DateTime.Today, DateTime.Today));
-        F.Begin(() => F.Click("btnOK", loDialog));
+        Task loOK = F.Begin(() => F.Click("btnOK", loDialog));
         Assert.Equal(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_NameMustBeEntered, F.WaitForMessage());
+        Done(loOK);
         Assert.True(F.Ui(() => loDialog.Visible));
         F.Ui(() => F.Click("btnCancel", loDialog));
         Done(loCreate);

@@ -278,7 +278,7 @@ public class ManagerFixture : IDisposable
     /// <summary>
     /// The texts of the message boxes open now (call on the window's thread).
     /// </summary>
-    public static IEnumerable<Form> OpenMessageBoxes() =>
+    public static List<Form> OpenMessageBoxes() =>
         Application.OpenForms.Cast<Form>().Where(f => f.Visible && f.GetType().Name == "MessageBoxForm").ToList();
 
     private static string MessageText(Form poBox) =>

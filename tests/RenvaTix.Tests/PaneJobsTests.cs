@@ -63,8 +63,9 @@ public class PaneJobsTests : IDisposable
         Task loCreate = F.Begin(() => F.Click("biCreateSubject"));
         frmSubjectCUDialog loDialog = F.WaitForForm<frmSubjectCUDialog>();
         F.Ui(() => loDialog.txtName.Text = "");
-        F.Begin(() => F.Click("btnOK", loDialog));
+        Task loOK = F.Begin(() => F.Click("btnOK", loDialog));
         Assert.Equal(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_NameMustBeEntered, F.WaitForMessage());
+        Done(loOK);
         Assert.True(F.Ui(() => loDialog.Visible));
         F.Ui(() => F.Click("btnCancel", loDialog));
         Done(loCreate);
@@ -309,11 +310,10 @@ public class PaneJobsTests : IDisposable
                 SetProperty(loDialog.pgUserSettings, L.T_RefreshIntervall, (ushort)10);
                 SetProperty(loDialog.pgUserSettings, L.T_ManualProxyAddress, "proxy:8080");
             });
-            F.Begin(() => F.Click("btnClose", loDialog));
+            Task loRefused = F.Begin(() => F.Click("btnClose", loDialog));
             Assert.Contains("'proxy:8080'", F.WaitForMessage());
-            // Mono's Close() of a modal dialog runs FormClosing a second time: the same refusal.
-            System.Threading.Thread.Sleep(1000);
-            if (F.Ui(() => ManagerFixture.OpenMessageBoxes().Any())) Assert.Contains("'proxy:8080'", F.WaitForMessage());
+            // Mono's Close() of a modal dialog runs FormClosing a second time: the same refusal, closed too.
+            F.WaitUntil(() => loRefused.IsCompleted || F.Ui(() => { ManagerFixture.OpenMessageBoxes().ForEach(b => b.Close()); return false; }), "the refusal's end");
             Assert.True(F.Ui(() => loDialog.Visible));
 
             F.Ui(() => { SetProperty(loDialog.pgUserSettings, L.T_ManualProxyAddress, ""); F.Click("btnClose", loDialog); });
