@@ -22,6 +22,7 @@ using DevExpress.XtraScheduler;
 using NLog;
 using ServiceInterchanger.Interchangers.Net.Complex;
 using Timer = System.Windows.Forms.Timer;
+using static RenvaTix.GUI.GUIStaticMethods;
 
 namespace RenvaTix;
 

@@ -86,7 +86,7 @@ namespace RenvaTix
             moTreeArchivesCtl = new TreeArchiveController(moAMEngine, advArchivesTree, this);
             moScheduleAssessmentCtl = new ScheduleAssessmentController(moAMEngine, scAssessments, this);
             moGridAssessmentCtl = new GridAssessmentController(moAMEngine, sgAssessments, this);
-            moGridAssessmentCtl.RefreshOrReloadGridRows(null);
+            moGridAssessmentCtl.RefreshOrReloadGridRows(moScheduleAssessmentCtl.Assessments);
 
             moGridUserCtl.RestoreGridColSizes();
             moGridUsergroupCtl.RestoreGridColSizes();
@@ -419,22 +419,6 @@ namespace RenvaTix
         }
 
         /// <summary>
-        /// Locks or (IntPtr.Zero) releases the redraw of a window. Mono's user32 has no
-        /// LockWindowUpdate: there the window simply redraws as it changes.
-        /// </summary>
-        private static IntPtr LockWindowUpdate(IntPtr hWnd)
-        {
-            try
-            {
-                return LockWindowUpdateNative(hWnd);
-            }
-            catch (EntryPointNotFoundException)
-            {
-                return IntPtr.Zero;
-            }
-        }
-
-        /// <summary>
         /// Whether the Office application behind the ProgID is installed. Mono has no COM: there the
         /// lookup throws instead of finding nothing, which means the same.
         /// </summary>
@@ -557,33 +541,7 @@ namespace RenvaTix
         /// <summary>
         /// The context menu of the calendar or the list asks for the final report of an assessment.
         /// </summary>
-        private void BuildFinalReportEvent(AssessmentsRecord poAR)
-        {
-            try
-            {
-                Logging.TraceEnterMethods(this);
-                SuspendAssessmentsAutoRefresh();
-                BuildFinalReport(poAR);
-            }
-            catch (Exception ex)
-            {
-                if (ex.Message.Substring(0, 4).ToUpper() == "INF_")
-                {
-                    moLogger.Info("BuildFinalReportEvent: {0}", ex.Message.Substring(4));
-                    ErrorMsgDialog(this, ex.Message);
-                }
-                else
-                {
-                    moLogger.Error("BuildFinalReportEvent: {0}", ex);
-                    HandleException(this, ex);
-                }
-            }
-            finally
-            {
-                ResumeAssessmentsAutoRefresh();
-                Logging.TraceLeaveMethods(this);
-            }
-        }
+        private void BuildFinalReportEvent(AssessmentsRecord poAR) => RunCommand("BuildFinalReportEvent", () => BuildFinalReport(poAR));
 
         /// <summary>
         /// A renamed user appears in the user groups and in the reports: both are shown anew.
@@ -958,24 +916,27 @@ namespace RenvaTix
             ActivateGridPane("dciUsergroups_MouseUp", dciUsergroups, sgUsergroups, () => moGridUsergroupCtl.SelectGridRow());
         }
 
-        private void dciSubjects_MouseUp(object sender, MouseEventArgs e)
+        /// <summary>
+        /// A click on a tree pane's tab, as on the archives' tab: the tree's selection is synced
+        /// first, the other selections are dropped, and only then the buttons follow the nodes.
+        /// </summary>
+        private void ActivateTreePane(string psName, DockContainerItem poPane, DevComponents.AdvTree.AdvTree poTree, Action poSelectTreeNode, Action poSelectionChanged)
         {
             try
             {
                 Logging.TraceEnterMethods(this);
                 SuspendAssessmentsAutoRefresh();
-                // As for the archives: sync the selection, drop the others, then the buttons.
-                moTreeSubjectCtl.SelectTreeNode();
-                DeselectInactiveTreeNodes(advSubjectsTree, true);
-                moActiveContainerView = dciSubjects;
-                if (advSubjectsTree.SelectedNodes.Count > 0)
+                poSelectTreeNode();
+                DeselectInactiveTreeNodes(poTree, true);
+                moActiveContainerView = poPane;
+                if (poTree.SelectedNodes.Count > 0)
                 {
-                    advSubjectsTree_SelectionChanged(null, null);
+                    poSelectionChanged();
                 }
             }
             catch (Exception ex)
             {
-                moLogger.Error("dciSubjects_MouseUp: {0}", ex);
+                moLogger.Error("{0}: {1}", psName, ex);
                 HandleException(this, ex);
             }
             finally
@@ -985,30 +946,14 @@ namespace RenvaTix
             }
         }
 
+        private void dciSubjects_MouseUp(object sender, MouseEventArgs e)
+        {
+            ActivateTreePane("dciSubjects_MouseUp", dciSubjects, advSubjectsTree, () => moTreeSubjectCtl.SelectTreeNode(), () => advSubjectsTree_SelectionChanged(null, null));
+        }
+
         private void dciDatasets_MouseUp(object sender, MouseEventArgs e)
         {
-            try
-            {
-                Logging.TraceEnterMethods(this);
-                SuspendAssessmentsAutoRefresh();
-                moTreeDatasetCtl.SelectTreeNode();
-                DeselectInactiveTreeNodes(advDatasetsTree, true);
-                moActiveContainerView = dciDatasets;
-                if (advDatasetsTree.SelectedNodes.Count > 0)
-                {
-                    advDatasetsTree_SelectionChanged(null, null);
-                }
-            }
-            catch (Exception ex)
-            {
-                moLogger.Error("dciDatasets_MouseUp: {0}", ex);
-                HandleException(this, ex);
-            }
-            finally
-            {
-                ResumeAssessmentsAutoRefresh();
-                Logging.TraceLeaveMethods(this);
-            }
+            ActivateTreePane("dciDatasets_MouseUp", dciDatasets, advDatasetsTree, () => moTreeDatasetCtl.SelectTreeNode(), () => advDatasetsTree_SelectionChanged(null, null));
         }
 
         #endregion

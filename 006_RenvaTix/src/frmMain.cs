@@ -511,14 +511,6 @@ namespace RenvaTix
 
         #region Konstruktoren u Destruktoren
 
-        /// <summary>
-        /// LockWindowUpdate allows only one locked window at a time across the system. Passing
-        /// IntPtr.Zero unlocks it again. A lock that is never released leaves that window without
-        /// redraws.
-        /// </summary>
-        [System.Runtime.InteropServices.DllImport("user32", EntryPoint = "LockWindowUpdate")]
-        private static extern System.IntPtr LockWindowUpdateNative(System.IntPtr hWnd);
-
         #endregion
 
         #region Methoden

@@ -42,16 +42,13 @@ Public Class BaseHandler
 		Return GetAllVersions(psLicenseGroup, psElementName).LastOrDefault()
 	End Function
 	Public Function GetReleaseDateOfCurrentVersion(psLicenseGroup As String, psElementName As String) As Date
-		Dim loVersion As XElement = GetVersion(psLicenseGroup, psElementName, GetCurrentVersionNumber(psLicenseGroup, psElementName))
-		Return ParseDate(loVersion.@ReleaseDate)
+		Return ParseDate(GetCurrentVersion(psLicenseGroup, psElementName).@ReleaseDate)
 	End Function
 	''' <summary>
 	''' All version numbers of the element, the oldest first.
 	''' </summary>
 	Public Function GetAllVersions(psLicenseGroup As String, psElementName As String) As List(Of String)
-		Dim lsVersions As List(Of String) = GetElement(LoadLicenseGroup(psLicenseGroup), psElementName).Elements("Version").Select(Function(v) v.@Number).ToList()
-		lsVersions.Sort(AddressOf CompareVersions)
-		Return lsVersions
+		Return GetVersionNumbers(GetElement(LoadLicenseGroup(psLicenseGroup), psElementName))
 	End Function
 	Public Function IsNewVersionAvailable(psLicenseGroup As String, psElementName As String, psProductVersion As String) As Boolean
 		Dim lsCurrent As String = GetCurrentVersionNumber(psLicenseGroup, psElementName)
@@ -62,7 +59,7 @@ Public Class BaseHandler
 										   psElement As String,
 										   psDestinationFolder As String,
 										   Optional psFileName As String = "") As String
-		Return DownloadVersion(psLicenseGroup, psElement, GetCurrentVersionNumber(psLicenseGroup, psElement), psDestinationFolder, psFileName)
+		Return Download(psLicenseGroup, psElement, GetCurrentVersion(psLicenseGroup, psElement), psDestinationFolder, psFileName)
 	End Function
 	''' <summary>
 	''' Stores the setup file in the folder, under its own name unless psFileName is given, and
@@ -73,12 +70,7 @@ Public Class BaseHandler
 									psVersion As String,
 									psDestinationFolder As String,
 									Optional psFileName As String = "") As String
-		If String.IsNullOrEmpty(psFileName) Then psFileName = GetSetupFileName(psLicenseGroup, psElement, psVersion)
-		Dim lsTarget As String = Path.Combine(psDestinationFolder, psFileName)
-		Using loClient As New WebClient
-			loClient.DownloadFile(GetDownloadLinkForVersion(psLicenseGroup, psElement, psVersion), lsTarget)
-		End Using
-		Return lsTarget
+		Return Download(psLicenseGroup, psElement, GetVersion(psLicenseGroup, psElement, psVersion), psDestinationFolder, psFileName)
 	End Function
 
 	''' <summary>
@@ -88,11 +80,10 @@ Public Class BaseHandler
 											 psElementName As String,
 											 psProductVersion As String,
 											 peLanguage As Language) As String
-		Dim loNote As XElement = GetVersion(psLicenseGroup, psElementName, psProductVersion).Elements("ReleaseNote").FirstOrDefault(Function(n) n.@Language = peLanguage.ToString())
-		Return If(loNote Is Nothing, "", loNote.Value)
+		Return GetReleaseNote(GetVersion(psLicenseGroup, psElementName, psProductVersion), peLanguage)
 	End Function
 	Public Function GetCurrentReleaseNote(psLicenseGroup As String, psElementName As String, peLanguage As Language) As String
-		Return GetReleaseNoteForVersion(psLicenseGroup, psElementName, GetCurrentVersionNumber(psLicenseGroup, psElementName), peLanguage)
+		Return GetReleaseNote(GetCurrentVersion(psLicenseGroup, psElementName), peLanguage)
 	End Function
 
 	''' <summary>
@@ -113,11 +104,10 @@ Public Class BaseHandler
 	End Function
 
 	Public Function GetDownloadLinkForCurrentVersion(psLicenseGroup As String, psElementName As String) As String
-		Return GetDownloadLinkForVersion(psLicenseGroup, psElementName, GetCurrentVersionNumber(psLicenseGroup, psElementName))
+		Return GetDownloadLink(psLicenseGroup, psElementName, GetCurrentVersion(psLicenseGroup, psElementName))
 	End Function
 	Public Function GetDownloadLinkForVersion(psLicenseGroup As String, psElementName As String, psVersion As String) As String
-		Return GetGroupUrl(psLicenseGroup) & "/" & Uri.EscapeDataString(psElementName) & "/" & Uri.EscapeDataString(psVersion) & "/" &
-			Uri.EscapeDataString(GetSetupFileName(psLicenseGroup, psElementName, psVersion))
+		Return GetDownloadLink(psLicenseGroup, psElementName, GetVersion(psLicenseGroup, psElementName, psVersion))
 	End Function
 	Public Function GetElementsInLicenseGroup(psLicenseGroup As String) As List(Of String)
 		Return LoadLicenseGroup(psLicenseGroup).Root.Elements("Element").Select(Function(e) e.@Name).ToList()
@@ -126,7 +116,7 @@ Public Class BaseHandler
 		Return GetVersion(psLicenseGroup, psElementName, psVersion).@SetupFile
 	End Function
 	Public Function GetSetupFileNameOfCurrentVersion(psLicenseGroup As String, psElementName As String) As String
-		Return GetSetupFileName(psLicenseGroup, psElementName, GetCurrentVersionNumber(psLicenseGroup, psElementName))
+		Return GetCurrentVersion(psLicenseGroup, psElementName).@SetupFile
 	End Function
 	Public Function ElementExists(psLicenseGroup As String, psElementName As String) As Boolean
 		Return GetElementsInLicenseGroup(psLicenseGroup).Contains(psElementName)
@@ -136,7 +126,8 @@ Public Class BaseHandler
 		Return UpdateBaseURL.TrimEnd("/"c) & "/" & Uri.EscapeDataString(psLicenseGroup)
 	End Function
 	''' <summary>
-	''' Fetches the group's catalogue anew on every call, so each answer is the server's current one.
+	''' Fetches the group's catalogue anew on every public call (once), so each answer is the
+	''' server's current one.
 	''' </summary>
 	Private Shared Function LoadLicenseGroup(psLicenseGroup As String) As XDocument
 		Using loClient As New WebClient
@@ -150,10 +141,44 @@ Public Class BaseHandler
 	Private Shared Function GetElement(poGroup As XDocument, psElementName As String) As XElement
 		Return If(poGroup.Root.Elements("Element").FirstOrDefault(Function(e) e.@Name = psElementName), New XElement("Element"))
 	End Function
+	''' <summary>
+	''' The element's version numbers, the oldest first.
+	''' </summary>
+	Private Shared Function GetVersionNumbers(poElement As XElement) As List(Of String)
+		Dim lsVersions As List(Of String) = poElement.Elements("Version").Select(Function(v) v.@Number).ToList()
+		lsVersions.Sort(AddressOf CompareVersions)
+		Return lsVersions
+	End Function
 	Private Shared Function GetVersion(psLicenseGroup As String, psElementName As String, psVersion As String) As XElement
-		Dim loVersion As XElement = GetElement(LoadLicenseGroup(psLicenseGroup), psElementName).Elements("Version").FirstOrDefault(Function(v) v.@Number = psVersion)
+		Return FindVersion(GetElement(LoadLicenseGroup(psLicenseGroup), psElementName), psLicenseGroup, psElementName, psVersion)
+	End Function
+	''' <summary>
+	''' The newest version of the element, from one fetch of the catalogue.
+	''' </summary>
+	Private Shared Function GetCurrentVersion(psLicenseGroup As String, psElementName As String) As XElement
+		Dim loElement As XElement = GetElement(LoadLicenseGroup(psLicenseGroup), psElementName)
+		Return FindVersion(loElement, psLicenseGroup, psElementName, GetVersionNumbers(loElement).LastOrDefault())
+	End Function
+	Private Shared Function FindVersion(poElement As XElement, psLicenseGroup As String, psElementName As String, psVersion As String) As XElement
+		Dim loVersion As XElement = poElement.Elements("Version").FirstOrDefault(Function(v) v.@Number = psVersion)
 		If loVersion Is Nothing Then Throw New ArgumentException("Version '" & psVersion & "' of '" & psElementName & "' not found in license group '" & psLicenseGroup & "'.")
 		Return loVersion
+	End Function
+	Private Shared Function GetReleaseNote(poVersion As XElement, peLanguage As Language) As String
+		Dim loNote As XElement = poVersion.Elements("ReleaseNote").FirstOrDefault(Function(n) n.@Language = peLanguage.ToString())
+		Return If(loNote Is Nothing, "", loNote.Value)
+	End Function
+	Private Shared Function GetDownloadLink(psLicenseGroup As String, psElementName As String, poVersion As XElement) As String
+		Return GetGroupUrl(psLicenseGroup) & "/" & Uri.EscapeDataString(psElementName) & "/" & Uri.EscapeDataString(poVersion.@Number) & "/" &
+			Uri.EscapeDataString(poVersion.@SetupFile)
+	End Function
+	Private Shared Function Download(psLicenseGroup As String, psElement As String, poVersion As XElement, psDestinationFolder As String, psFileName As String) As String
+		If String.IsNullOrEmpty(psFileName) Then psFileName = poVersion.@SetupFile
+		Dim lsTarget As String = Path.Combine(psDestinationFolder, psFileName)
+		Using loClient As New WebClient
+			loClient.DownloadFile(GetDownloadLink(psLicenseGroup, psElement, poVersion), lsTarget)
+		End Using
+		Return lsTarget
 	End Function
 	Private Shared Function GetMaintananceEnd(poMaintenance As XElement) As Date
 		Return If(poMaintenance Is Nothing, Date.MinValue, ParseDate(poMaintenance.@End))

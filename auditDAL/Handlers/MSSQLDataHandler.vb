@@ -26,28 +26,34 @@ Namespace Handlers
 			Public IsReadOnly As Boolean
 		End Class
 
+		' The table and its columns depend on T alone: read once per record type.
+		Private Shared ReadOnly msTable As String = GetType(T).GetCustomAttribute(Of TableName)().Name
+		Private Shared ReadOnly moColumns As List(Of Column) = ReadColumns()
+
 		Private ReadOnly msConnectionString As String
-		Private ReadOnly msTable As String
-		Private ReadOnly moColumns As New List(Of Column)
 
 		Public ReadOnly Property DBConnection As NpgsqlConnection
 		Public ReadOnly Property Transaction As NpgsqlTransaction
 
 		Public Sub New(psConnectionString As String)
 			msConnectionString = psConnectionString
-			msTable = GetType(T).GetCustomAttribute(Of TableName)().Name
+		End Sub
+
+		Private Shared Function ReadColumns() As List(Of Column)
+			Dim loColumns As New List(Of Column)
 			For Each loField As FieldInfo In GetType(T).GetFields()
 				Dim loName As ColumnName = loField.GetCustomAttribute(Of ColumnName)()
 				If loName IsNot Nothing Then
 					Dim loEncrypted As Encrypted = loField.GetCustomAttribute(Of Encrypted)()
 					Dim loReadOnly As ReadOnlyCA = loField.GetCustomAttribute(Of ReadOnlyCA)()
-					moColumns.Add(New Column With {.Name = loName.Name, .Field = loField,
+					loColumns.Add(New Column With {.Name = loName.Name, .Field = loField,
 										.IsKey = loField.GetCustomAttribute(Of KeyColumn)() IsNot Nothing,
 										.IsEncrypted = loEncrypted IsNot Nothing AndAlso loEncrypted.IsEncrypted,
 										.IsReadOnly = loReadOnly IsNot Nothing AndAlso loReadOnly.IsReadOnly})
 				End If
 			Next
-		End Sub
+			Return loColumns
+		End Function
 
 #Region "Transaction"
 

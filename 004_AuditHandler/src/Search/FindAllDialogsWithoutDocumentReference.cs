@@ -64,7 +64,7 @@ namespace AuditHandler.Search
 
 				if (lbFound == false)
 				{
-					List<BaseClassVariableNode> loList = ((ScreenNode)loScreenItem.DeclarationNode).GetChildNodesByType<BaseClassVariableNode>();
+					List<BaseClassVariableNode> loList = loScreenItem.DeclarationNode.GetChildNodesByType<BaseClassVariableNode>();
 					if (loList != null)
 					{
 						if (loList.Count > 0)

@@ -52,7 +52,7 @@ namespace AuditHandler.Search
 			ScreenItem loScreenItem = poItemToCheck as ScreenItem;
 			if (loScreenItem != null)
 			{
-				List<BaseClassVariableNode> loList = ((ScreenNode)loScreenItem.DeclarationNode).GetChildNodesByType<BaseClassVariableNode>();
+				List<BaseClassVariableNode> loList = loScreenItem.DeclarationNode.GetChildNodesByType<BaseClassVariableNode>();
 				if (loList != null)
 				{
 					if (loList.Count > 0)

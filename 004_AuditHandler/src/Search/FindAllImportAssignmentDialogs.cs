@@ -36,7 +36,7 @@ namespace AuditHandler.Search
 				// branches are not listed.
 				if (loScreenItem.DeclarationNode.IsIfChainActiveForNode())
 				{
-					List<BaseClassVariableNode> loChilds = ((ScreenNode)loScreenItem.DeclarationNode).GetChildNodesByType<BaseClassVariableNode>();
+					List<BaseClassVariableNode> loChilds = loScreenItem.DeclarationNode.GetChildNodesByType<BaseClassVariableNode>();
 					if (loChilds != null)
 					{
 						if (loChilds.Count > 0)

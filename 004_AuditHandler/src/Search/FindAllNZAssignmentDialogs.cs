@@ -35,7 +35,7 @@ namespace AuditHandler.Search
 				// Dialogs on an inactive if chain are skipped.
 				if (loScreenItem.DeclarationNode.IsIfChainActiveForNode())
 				{
-					List<BaseClassVariableNode> loChilds = ((ScreenNode)loScreenItem.DeclarationNode).GetChildNodesByType<BaseClassVariableNode>();
+					List<BaseClassVariableNode> loChilds = loScreenItem.DeclarationNode.GetChildNodesByType<BaseClassVariableNode>();
 					if (loChilds != null)
 					{
 						if (loChilds.Count > 0)

@@ -35,7 +35,7 @@ namespace AuditHandler.Search
 				// the current capture are not reported.
 				if (loScreenItem.DeclarationNode.IsIfChainActiveForNode())
 				{
-					List<BaseClassVariableNode> loChilds = ((ScreenNode)loScreenItem.DeclarationNode).GetChildNodesByType<BaseClassVariableNode>();
+					List<BaseClassVariableNode> loChilds = loScreenItem.DeclarationNode.GetChildNodesByType<BaseClassVariableNode>();
 					if (loChilds != null)
 					{
 						if (loChilds.Count > 0)

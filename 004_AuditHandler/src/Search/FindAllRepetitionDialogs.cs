@@ -38,7 +38,7 @@ namespace AuditHandler.Search
 			if (loScreenItem != null)
 			{
 				// No if chain check here, so dialogs on inactive branches are reported too.
-				List<BaseClassVariableNode> loChilds = ((ScreenNode)loScreenItem.DeclarationNode).GetChildNodesByType<BaseClassVariableNode>();
+				List<BaseClassVariableNode> loChilds = loScreenItem.DeclarationNode.GetChildNodesByType<BaseClassVariableNode>();
 				if (loChilds != null)
 				{
 					if (loChilds.Count > 0)

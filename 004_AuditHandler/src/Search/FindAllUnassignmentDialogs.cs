@@ -35,7 +35,7 @@ namespace AuditHandler.Search
 				// Questions on an inactive if chain are not required and are therefore skipped.
 				if (loScreenItem.DeclarationNode.IsIfChainActiveForNode())
 				{
-					List<BaseClassVariableNode> loChilds = ((ScreenNode)loScreenItem.DeclarationNode).GetChildNodesByType<BaseClassVariableNode>();
+					List<BaseClassVariableNode> loChilds = loScreenItem.DeclarationNode.GetChildNodesByType<BaseClassVariableNode>();
 					if (loChilds != null)
 					{
 						if (loChilds.Count > 0)

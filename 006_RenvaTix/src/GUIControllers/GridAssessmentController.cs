@@ -6,6 +6,7 @@ using System.Windows.Forms;
 using AMEngine;
 using AMEngine.Helper;
 using RenviVik;
+using RenvaTix.GUI;
 using RenvaTix.GUI.ModalForms;
 using auditDAO.Records;
 using DevComponents.DotNetBar.SuperGrid;
@@ -66,30 +67,6 @@ namespace RenvaTix.GUIControllers
         private ToolStripMenuItem moCIRefreshList;
 
         private List<AssessmentsRecord> moARL = new List<AssessmentsRecord>();
-
-        private frmAssessmentCUDialog _FrmAssessmentCUDialog;
-
-        private frmAssessmentCUDialog moFrmAssessmentCUDialog
-        {
-            [MethodImpl(MethodImplOptions.Synchronized)]
-            get
-            {
-                return _FrmAssessmentCUDialog;
-            }
-            [MethodImpl(MethodImplOptions.Synchronized)]
-            set
-            {
-                if (_FrmAssessmentCUDialog != null)
-                {
-                    _FrmAssessmentCUDialog.UpdateAssessments -= moFrmAssessmentCUDialog_UpdateGrid;
-                }
-                _FrmAssessmentCUDialog = value;
-                if (_FrmAssessmentCUDialog != null)
-                {
-                    _FrmAssessmentCUDialog.UpdateAssessments += moFrmAssessmentCUDialog_UpdateGrid;
-                }
-            }
-        }
 
         private SuperGridControl _EventGrid;
 
@@ -200,25 +177,7 @@ namespace RenvaTix.GUIControllers
 
         protected override string GetStatusText(AssessmentsRecord poRecord)
         {
-            Logging.TraceEnterMethods(this);
-            string lsResult;
-            switch (poRecord.State)
-            {
-                case AssessmentsRecord.AssessmentState.Activated:
-                    lsResult = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Activated;
-                    break;
-                case AssessmentsRecord.AssessmentState.Completed:
-                    lsResult = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Locked;
-                    break;
-                case AssessmentsRecord.AssessmentState.Created:
-                    lsResult = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Created;
-                    break;
-                default:
-                    lsResult = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Deactivated;
-                    break;
-            }
-            Logging.TraceLeaveMethods(this);
-            return lsResult;
+            return GUIStaticMethods.AssessmentStateText(poRecord.State);
         }
 
         /// <summary>
@@ -586,29 +545,6 @@ namespace RenvaTix.GUIControllers
             }
         }
 
-        internal void moFrmAssessmentCUDialog_UpdateGrid(AssessmentsRecord poAR)
-        {
-            Logging.TraceEnterMethods(this);
-            try
-            {
-                RefreshOrReloadGridRows(null, poAR, true);
-            }
-            catch (Exception ex)
-            {
-                if (ex.Message.Substring(0, 4).ToUpper() == "INF_")
-                {
-                    moLogger.Info("moFrmAssessmentCUDialog_UpdateGrid: {0}", ex.Message.Substring(4));
-                    moFrmMain.ErrorMsgDialog(moFrmMain, ex.Message);
-                }
-                else
-                {
-                    moLogger.Error("moFrmAssessmentCUDialog_UpdateGrid: {0}", ex);
-                    moFrmMain.HandleException(moFrmMain, ex);
-                }
-            }
-            Logging.TraceLeaveMethods(this);
-        }
-
         /// <summary>
         /// Opens the dialog for a new assessment from today for three days. Without subjects or
         /// templates there is nothing to plan, and the user is told so.
@@ -634,20 +570,20 @@ namespace RenvaTix.GUIControllers
             }
             Cursor.Current = Cursors.WaitCursor;
             moFrmMain.SuspendAssessmentsAutoRefresh();
-            moFrmAssessmentCUDialog = new frmAssessmentCUDialog
+            frmAssessmentCUDialog loDialog = new frmAssessmentCUDialog
             {
                 AssessmentStartDate = DateTime.Today,
                 AssessmentEndDate = DateTime.Today.AddDays(3.0),
                 StartPosition = FormStartPosition.CenterParent
             };
-            moFrmAssessmentCUDialog.ShowDialogCreate(moAMEngine, GetNextFileNumber4Name(PritaNex.Handler.LanguageHandler.AllText.Specials.T_NewAssessmentDefaultName, true), moFrmMain);
+            loDialog.ShowDialogCreate(moAMEngine, GetNextFileNumber4Name(PritaNex.Handler.LanguageHandler.AllText.Specials.T_NewAssessmentDefaultName, true), moFrmMain);
             // Guid.Empty means the dialog was cancelled; otherwise the new assessment was locked
             // while it was created and is unlocked after the reload.
-            if (moFrmAssessmentCUDialog.AssessmentID != Guid.Empty)
+            if (loDialog.AssessmentID != Guid.Empty)
             {
                 Cursor.Current = Cursors.WaitCursor;
-                RefreshOrReloadGridRows(null, moFrmAssessmentCUDialog.moAR, true);
-                moAMEngine.UnLock(Engine.LockTarget.Assessment, moFrmAssessmentCUDialog.AssessmentID, "", true);
+                RefreshOrReloadGridRows(null, loDialog.moAR, true);
+                moAMEngine.UnLock(Engine.LockTarget.Assessment, loDialog.AssessmentID, "", true);
             }
             Cursor.Current = Cursors.Default;
             Logging.TraceLeaveMethods(this);

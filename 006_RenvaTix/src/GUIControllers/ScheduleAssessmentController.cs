@@ -124,6 +124,11 @@ namespace RenvaTix.GUIControllers
 
 		private List<AssessmentsRecord> moARL;
 
+		/// <summary>
+		/// The assessments the calendar was last loaded with (the list starts from the same).
+		/// </summary>
+		internal List<AssessmentsRecord> Assessments => moARL;
+
 		private Guid moAssessmentID = Guid.Empty;
 
 		private Guid moAppointmentID = Guid.Empty;

@@ -814,14 +814,7 @@ namespace AuditData.TreeNodes {
 			/// Liefert den gesamten Text der Zelle; dabei werden alle untergeordneten Knoten verschmolzen.
 			/// </summary>
 			public string GetFullCellText(string psTempPath, string psExcelChartSystemTemplatesPath, string psExcelChartCustomTemplatesPath, bool pbIgnoreSwitches) {
-			DOM loDOM = new DOM(psTempPath, psExcelChartSystemTemplatesPath, psExcelChartCustomTemplatesPath, psTempPath, "preview_", new lanneTec.Document.Renderers.PlainTextRenderer(), new obmeNex.Renderers.NullRenderer());
-			StructureContainer loContainer = new StructureContainer();
-			TableRowBlock loRowBlock = new TableRowBlock();
-
-				loContainer.AddBlock(loRowBlock);
-				BuildDOM(pbIgnoreSwitches, loDOM, loContainer, loRowBlock, false, null);
-
-				return(loContainer.GetPlainText());
+				return GetFullText(psTempPath, psExcelChartSystemTemplatesPath, psExcelChartCustomTemplatesPath, pbIgnoreSwitches, false, new TableRowBlock());
 			}
 
 			public TableCellItem Item
@@ -944,13 +937,7 @@ namespace AuditData.TreeNodes {
 					return;
 				}
 
-				BlockIndividualization loIndividualization = this.Item.BlockIndividualization;
-
-				if(loIndividualization != null && (loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.Before | loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.Replace)) {
-					BuildIndivdualizationDOM(loIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer);
-				}
-
-				if(loIndividualization == null || (loIndividualization.TextPosition != BlockIndividualization.IndividualTextPositions.Replace && loIndividualization.TextPosition != BlockIndividualization.IndividualTextPositions.Remove)) {
+				BuildIndividualizedBlockDOM(this.Item.BlockIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer, () => {
 				TableBlock loTableBlock = new TableBlock(GetStyleAttributes(GetStyleName()));
 				List<TableColumnNode> loColumns = GetChildNodesByType<TableColumnNode>();
 
@@ -981,11 +968,7 @@ namespace AuditData.TreeNodes {
 
 					// Rows, switches and labels are built into the table block
 					BuildChildNodesDOM(pbIgnoreSwitches, poDOM, poParentStructureContainer, loTableBlock, pbBuildClassElementsAsTextReferences, poMarkupNodes);
-				}
-
-				if(loIndividualization != null && loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.After) {
-					BuildIndivdualizationDOM(loIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer);
-				}
+				});
 			}
 
 
@@ -1140,13 +1123,7 @@ namespace AuditData.TreeNodes {
 					return;
 				}
 
-				BlockIndividualization loIndividualization = this.Item.BlockIndividualization;
-
-				if(loIndividualization != null && (loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.Before | loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.Replace)) {
-					BuildIndivdualizationDOM(loIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer);
-				}
-
-				if(loIndividualization == null || (loIndividualization.TextPosition != BlockIndividualization.IndividualTextPositions.Replace && loIndividualization.TextPosition != BlockIndividualization.IndividualTextPositions.Remove)) {
+				BuildIndividualizedBlockDOM(this.Item.BlockIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer, () => {
 				string lsStyleName = GetStyleName();
 				lanneTec.Document.Generators.DOCXGenerator.JustificationTypes leJustification = GetTextJustification();
 
@@ -1166,11 +1143,7 @@ namespace AuditData.TreeNodes {
 					poParentStructureContainer.AddBlock(loParagraph);
 
 					BuildChildNodesDOM(pbIgnoreSwitches, poDOM, poParentStructureContainer, loParagraph, pbBuildClassElementsAsTextReferences, poMarkupNodes);
-				}
-
-				if(loIndividualization != null && loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.After) {
-					BuildIndivdualizationDOM(loIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer);
-				}
+				});
 			}
 
 
@@ -1178,12 +1151,7 @@ namespace AuditData.TreeNodes {
 			/// Liefert den gesamten Text des Absatzes; dabei werden alle untergeordneten Knoten verschmolzen.
 			/// </summary>
 			public string GetFullParagraphText(string psTempPath, string psExcelChartSystemTemplatesPath, string psExcelChartCustomTemplatesPath, bool pbIgnoreSwitches, bool pbBuildClassElementsAsTextReferences) {
-			DOM loDOM = new DOM(psTempPath, psExcelChartSystemTemplatesPath, psExcelChartCustomTemplatesPath, psTempPath, "preview_", new lanneTec.Document.Renderers.PlainTextRenderer(), new obmeNex.Renderers.NullRenderer());
-			StructureContainer loContainer = new StructureContainer();
-
-				BuildDOM(pbIgnoreSwitches, loDOM, loContainer, null, pbBuildClassElementsAsTextReferences, null);
-
-				return(loContainer.GetPlainText());
+				return GetFullText(psTempPath, psExcelChartSystemTemplatesPath, psExcelChartCustomTemplatesPath, pbIgnoreSwitches, pbBuildClassElementsAsTextReferences, null);
 			}
 
 			public ParagraphItem Item

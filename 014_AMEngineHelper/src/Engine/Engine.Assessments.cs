@@ -227,25 +227,35 @@ namespace AMEngine
         {
             Logging.TraceEnterMethods(this);
             string lsWorkingCopy = CreateAssessmentWorkingCopy(poAssessmentID);
-            // The history copy has the working copy's name with the history extension.
-            string lsHistory = Path.GetFileNameWithoutExtension(lsWorkingCopy) + ".awh";
             try
             {
-                ReceiveFileInterchanger loReceiver = new ReceiveFileInterchanger();
-                loReceiver.RemoteFilename = csServiceTempFolder + "\\" + lsHistory;
-                loReceiver.LocalFilePath = psFQFilename;
-                loReceiver.SendRequest();
+                DownloadWorkingCopyHistory(lsWorkingCopy, psFQFilename);
             }
             finally
             {
                 if (pbDeleteWorkingCopy)
                 {
                     DeleteTempFile(lsWorkingCopy);
-                    DeleteTempFile(lsHistory);
+                    DeleteTempFile(WorkingCopyHistory(lsWorkingCopy));
                 }
             }
             Logging.TraceLeaveMethods(this);
         }
+
+        /// <summary>
+        /// Saves the history that came with the working copy psWorkingCopy (see
+        /// CreateAssessmentWorkingCopy) as psFQFilename.
+        /// </summary>
+        public void DownloadWorkingCopyHistory(string psWorkingCopy, string psFQFilename)
+        {
+            ReceiveFileInterchanger loReceiver = new ReceiveFileInterchanger();
+            loReceiver.RemoteFilename = csServiceTempFolder + "\\" + WorkingCopyHistory(psWorkingCopy);
+            loReceiver.LocalFilePath = psFQFilename;
+            loReceiver.SendRequest();
+        }
+
+        // The history copy has the working copy's name with the history extension.
+        private static string WorkingCopyHistory(string psWorkingCopy) => Path.GetFileNameWithoutExtension(psWorkingCopy) + ".awh";
 
         /// <summary>
         /// Counts the assessment's variables, notes, references... anew and stores the counters.

@@ -33,14 +33,6 @@ namespace AMEngine
             throw new ArgumentException(string.Format("Unbekannte Datenset-Dateiendung '{0}'", psFileExtension));
         }
 
-        /// <summary>
-        /// The service (015) has no interchanger for this job yet: it is refused.
-        /// </summary>
-        private static NotSupportedException NoServiceJob(string psActionKey)
-        {
-            return new NotSupportedException(string.Format("Der Dienst bietet die Aktion '{0}' nicht an.", psActionKey));
-        }
-
         #endregion
 
         #region Install from file

@@ -1,8 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
-using System.Security.Cryptography;
-using System.Text;
 using NLog;
 using RenviVik;
 using ServiceInterchanger.Interchangers;
@@ -142,48 +140,15 @@ namespace AMEngine
         }
 
         /// <summary>
-        /// Encrypts a text for the settings files (TripleDES, base64), as the service does.
+        /// Encrypts a text for the settings files (TripleDES, base64) with the service's own
+        /// CryptoHandler.
         /// </summary>
-        public string EncryptTD(string psPlaintext)
-        {
-            using (TripleDESCryptoServiceProvider loTripleDES = GetTripleDES())
-            using (ICryptoTransform loEncryptor = loTripleDES.CreateEncryptor())
-            {
-                byte[] laPlain = Encoding.Unicode.GetBytes(psPlaintext ?? "");
-                return Convert.ToBase64String(loEncryptor.TransformFinalBlock(laPlain, 0, laPlain.Length));
-            }
-        }
+        public string EncryptTD(string psPlaintext) => ServiceInterchanger.Helper.CryptoHandler.encryptTripleDES(psPlaintext ?? "");
 
         /// <summary>
         /// The counterpart of EncryptTD.
         /// </summary>
-        public string DecryptTD(string psEncryptedtext)
-        {
-            using (TripleDESCryptoServiceProvider loTripleDES = GetTripleDES())
-            using (ICryptoTransform loDecryptor = loTripleDES.CreateDecryptor())
-            {
-                byte[] laEncrypted = Convert.FromBase64String(psEncryptedtext);
-                return Encoding.Unicode.GetString(loDecryptor.TransformFinalBlock(laEncrypted, 0, laEncrypted.Length));
-            }
-        }
-
-        private static TripleDESCryptoServiceProvider GetTripleDES()
-        {
-            TripleDESCryptoServiceProvider loTripleDES = new TripleDESCryptoServiceProvider();
-            loTripleDES.Key = TruncateHash("<encryption-key>", loTripleDES.KeySize / 8);
-            loTripleDES.IV = TruncateHash("", loTripleDES.BlockSize / 8);
-            return loTripleDES;
-        }
-
-        private static byte[] TruncateHash(string psKey, int piLength)
-        {
-            using (SHA1CryptoServiceProvider loSha1 = new SHA1CryptoServiceProvider())
-            {
-                byte[] laHash = loSha1.ComputeHash(Encoding.Unicode.GetBytes(psKey));
-                Array.Resize(ref laHash, piLength);
-                return laHash;
-            }
-        }
+        public string DecryptTD(string psEncryptedtext) => ServiceInterchanger.Helper.CryptoHandler.decryptTripleDES(psEncryptedtext);
 
         /// <summary>
         /// A new file name in the application's temp folder.

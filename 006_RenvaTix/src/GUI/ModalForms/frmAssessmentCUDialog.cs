@@ -397,7 +397,7 @@ namespace RenvaTix.GUI.ModalForms
                 lsWorkingCopy = moAMEngine.CreateAssessmentWorkingCopy(AssessmentID);
                 AppHandler.NextProgressStep(AppHandler.LanguageHandler.AllText.Messages.Informations.T_ReceivingAssessment);
                 moAMEngine.CheckOutAssessmentContainer(AssessmentID, lsContainerFile);
-                moAMEngine.DownloadAssessmentHistory(AssessmentID, lsHistoryFile, true);
+                moAMEngine.DownloadWorkingCopyHistory(lsWorkingCopy, lsHistoryFile);
                 if (!File.Exists(lsHistoryFile))
                 {
                     dorvitec.SharpZip.CreateFile(lsHistoryFile, true, "", UseZip64.On);

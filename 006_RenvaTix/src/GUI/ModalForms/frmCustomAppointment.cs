@@ -29,7 +29,6 @@ namespace RenvaTix.GUI.ModalForms
         private readonly SchedulerControl moScheduler;
         private readonly Appointment moAppointment;
         private readonly bool mbOpenRecurrenceForm;
-        private readonly ScheduleAssessmentController moController;
         private readonly AppointmentFormControllerBase moFormController;
         private Engine moAMEngine;
         private frmMain moFrmMain;
@@ -72,7 +71,6 @@ namespace RenvaTix.GUI.ModalForms
             moScheduler = poScheduler;
             moAppointment = poAppointment;
             mbOpenRecurrenceForm = pbOpenRecurrenceForm;
-            moController = poController;
             // The form works on a copy; the appointment itself changes only on OK.
             moFormController = new AppointmentFormControllerBase(poScheduler, poAppointment);
         }

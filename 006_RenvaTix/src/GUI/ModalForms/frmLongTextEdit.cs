@@ -13,14 +13,12 @@ namespace RenvaTix.GUI.ModalForms
     public partial class frmLongTextEdit : Form
     {
         private readonly NLog.Logger moLogger = NLog.LogManager.GetCurrentClassLogger();
-        private readonly Engine moAMEngine;
         private readonly frmMain moFrmMain;
 
         public string EditString;
 
         public frmLongTextEdit(Engine poAMEngine, frmMain poFrmMain)
         {
-            moAMEngine = poAMEngine;
             moFrmMain = poFrmMain;
             InitializeComponent();
         }

@@ -18,6 +18,7 @@ using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.Controls;
 using DevComponents.Editors;
 using NLog;
+using static RenvaTix.GUI.GUIStaticMethods;
 
 #endregion NameSpaces
 
@@ -31,16 +32,6 @@ namespace RenvaTix.GUI.ModalForms
 
     #endregion Properties
     #region Fields
-
-    [DllImport("user32", EntryPoint = "LockWindowUpdate")]
-    private static extern IntPtr LockWindowUpdateNative(IntPtr hWnd);
-
-    // Mono's user32 has no LockWindowUpdate: there the grid simply redraws as it changes.
-    private static IntPtr LockWindowUpdate(IntPtr hWnd)
-    {
-      try { return LockWindowUpdateNative(hWnd); }
-      catch (EntryPointNotFoundException) { return IntPtr.Zero; }
-    }
 
     private int miYear = DateTime.Now.Year;
     private int miMonth = DateTime.Now.Month;

@@ -39,6 +39,15 @@ namespace AuditData.DatastoreItems.Branches
         }
 
         /// <summary>
+        /// The declaration node of a screen item is its screen node.
+        /// </summary>
+        [XmlIgnore]
+        public new TreeNodes.Branches.ScreenNode DeclarationNode
+        {
+            get { return (TreeNodes.Branches.ScreenNode)base.DeclarationNode; }
+        }
+
+        /// <summary>
         /// Returns the mapped TreeNode-Type for this datastore-item
         /// </summary>
         public override Type GetNodeType()

@@ -257,6 +257,44 @@ namespace AuditData.TreeNodes.Branches
         }
 
         /// <summary>
+        /// Baut einen Block mit seiner Individualisierung: deren Text vor (Before, Replace) oder nach (After)
+        /// dem Block; bei Replace und Remove entfällt der Block selbst (poBuildBlock)
+        /// </summary>
+        protected void BuildIndividualizedBlockDOM(BlockIndividualization poIndividualization, bool pbBuildClassElementsAsTextReferences, DOM poDOM, StructureContainer poParentStructureContainer, Action poBuildBlock)
+        {
+            if (poIndividualization != null && (poIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.Before || poIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.Replace))
+            {
+                BuildIndivdualizationDOM(poIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer);
+            }
+
+            if (poIndividualization == null || (poIndividualization.TextPosition != BlockIndividualization.IndividualTextPositions.Replace && poIndividualization.TextPosition != BlockIndividualization.IndividualTextPositions.Remove))
+            {
+                poBuildBlock();
+            }
+
+            if (poIndividualization != null && poIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.After)
+            {
+                BuildIndivdualizationDOM(poIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer);
+            }
+        }
+
+        /// <summary>
+        /// Liefert den gesamten Text des Knotens; dabei werden alle untergeordneten Knoten verschmolzen. poBlock ist
+        /// der Block, in den der Knoten gebaut wird (eine Zelle in eine Tabellenzeile), sonst null
+        /// </summary>
+        protected string GetFullText(string psTempPath, string psExcelChartSystemTemplatesPath, string psExcelChartCustomTemplatesPath, bool pbIgnoreSwitches, bool pbBuildClassElementsAsTextReferences, Block poBlock)
+        {
+            DOM loDOM = new DOM(psTempPath, psExcelChartSystemTemplatesPath, psExcelChartCustomTemplatesPath, psTempPath, "preview_", new lanneTec.Document.Renderers.PlainTextRenderer(), new obmeNex.Renderers.NullRenderer());
+            StructureContainer loContainer = new StructureContainer();
+            if (poBlock != null)
+            {
+                loContainer.AddBlock(poBlock);
+            }
+            BuildDOM(pbIgnoreSwitches, loDOM, loContainer, poBlock, pbBuildClassElementsAsTextReferences, null);
+            return loContainer.GetPlainText();
+        }
+
+        /// <summary>
         /// Baut die Kindknoten in den übergebenen Block: Zweige mit Container und Block, Inhalte in den Block
         /// </summary>
         protected void BuildChildNodesDOM(bool pbIgnoreSwitches, DOM poDOM, StructureContainer poParentStructureContainer, Block poBlock, bool pbBuildClassElementsAsTextReferences, List<BaseNode> poMarkupNodes)

@@ -69,14 +69,7 @@ namespace AuditData.TreeNodes.Branches
                 return;
             }
 
-            BlockIndividualization loIndividualization = Item.BlockIndividualization;
-
-            if (loIndividualization != null && (loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.Before || loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.Replace))
-            {
-                BuildIndivdualizationDOM(loIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer);
-            }
-
-            if (loIndividualization == null || (loIndividualization.TextPosition != BlockIndividualization.IndividualTextPositions.Replace && loIndividualization.TextPosition != BlockIndividualization.IndividualTextPositions.Remove))
+            BuildIndividualizedBlockDOM(Item.BlockIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer, () =>
             {
                 // Top-level lists use the style of level 1, nested lists the next ones
                 int liLevel = GetNodeTypeTreeLevel() + 1;
@@ -112,12 +105,7 @@ namespace AuditData.TreeNodes.Branches
                         ((BaseContentNode)loNode).BuildDOM(poDOM, loParagraph, pbBuildClassElementsAsTextReferences, poMarkupNodes);
                     }
                 }
-            }
-
-            if (loIndividualization != null && loIndividualization.TextPosition == BlockIndividualization.IndividualTextPositions.After)
-            {
-                BuildIndivdualizationDOM(loIndividualization, pbBuildClassElementsAsTextReferences, poDOM, poParentStructureContainer);
-            }
+            });
         }
 
         /// <summary>
@@ -125,12 +113,7 @@ namespace AuditData.TreeNodes.Branches
         /// </summary>
         public string GetFullListNodeText(string psTempPath, string psExcelChartSystemTemplatesPath, string psExcelChartCustomTemplatesPath, bool pbIgnoreSwitches, bool pbBuildClassElementsAsTextReferences)
         {
-            DOM loDOM = new DOM(psTempPath, psExcelChartSystemTemplatesPath, psExcelChartCustomTemplatesPath, psTempPath, "preview_", new lanneTec.Document.Renderers.PlainTextRenderer(), new obmeNex.Renderers.NullRenderer());
-            StructureContainer loContainer = new StructureContainer();
-
-            BuildDOM(pbIgnoreSwitches, loDOM, loContainer, null, pbBuildClassElementsAsTextReferences, null);
-
-            return loContainer.GetPlainText();
+            return GetFullText(psTempPath, psExcelChartSystemTemplatesPath, psExcelChartCustomTemplatesPath, pbIgnoreSwitches, pbBuildClassElementsAsTextReferences, null);
         }
 
         public override Type GetItemType()

@@ -964,10 +964,9 @@ Public MustInherit Class BaseInterchangerComplex
     End Sub
 
     ''' <summary>
-    ''' Appends one line per time entry to Istzeiten.csv, with the same layout and
-    ''' sync-before-stored precedence as WriteValuesCSV: the synced entries, or else, for a task ID
-    ''' other than Guid.Empty, all stored entries of that task, deleted ones included, where a
-    ''' non-empty psWinUser replaces modifier and time as for archive records.
+    ''' Appends one line per synced time entry to Istzeiten.csv, in the layout of WriteValuesCSV,
+    ''' with the modifier and time each entry carries. The one caller, the sync, passes its entries
+    ''' and neither task nor user (poTaskID and psWinUser are not read).
     ''' </summary>
     Protected Sub WriteTimeEntriesCSV(poZip As ICSharpCode.SharpZipLib.Zip.ZipFile, _
                                       poSyncTimeEntries As List(Of AuditHandler.Results.TimeEntryRecordResultInfo), _
@@ -996,14 +995,7 @@ Public MustInherit Class BaseInterchangerComplex
             lbCreateNewCSV = True
         End If
 
-        Dim loTERL As New List(Of TimeEntriesRecord)
-        If Not poSyncTimeEntries Is Nothing Then
-            loTERL.AddRange(From loTERI As AuditHandler.Results.TimeEntryRecordResultInfo In poSyncTimeEntries Select loTERI.Record)
-        ElseIf poTaskID <> Guid.Empty Then
-            loTERL.AddRange(SelectTimeEntries4Task(poTaskID, True))
-        End If
-
-        For Each loTER As TimeEntriesRecord In loTERL
+        For Each loTER As TimeEntriesRecord In From loTERI As AuditHandler.Results.TimeEntryRecordResultInfo In poSyncTimeEntries Select loTERI.Record
             Dim lsLine As String = """" & ldUpdated & """;" & _
                                    """" & loTER.ID.ToString() & """;" & _
                                    """" & loTER.UserName & """;" & _
@@ -1012,14 +1004,8 @@ Public MustInherit Class BaseInterchangerComplex
                                    """" & loTER.Hours.ToString & """;" & _
                                    """" & Replace(loTER.Description, """", "'") & """;" & _
                                    """" & loTER.DeletedFlag.ToString & """;" & _
-                                   """"
-            If Not poSyncTimeEntries Is Nothing OrElse psWinUser = "" Then
-                lsLine = lsLine & loTER.ModifiedBy & """;" &
-                                  """" & loTER.ModifyDate.ToString("yyyy.MM.dd HH:mm:ss") & """"
-            Else
-                lsLine = lsLine & psWinUser & """;" &
-                                  """" & Date.Now.ToString("yyyy.MM.dd HH:mm:ss") & """"
-            End If
+                                   """" & loTER.ModifiedBy & """;" & _
+                                   """" & loTER.ModifyDate.ToString("yyyy.MM.dd HH:mm:ss") & """"
             loSB.AppendLine(lsLine)
         Next
 
@@ -1032,6 +1018,29 @@ Public MustInherit Class BaseInterchangerComplex
 
         TraceLeaveMethods(Me, "")
 
+    End Sub
+
+    ''' <summary>
+    ''' Brings the assessment's data in the database up to the container of a working copy
+    ''' (statistics, users, user groups, references, the record) and saves the record back into
+    ''' the container, as a restore of the working copy does.
+    ''' </summary>
+    Protected Sub UpdateAssessmentFromContainer(poAR As AssessmentsRecord, psAssessmentID As String, poContainer As AuditHandler.Container)
+        poContainer.BuildAssembly() ' Render everything transient 
+
+        ' Update the corresponding data (functions should exist already as every change must be commited to the container, which would fail before)
+        UpdateAssessmentStatistics(poAR, poContainer)
+        UpdateAssessmentUsersStatistics(psAssessmentID, poContainer, True) ' ForceCreation is true, so everthing will be exisinting after this method
+        UpdateAssessmentUserGroupTable(psAssessmentID, poContainer)
+        UpdateAssessmentReferences4Assessment(poAR, poContainer)
+        ' The database is updated before the container is saved and copied. A failure
+        ' after this point leaves these updates in place.
+        UpdateAssessmentRecord(poAR)
+        ' Put the values permanently back in the container
+        poContainer.AssessmentRecord = poAR
+        ' The copy below takes the file from disk, so the save must finish before
+        ' copying.
+        poContainer.SaveContainer(False, Nothing, True, True, False)
     End Sub
 
     ''' <summary>

@@ -78,8 +78,9 @@ Namespace Net.Complex
 
                 Dim oAssessmentsRecord As auditDAO.Records.AssessmentsRecord = SelectAssessmentRecord(Guid.Parse(sAssessmentId))
                 If oAssessmentsRecord Is Nothing Then Throw New Exception(String.Format("ERR_Prüfungsdatensatz '{0}' nicht gefunden", sAssessmentId))
-                Dim sFQAssessmentFile As String = Path.Combine(Interchanger.AssessmentsFolder, sAssessmentId & ".aec")
-                If Not File.Exists(sFQAssessmentFile) Then Throw New Exception(String.Format("ERR_Prüfungsdatei '{0}' ({1}) nicht gefunden", sAssessmentId & ".aec", oAssessmentsRecord.Name))
+                Dim sAssessmentFile As String = GetAssessmentFilename(oAssessmentsRecord.ID)
+                Dim sFQAssessmentFile As String = Path.Combine(Interchanger.AssessmentsFolder, sAssessmentFile)
+                If Not File.Exists(sFQAssessmentFile) Then Throw New Exception(String.Format("ERR_Prüfungsdatei '{0}' ({1}) nicht gefunden", sAssessmentFile, oAssessmentsRecord.Name))
 
                 Dim sWorkingCopyFile As String = Path.Combine(Interchanger.TempFolder, sWorkingCopyName)
                 File.WriteAllBytes(sWorkingCopyFile, New BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64)))
@@ -89,16 +90,8 @@ Namespace Net.Complex
                     Dim oContainer As New AuditHandler.Container
                     oContainer.LoadContainer(False, sWorkingCopyFile, True, Nothing)
                     CopyUserTablesIntoContainer(oContainer)
-                    oContainer.BuildAssembly()
-
-                    UpdateAssessmentStatistics(oAssessmentsRecord, oContainer)
-                    UpdateAssessmentUsersStatistics(sAssessmentId, oContainer, True)
-                    UpdateAssessmentUserGroupTable(sAssessmentId, oContainer)
-                    UpdateAssessmentReferences4Assessment(oAssessmentsRecord, oContainer)
                     oAssessmentsRecord.ModifiedBy = sWinUser
-                    UpdateAssessmentRecord(oAssessmentsRecord)
-                    oContainer.AssessmentRecord = oAssessmentsRecord
-                    oContainer.SaveContainer(False, Nothing, True, True, False)
+                    UpdateAssessmentFromContainer(oAssessmentsRecord, sAssessmentId, oContainer)
                     oContainer = Nothing
 
                     Dim sFQBackupFile As String = Path.Combine(Interchanger.BackupsFolder, sAssessmentId & "_ReplacedAssessment_" & Format(Date.Now, "yyyyMMddhhmmss") & ".aeb")

@@ -96,21 +96,7 @@ Namespace Net.Complex
                         moLogger.Debug("SendResponse.USESERVERPROCESSING: True")
                     End If
 
-                    oSourceContainer.BuildAssembly() ' Render everything transient 
-
-                    ' Update the corresponding data (functions should exist already as every change must be commited to the container, which would fail before)
-                    UpdateAssessmentStatistics(oAssessmentsRecord, oSourceContainer)
-                    UpdateAssessmentUsersStatistics(sAssessmentId, oSourceContainer, True) ' ForceCreation is true, so everthing will be exisinting after this method
-                    UpdateAssessmentUserGroupTable(sAssessmentId, oSourceContainer)
-                    UpdateAssessmentReferences4Assessment(oAssessmentsRecord, oSourceContainer)
-                    ' The database is updated before the container is saved and copied. A failure
-                    ' after this point leaves these updates in place.
-                    UpdateAssessmentRecord(oAssessmentsRecord)
-                    ' Put the values permanently back in the container
-                    oSourceContainer.AssessmentRecord = oAssessmentsRecord
-                    ' The copy below takes the file from disk, so the save must finish before
-                    ' copying.
-                    oSourceContainer.SaveContainer(False, Nothing, True, True, False)
+                    UpdateAssessmentFromContainer(oAssessmentsRecord, sAssessmentId, oSourceContainer)
                     oSourceContainer = Nothing
 
                     ' Okay, lets copy it

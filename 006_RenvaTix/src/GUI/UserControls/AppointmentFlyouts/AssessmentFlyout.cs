@@ -19,21 +19,7 @@ namespace RenvaTix.GUI.UserControls.AppointmentFlyouts
             AssessmentsRecord loAR = (AssessmentsRecord)poFD.Appointment.CustomFields["ASSESSMENT"];
             lblSubject.Text = loAR.Name;
             slReminderLabel.Text = loLabels.T_Status + ":";
-            switch (loAR.State)
-            {
-                case AssessmentsRecord.AssessmentState.Activated:
-                    slReminder.Text = loLabels.T_Activated;
-                    break;
-                case AssessmentsRecord.AssessmentState.Completed:
-                    slReminder.Text = loLabels.T_Locked;
-                    break;
-                case AssessmentsRecord.AssessmentState.Created:
-                    slReminder.Text = loLabels.T_Created;
-                    break;
-                default:
-                    slReminder.Text = loLabels.T_Deactivated;
-                    break;
-            }
+            slReminder.Text = GUIStaticMethods.AssessmentStateText(loAR.State);
         }
     }
 }
