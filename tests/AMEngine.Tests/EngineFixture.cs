@@ -1,11 +1,15 @@
 using System;
+using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Reflection;
+using System.Runtime.Serialization;
 using System.Xml.Linq;
 using auditDAO.Records;
+using dorlaVik;
 using Npgsql;
 using Xunit;
 
@@ -27,6 +31,7 @@ public class EngineFixture : IDisposable
 
     public readonly string Folder = Path.Combine(Path.GetTempPath(), "amengine_tests_" + Guid.NewGuid().ToString("N"));
     public readonly string Prefix;
+    public readonly string ArchivesFolder;
     private readonly string msConnectionString;
     private readonly auditService.ServiceHost moHost;
 
@@ -43,11 +48,8 @@ public class EngineFixture : IDisposable
         loBuilder.Database = csDatabase;
         msConnectionString = loBuilder.ConnectionString;
 
-        var loUsers = new auditDAL.Handlers.MSSQLDataHandler<UsersRecord>(msConnectionString);
-        loUsers.BeginTransaction();
-        loUsers.InsertObjects(new[] { new UsersRecord { ID = Guid.NewGuid(), Name = "Tester", Identity = "1|TESTER|M" },
-                                      new UsersRecord { ID = Guid.NewGuid(), Name = "Other", Identity = "1|OTHER|M" } });
-        loUsers.CommitTransaction();
+        Insert(new UsersRecord { ID = Guid.NewGuid(), Name = "Tester", Identity = "1|TESTER|M" },
+               new UsersRecord { ID = Guid.NewGuid(), Name = "Other", Identity = "1|OTHER|M" });
 
         var loPort = new TcpListener(IPAddress.Loopback, 0);
         loPort.Start();
@@ -62,6 +64,7 @@ public class EngineFixture : IDisposable
         loConfig.Save(lsConfig);
         moHost = new auditService.ServiceHost(lsConfig);
         moHost.Start();
+        ArchivesFolder = Path.Combine(Folder, loConfig.Root.Element("Folders").Element("ArchivesFolder").Value);
 
         // The bindings are stored encrypted the way the service reads them (read-only columns for
         // the service's data layer).
@@ -94,9 +97,74 @@ public class EngineFixture : IDisposable
             UserSettings = new PritaNex.UserSettings(),
             DynamicSettings = new PritaNex.DynamicSettings()
         };
+        return NewEngine(loHandler, psCustomer, psWinUser);
+    }
+
+    /// <summary>
+    /// An engine on the settings of poHandler, through its private constructor (what a passed
+    /// InitFramework hands it).
+    /// </summary>
+    public static AMEngine.Engine NewEngine(PritaNex.Handler poHandler, string psCustomer, string psWinUser)
+    {
         ConstructorInfo loConstructor = typeof(AMEngine.Engine).GetConstructor(BindingFlags.NonPublic | BindingFlags.Instance, null,
             new[] { typeof(PritaNex.Handler), typeof(string), typeof(string), typeof(string) }, null);
-        return (AMEngine.Engine)loConstructor.Invoke(new object[] { loHandler, psCustomer, Vendor, psWinUser });
+        return (AMEngine.Engine)loConstructor.Invoke(new object[] { poHandler, psCustomer, Vendor, psWinUser });
+    }
+
+    /// <summary>
+    /// The application licence as loaded after its checks: version 2, no expiry, bound to the
+    /// customer, with these keys.
+    /// </summary>
+    public static PritaNex.ApplicationLicenseHandler Licence(params LicenseKey[] paKeys)
+    {
+        LicenseFile loFile = LicenseFile.CreateNew();
+        loFile.LicenseKeys.Add(new LicenseKey { Name = "License.Version", Value = 2 });
+        loFile.LicenseKeys.AddRange(paKeys);
+        loFile.LicenseBindings = new List<LicenseBinding> { new LicenseBinding { Name = "Company", Value = Customer } };
+        var loLicence = (PritaNex.ApplicationLicenseHandler)FormatterServices.GetUninitializedObject(typeof(PritaNex.ApplicationLicenseHandler));
+        Type loType = typeof(PritaNex.ApplicationLicenseHandler);
+        loType.GetField("_moLicense", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(loLicence, loFile);
+        loType.GetField("_LicenseVersion", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(loLicence, 2.0);
+        loType.GetField("_ExpiryDate", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(loLicence, new DateTime(1900, 1, 1));
+        loType.GetField("_Edition", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(loLicence, "");
+        loType.GetField("_Description", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(loLicence, "");
+        return loLicence;
+    }
+
+    /// <summary>
+    /// Writes test records into the service's database (the data layer encrypts what is stored
+    /// encrypted).
+    /// </summary>
+    public void Insert<T>(params T[] paRecords) where T : auditDAO.Records.Record
+    {
+        var loHandler = new auditDAL.Handlers.MSSQLDataHandler<T>(msConnectionString);
+        loHandler.BeginTransaction();
+        loHandler.InsertObjects(paRecords);
+        loHandler.CommitTransaction();
+    }
+
+    /// <summary>
+    /// A new assessment of a new subject (named like it) through poEngine, from the template an
+    /// empty editor container gives (installed on first use).
+    /// </summary>
+    public AssessmentsRecord NewAssessment(AMEngine.Engine poEngine, string psName, DateTime pdStart, DateTime pdEnd)
+    {
+        TemplatesRecord loTemplate = poEngine.DAOReadAllTemplates().FirstOrDefault();
+        if (loTemplate == null)
+        {
+            Behind.ChecksPassed();
+            string lsFile = Path.Combine(Folder, "Vorlage.aet");
+            using (var loContainer = new AuditHandler.Container())
+            {
+                loContainer.CreateContainer("1.0.0");
+                loContainer.SaveContainerAs(false, lsFile, null, true, true, false);
+            }
+            poEngine.InstallTemplateContainer(lsFile, false, DateTime.Now, Guid.Empty);
+            loTemplate = poEngine.DAOReadAllTemplates().Single();
+        }
+        poEngine.DAOCreateSubject("Gegenstand " + psName, "", Guid.Empty, false);
+        SubjectsRecord loSubject = poEngine.DAOReadSubject("Gegenstand " + psName);
+        return poEngine.CreateAssessment(pdStart, pdEnd, psName, "", loTemplate.ID, loSubject.ID);
     }
 
     private static void Execute(string psConnectionString, string psSql)

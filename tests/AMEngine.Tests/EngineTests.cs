@@ -198,26 +198,5 @@ public class EngineTests
         Assert.Equal(lsSystemFile, moEngine.GetAdditionalArchiveFiles(loAR.ID));
     }
 
-    /// <summary>
-    /// A new assessment of a new subject from a template the editor made and the engine installed.
-    /// </summary>
-    private AssessmentsRecord NewAssessment(string psName)
-    {
-        TemplatesRecord loTemplate = moEngine.DAOReadAllTemplates().FirstOrDefault();
-        if (loTemplate == null)
-        {
-            Behind.ChecksPassed();
-            string lsFile = Path.Combine(moFixture.Folder, "Vorlage.aet");
-            using (var loContainer = new Container())
-            {
-                loContainer.CreateContainer("1.0.0");
-                loContainer.SaveContainerAs(false, lsFile, null, true, true, false);
-            }
-            moEngine.InstallTemplateContainer(lsFile, false, DateTime.Now, Guid.Empty);
-            loTemplate = moEngine.DAOReadAllTemplates().Single();
-        }
-        moEngine.DAOCreateSubject("Gegenstand " + psName, "", Guid.Empty, false);
-        SubjectsRecord loSubject = moEngine.DAOReadSubject("Gegenstand " + psName);
-        return moEngine.CreateAssessment(new DateTime(2024, 3, 1), new DateTime(2024, 3, 31), psName, "", loTemplate.ID, loSubject.ID);
-    }
+    private AssessmentsRecord NewAssessment(string psName) => moFixture.NewAssessment(moEngine, psName, new DateTime(2024, 3, 1), new DateTime(2024, 3, 31));
 }

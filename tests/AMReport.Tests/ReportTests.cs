@@ -27,21 +27,6 @@ public class ReportTests
         new TimeEntriesRecord { ID = Guid.NewGuid(), TaskID = poTask, WinUser = psLogin, UserName = psName, Hours = pdHours, ChargedFlag = pbCharged, DeletedFlag = pbDeleted,
                                 BeginDate = new DateTime(2024, 3, piDay, 8, 0, 0), EndDate = new DateTime(2024, 3, piDay, 16, 0, 0) };
 
-    /// <summary>
-    /// The state a passed licence check leaves: the application licence (version 2) loaded, with
-    /// these add-in keys.
-    /// </summary>
-    private static void SetApplicationLicence(params LicenseKey[] paAddIns)
-    {
-        LicenseFile loFile = LicenseFile.CreateNew();
-        loFile.LicenseKeys.Add(new LicenseKey { Name = "License.Version", Value = 2 });
-        loFile.LicenseKeys.AddRange(paAddIns);
-        var loLicence = (PritaNex.ApplicationLicenseHandler)FormatterServices.GetUninitializedObject(typeof(PritaNex.ApplicationLicenseHandler));
-        typeof(PritaNex.ApplicationLicenseHandler).GetField("_moLicense", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(loLicence, loFile);
-        typeof(PritaNex.ApplicationLicenseHandler).GetField("_LicenseVersion", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(loLicence, 2.0);
-        PritaNex.Handler.ApplicationLicense = loLicence;
-    }
-
     [Fact]
     public void DatasetReport_ShowsTheDatasetsValues_AGroupOnlyItsDates()
     {
@@ -158,7 +143,7 @@ public class ReportTests
     public void UserReport_ShowsAssignmentsGroupsLicences_AndTheLicensedTimeEntriesAndPlanning()
     {
         UsersRecord loUser = AssignedUser("ANNA", "Prüfung Anna");
-        SetApplicationLicence(new LicenseKey { Name = "License.AddIn.IstZeiten", Value = "ANNA" }, new LicenseKey { Name = "License.AddIn.Planung", Value = "ANNA" });
+        PritaNex.Handler.ApplicationLicense = EngineFixture.Licence(new LicenseKey { Name = "License.AddIn.IstZeiten", Value = "ANNA" }, new LicenseKey { Name = "License.AddIn.Planung", Value = "ANNA" });
 
         string lsHtml = File.ReadAllText(new UserReport(loUser, F.Engine, true, true).GenerateReport(F.NewReportDir()));
         foreach (string lsValue in new[] { "Prüfung Anna", "Gruppe Prüfung Anna", "VT Prüfung Anna", "Lizenz Prüfung Anna", L.T_AE_Manager,
@@ -170,7 +155,7 @@ public class ReportTests
     public void UserReport_WithoutTheAddInLicences_HidesTimeEntriesAndPlanning()
     {
         UsersRecord loUser = AssignedUser("ANNA", "Prüfung ohne Add-ins");
-        SetApplicationLicence();
+        PritaNex.Handler.ApplicationLicense = EngineFixture.Licence();
 
         string lsHtml = File.ReadAllText(new UserReport(loUser, F.Engine, false, false).GenerateReport(F.NewReportDir()));
         Assert.Contains("Prüfung ohne Add-ins", lsHtml);

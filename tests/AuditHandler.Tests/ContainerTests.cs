@@ -289,13 +289,5 @@ public class ContainerTests : IDisposable
         Assert.False(loC.HasValidSignatures());
     }
 
-    // A key the test makes itself (its own RSA pair in the key's XML form); no product key.
-    private static VendorKey TestKey()
-    {
-        using (var loRsa = new System.Security.Cryptography.RSACryptoServiceProvider(1024))
-        {
-            string lsXml = "<VendorKey><PK>" + System.Security.SecurityElement.Escape(loRsa.ToXmlString(true)) + "</PK></VendorKey>";
-            return (VendorKey)new System.Xml.Serialization.XmlSerializer(typeof(VendorKey)).Deserialize(new StringReader(lsXml));
-        }
-    }
+    private static VendorKey TestKey() => TestKeys.NewVendorKey<VendorKey>();
 }

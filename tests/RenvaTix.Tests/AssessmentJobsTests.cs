@@ -46,7 +46,7 @@ public class AssessmentJobsTests
             Fill(loDialog, "Prüfung Nord", loSubject, DateTime.Today, DateTime.Today.AddDays(4));
             F.Click("btnOK", loDialog);
         });
-        Done(loCreate);
+        F.Done(loCreate);
         AssessmentsRecord loAR = F.Engine.DAOReadAllAssessments().Single(a => a.Name == "Prüfung Nord");
         Assert.Equal(loSubject.ID, loAR.IdSubject);
         Assert.Equal(DateTime.Today.AddDays(4), loAR.EndDate);
@@ -65,7 +65,7 @@ public class AssessmentJobsTests
             loDialog.dtiEnd.Value = DateTime.Today.AddDays(9);
             F.Click("btnOK", loDialog);
         });
-        Done(loEdit);
+        F.Done(loEdit);
         loAR = F.Engine.DAOReadAssessmentById(loAR.ID);
         Assert.Equal("Prüfung Nord 2026", loAR.Name);
         Assert.Equal(DateTime.Today.AddDays(9), loAR.EndDate);
@@ -74,7 +74,7 @@ public class AssessmentJobsTests
         Select(loAR.ID);
         Task loDelete = F.Begin(() => F.Click("biDeleteAssessment"));
         F.WaitForMessage(DialogResult.Yes);
-        Done(loDelete);
+        F.Done(loDelete);
         Assert.Null(F.Engine.DAOReadAssessmentById(loAR.ID));
         Assert.Null(F.Ui(() => Entry(loAR.ID)));
         Assert.DoesNotContain(F.Ui(() => M.sgAssessments.PrimaryGrid.Rows.Cast<GridRow>().ToList()), r => ((AssessmentsRecord)r.Tag).ID == loAR.ID);
@@ -90,10 +90,10 @@ public class AssessmentJobsTests
         F.Ui(() => Fill(loDialog, " ", loSubject, DateTime.Today, DateTime.Today));
         Task loOK = F.Begin(() => F.Click("btnOK", loDialog));
         Assert.Equal(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_NameMustBeEntered, F.WaitForMessage());
-        Done(loOK);
+        F.Done(loOK);
         Assert.True(F.Ui(() => loDialog.Visible));
         F.Ui(() => F.Click("btnCancel", loDialog));
-        Done(loCreate);
+        F.Done(loCreate);
         Assert.Equal(liCount, F.Engine.DAOReadAllAssessments().Count);
     }
 
@@ -116,19 +116,19 @@ public class AssessmentJobsTests
             loEntry.txtWork.Text = "Belegprüfung";
             F.Click("btnOK", loEntry);
         });
-        Done(loCreate);
+        F.Done(loCreate);
         TimeEntriesRecord loWritten = F.Engine.TimeEntriesRead(loAR.ID).Single();
         Assert.Equal(ManagerFixture.WinUser, loWritten.WinUser);
         Assert.Equal(6.5, loWritten.Hours);
         Assert.Equal("Belegprüfung", loWritten.Description);
         F.Ui(() => F.Click("btnCancel", loDialog));
-        Done(loDialogTask);
+        F.Done(loDialogTask);
 
         loDialogTask = F.Begin(() => F.Click("biAssessmentTimeEntries"));
         loDialog = F.WaitForForm<frmTimeEntriesDialog>();
         Assert.Equal("Belegprüfung", F.Ui(() => loDialog.lvTimeEntries.Items.Cast<ListViewItem>().Single().SubItems[5].Text));
         F.Ui(() => F.Click("btnCancel", loDialog));
-        Done(loDialogTask);
+        F.Done(loDialogTask);
     }
 
     [Fact]
@@ -138,7 +138,7 @@ public class AssessmentJobsTests
         Select(loAR.ID);
         Task loLock = F.Begin(() => F.Click("biAssessmentLock"));
         string lsQuestion = F.WaitForMessage(DialogResult.Yes);
-        Done(loLock);
+        F.Done(loLock);
         // The question names the assessment once; the paragraph break stands between its sentences.
         Assert.Single(lsQuestion.Split(new[] { "Prüfung Archiv" }, StringSplitOptions.None).Skip(1));
         Assert.Equal(AssessmentsRecord.AssessmentState.Completed, F.Engine.DAOReadAssessmentById(loAR.ID).State);
@@ -146,7 +146,7 @@ public class AssessmentJobsTests
         Select(loAR.ID);
         Task loArchive = F.Begin(() => F.Click("biAssessmentArchive"));
         F.WaitForMessage(DialogResult.Yes);
-        Done(loArchive);
+        F.Done(loArchive);
         Assert.Null(F.Engine.DAOReadAssessmentById(loAR.ID));
         Assert.Null(F.Ui(() => Entry(loAR.ID)));
         Assert.Contains(F.Ui(() => M.advArchivesTree.Nodes[0].Nodes.Cast<Node>().Select(n => n.Text).ToList()), t => t == "Prüfung Archiv");
@@ -158,7 +158,7 @@ public class AssessmentJobsTests
         AssessmentsRecord loOne = F.NewAssessment("Prüfung Filter Eins", DateTime.Today, DateTime.Today);
         AssessmentsRecord loTwo = Shown(F.NewAssessment("Prüfung Filter Zwei", DateTime.Today, DateTime.Today));
         F.Ui(() => F.Click("biListView"));
-        Done(F.Begin(() => F.Click("biRefreshWS")));
+        F.Done(F.Begin(() => F.Click("biRefreshWS")));
         F.Ui(() => M.txtFilter.Text = "filter zwei");
         Assert.Equal("Eins: -/-, Zwei: list/calendar", Shows(loOne.ID, loTwo.ID));
         F.Ui(() => F.Click("btnClearFilter"));
@@ -188,16 +188,10 @@ public class AssessmentJobsTests
         // The grid's window stands inside the dialog (it is made with the dialog, not before it).
         Assert.True(F.Ui(() => loDialog.RectangleToScreen(loDialog.ClientRectangle).Contains(loDialog.SuperGrid.PointToScreen(Point.Empty))));
         F.Ui(() => F.Click("btnClose", loDialog));
-        Done(loOpen);
+        F.Done(loOpen);
     }
 
     #region Helpers
-
-    private void Done(Task poTask)
-    {
-        F.WaitUntil(() => poTask.IsCompleted, "the command to end");
-        poTask.Wait();
-    }
 
     private SubjectsRecord Subject(string psName)
     {
@@ -223,7 +217,7 @@ public class AssessmentJobsTests
     private AssessmentsRecord Shown(AssessmentsRecord poAR)
     {
         F.Engine.UnLock(AMEngine.Engine.LockTarget.Assessment, poAR.ID, "", true);
-        Done(F.Begin(() => F.Click("biRefreshWS")));
+        F.Done(F.Begin(() => F.Click("biRefreshWS")));
         Assert.NotNull(F.Ui(() => Entry(poAR.ID)));
         return poAR;
     }

@@ -110,32 +110,11 @@ public class ManagerFixture : IDisposable
         loHandler.UserSettings.LanguageFile = loHandler.SystemSettings.DefaultLanguageFile;
         loHandler.UserSettings.FeatureFile = loHandler.SystemSettings.DefaultFeatureFile;
         SetStatic("_IconHandler", new PritaNex.IconHandler(Path.Combine(lsStartup, "repository", "icons")));
-        PritaNex.Handler.ApplicationLicense = Licence(new LicenseKey { Name = "License.AddIn.Planung", Value = WinUser },
+        PritaNex.Handler.ApplicationLicense = EngineFixture.Licence(new LicenseKey { Name = "License.AddIn.Planung", Value = WinUser },
                                                       new LicenseKey { Name = "License.AddIn.IstZeiten", Value = WinUser },
                                                       new LicenseKey { Name = "License.AddIn.DKR", Value = WinUser });
 
-        ConstructorInfo loConstructor = typeof(AMEngine.Engine).GetConstructor(BindingFlags.NonPublic | BindingFlags.Instance, null,
-            new[] { typeof(PritaNex.Handler), typeof(string), typeof(string), typeof(string) }, null);
-        return (AMEngine.Engine)loConstructor.Invoke(new object[] { loHandler, EngineFixture.Customer, EngineFixture.Vendor, WinUser });
-    }
-
-    /// <summary>
-    /// The application licence as loaded after its checks: version 2, no expiry, bound to the
-    /// customer, with these keys.
-    /// </summary>
-    public static PritaNex.ApplicationLicenseHandler Licence(params LicenseKey[] paKeys)
-    {
-        LicenseFile loFile = LicenseFile.CreateNew();
-        loFile.LicenseKeys.Add(new LicenseKey { Name = "License.Version", Value = 2 });
-        loFile.LicenseKeys.AddRange(paKeys);
-        loFile.LicenseBindings = new List<LicenseBinding> { new LicenseBinding { Name = "Company", Value = EngineFixture.Customer } };
-        var loLicence = (PritaNex.ApplicationLicenseHandler)FormatterServices.GetUninitializedObject(typeof(PritaNex.ApplicationLicenseHandler));
-        Type loType = typeof(PritaNex.ApplicationLicenseHandler);
-        loType.GetField("_moLicense", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(loLicence, loFile);
-        loType.GetField("_LicenseVersion", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(loLicence, 2.0);
-        loType.GetField("_ExpiryDate", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(loLicence, new DateTime(1900, 1, 1));
-        loType.GetField("_Edition", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(loLicence, "");
-        return loLicence;
+        return EngineFixture.NewEngine(loHandler, EngineFixture.Customer, WinUser);
     }
 
     private static T Load<T>(string psFile)
@@ -150,28 +129,9 @@ public class ManagerFixture : IDisposable
     #region For the tests
 
     /// <summary>
-    /// A new assessment of a new subject (named like it) through the engine, from the template an
-    /// empty editor container gives (installed on first use).
+    /// A new assessment of a new subject (named like it) through the engine.
     /// </summary>
-    public AssessmentsRecord NewAssessment(string psName, DateTime pdStart, DateTime pdEnd)
-    {
-        TemplatesRecord loTemplate = Engine.DAOReadAllTemplates().FirstOrDefault();
-        if (loTemplate == null)
-        {
-            Behind.ChecksPassed();
-            string lsFile = Path.Combine(Service.Folder, "Vorlage.aet");
-            using (var loContainer = new AuditHandler.Container())
-            {
-                loContainer.CreateContainer("1.0.0");
-                loContainer.SaveContainerAs(false, lsFile, null, true, true, false);
-            }
-            Engine.InstallTemplateContainer(lsFile, false, DateTime.Now, Guid.Empty);
-            loTemplate = Engine.DAOReadAllTemplates().Single();
-        }
-        Engine.DAOCreateSubject("Gegenstand " + psName, "", Guid.Empty, false);
-        SubjectsRecord loSubject = Engine.DAOReadSubject("Gegenstand " + psName);
-        return Engine.CreateAssessment(pdStart, pdEnd, psName, "", loTemplate.ID, loSubject.ID);
-    }
+    public AssessmentsRecord NewAssessment(string psName, DateTime pdStart, DateTime pdEnd) => Service.NewAssessment(Engine, psName, pdStart, pdEnd);
 
     /// <summary>
     /// Runs on the window's thread and waits for it; exceptions come back to the test.
@@ -201,6 +161,15 @@ public class ManagerFixture : IDisposable
             try { poAction(); loDone.SetResult(true); } catch (Exception ex) { loDone.SetException(ex); }
         }));
         return loDone.Task;
+    }
+
+    /// <summary>
+    /// Waits for a command started with Begin to end (failing with the open message box's text).
+    /// </summary>
+    public void Done(Task poTask)
+    {
+        WaitUntil(() => poTask.IsCompleted, "the command to end");
+        poTask.Wait();
     }
 
     /// <summary>
@@ -236,17 +205,6 @@ public class ManagerFixture : IDisposable
             if (loProperty != null) return (T)loProperty.GetValue(poObject);
         }
         throw new MissingMemberException(poObject.GetType().Name, psName);
-    }
-
-    /// <summary>
-    /// Calls a method (any visibility) of the main window or of poObject on the window's thread.
-    /// </summary>
-    public object Call(string psName, object poObject = null, params object[] paArgs)
-    {
-        poObject = poObject ?? Main;
-        MethodInfo loMethod = poObject.GetType().GetMethods(BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance)
-            .First(m => m.Name == psName && m.GetParameters().Length == paArgs.Length);
-        return Ui(() => loMethod.Invoke(poObject, paArgs));
     }
 
     /// <summary>
@@ -300,17 +258,6 @@ public class ManagerFixture : IDisposable
             }
             Thread.Sleep(100);
         }
-    }
-
-    /// <summary>
-    /// A screenshot of the (virtual) display into psFile (png), for trying by hand; imagemagick's
-    /// import. Not for assertions.
-    /// </summary>
-    public void Screenshot(string psFile)
-    {
-        Ui(() => Application.DoEvents());
-        using (var loImport = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("import", "-window root \"" + psFile + "\"") { UseShellExecute = false }))
-            loImport.WaitForExit();
     }
 
     #endregion

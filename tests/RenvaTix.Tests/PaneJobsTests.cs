@@ -52,7 +52,7 @@ public class PaneJobsTests : IDisposable
         Select(M.advSubjectsTree, "Firma Nord");
         Task loDelete = F.Begin(() => F.Click("biDeleteSubjectOrGroup"));
         F.WaitForMessage(DialogResult.Yes);
-        Done(loDelete);
+        F.Done(loDelete);
         Assert.Null(F.Engine.DAOReadSubject("Firma Nord"));
     }
 
@@ -65,10 +65,10 @@ public class PaneJobsTests : IDisposable
         F.Ui(() => loDialog.txtName.Text = "");
         Task loOK = F.Begin(() => F.Click("btnOK", loDialog));
         Assert.Equal(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_NameMustBeEntered, F.WaitForMessage());
-        Done(loOK);
+        F.Done(loOK);
         Assert.True(F.Ui(() => loDialog.Visible));
         F.Ui(() => F.Click("btnCancel", loDialog));
-        Done(loCreate);
+        F.Done(loCreate);
     }
 
     [Fact]
@@ -86,14 +86,14 @@ public class PaneJobsTests : IDisposable
             F.Click("btnAdd2Group", loDialog);
             F.Click("btnOK", loDialog);
         });
-        Done(loAdd);
+        F.Done(loAdd);
         UsergroupsRecord loGroup = F.Engine.DAOReadUsergroup("Prüfteam");
         Assert.Equal(new[] { "OTHER" }, F.Engine.DAOReadUsergroupUsers(loGroup.ID).Select(u => F.Engine.DAOReadUser(u.idUser).WinLogin));
 
         SelectRow<UsergroupsRecord>(M.sgUsergroups, g => g.ID == loGroup.ID);
         Task loDelete = F.Begin(() => F.Click("biDeleteUsergroup"));
         F.WaitForMessage(DialogResult.Yes);
-        Done(loDelete);
+        F.Done(loDelete);
         Assert.Null(F.Engine.DAOReadUsergroup("Prüfteam"));
     }
 
@@ -104,10 +104,7 @@ public class PaneJobsTests : IDisposable
     [Fact]
     public void Users_ShowInactive_ListsTheInactiveUser_WhomDeleteInactiveRemoves()
     {
-        var loUsers = new auditDAL.Handlers.MSSQLDataHandler<UsersRecord>(ServiceInterchanger.Interchangers.Interchanger.MSSQLConnectionString);
-        loUsers.BeginTransaction();
-        loUsers.InsertObjects(new[] { new UsersRecord { ID = Guid.NewGuid(), Name = "Ehemalig", Identity = "0|GONE|M" } });
-        loUsers.CommitTransaction();
+        F.Service.Insert(new UsersRecord { ID = Guid.NewGuid(), Name = "Ehemalig", Identity = "0|GONE|M" });
         Pane(M.dciUsers);
         F.Ui(() => F.Click("biRefreshUsers"));
         Assert.DoesNotContain(Rows<UsersRecord>(M.sgUsers), u => u.WinLogin == "GONE");
@@ -118,7 +115,7 @@ public class PaneJobsTests : IDisposable
         Assert.True(F.Ui(() => M.biDeleteInactiveUsers.Enabled));
         Task loDelete = F.Begin(() => F.Click("biDeleteInactiveUsers"));
         F.WaitForMessage(DialogResult.Yes);
-        Done(loDelete);
+        F.Done(loDelete);
         Assert.Null(F.Engine.DAOReadUser("GONE"));
 
         F.Ui(() => F.Click("chkShowInactiveUsers"));
@@ -138,20 +135,20 @@ public class PaneJobsTests : IDisposable
         Task loInstall = F.Begin(() => F.Click("biInstallTemplate"));
         AnswerFileDialog(lsOwn);
         Assert.Contains("Vorlage Kunde", F.WaitForMessage());
-        Done(loInstall);
+        F.Done(loInstall);
         TemplatesRecord loTemplate = F.Engine.DAOReadAllTemplates().Single(t => t.Name == "Vorlage Kunde");
         Assert.Contains(Rows<TemplatesRecord>(M.sgTemplates), t => t.ID == loTemplate.ID);
 
         loInstall = F.Begin(() => F.Click("biInstallTemplate"));
         AnswerFileDialog(lsForeign);
         Assert.Contains("Prüfgesellschaft", F.WaitForMessage());
-        Done(loInstall);
+        F.Done(loInstall);
         Assert.DoesNotContain(F.Engine.DAOReadAllTemplates(), t => t.Name == "Vorlage Fremd");
 
         SelectRow<TemplatesRecord>(M.sgTemplates, t => t.ID == loTemplate.ID);
         Task loUninstall = F.Begin(() => F.Click("biDeleteTemplate"));
         F.WaitForMessage(DialogResult.Yes);
-        Done(loUninstall);
+        F.Done(loUninstall);
         Assert.DoesNotContain(F.Engine.DAOReadAllTemplates(), t => t.ID == loTemplate.ID);
     }
 
@@ -163,7 +160,7 @@ public class PaneJobsTests : IDisposable
         Task loCreate = F.Begin(() => F.Click("biCreateDatasetsGroup"));
         frmDatasetCUDialog loDialog = F.WaitForForm<frmDatasetCUDialog>();
         F.Ui(() => { loDialog.txtName.Text = "Werte 2024"; F.Click("btnOK", loDialog); });
-        Done(loCreate);
+        F.Done(loCreate);
 
         var loSeries = new AuditData.Merge.Series.ValuesSeries { Name = "Bilanz", Description = "aus Datei" };
         loSeries.Actions.Add(new AuditData.Merge.Actions.ValueAction());
@@ -173,7 +170,7 @@ public class PaneJobsTests : IDisposable
         Task loInstall = F.Begin(() => F.Click("biInstallDatasetFromFile"));
         AnswerFileDialog(lsFile);
         Assert.Contains("Bilanz", F.WaitForMessage());
-        Done(loInstall);
+        F.Done(loInstall);
 
         DatasetsRecord loGroup = F.Engine.DAOReadAllDatasets().Single(d => d.Name == "Werte 2024" && d.IsGroup);
         DatasetsRecord loValues = F.Engine.DAOReadDataset("Bilanz", loGroup.ID, F.Engine.AppHandler.BrandingSettings.ValueSetFileExtension, false);
@@ -201,7 +198,7 @@ public class PaneJobsTests : IDisposable
         {
             Task loSelect = F.Begin(() => F.Click(loFile.Item1, loDialog));
             AnswerFileDialog(loFile.Item2);
-            Done(loSelect);
+            F.Done(loSelect);
         }
         F.Ui(() => F.Click("btnPrepare", loDialog));
         string lsName = L.T_BookingsDatasetRootPoint + "_2023";
@@ -209,9 +206,9 @@ public class PaneJobsTests : IDisposable
 
         Task loInstall = F.Begin(() => F.Click("btnInstallActionset", loDialog));
         Assert.Contains(lsName, F.WaitForMessage());
-        Done(loInstall);
+        F.Done(loInstall);
         F.Ui(() => loDialog.Close());
-        Done(loImport);
+        F.Done(loImport);
         Assert.Equal((int)BaseInterchangerComplex.DatasetContentType.Values,
             F.Engine.DAOReadDataset(lsName, Guid.Empty, F.Engine.AppHandler.BrandingSettings.ValueSetFileExtension, false).Type);
     }
@@ -238,9 +235,9 @@ public class PaneJobsTests : IDisposable
         Task loInstall = F.Begin(() => F.Click("btnInstall", loDialog));
         F.WaitForMessage(DialogResult.Yes);
         Assert.Contains("nicht signiert", F.WaitForMessage());
-        Done(loInstall);
+        F.Done(loInstall);
         F.Ui(() => loDialog.Close());
-        Done(loOpen);
+        F.Done(loOpen);
         Assert.DoesNotContain(F.Engine.DAOReadAllDatasets(), d => d.Name.EndsWith(loAssessment.Name));
     }
 
@@ -260,16 +257,16 @@ public class PaneJobsTests : IDisposable
 
         Task loAttach = F.Begin(() => loDialog.biAddFile.RaiseClick());
         AnswerFileDialog(lsReport);
-        Done(loAttach);
+        F.Done(loAttach);
         Assert.EndsWith("|Bericht.txt", F.Engine.GetAdditionalArchiveFiles(loArchive.ID));
         Assert.Equal("Bericht.txt", F.Ui(() => loDialog.lvArchiveFiles.SelectedItems[0].Text));
 
         Task loDelete = F.Begin(() => loDialog.biDeleteFiles.RaiseClick());
         F.WaitForMessage(DialogResult.Yes);
-        Done(loDelete);
+        F.Done(loDelete);
         Assert.DoesNotContain("Bericht.txt", F.Engine.GetAdditionalArchiveFiles(loArchive.ID));
         F.Ui(() => F.Click("btnCancel", loDialog));
-        Done(loEdit);
+        F.Done(loEdit);
     }
 
     [Fact]
@@ -298,9 +295,6 @@ public class PaneJobsTests : IDisposable
             loCommand.Parameters.AddWithValue("version", "1.0");
             loCommand.ExecuteNonQuery();
         }
-        // The loaded licence's description (none in the test's licence) is shown in the dialog.
-        FieldInfo loDescription = typeof(PritaNex.ApplicationLicenseHandler).GetField("_Description", BindingFlags.NonPublic | BindingFlags.Instance);
-        loDescription.SetValue(PritaNex.Handler.ApplicationLicense, loDescription.GetValue(PritaNex.Handler.ApplicationLicense) ?? "");
         try
         {
             Task loSettings = F.Begin(() => F.Click("biApplicationSettings"));
@@ -317,7 +311,7 @@ public class PaneJobsTests : IDisposable
             Assert.True(F.Ui(() => loDialog.Visible));
 
             F.Ui(() => { SetProperty(loDialog.pgUserSettings, L.T_ManualProxyAddress, ""); F.Click("btnClose", loDialog); });
-            Done(loSettings);
+            F.Done(loSettings);
             Assert.Equal(30, F.Engine.AppHandler.UserSettings.RefreshIntervall);
             Assert.Equal(30000, F.Ui(() => M.moRefreshTimer.Interval));
         }
@@ -355,15 +349,6 @@ public class PaneJobsTests : IDisposable
     }
 
     #region Helpers
-
-    /// <summary>
-    /// Waits for a command started with Begin to end (failing with the open message box's text).
-    /// </summary>
-    private void Done(Task poTask)
-    {
-        F.WaitUntil(() => poTask.IsCompleted, "the command to end");
-        poTask.Wait();
-    }
 
     private void Pane(DockContainerItem poPane) => F.Ui(() => poPane.Selected = true);
 
@@ -420,7 +405,7 @@ public class PaneJobsTests : IDisposable
         Task loCreate = F.Begin(() => F.Click(psButton));
         frmSubjectCUDialog loDialog = F.WaitForForm<frmSubjectCUDialog>();
         F.Ui(() => { loDialog.txtName.Text = psName; F.Click("btnOK", loDialog); });
-        Done(loCreate);
+        F.Done(loCreate);
     }
 
     /// <summary>

@@ -11,15 +11,7 @@ using Xunit;
 
 public class ItemStoreTests
 {
-    // A vendor key the test makes itself (its own RSA pair in the key's XML form); no product key.
-    static VendorKey NewTestKey()
-    {
-        using (var loRsa = new RSACryptoServiceProvider(1024))
-        {
-            string lsXml = "<VendorKey><PK>" + SecurityElement.Escape(loRsa.ToXmlString(true)) + "</PK></VendorKey>";
-            return (VendorKey)new XmlSerializer(typeof(VendorKey)).Deserialize(new StringReader(lsXml));
-        }
-    }
+    static VendorKey NewTestKey() => TestKeys.NewVendorKey<VendorKey>();
 
     static string NewStoreFile()
     {

@@ -10,15 +10,7 @@ using Xunit;
 
 public class KeyRegistryTests
 {
-    // A vendor key the test makes itself (its own RSA pair in the key's XML form); no product key.
-    static VendorKey NewTestKey()
-    {
-        using (var loRsa = new RSACryptoServiceProvider(1024))
-        {
-            string lsXml = "<VendorKey><PK>" + SecurityElement.Escape(loRsa.ToXmlString(true)) + "</PK></VendorKey>";
-            return (VendorKey)new XmlSerializer(typeof(VendorKey)).Deserialize(new StringReader(lsXml));
-        }
-    }
+    static VendorKey NewTestKey() => TestKeys.NewVendorKey<VendorKey>();
 
     [Fact]
     public void WithoutKeyListBesideTheAssembly_LoadingIsRefused_AndStaysRefused()

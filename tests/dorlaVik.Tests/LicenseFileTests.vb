@@ -7,12 +7,8 @@ Imports Xunit
 
 Public Class LicenseFileTests
 
-    ' A vendor key the test makes itself (its own RSA pair in the key's XML form); no product key.
     Private Shared Function NewTestKey() As VendorKey
-        Using loRsa As New RSACryptoServiceProvider(1024)
-            Dim lsXml = "<VendorKey><PK>" & SecurityElement.Escape(loRsa.ToXmlString(True)) & "</PK></VendorKey>"
-            Return CType(New XmlSerializer(GetType(VendorKey)).Deserialize(New StringReader(lsXml)), VendorKey)
-        End Using
+        Return NewVendorKey(Of VendorKey)()
     End Function
 
     Private Shared Function NewTempDir() As String
