@@ -8,6 +8,14 @@ using System.Net.Sockets;
 using System.Reflection;
 using System.Runtime.Serialization;
 using System.Xml.Linq;
+using AuditData.DatastoreItems;
+using AuditData.DatastoreItems.Branches;
+using AuditData.DatastoreItems.ClassElements;
+using AuditData.DatastoreItems.Contents;
+using AuditData.TreeNodes;
+using AuditData.TreeNodes.Branches;
+using AuditData.TreeNodes.ClassElements;
+using AuditData.TreeNodes.Contents;
 using auditDAO.Records;
 using dorlaVik;
 using Npgsql;
@@ -144,27 +152,63 @@ public class EngineFixture : IDisposable
     }
 
     /// <summary>
-    /// A new assessment of a new subject (named like it) through poEngine, from the template an
-    /// empty editor container gives (installed on first use).
+    /// The template new assessments are made from: the signed one of SignedTemplateFile, installed
+    /// through the engine on first use unless a test installed it before (as the manager's fixture
+    /// does through the Templates pane).
+    /// </summary>
+    public TemplatesRecord Template;
+
+    /// <summary>
+    /// A new assessment of a new subject (named like it) through poEngine, from Template.
     /// </summary>
     public AssessmentsRecord NewAssessment(AMEngine.Engine poEngine, string psName, DateTime pdStart, DateTime pdEnd)
     {
-        TemplatesRecord loTemplate = poEngine.DAOReadAllTemplates().FirstOrDefault();
-        if (loTemplate == null)
+        if (Template == null)
         {
-            Behind.ChecksPassed();
-            string lsFile = Path.Combine(Folder, "Vorlage.aet");
-            using (var loContainer = new AuditHandler.Container())
-            {
-                loContainer.CreateContainer("1.0.0");
-                loContainer.SaveContainerAs(false, lsFile, null, true, true, false);
-            }
-            poEngine.InstallTemplateContainer(lsFile, false, DateTime.Now, Guid.Empty);
-            loTemplate = poEngine.DAOReadAllTemplates().Single();
+            poEngine.InstallTemplateContainer(SignedTemplateFile(), false, DateTime.Now, Guid.Empty);
+            Template = poEngine.DAOReadAllTemplates().Single(t => t.Name == "Vorlage");
         }
         poEngine.DAOCreateSubject("Gegenstand " + psName, "", Guid.Empty, false);
         SubjectsRecord loSubject = poEngine.DAOReadSubject("Gegenstand " + psName);
-        return poEngine.CreateAssessment(pdStart, pdEnd, psName, "", loTemplate.ID, loSubject.ID);
+        return poEngine.CreateAssessment(pdStart, pdEnd, psName, "", Template.ID, loSubject.ID);
+    }
+
+    /// <summary>
+    /// The template "Vorlage" as the customer's editor leaves it (its checks passed): class "Firma"
+    /// with the numeric variable "Umsatz" (250), and chapter "Ergebnis" whose paragraph holds the
+    /// text "Umsatz im Bild:" and the column chart "Umsatzentwicklung" (data point "2024", series
+    /// "Umsatz" showing the variable). Signed with Behind.VendorKey, the customer's key that the
+    /// loaded key list names, through the container's own SignAll, and saved with its installable
+    /// state checked (compiled). Returns the file.
+    /// </summary>
+    public string SignedTemplateFile()
+    {
+        Behind.ChecksPassed();
+        string lsFile = Path.Combine(Folder, "Vorlage.aet");
+        using (var loC = new AuditHandler.Container())
+        {
+            T Add<T>(BaseBranchNode poParent, Type poItemType, string psText) where T : BaseNode
+            {
+                BaseItem loItem = loC.DatastoreHandler.CreateNewItem(poItemType);
+                loItem.Name = loItem.Text = psText;
+                var loNode = (T)loItem.CreateNewDeclarationNode();
+                poParent.AddNode(loNode);
+                return loNode;
+            }
+            loC.CreateContainer("1.0.0");
+            loC.TemplateRecord.Name = loC.TemplateRecord.Identity = "Vorlage";
+            var loRevenue = Add<NumericVariableNode>(Add<ClassNode>(loC.ClasstreeHandler.RootNode, typeof(ClassItem), "Firma"), typeof(NumericVariableItem), "Umsatz");
+            loRevenue.Item.Assignment = new ClassVariableAssignment { Value = 250m };
+            var loParagraph = Add<ParagraphNode>(Add<ChapterNode>(loC.DocumentTreeHandler.RootNode, typeof(ChapterItem), "Ergebnis"), typeof(ParagraphItem), "Absatz");
+            Add<TextNode>(loParagraph, typeof(TextItem), "Umsatz im Bild:");
+            var loChart = Add<ChartNode>(loParagraph, typeof(ChartItem), "Umsatzentwicklung");
+            Add<ChartDatapointNode>(loChart, typeof(ChartDatapointItem), "2024");
+            Add<ChartSeriesNode>(loChart, typeof(ChartSeriesItem), "Umsatz").AddNode(loRevenue.Item.CreateNewReferenceNode());
+            Behind.VendorKey.Owner = new OwnerKeyInfo { Company = Customer };
+            loC.SignAll(null, Behind.VendorKey, "1.0.0", 2, false, true);
+            loC.SaveContainerAs(false, lsFile, null, true);
+        }
+        return lsFile;
     }
 
     private static void Execute(string psConnectionString, string psSql)

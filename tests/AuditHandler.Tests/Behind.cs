@@ -11,11 +11,17 @@ using ValbeTo.Helper;
 
 /// <summary>
 /// The state the product's checks leave once they are passed, set up by the tests only: the vendor-key
-/// list loaded (empty, so no vendor key is known to it) and the editor's application and branding
-/// licences loaded with their company binding. No key, key list or licence file is made.
+/// list loaded, naming one key, the test's own VendorKey (a customer's key), and the editor's
+/// application and branding licences loaded with their company binding. No product key, key list
+/// or licence file is made.
 /// </summary>
 internal static class Behind
 {
+    /// <summary>
+    /// The test's own vendor key, which the loaded key list names: templates signed with it pass the
+    /// signature check.
+    /// </summary>
+    public static readonly VendorKey VendorKey = TestKeys.NewVendorKey<VendorKey>();
     private static readonly object _Lock = new object();
     private static bool _Done;
 
@@ -27,7 +33,8 @@ internal static class Behind
             Type loType = typeof(PublicVendorKeyRegistry);
             Type loListType = loType.GetNestedType("KeyList");
             object loList = loListType.GetConstructors(BindingFlags.NonPublic | BindingFlags.Instance)[0]
-                .Invoke(new object[] { new PublicVendorKeyRegistry.Entry[0], new PublicVendorKeyRegistry.KeyListInfo { Version = 1 }, PublicVendorKeyRegistry.DefaultKeysFilePath, null });
+                .Invoke(new object[] { new[] { new PublicVendorKeyRegistry.Entry(PublicVendorKeyRegistry.KeyStatus.Active, PublicVendorKeyRegistry.VendorType.Customer,
+                    "Prüfschlüssel", Guid.NewGuid().ToString(), VendorKey.GetPublicKey()) }, new PublicVendorKeyRegistry.KeyListInfo { Version = 1 }, PublicVendorKeyRegistry.DefaultKeysFilePath, null });
             Delegate loFactory = Expression.Lambda(typeof(Func<>).MakeGenericType(loListType), Expression.Constant(loList, loListType)).Compile();
             var loRsa = new RSACryptoServiceProvider();
             loRsa.FromXmlString(DLLCustomPart.AuditSuiteApplicationMasterKey);

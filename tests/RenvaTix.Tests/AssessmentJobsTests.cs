@@ -206,7 +206,7 @@ public class AssessmentJobsTests
     {
         poDialog.txtName.Text = psName;
         poDialog.cboSubject.SelectedItem = poDialog.cboSubject.Items.Cast<ComboItem>().First(i => ((SubjectsRecord)i.Tag).ID == poSubject.ID);
-        poDialog.cboTemplate.SelectedItem = poDialog.cboTemplate.Items.Cast<ComboItem>().First(i => ((TemplatesRecord)i.Tag).ID == F.StartAssessment.IdTemplate);
+        poDialog.cboTemplate.SelectedItem = poDialog.cboTemplate.Items.Cast<ComboItem>().First(i => ((TemplatesRecord)i.Tag).ID == F.Service.Template.ID);
         poDialog.dtiStart.Value = pdStart;
         poDialog.dtiEnd.Value = pdEnd;
     }

@@ -30,10 +30,6 @@ public class ManagerFixture : IDisposable
     public readonly EngineFixture Service = new EngineFixture();
     public AMEngine.Engine Engine { get; private set; }
     public frmMain Main { get; private set; }
-    /// <summary>
-    /// An assessment of this month, made through the engine before the window came up.
-    /// </summary>
-    public AssessmentsRecord StartAssessment { get; private set; }
 
     private Thread moUiThread;
     private Control moInvoker;
@@ -49,7 +45,6 @@ public class ManagerFixture : IDisposable
                 moInvoker = new Control();
                 moInvoker.CreateControl();
                 Engine = ChecksPassed();
-                StartAssessment = NewAssessment("Prüfung Start", DateTime.Today.AddDays(-2), DateTime.Today.AddDays(5));
             }
             catch (Exception ex)
             {
@@ -63,6 +58,23 @@ public class ManagerFixture : IDisposable
         loReady.Wait();
         if (loError != null) throw loError;
         Main = StartWindow();
+        InstallTemplate();
+    }
+
+    /// <summary>
+    /// The signed template of EngineFixture.SignedTemplateFile, installed as its user installs it
+    /// (Templates pane, Install, file dialog); the tests' assessments are made from it.
+    /// </summary>
+    private void InstallTemplate()
+    {
+        string lsFile = Service.SignedTemplateFile();
+        Ui(() => Main.dciTemplates.Selected = true);
+        Task loInstall = Begin(() => Click("biInstallTemplate"));
+        AnswerFileDialog(lsFile);
+        Assert.Contains("'Vorlage'", WaitForMessage());
+        Done(loInstall);
+        Service.Template = Engine.DAOReadAllTemplates().Single(t => t.Name == "Vorlage");
+        Ui(() => Main.dciAssessments.Selected = true);
     }
 
     /// <summary>
@@ -215,6 +227,17 @@ public class ManagerFixture : IDisposable
         T loForm = null;
         WaitUntil(() => (loForm = Ui(() => Application.OpenForms.OfType<T>().FirstOrDefault(f => f.Visible))) != null, typeof(T).Name);
         return loForm;
+    }
+
+    /// <summary>
+    /// Answers the open or save file dialog (Mono's own) with the file psFile.
+    /// </summary>
+    public void AnswerFileDialog(string psFile)
+    {
+        Form loDialog = null;
+        WaitUntil(() => (loDialog = Ui(() => Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Visible && f.GetType().Name == "DialogForm"))) != null, "a file dialog");
+        Ui(() => loDialog.Controls.OfType<ComboBox>().First(c => c.GetType() == typeof(ComboBox) && c.DropDownStyle == ComboBoxStyle.DropDown).Text = psFile);
+        Begin(() => ((Button)loDialog.AcceptButton).PerformClick());
     }
 
     /// <summary>

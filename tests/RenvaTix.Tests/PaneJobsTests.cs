@@ -133,14 +133,14 @@ public class PaneJobsTests : IDisposable
         string lsForeign = TemplateFile("Vorlage Fremd", null);
         Pane(M.dciTemplates);
         Task loInstall = F.Begin(() => F.Click("biInstallTemplate"));
-        AnswerFileDialog(lsOwn);
+        F.AnswerFileDialog(lsOwn);
         Assert.Contains("Vorlage Kunde", F.WaitForMessage());
         F.Done(loInstall);
         TemplatesRecord loTemplate = F.Engine.DAOReadAllTemplates().Single(t => t.Name == "Vorlage Kunde");
         Assert.Contains(Rows<TemplatesRecord>(M.sgTemplates), t => t.ID == loTemplate.ID);
 
         loInstall = F.Begin(() => F.Click("biInstallTemplate"));
-        AnswerFileDialog(lsForeign);
+        F.AnswerFileDialog(lsForeign);
         Assert.Contains("Prüfgesellschaft", F.WaitForMessage());
         F.Done(loInstall);
         Assert.DoesNotContain(F.Engine.DAOReadAllTemplates(), t => t.Name == "Vorlage Fremd");
@@ -168,7 +168,7 @@ public class PaneJobsTests : IDisposable
         File.WriteAllText(lsFile, AMEngine.Helper.StringFunctions.ObjectToString(loSeries));
         Select(M.advDatasetsTree, "Werte 2024");
         Task loInstall = F.Begin(() => F.Click("biInstallDatasetFromFile"));
-        AnswerFileDialog(lsFile);
+        F.AnswerFileDialog(lsFile);
         Assert.Contains("Bilanz", F.WaitForMessage());
         F.Done(loInstall);
 
@@ -197,7 +197,7 @@ public class PaneJobsTests : IDisposable
         foreach (var loFile in new[] { ("btnSelectBookingFile", lsBookings), ("btnSelectAccountsChartFile", lsChart), ("btnSelectCalcFile", lsPositions) })
         {
             Task loSelect = F.Begin(() => F.Click(loFile.Item1, loDialog));
-            AnswerFileDialog(loFile.Item2);
+            F.AnswerFileDialog(loFile.Item2);
             F.Done(loSelect);
         }
         F.Ui(() => F.Click("btnPrepare", loDialog));
@@ -215,11 +215,11 @@ public class PaneJobsTests : IDisposable
 
     /// <summary>
     /// Opened for an assessment (as the calendar's context menu does), the dialog shows it chosen
-    /// with its dataset points; the service refuses to compile the unsigned container the test's
-    /// template gives (the signature check stays in force).
+    /// with its dataset points; Install makes a value set of the chosen point that holds the
+    /// assessment's value (its signed container compiles on the service).
     /// </summary>
     [Fact]
-    public void DatasetFromAssessment_ShowsThePointsOfTheChosenAssessment_AndTheUnsignedContainerIsRefused()
+    public void DatasetFromAssessment_InstallsTheValuesOfTheChosenAssessment()
     {
         AssessmentsRecord loAssessment = F.NewAssessment("Prüfung Datenset", DateTime.Today, DateTime.Today.AddDays(1));
         F.Engine.DeactivateAssessment(F.Engine.DAOReadAssessmentById(loAssessment.ID));
@@ -233,12 +233,15 @@ public class PaneJobsTests : IDisposable
         Assert.Equal(loAssessment.ID, F.Ui(() => ((AssessmentsRecord)loDialog.ctAssessments.SelectedNode.Tag).ID));
 
         Task loInstall = F.Begin(() => F.Click("btnInstall", loDialog));
-        F.WaitForMessage(DialogResult.Yes);
-        Assert.Contains("nicht signiert", F.WaitForMessage());
+        string lsName = F.Ui(() => loDialog.txtDSName.Text);
+        Assert.Contains(lsName, F.WaitForMessage());
         F.Done(loInstall);
         F.Ui(() => loDialog.Close());
         F.Done(loOpen);
-        Assert.DoesNotContain(F.Engine.DAOReadAllDatasets(), d => d.Name.EndsWith(loAssessment.Name));
+        DatasetsRecord loValues = F.Engine.DAOReadAllDatasets().Single(d => d.Name == lsName);
+        string lsFile = Path.Combine(F.Service.Folder, "Werte." + F.Engine.AppHandler.BrandingSettings.ValueSetFileExtension);
+        F.Engine.DownloadDatasetFile(loValues.ID, lsFile);
+        Assert.Contains(">250<", File.ReadAllText(lsFile));
     }
 
     [Fact]
@@ -256,7 +259,7 @@ public class PaneJobsTests : IDisposable
         frmArchiveCUDialog loDialog = F.WaitForForm<frmArchiveCUDialog>();
 
         Task loAttach = F.Begin(() => loDialog.biAddFile.RaiseClick());
-        AnswerFileDialog(lsReport);
+        F.AnswerFileDialog(lsReport);
         F.Done(loAttach);
         Assert.EndsWith("|Bericht.txt", F.Engine.GetAdditionalArchiveFiles(loArchive.ID));
         Assert.Equal("Bericht.txt", F.Ui(() => loDialog.lvArchiveFiles.SelectedItems[0].Text));
@@ -406,17 +409,6 @@ public class PaneJobsTests : IDisposable
         frmSubjectCUDialog loDialog = F.WaitForForm<frmSubjectCUDialog>();
         F.Ui(() => { loDialog.txtName.Text = psName; F.Click("btnOK", loDialog); });
         F.Done(loCreate);
-    }
-
-    /// <summary>
-    /// Answers the open or save file dialog (Mono's own) with the file psFile.
-    /// </summary>
-    private void AnswerFileDialog(string psFile)
-    {
-        Form loDialog = null;
-        F.WaitUntil(() => (loDialog = F.Ui(() => Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Visible && f.GetType().Name == "DialogForm"))) != null, "a file dialog");
-        F.Ui(() => loDialog.Controls.OfType<ComboBox>().First(c => c.GetType() == typeof(ComboBox) && c.DropDownStyle == ComboBoxStyle.DropDown).Text = psFile);
-        F.Begin(() => ((Button)loDialog.AcceptButton).PerformClick());
     }
 
     private static void SetProperty(PropertyGrid poGrid, string psName, object poValue) =>
