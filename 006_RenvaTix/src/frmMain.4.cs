@@ -222,6 +222,7 @@ namespace RenvaTix
             finally
             {
                 ResumeAssessmentsAutoRefresh();
+                PritaNex.Handler.CloseProgress();
                 TraceLeaveMethods(this);
             }
         }

@@ -294,7 +294,7 @@ namespace PritaNex
 					public string T_DatasetContainsNoData="@Die Datei enthält keine Daten.";
 					public string T_NoDatasetName="@Das Datenset hat keinen Namen.";
 					public string T3_DatasetExists="@Es ist bereits ein Datenset des Typs '{0}' mit dem Namen '{1}' ist in der Gruppe '{2}' vorhanden.";
-					public string T_EmptyDataset="@Das zu installierende Datenset des wird keine Werte enthalten.";
+					public string T_EmptyDataset="@Das zu installierende Datenset des Datensetpunkts '{0}' wird keine Werte enthalten.";
 					public string T_NoPositions="@Keine Buchungspositionen gefunden.";
 					public string T_YearsCount="@Die Buchungsdatei darf nur Buchungen eines Jahres enthalten.";
 					public string T_NoAssessmentSelected="Kein Prüfcontainer ausgewählt.";			

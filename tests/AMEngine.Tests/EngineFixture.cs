@@ -152,16 +152,17 @@ public class EngineFixture : IDisposable
     }
 
     /// <summary>
-    /// The template new assessments are made from: the signed one of SignedTemplateFile, installed
-    /// through the engine on first use unless a test installed it before (as the manager's fixture
-    /// does through the Templates pane).
+    /// The template new assessments are made from: the signed "Vorlage" of SignedTemplateFile,
+    /// installed through the engine on first use unless a test installed it before (as the
+    /// manager's fixture does through the Templates pane).
     /// </summary>
     public TemplatesRecord Template;
 
     /// <summary>
-    /// A new assessment of a new subject (named like it) through poEngine, from Template.
+    /// A new assessment of a new subject (named like it) through poEngine, from poTemplate (default:
+    /// Template).
     /// </summary>
-    public AssessmentsRecord NewAssessment(AMEngine.Engine poEngine, string psName, DateTime pdStart, DateTime pdEnd)
+    public AssessmentsRecord NewAssessment(AMEngine.Engine poEngine, string psName, DateTime pdStart, DateTime pdEnd, TemplatesRecord poTemplate = null)
     {
         if (Template == null)
         {
@@ -170,21 +171,21 @@ public class EngineFixture : IDisposable
         }
         poEngine.DAOCreateSubject("Gegenstand " + psName, "", Guid.Empty, false);
         SubjectsRecord loSubject = poEngine.DAOReadSubject("Gegenstand " + psName);
-        return poEngine.CreateAssessment(pdStart, pdEnd, psName, "", Template.ID, loSubject.ID);
+        return poEngine.CreateAssessment(pdStart, pdEnd, psName, "", (poTemplate ?? Template).ID, loSubject.ID);
     }
 
     /// <summary>
-    /// The template "Vorlage" as the customer's editor leaves it (its checks passed): class "Firma"
+    /// The template psName as the customer's editor leaves it (its checks passed): class "Firma"
     /// with the numeric variable "Umsatz" (250), and chapter "Ergebnis" whose paragraph holds the
     /// text "Umsatz im Bild:" and the column chart "Umsatzentwicklung" (data point "2024", series
-    /// "Umsatz" showing the variable). Signed with Behind.VendorKey, the customer's key that the
-    /// loaded key list names, through the container's own SignAll, and saved with its installable
-    /// state checked (compiled). Returns the file.
+    /// "Umsatz" showing the variable). Signed (unless pbSigned is false) with Behind.VendorKey, the
+    /// customer's key that the loaded key list names, through the container's own SignAll, and
+    /// saved with its installable state checked (compiled). Returns the file.
     /// </summary>
-    public string SignedTemplateFile()
+    public string SignedTemplateFile(string psName = "Vorlage", bool pbSigned = true)
     {
         Behind.ChecksPassed();
-        string lsFile = Path.Combine(Folder, "Vorlage.aet");
+        string lsFile = Path.Combine(Folder, psName + ".aet");
         using (var loC = new AuditHandler.Container())
         {
             T Add<T>(BaseBranchNode poParent, Type poItemType, string psText) where T : BaseNode
@@ -196,7 +197,7 @@ public class EngineFixture : IDisposable
                 return loNode;
             }
             loC.CreateContainer("1.0.0");
-            loC.TemplateRecord.Name = loC.TemplateRecord.Identity = "Vorlage";
+            loC.TemplateRecord.Name = loC.TemplateRecord.Identity = psName;
             var loRevenue = Add<NumericVariableNode>(Add<ClassNode>(loC.ClasstreeHandler.RootNode, typeof(ClassItem), "Firma"), typeof(NumericVariableItem), "Umsatz");
             loRevenue.Item.Assignment = new ClassVariableAssignment { Value = 250m };
             var loParagraph = Add<ParagraphNode>(Add<ChapterNode>(loC.DocumentTreeHandler.RootNode, typeof(ChapterItem), "Ergebnis"), typeof(ParagraphItem), "Absatz");
@@ -205,7 +206,7 @@ public class EngineFixture : IDisposable
             Add<ChartDatapointNode>(loChart, typeof(ChartDatapointItem), "2024");
             Add<ChartSeriesNode>(loChart, typeof(ChartSeriesItem), "Umsatz").AddNode(loRevenue.Item.CreateNewReferenceNode());
             Behind.VendorKey.Owner = new OwnerKeyInfo { Company = Customer };
-            loC.SignAll(null, Behind.VendorKey, "1.0.0", 2, false, true);
+            if (pbSigned) loC.SignAll(null, Behind.VendorKey, "1.0.0", 2, false, true);
             loC.SaveContainerAs(false, lsFile, null, true);
         }
         return lsFile;

@@ -114,6 +114,30 @@ public class EngineTests
         loOther.UnLock(Engine.LockTarget.Utility, Guid.Empty, "Ressourcenplanung");
     }
 
+    /// <summary>
+    /// A CreateAssessment the service refuses (the template's container, saved by a newer editor,
+    /// doesn't load) leaves neither a record nor a container file.
+    /// </summary>
+    [Fact]
+    public void CreateAssessment_FromATemplateThatDoesNotLoad_IsRefused_AndLeavesNothingBehind()
+    {
+        string lsFile = moFixture.SignedTemplateFile("Vorlage Neu");
+        using (var loC = new Container())
+        {
+            loC.LoadContainer(false, lsFile, true);
+            loC.MetaData.EditorVersion = "99.0.0";
+            loC.SaveContainer(false, null, true, false, false);
+        }
+        moEngine.InstallTemplateContainer(lsFile, false, DateTime.Now, Guid.Empty);
+        TemplatesRecord loTemplate = moEngine.DAOReadAllTemplates().Single(t => t.Name == "Vorlage Neu");
+        int liFiles = Directory.GetFiles(ServiceInterchanger.Interchangers.Interchanger.AssessmentsFolder).Length;
+
+        Exception loRefusal = Assert.ThrowsAny<Exception>(() => moFixture.NewAssessment(moEngine, "Prüfung Neu", DateTime.Today, DateTime.Today, loTemplate));
+        Assert.Contains("99.0.0", loRefusal.Message);
+        Assert.DoesNotContain(moEngine.DAOReadAllAssessments(), a => a.Name == "Prüfung Neu");
+        Assert.Equal(liFiles, Directory.GetFiles(ServiceInterchanger.Interchangers.Interchanger.AssessmentsFolder).Length);
+    }
+
     [Fact]
     public void Assessment_CreateCopyDelete_AndAnotherSessionsLockRefusesTheDelete()
     {
@@ -177,7 +201,7 @@ public class EngineTests
     {
         AssessmentsRecord loAR = NewAssessment("Prüfung Archiv");
         moEngine.LockAssessment(loAR);
-        moEngine.StartOrRefreshLock(Engine.LockTarget.Assessment, loAR.ID, 1);
+        moEngine.StartOrRefreshLock(Engine.LockTarget.Assessment, loAR.ID, 60);
         moEngine.ArchiveAssessment(loAR);
         Assert.Null(moEngine.DAOReadAssessmentById(loAR.ID));
         Assert.Equal("Prüfung Archiv", moEngine.DAOReadArchive(loAR.ID).Name);

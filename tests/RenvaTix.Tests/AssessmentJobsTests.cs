@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Threading.Tasks;
@@ -165,6 +166,110 @@ public class AssessmentJobsTests
         Assert.Equal("Eins: list/calendar, Zwei: list/calendar", Shows(loOne.ID, loTwo.ID));
     }
 
+    /// <summary>
+    /// Copy from the calendar's menu, then from the ribbon in the list: the service compiles each
+    /// copy of the signed template's assessment for its statistics, and the second is numbered.
+    /// </summary>
+    [Fact]
+    public void Copy_FromTheCalendarMenuAndInTheListFromTheRibbon_MakesCountedCopies()
+    {
+        AssessmentsRecord loAR = Shown(F.NewAssessment("Prüfung Kopie", DateTime.Today, DateTime.Today.AddDays(2)));
+        string lsCopy = "Prüfung Kopie - " + PritaNex.Handler.LanguageHandler.AllText.Labels.T_IsCopy;
+        Select(loAR.ID);
+        F.Ui(() => F.Click("moCICopy", Calendar));
+        AssessmentsRecord loCopy = F.Engine.DAOReadAllAssessments().Single(a => a.Name == lsCopy);
+        Assert.Equal(1, loCopy.AllVariablesTotal);
+        Assert.NotNull(F.Ui(() => Entry(loCopy.ID)));
+
+        F.Ui(() =>
+        {
+            F.Click("biListView");
+            M.sgAssessments.PrimaryGrid.ClearSelectedRows();
+            Row(loAR.ID).SetActive(true);
+            Row(loAR.ID).IsSelected = true;
+            F.Click("biAssessmentCopy");
+        });
+        Assert.Equal(1, F.Engine.DAOReadAllAssessments().Single(a => a.Name == lsCopy + " (1)").AllVariablesTotal);
+    }
+
+    /// <summary>
+    /// A Copy the service refuses (the assessment's template is unsigned, so its copy can't be
+    /// compiled; the signature check stays in force) leaves no copy and no progress window.
+    /// </summary>
+    [Fact]
+    public void Copy_OfAnUnsignedAssessment_IsRefused_AndLeavesNothingBehind()
+    {
+        F.Engine.InstallTemplateContainer(F.Service.SignedTemplateFile("Vorlage ohne Signatur", false), false, DateTime.Now, Guid.Empty);
+        TemplatesRecord loUnsigned = F.Engine.DAOReadAllTemplates().Single(t => t.Name == "Vorlage ohne Signatur");
+        AssessmentsRecord loAR = Shown(F.Service.NewAssessment(F.Engine, "Prüfung unsigniert", DateTime.Today, DateTime.Today, loUnsigned));
+        int liCount = F.Engine.DAOReadAllAssessments().Count;
+        int liFiles = Directory.GetFiles(ServiceInterchanger.Interchangers.Interchanger.AssessmentsFolder).Length;
+        Select(loAR.ID);
+        Task loCopy = F.Begin(() => F.Click("biAssessmentCopy"));
+        Assert.Contains("nicht signiert", F.WaitForMessage());
+        F.Done(loCopy);
+        Assert.Equal(liCount, F.Engine.DAOReadAllAssessments().Count);
+        Assert.Equal(liFiles, Directory.GetFiles(ServiceInterchanger.Interchangers.Interchanger.AssessmentsFolder).Length);
+        Assert.False(F.Ui(() => Application.OpenForms.OfType<PritaNex.GUI.Dialogs.FormProgressInfo>().Any()));
+    }
+
+    /// <summary>
+    /// Recalc from the calendar menu's "More…" counts the compiled container's variables anew.
+    /// </summary>
+    [Fact]
+    public void Recalc_FromTheCalendarMenu_CountsTheAssessmentsVariables()
+    {
+        AssessmentsRecord loAR = Shown(F.NewAssessment("Prüfung Statistik", DateTime.Today, DateTime.Today.AddDays(1)));
+        Assert.Equal(0, F.Engine.DAOReadAssessmentById(loAR.ID).AllVariablesTotal);
+        Select(loAR.ID);
+        F.Ui(() => F.Click("moCIRecalcAssessment", Calendar));
+        Assert.Equal(1, F.Engine.DAOReadAssessmentById(loAR.ID).AllVariablesTotal);
+    }
+
+    /// <summary>
+    /// The assessment's container, checked out from the calendar menu and changed outside (as the
+    /// editor does), is checked in again with "Replace assessment…".
+    /// </summary>
+    [Fact]
+    public void ReplaceContainer_ChecksInTheCheckedOutContainer_WithItsChangedValue()
+    {
+        AssessmentsRecord loAR = Shown(F.NewAssessment("Prüfung Ersatz", DateTime.Today, DateTime.Today.AddDays(1)));
+        string lsFile = Path.Combine(F.Service.Folder, "Prüfung Ersatz." + F.Engine.AppHandler.BrandingSettings.ApplicationsFileExtension);
+        Select(loAR.ID);
+        Task loCheckOut = F.Begin(() => F.Click("moCIDLContainer", Calendar));
+        F.AnswerFileDialog(lsFile);
+        F.Done(loCheckOut);
+        Assert.Equal(250m, Revenue(lsFile, 300m));
+
+        Task loReplace = F.Begin(() => F.Click("moCIReplaceAssessment", Calendar));
+        F.AnswerFileDialog(lsFile);
+        F.WaitForMessage(DialogResult.Yes);
+        Assert.Equal(string.Format(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T1_AssessmentReplacementSuccess, Environment.NewLine + Environment.NewLine), F.WaitForMessage());
+        F.Done(loReplace);
+        F.Engine.CheckOutAssessmentContainer(loAR.ID, lsFile);
+        Assert.Equal(300m, Revenue(lsFile));
+    }
+
+    /// <summary>
+    /// The value of "Umsatz" in the container file; pnNew, when given, is set afterwards and saved
+    /// as the editor saves.
+    /// </summary>
+    private static decimal Revenue(string psFile, decimal? pnNew = null)
+    {
+        using (var loC = new AuditHandler.Container())
+        {
+            loC.LoadContainer(false, psFile, true);
+            var loRevenue = loC.DatastoreHandler.GetItems<AuditData.DatastoreItems.ClassElements.BaseClassVariableItem>().Single(i => i.Name == "Umsatz");
+            decimal lnValue = Convert.ToDecimal(loRevenue.Assignment.Value);
+            if (pnNew != null)
+            {
+                loRevenue.Assignment = new AuditData.DatastoreItems.ClassElements.ClassVariableAssignment { Value = pnNew };
+                loC.SaveContainer(false, null, true);
+            }
+            return lnValue;
+        }
+    }
+
     private string Shows(Guid poOne, Guid poTwo) => F.Ui(() =>
         string.Format("Eins: {0}/{1}, Zwei: {2}/{3}", Row(poOne).Visible ? "list" : "-", Entry(poOne) != null ? "calendar" : "-",
                       Row(poTwo).Visible ? "list" : "-", Entry(poTwo) != null ? "calendar" : "-"));
@@ -221,6 +326,8 @@ public class AssessmentJobsTests
         Assert.NotNull(F.Ui(() => Entry(poAR.ID)));
         return poAR;
     }
+
+    private RenvaTix.GUIControllers.ScheduleAssessmentController Calendar => F.Field<RenvaTix.GUIControllers.ScheduleAssessmentController>("moScheduleAssessmentCtl");
 
     private Appointment Entry(Guid poID) =>
         M.scAssessments.DataStorage.Appointments.Items.FirstOrDefault(a => (a.CustomFields["ASSESSMENT"] as AssessmentsRecord)?.ID == poID);

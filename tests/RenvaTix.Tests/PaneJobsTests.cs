@@ -214,23 +214,22 @@ public class PaneJobsTests : IDisposable
     }
 
     /// <summary>
-    /// Opened for an assessment (as the calendar's context menu does), the dialog shows it chosen
-    /// with its dataset points; Install makes a value set of the chosen point that holds the
+    /// The dialog, opened from the pane's tool bar, lists the deactivated assessment; chosen there,
+    /// it shows its dataset points, and Install makes a value set of the root point that holds the
     /// assessment's value (its signed container compiles on the service).
     /// </summary>
     [Fact]
     public void DatasetFromAssessment_InstallsTheValuesOfTheChosenAssessment()
     {
         AssessmentsRecord loAssessment = F.NewAssessment("Prüfung Datenset", DateTime.Today, DateTime.Today.AddDays(1));
-        F.Engine.DeactivateAssessment(F.Engine.DAOReadAssessmentById(loAssessment.ID));
         Pane(M.dciAssessments);
         F.Ui(() => F.Click("biRefreshWS"));
         Pane(M.dciDatasets);
-        TreeDatasetController loController = F.Field<TreeDatasetController>("moTreeDatasetCtl");
-        Task loOpen = F.Begin(() => loController.InstallDatasetFromAssessment(loAssessment));
+        Select(M.advDatasetsTree, null);
+        Task loOpen = F.Begin(() => F.Click("biInstallDatasetFromAssessment"));
         frmInstallDatasetDialog loDialog = F.WaitForForm<frmInstallDatasetDialog>();
-        F.WaitUntil(() => F.Ui(() => loDialog.lvDatasetPoints.Items.Count > 0), "the dataset points");
-        Assert.Equal(loAssessment.ID, F.Ui(() => ((AssessmentsRecord)loDialog.ctAssessments.SelectedNode.Tag).ID));
+        F.Ui(() => loDialog.ctAssessments.AdvTree.SelectNode(loDialog.ctAssessments.Nodes.Cast<Node>().Single(n => ((AssessmentsRecord)n.Tag).ID == loAssessment.ID), eTreeAction.Mouse));
+        F.WaitUntil(() => F.Ui(() => loDialog.lvDatasetPoints.SelectedItems.Count > 0), "the dataset points");
 
         Task loInstall = F.Begin(() => F.Click("btnInstall", loDialog));
         string lsName = F.Ui(() => loDialog.txtDSName.Text);

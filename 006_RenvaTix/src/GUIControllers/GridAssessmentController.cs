@@ -618,7 +618,7 @@ namespace RenvaTix.GUIControllers
                     }
                     loAR = moAMEngine.CopyAsNewAssessment(loAR.ID, lsName);
                     PritaNex.Handler.NextProgressStep(PritaNex.Handler.LanguageHandler.AllText.Labels.T_AssessmentStatistics);
-                    moAMEngine.RecalcAssessmentStatistics(loAR.ID, true);
+                    moAMEngine.RecalcCopyStatistics(loAR.ID);
                     PritaNex.Handler.NextProgressStep(PritaNex.Handler.LanguageHandler.AllText.Labels.T_AssessmentStatistics);
                     RefreshOrReloadGridRows(null, loAR, true);
                 }

@@ -1032,6 +1032,7 @@ namespace RenvaTix.GUIControllers
 			finally
 			{
 				moFrmMain.ResumeAssessmentsAutoRefresh();
+				PritaNex.Handler.CloseProgress();
 			}
 			Logging.TraceLeaveMethods(this, "");
 		}
@@ -1061,7 +1062,7 @@ namespace RenvaTix.GUIControllers
 				}
 				activeRecord = base.moAMEngine.CopyAsNewAssessment(activeRecord.ID, text);
 				PritaNex.Handler.NextProgressStep(PritaNex.Handler.LanguageHandler.AllText.Labels.T_AssessmentStatistics);
-				base.moAMEngine.RecalcAssessmentStatistics(activeRecord.ID, true);
+				base.moAMEngine.RecalcCopyStatistics(activeRecord.ID);
 				PritaNex.Handler.NextProgressStep(PritaNex.Handler.LanguageHandler.AllText.Labels.T_AssessmentStatistics);
 				RefreshOrReloadCalendarEntries(null, activeRecord);
 				System.Threading.Thread.Sleep(500);

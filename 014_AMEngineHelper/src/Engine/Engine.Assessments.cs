@@ -161,6 +161,24 @@ namespace AMEngine
         }
 
         /// <summary>
+        /// Counts the statistics of the copy poCopyID that CopyAsNewAssessment made. A copy they
+        /// can't be counted for (its container can't be compiled) is deleted again, so that a
+        /// refused Copy leaves no half-made assessment.
+        /// </summary>
+        public AssessmentsRecord RecalcCopyStatistics(Guid poCopyID)
+        {
+            try
+            {
+                return RecalcAssessmentStatistics(poCopyID, true);
+            }
+            catch
+            {
+                DeleteAssessment(poCopyID);
+                throw;
+            }
+        }
+
+        /// <summary>
         /// Copies the assessment's container (and its history) into the service's temp folder;
         /// returns the copy's file name there.
         /// </summary>

@@ -1023,7 +1023,7 @@ namespace RenvaTix.GUI.ModalForms
 				// requires.
 				if (Convert.ToInt32(lvDatasetPoints.SelectedItems[0].SubItems[5].Text) == 0)
 				{
-					string sMessage = string.Format(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_EmptyDataset);
+					string sMessage = string.Format(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_EmptyDataset, lvDatasetPoints.SelectedItems[0].Text);
 					sMessage = sMessage + System.Environment.NewLine + System.Environment.NewLine + PritaNex.Handler.LanguageHandler.AllText.Messages.Questions.T_InstallEmptyDatasetYN;
 
 						bOK = DevComponents.DotNetBar.MessageBoxEx.Show(this, sMessage, PritaNex.Handler.LanguageHandler.AllText.Labels.T_InstallDatasetFromAssessment, MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes;

@@ -86,10 +86,11 @@ Namespace Net.Complex
 
         ''' <summary>
         ''' Creates the assessment from the posted record: the locked template file is copied as
-        ''' &lt;id&gt;.aec, the record is stored with the template's and subject's data, the users of
-        ''' the template's licence group are linked (InsertAssessmentUsers removes file and record
-        ''' again when the group is not licensed), and the container gets its assessment, subject and
-        ''' user tables. The stored record is the answer.
+        ''' &lt;id&gt;.aec and loaded (a copy that doesn't load is removed again), the record is
+        ''' stored with the template's and subject's data, the users of the template's licence group
+        ''' are linked (InsertAssessmentUsers removes file and record again when the group is not
+        ''' licensed), and the container gets its assessment, subject and user tables. The stored
+        ''' record is the answer.
         ''' </summary>
         Public Overrides Sub SendResponse(poContext As HttpListenerContext, pdMaxRequestDuration As Double)
             Dim loswAction As Stopwatch = Nothing
@@ -138,11 +139,16 @@ Namespace Net.Complex
 
                 Dim lsFQAssessmentFile As String = IO.Path.Combine(Interchanger.AssessmentsFolder, GetAssessmentFilename(loAssessmentRecord.ID))
                 IO.File.Copy(lsTemplateFile, lsFQAssessmentFile, False)
+                Dim loContainer As New AuditHandler.Container
+                Try
+                    loContainer.LoadContainer(False, lsFQAssessmentFile, True, Nothing)
+                Catch
+                    IO.File.Delete(lsFQAssessmentFile)
+                    Throw
+                End Try
                 InsertAssessmentRecord(loAssessmentRecord)
                 InsertAssessmentUsers(loAssessmentRecord, loTemplateRecord.BindingTemplate, loTemplateRecord.BindingVendor, lsFQAssessmentFile)
 
-                Dim loContainer As New AuditHandler.Container
-                loContainer.LoadContainer(False, lsFQAssessmentFile, True, Nothing)
                 loContainer.AssessmentRecord = loAssessmentRecord
                 loContainer.SubjectRecord = loSubjectRecord
                 CopyUserTablesIntoContainer(loContainer)
