@@ -420,7 +420,8 @@ namespace RenvaTix
 
         /// <summary>
         /// Whether the Office application behind the ProgID is installed. Mono has no COM: there the
-        /// lookup throws instead of finding nothing, which means the same.
+        /// lookup throws, and Visual Basic's CreateObject makes the class whose ProgId fits (in the
+        /// program or a DLL beside it), or refuses.
         /// </summary>
         private static bool ProgIDIsRegistered(string psProgID)
         {
@@ -430,7 +431,8 @@ namespace RenvaTix
             }
             catch (NotImplementedException)
             {
-                return false;
+                try { return Microsoft.VisualBasic.Interaction.CreateObject(psProgID) != null; }
+                catch (Exception) { return false; }
             }
         }
 

@@ -1,5 +1,5 @@
 // Stand-in for the outside Excel interop library (Microsoft.Office.Interop.Excel): the chart interfaces and enums the
-// callers use. Excel is a host program; nothing here draws or holds a chart.
+// callers use. Excel is a host program; its stand-in ApplicationClass holds the charts.
 using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Interop.Excel

@@ -1,6 +1,6 @@
 // Stand-in for the outside Excel interop library (Microsoft.Office.Interop.Excel). Excel is a host program: these are
 // only the interfaces its callers use. An instance comes from Excel itself (started through the ProgID
-// "Excel.Application"); where Excel is not installed there is none. Members that return Excel objects untyped give
+// "Excel.Application"), here from its stand-in ApplicationClass. Members that return Excel objects untyped give
 // `dynamic`, as embedded interop types do.
 namespace Microsoft.Office.Interop.Excel
 {

@@ -84,7 +84,7 @@ public class RendererTests
     }
 
     [Fact]
-    public void WrongChartData_OrNoExcel_IsRefused()
+    public void WrongChartData_OrAMissingChartTemplate_IsRefused()
     {
         string lsFile = TempImage();
         var loExcelChart = new ExcelChartData("Column-Chart.xlsx", lsFile + ".xlsx");
@@ -93,11 +93,11 @@ public class RendererTests
 
         Assert.Throws<Exception>(() => new DevCompRenderer().CreateImage(loExcelChart, lsFile, "T"));
 
-        // Excel is not installed here: nothing is started and the chart is refused.
+        // Excel starts (here its stand-in beside the program, made by its ProgID); the chart template is not there.
         var loRenderer = new ExcelRenderer();
-        Assert.False(loRenderer.PrepareRenderer());
+        Assert.True(loRenderer.PrepareRenderer());
         Assert.Throws<Exception>(() => loRenderer.CreateImage(new DevCompChartData(), lsFile, "T"));
-        Assert.Throws<Exception>(() => loRenderer.CreateImage(loExcelChart, lsFile, "T"));
+        Assert.ThrowsAny<Exception>(() => loRenderer.CreateImage(loExcelChart, lsFile, "T"));
         Assert.True(loRenderer.ClearRenderer());
         Assert.False(File.Exists(lsFile));
     }

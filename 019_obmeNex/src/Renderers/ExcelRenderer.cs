@@ -112,7 +112,7 @@ namespace obmeNex.Renderers
             finally
             {
                 loWorkbook.Close(false);
-                Marshal.ReleaseComObject(loWorkbook);
+                if (Marshal.IsComObject(loWorkbook)) Marshal.ReleaseComObject(loWorkbook);
             }
         }
 
@@ -130,7 +130,10 @@ namespace obmeNex.Renderers
             }
             catch (NotImplementedException)
             {
-                // Mono has no COM: there the lookup throws instead of finding nothing.
+                // Mono has no COM: there the lookup throws, and Visual Basic's CreateObject makes the
+                // class whose ProgId fits (in the program or a DLL beside it), if there is one.
+                try { loExcelType = Microsoft.VisualBasic.Interaction.CreateObject("Excel.Application").GetType(); }
+                catch (Exception) { }
             }
             if (loExcelType == null)
             {
@@ -152,7 +155,7 @@ namespace obmeNex.Renderers
             if (moExcelApp != null)
             {
                 moExcelApp.Quit();
-                Marshal.ReleaseComObject(moExcelApp);
+                if (Marshal.IsComObject(moExcelApp)) Marshal.ReleaseComObject(moExcelApp);
                 moExcelApp = null;
             }
             return true;
