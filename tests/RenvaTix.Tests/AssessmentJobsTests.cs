@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Threading.Tasks;
@@ -10,9 +11,12 @@ using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.SuperGrid;
 using DevComponents.Editors;
 using DevExpress.XtraScheduler;
+using DocumentFormat.OpenXml;
+using DocumentFormat.OpenXml.Packaging;
 using RenvaTix;
 using RenvaTix.GUI.ModalForms;
 using Xunit;
+using W = DocumentFormat.OpenXml.Wordprocessing;
 
 /// <summary>
 /// The jobs of the ribbon's Assessment group and of the assessments pane (calendar and list), each
@@ -189,6 +193,47 @@ public class AssessmentJobsTests
         Assert.True(F.Ui(() => loDialog.RectangleToScreen(loDialog.ClientRectangle).Contains(loDialog.SuperGrid.PointToScreen(Point.Empty))));
         F.Ui(() => F.Click("btnClose", loDialog));
         F.Done(loOpen);
+    }
+
+    [Fact]
+    public void FinalReport_BuiltFromTheRibbon_OnTheChosenWordTemplate_HoldsTheTextAndTheChart()
+    {
+        // The Word template installed in the maintenance window's Office templates (they stay on the service, where
+        // the report's dialog offers them), the chart template copied into the customer's template folder.
+        string lsDotx = Path.Combine(F.Service.Folder, "Bericht.dotx");
+        using (WordprocessingDocument loDotx = WordprocessingDocument.Create(lsDotx, WordprocessingDocumentType.Template))
+            loDotx.AddMainDocumentPart().Document = new W.Document(new W.Body());
+        Task loTools = F.Begin(() => F.Click("biShowMaintanance"));
+        frmMaintenance loMaintenance = F.WaitForForm<frmMaintenance>();
+        Task loOffice = F.Begin(() => F.Click("btnManageOfficeTemplates", loMaintenance));
+        frmOfficeTemplatesCUDialog loOfficeTemplates = F.WaitForForm<frmOfficeTemplatesCUDialog>();
+        Task loInstall = F.Begin(() => F.Click("btnInstallWord", loOfficeTemplates));
+        F.AnswerFileDialog(lsDotx);
+        Assert.Contains("Bericht.dotx", F.WaitForMessage());
+        F.Done(loInstall);
+        F.Ui(() => F.Click("btnClose", loOfficeTemplates));
+        F.Done(loOffice);
+        F.Ui(() => loMaintenance.Close());
+        F.Done(loTools);
+        using (SpreadsheetDocument loChart = SpreadsheetDocument.Create(Path.Combine(F.Engine.AppHandler.SystemSettings.ResolvedCustomTemplatesDir, "Column-Chart.xlsx"), SpreadsheetDocumentType.Workbook))
+            loChart.AddWorkbookPart().Workbook = new DocumentFormat.OpenXml.Spreadsheet.Workbook();
+
+        AssessmentsRecord loAR = Shown(F.NewAssessment("Prüfung Bericht", DateTime.Today, DateTime.Today.AddDays(2)));
+        Select(loAR.ID);
+        Task loBuild = F.Begin(() => F.Click("biBuildFinalReport"));
+        frmSelectDotxDialog loDialog = F.WaitForForm<frmSelectDotxDialog>();
+        F.Ui(() =>
+        {
+            loDialog.lvTemplates.Items["Bericht.dotx"].Selected = true;
+            F.Click("btnOK", loDialog);
+        });
+        F.Done(loBuild);
+
+        using (WordprocessingDocument loReport = WordprocessingDocument.Open(Path.Combine(F.Engine.AppHandler.SystemSettings.ResolvedApplicationDownloadDir, "Prüfung Bericht.docx"), false))
+        {
+            Assert.Contains("Umsatz im Bild:", loReport.MainDocumentPart.Document.InnerText);
+            Assert.Single(loReport.MainDocumentPart.ImageParts);
+        }
     }
 
     #region Helpers
