@@ -209,12 +209,12 @@ namespace RenvaTix
 
         internal DialogResult InfoMsgDialog(IWin32Window poOwner, string psMessage, string psCaption = null)
         {
-            return MessageBoxEx.Show(poOwner, psMessage, psCaption ?? Handler.LanguageHandler.AllText.Labels.T_Information, MessageBoxButtons.OK, MessageBoxIcon.Information);
+            return MessageBoxEx.Show(poOwner, GUIStaticMethods.MessageText(psMessage), psCaption ?? Handler.LanguageHandler.AllText.Labels.T_Information, MessageBoxButtons.OK, MessageBoxIcon.Information);
         }
 
         internal DialogResult ExclamationMsg(IWin32Window poOwner, string psMessage, string psCaption = null)
         {
-            return MessageBoxEx.Show(poOwner, psMessage, psCaption ?? ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+            return MessageBoxEx.Show(poOwner, GUIStaticMethods.MessageText(psMessage), psCaption ?? ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
         }
 
         /// <summary>

@@ -361,3 +361,23 @@ LANGUAGE sql AS $$
     VALUES ("poRequestId", "psRequestType", "pfRequestDuration", "pfRequestLoad");
   SELECT coalesce(sum(requestduration * requestload), 0) > "pfMaxRequestDuration" FROM requestqueue;
 $$;
+
+-- What a delete takes with it, where the manager deletes only the record: the rows linking a
+-- deleted user or user group (foreign keys), and an archive group's descendants
+-- (TreeArchiveController.DeleteSelectedGroup); root archives carry the empty id as parent, so a
+-- trigger deletes those.
+ALTER TABLE benutzergruppenbenutzer ADD FOREIGN KEY (id_benutzergruppe) REFERENCES benutzergruppen ON DELETE CASCADE,
+                                    ADD FOREIGN KEY (id_benutzer) REFERENCES benutzer ON DELETE CASCADE;
+ALTER TABLE pruefungenbenutzergruppen ADD FOREIGN KEY (id_benutzergruppe) REFERENCES benutzergruppen ON DELETE CASCADE;
+ALTER TABLE pruefungenbenutzer ADD FOREIGN KEY (id_benutzer) REFERENCES benutzer ON DELETE CASCADE;
+ALTER TABLE herstellervorlagenbenutzer ADD FOREIGN KEY (id_benutzer) REFERENCES benutzer ON DELETE CASCADE;
+ALTER TABLE benutzerabwesenheiten ADD FOREIGN KEY (id_benutzer) REFERENCES benutzer ON DELETE CASCADE;
+
+CREATE FUNCTION archive_delete_descendants() RETURNS trigger
+LANGUAGE plpgsql AS $$
+BEGIN
+  DELETE FROM archive WHERE parent = OLD.id;
+  RETURN OLD;
+END $$;
+CREATE TRIGGER archive_delete_descendants AFTER DELETE ON archive
+  FOR EACH ROW EXECUTE FUNCTION archive_delete_descendants();

@@ -125,10 +125,11 @@ public class ReportTests
     /// </summary>
     private UsersRecord AssignedUser(string psLogin, string psAssessment)
     {
-        var loUser = new UsersRecord { ID = Guid.NewGuid(), Name = psLogin + " Nutzer", WinLogin = psLogin, LicenseAM = true, LicenseAE = true, UserLevelAE = UserLevelAE.Manager };
+        var loUser = new UsersRecord { ID = Guid.NewGuid(), Name = psAssessment + " Nutzer", Identity = "1|" + psLogin + "|ME2", WinLogin = psLogin, LicenseAM = true, LicenseAE = true, UserLevelAE = UserLevelAE.Manager };
         AssessmentsRecord loAssessment = Assessment(psAssessment, AssessmentsRecord.AssessmentState.Activated);
         var loGroup = new UsergroupsRecord { ID = Guid.NewGuid(), Name = "Gruppe " + psAssessment };
         var loLicence = new VendortemplatesRecord { ID = Guid.NewGuid(), BindingTemplate = "VT " + psAssessment, Description = "Lizenz " + psAssessment };
+        F.Insert(loUser);
         F.Insert(loAssessment);
         F.Insert(new AssessmentUserRecord { ID = Guid.NewGuid(), idAssessment = loAssessment.ID, idUser = loUser.ID, PredictedEffort = 10, Availability = 8, UserIsActive = true });
         F.Insert(TimeEntry(loAssessment.ID, psLogin, loUser.Name, 2, 4), TimeEntry(loAssessment.ID, psLogin, loUser.Name, 3, 6), TimeEntry(loAssessment.ID, psLogin, loUser.Name, 4, 9, pbDeleted: true));

@@ -17,7 +17,7 @@ using Xunit;
 /// The manager's main window behind the licence checks, against the auditService host of
 /// EngineFixture (own port, own database, users TESTER and OTHER). Test code sets up the state a
 /// passed PritaNex InitFramework leaves (the shipped SystemConfig.xml/BrandingConfig.xml read as
-/// it reads them, its folders, icons, an application licence loaded for TESTER) and builds the
+/// it reads them, its folders, icons, language, an application licence loaded for TESTER) and builds the
 /// engine through its private constructor; then the window is shown on its own UI thread, and its
 /// own Load and first detail-timer tick log on and build the workspaces. Everything that touches
 /// the window runs on that thread: Ui(...) / Begin(...).
@@ -110,6 +110,8 @@ public class ManagerFixture : IDisposable
         loHandler.UserSettings.LanguageFile = loHandler.SystemSettings.DefaultLanguageFile;
         loHandler.UserSettings.FeatureFile = loHandler.SystemSettings.DefaultFeatureFile;
         SetStatic("_IconHandler", new PritaNex.IconHandler(Path.Combine(lsStartup, "repository", "icons")));
+        PritaNex.Handler.LanguageHandler = (PritaNex.LanguageHandler)typeof(PritaNex.Handler).GetMethod("LoadLanguage", BindingFlags.NonPublic | BindingFlags.Static)
+            .Invoke(null, new object[] { Path.Combine(lsStartup, "repository", PritaNex.Handler.RepositoryLanguageDir, loHandler.UserSettings.LanguageFile + ".xml") });
         PritaNex.Handler.ApplicationLicense = EngineFixture.Licence(new LicenseKey { Name = "License.AddIn.Planung", Value = WinUser },
                                                       new LicenseKey { Name = "License.AddIn.IstZeiten", Value = WinUser },
                                                       new LicenseKey { Name = "License.AddIn.DKR", Value = WinUser });

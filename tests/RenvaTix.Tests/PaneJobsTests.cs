@@ -95,6 +95,30 @@ public class PaneJobsTests : IDisposable
         F.WaitForMessage(DialogResult.Yes);
         F.Done(loDelete);
         Assert.Null(F.Engine.DAOReadUsergroup("Prüfteam"));
+        Assert.Empty(F.Engine.DAOReadUsergroupUsers(loGroup.ID));
+    }
+
+    /// <summary>
+    /// A taken name is refused and the dialog opens again: the name given then is kept.
+    /// </summary>
+    [Fact]
+    public void User_RenamedAfterATakenName_KeepsTheNewName()
+    {
+        F.Service.Insert(new UsersRecord { ID = Guid.NewGuid(), Name = "Neuling", Identity = "1|NEW|M" });
+        Pane(M.dciUsers);
+        F.Ui(() => F.Click("biRefreshUsers"));
+        SelectRow<UsersRecord>(M.sgUsers, u => u.WinLogin == "NEW");
+        void Rename(string psName)
+        {
+            frmUserCUDialog loDialog = F.WaitForForm<frmUserCUDialog>();
+            F.Ui(() => { loDialog.txtName.Text = psName; F.Click("btnOK", loDialog); });
+        }
+        Task loEdit = F.Begin(() => F.Click("biEditUser"));
+        Rename("Tester");
+        Assert.Contains("Tester", F.WaitForMessage());
+        Rename("Nora Neu");
+        F.Done(loEdit);
+        Assert.Equal("Nora Neu", F.Engine.DAOReadUser("NEW").Name);
     }
 
     /// <summary>
@@ -267,6 +291,20 @@ public class PaneJobsTests : IDisposable
         Assert.DoesNotContain("Bericht.txt", F.Engine.GetAdditionalArchiveFiles(loArchive.ID));
         F.Ui(() => F.Click("btnCancel", loDialog));
         F.Done(loEdit);
+    }
+
+    [Fact]
+    public void ArchiveGroup_DeletedWithItsSubgroup()
+    {
+        F.Engine.CreateArchivesGroup("Ablage Alt", "", Guid.Empty);
+        F.Engine.CreateArchivesGroup("Ablage Alt 2019", "", F.Engine.GetArchivesGroup("Ablage Alt", Guid.Empty).ID);
+        Pane(M.dciArchive);
+        F.Ui(() => F.Click("biRefreshArchives"));
+        Select(M.advArchivesTree, "Ablage Alt");
+        Task loDelete = F.Begin(() => F.Click("biDeleteArchivesGroup"));
+        F.WaitForMessage(DialogResult.Yes);
+        F.Done(loDelete);
+        Assert.DoesNotContain(F.Engine.DAOReadAllArchives(), a => a.Name.StartsWith("Ablage Alt"));
     }
 
     [Fact]

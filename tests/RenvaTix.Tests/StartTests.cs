@@ -46,4 +46,16 @@ public class StartTests
             F.Ui(() => loWindow.Close());
         }
     }
+
+    /// <summary>
+    /// The texts are the shipped language file's (as InitFramework loads it), not the built-in
+    /// defaults marked with "@".
+    /// </summary>
+    [Fact]
+    public void MainWindow_ShowsTheListsDatesUnderTheLanguageFilesLabels()
+    {
+        string[] laHeaders = F.Ui(() => F.Main.sgAssessments.Columns.Cast<System.Windows.Forms.DataGridViewColumn>()
+            .Where(c => F.Main.sgAssessments.PrimaryGrid.Columns[c.Index].DataType == typeof(DateTime)).Select(c => c.HeaderText).ToArray());
+        Assert.Equal(new[] { "Start", "Ende", "Geändert am" }, laHeaders);
+    }
 }

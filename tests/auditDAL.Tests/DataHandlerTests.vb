@@ -109,7 +109,10 @@ Public Class DataHandlerTests
     <Fact>
     Public Sub Delete_ByRecordsAndByQuery()
         Dim oGroup = Guid.NewGuid
-        Dim oLinks = Enumerable.Range(1, 3).Select(Function(i) New UsergroupUserRecord With {.ID = Guid.NewGuid, .idUsergroup = oGroup, .idUser = Guid.NewGuid}).ToArray
+        Run(Of UsergroupsRecord, Long)(Function(h) h.InsertObjects({New UsergroupsRecord With {.ID = oGroup, .Name = "G-" & oGroup.ToString}}))
+        Dim oUsers = Enumerable.Range(1, 3).Select(Function(i) New UsersRecord With {.ID = Guid.NewGuid, .Name = "U-" & Guid.NewGuid.ToString, .Identity = "1|U|M"}).ToArray
+        Run(Of UsersRecord, Long)(Function(h) h.InsertObjects(oUsers))
+        Dim oLinks = oUsers.Select(Function(u) New UsergroupUserRecord With {.ID = Guid.NewGuid, .idUsergroup = oGroup, .idUser = u.ID}).ToArray
         Run(Of UsergroupUserRecord, Long)(Function(h) h.InsertObjects(oLinks))
 
         Assert.Equal(1L, Run(Of UsergroupUserRecord, Long)(Function(h) h.DeleteObjects({oLinks(0)})))

@@ -56,7 +56,16 @@ namespace RenvaTix.GUI
         /// </summary>
         public static DialogResult ErrorMsgDialog(IWin32Window poOwner, string psMessage, string psCaption = null)
         {
-            return DevComponents.DotNetBar.MessageBoxEx.Show(poOwner, psMessage, psCaption ?? PritaNex.Handler.LanguageHandler.AllText.Labels.T_Error, MessageBoxButtons.OK, MessageBoxIcon.Error);
+            return DevComponents.DotNetBar.MessageBoxEx.Show(poOwner, MessageText(psMessage), psCaption ?? PritaNex.Handler.LanguageHandler.AllText.Labels.T_Error, MessageBoxButtons.OK, MessageBoxIcon.Error);
+        }
+
+        /// <summary>
+        /// The text of a message without the kind the service's answers begin with ("INF_",
+        /// "ERR_"), which the callers hand on whole.
+        /// </summary>
+        public static string MessageText(string psMessage)
+        {
+            return System.Text.RegularExpressions.Regex.Replace(psMessage ?? "", "^(INF|ERR)_", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
         }
     }
 }

@@ -381,8 +381,9 @@ namespace RenvaTix.GUIControllers
                 var loFrmUserCu = new GUI.ModalForms.frmUserCUDialog() { UserID = ((Record)loUser).ID, UserName = loUser.Name, UserWinLogin = loUser.WinLogin, StartPosition = FormStartPosition.CenterParent };
                 bool blUsernameFree = true;
 
-                // The user is locked before the dialog opens, and the finally block below always
-                // releases it, including when the dialog is cancelled or the update throws.
+                // The user is locked before the dialog opens, and the finally block below releases
+                // it, including when the dialog is cancelled or the update throws; after a taken
+                // name the retry saves and releases it.
                 moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.User, ((Record)loUser).ID, 100, "");
                 try
                 {
@@ -402,6 +403,7 @@ namespace RenvaTix.GUIControllers
                             DevComponents.DotNetBar.MessageBoxEx.Show(moFrmMain, lsmessage, LanguageHandler.AllText.Labels.T_RefreshUC, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                             loFrmUserCu.UserName = loUser.Name;
                             EditUser();
+                            return;
                         }
 
                         // The old name is captured before the record is overwritten so
@@ -416,7 +418,7 @@ namespace RenvaTix.GUIControllers
                 }
                 finally
                 {
-                    moAMEngine.UnLock(AMEngine.Engine.LockTarget.User, loUser.ID, "", false);
+                    if (blUsernameFree) moAMEngine.UnLock(AMEngine.Engine.LockTarget.User, loUser.ID, "", false);
                 }
             }
 
