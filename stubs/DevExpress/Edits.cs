@@ -265,8 +265,10 @@ namespace DevExpress.XtraEditors
 		public RepositoryItemPictureEdit Properties { get; }
 	}
 
-	public class ListBoxControl : ListBox
+	public class ListBoxControl : ListBox, ISupportInitialize
 	{
+		public void BeginInit() { BeginUpdate(); }
+		public void EndInit() { EndUpdate(); }
 		public string GetItemText(int index) => GetItemText(Items[index]);
 		public void UnSelectAll() { ClearSelected(); }
 

@@ -97,7 +97,7 @@ namespace DevExpress.XtraScheduler
 		private object mLabelKey = 0;
 		private Reminder mReminder;
 		private int mUpdateCount;
-		private bool mChangedInUpdate;
+		private bool mChangedInUpdate, mNewException;
 		private readonly Dictionary<int, Appointment> mOccurrences = new Dictionary<int, Appointment>();
 		private CustomFieldCollection mCustomFields = new CustomFieldCollection();
 
@@ -164,7 +164,7 @@ namespace DevExpress.XtraScheduler
 		// Deleting one occurrence keeps it as a deleted exception of its series; anything else leaves the storage.
 		public void Delete()
 		{
-			if (Type == AppointmentType.Occurrence) { ToException(AppointmentType.DeletedOccurrence); return; }
+			if (Type == AppointmentType.Occurrence) { ToException(AppointmentType.DeletedOccurrence); OnChanged(); return; }
 			Storage?.Appointments.Remove(this);
 		}
 
@@ -186,7 +186,8 @@ namespace DevExpress.XtraScheduler
 			if (mEnd <= mStart) mEnd = mStart.AddDays(1);
 		}
 
-		// An occurrence that is changed becomes a changed exception of its series.
+		// An occurrence that is changed becomes a changed exception of its series, an appointment of its own that joins the
+		// storage with its changes (at the end of an update).
 		private void BeforeChange()
 		{
 			if (Type == AppointmentType.Occurrence && RecurrencePattern.Storage != null) ToException(AppointmentType.ChangedOccurrence);
@@ -199,14 +200,15 @@ namespace DevExpress.XtraScheduler
 			Type = type;
 			mCustomFields = pattern.mCustomFields.Clone();
 			mCustomFields.Changed = OnChanged;
-			pattern.Storage.Appointments.Add(this);
+			mNewException = true;
 		}
 
 		internal void OnChanged()
 		{
 			if (Type == AppointmentType.Pattern) mOccurrences.Clear();
 			if (mUpdateCount > 0) { mChangedInUpdate = true; return; }
-			Storage?.OnAppointmentChanged(this);
+			if (mNewException) { mNewException = false; RecurrencePattern.Storage.Appointments.Add(this); }
+			else Storage?.OnAppointmentChanged(this);
 		}
 
 		internal static Appointment CreateOccurrence(Appointment pattern, int index, DateTime start)
@@ -451,6 +453,10 @@ namespace DevExpress.XtraScheduler
 				list.Add(apt.Source);
 			}
 			mOwner.RaiseInserted(apt);
+			// The Inserted handlers may give the new row a key of its own: the appointment's mapped fields follow its row.
+			if (apt.Source != null)
+				foreach (CustomField f in apt.CustomFields)
+					foreach (AppointmentCustomFieldMapping m in CustomFieldMappings.Where(m => m.Name == f.Name)) f.Value = Mapping.Get(apt.Source, m.Member);
 		}
 
 		// Removes an appointment (a series with its exceptions) unless an AppointmentDeleting handler cancels.

@@ -1,5 +1,7 @@
 using System;
+using System.Collections.Generic;
 using System.Drawing;
+using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Threading.Tasks;
@@ -9,9 +11,13 @@ using DevComponents.AdvTree;
 using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.SuperGrid;
 using DevComponents.Editors;
+using AuditData.DatastoreItems.Branches;
+using AuditData.DatastoreItems.ClassElements;
+using AuditData.TreeNodes.Branches;
 using DevExpress.XtraScheduler;
 using RenvaTix;
 using RenvaTix.GUI.ModalForms;
+using RenvaTix.GUIControllers;
 using Xunit;
 
 /// <summary>
@@ -173,8 +179,122 @@ public class AssessmentJobsTests
     public void Resources_AfterTheStateIsChosen_ShowTheUsersInTheDialog()
     {
         Task loOpen = F.Begin(() => F.Click("btnRessourcePlanningRibbon"));
+        FrmResourcesGrid loDialog = AfterState<FrmResourcesGrid>();
+        Assert.Contains(F.Ui(() => loDialog.SuperGrid.PrimaryGrid.Rows.Cast<GridRow>().Select(r => (r.Tag as UsersRecord)?.WinLogin).ToList()), l => l == ManagerFixture.WinUser);
+        // The grid's window stands inside the dialog (it is made with the dialog, not before it).
+        Assert.True(F.Ui(() => loDialog.RectangleToScreen(loDialog.ClientRectangle).Contains(loDialog.SuperGrid.PointToScreen(Point.Empty))));
+        F.Ui(() => F.Click("btnClose", loDialog));
+        F.Done(loOpen);
+    }
+
+    [Fact]
+    public void Appointment_WithTwoParticipantsChosen_IsStoredWithThem()
+    {
+        frmCustomAppointment loForm = NewAppointment("Termin Teilnehmer", out Task loCreate);
+        Task loChoose = F.Begin(() => F.Click("btnParticipants", loForm));
+        frmSelectParticipantsDialog loParticipants = F.WaitForForm<frmSelectParticipantsDialog>();
+        F.Ui(() =>
+        {
+            foreach (string lsName in new[] { "Tester", "Other" })
+                loParticipants.lbParticipants.SetSelected(loParticipants.lbParticipants.Items.IndexOf(lsName), true);
+            F.Click("btnOk", loParticipants);
+        });
+        F.Done(loChoose);
+        F.Ui(() => F.Click("btnOK", loForm));
+        F.Done(loCreate);
+        AppointmentsRecord loStored = F.Engine.DAOReadAllAppointments().Single(a => a.Subject == "Termin Teilnehmer");
+        Assert.Equal(new[] { "OTHER", "TESTER" }, loStored.ParticipantLogins.Split(new[] { ", " }, StringSplitOptions.None).OrderBy(l => l));
+    }
+
+    /// <summary>
+    /// A daily series of three, entered in the appointment and recurrence forms. "Only this
+    /// occurrence" makes the changed occurrence a row of its own (its series as base), also when it
+    /// is changed again; the series keeps its row.
+    /// </summary>
+    [Fact]
+    public void Occurrence_EditedAlone_GetsARowOfItsOwn_AndTheSeriesKeepsItsRow()
+    {
+        frmCustomAppointment loForm = NewAppointment("Serie", out Task loCreate);
+        F.Ui(() => { loForm.txtStartTime.Text = "09:00"; loForm.txtEndTime.Text = "10:00"; loForm.dtiEnd.Value = loForm.dtiStart.Value; });
+        Task loRecurrence = F.Begin(() => F.Click("btnRecurrence", loForm));
+        frmCustomAppointmentRecurrence loPattern = F.WaitForForm<frmCustomAppointmentRecurrence>();
+        F.Ui(() =>
+        {
+            F.Click("MyChkDaily", loPattern);
+            loPattern.MySpinRangeOccurrencesCount.Focus();
+            loPattern.MySpinRangeOccurrencesCount.Text = "3";
+            // The click on OK takes the focus from the count.
+            loPattern.MyBtnOk.Focus();
+            F.Click("MyBtnOk", loPattern);
+        });
+        F.Done(loRecurrence);
+        F.Ui(() => F.Click("btnOK", loForm));
+        F.Done(loCreate);
+        AppointmentsRecord loSeries = F.Engine.DAOReadAllAppointments().Single(a => a.Subject == "Serie");
+        Assert.Equal(3, loSeries.OccurrenceCount);
+
+        foreach (string lsSubject in new[] { "Einzeln", "Einzeln 2" })
+        {
+            Select(() => Entries().Single(a => a.RecurrencePattern != null && a.Start.Date == loSeries.StartDate.Date.AddDays(1)));
+            Task loEdit = F.Begin(() => F.Click("moCIEdit", F.Field<ScheduleAssessmentController>("moScheduleAssessmentCtl")));
+            frmEditRecurringAppointment loChoice = F.WaitForForm<frmEditRecurringAppointment>();
+            F.Ui(() => { loChoice.rg.SelectedIndex = 0; F.Click("btnOk", loChoice); });
+            loForm = F.WaitForForm<frmCustomAppointment>();
+            F.Ui(() => { loForm.txtSubject.Text = lsSubject; F.Click("btnOK", loForm); });
+            F.Done(loEdit);
+            AppointmentsRecord loChanged = F.Engine.DAOReadAllAppointments().Single(a => a.Type == (int)AppointmentType.ChangedOccurrence);
+            Assert.Equal((lsSubject, loSeries.ID), (loChanged.Subject, loChanged.RecurrenceBaseID));
+        }
+        loSeries = F.Engine.DAOReadAppointment(loSeries.ID);
+        Assert.Equal(("Serie", (int)AppointmentType.Pattern), (loSeries.Subject, loSeries.Type));
+    }
+
+    /// <summary>
+    /// The permissions dialog of the assessment's edit dialog: two users with an editor licence and
+    /// a predicted effort given to the variable show in its row. Putting the working copy back is
+    /// refused, since the service compiles only signed containers (the check stays in force).
+    /// </summary>
+    [Fact]
+    public void Permissions_TwoUsersAndAnEffortGivenToAVariable_ShowInItsRow()
+    {
+        F.Service.Insert(new UsersRecord { ID = Guid.NewGuid(), Name = "Prüfer Eins", Identity = "1|PRUEFER1|E" },
+                         new UsersRecord { ID = Guid.NewGuid(), Name = "Prüfer Zwei", Identity = "1|PRUEFER2|E" });
+        AssessmentsRecord loAR = Shown(AssessmentWithAVariable("Prüfung Rechte"));
+        Select(loAR.ID);
+        Task loEdit = F.Begin(() => F.Click("biEditAssessment"));
+        frmAssessmentCUDialog loDialog = F.WaitForForm<frmAssessmentCUDialog>();
+        Task loOpen = F.Begin(() => F.Click("btnPermissions", loDialog));
+        frmEditVariableUsersDialog loPermissions = AfterState<frmEditVariableUsersDialog>();
+        F.Ui(() =>
+        {
+            loPermissions.advPermissionsTree.SelectedNode = loPermissions.advPermissionsTree.FindNodeByText("Umsatz");
+            foreach (ListViewItem loUser in loPermissions.lvUsersAndGroups.Items) loUser.Selected = loUser.Text.StartsWith("Prüfer");
+            F.Click("btnAdd", loPermissions);
+        });
+        Task loEffort = F.Begin(() => F.Click("btnPredictedEffort", loPermissions));
+        frmEffortPrediction loEffortDialog = F.WaitForForm<frmEffortPrediction>();
+        F.Ui(() => { loEffortDialog.diEffort.Value = 12.5; F.Click("btnOK", loEffortDialog); });
+        F.Done(loEffort);
+        Assert.Equal(new[] { "Umsatz", "Prüfer Eins; Prüfer Zwei", 12.5.ToString() },
+                     F.Ui(() => loPermissions.advPermissionsTree.FindNodeByText("Umsatz").Cells.Cast<Cell>().Take(3).Select(c => c.Text)));
+
+        F.Ui(() => F.Click("btnClose", loPermissions));
+        Assert.Contains("nicht signiert", F.WaitForMessage());
+        F.Done(loOpen);
+        F.Ui(() => F.Click("btnCancel", loDialog));
+        F.Done(loEdit);
+    }
+
+    #region Helpers
+
+    /// <summary>
+    /// The dialog of type T that a command opens, after the state of the holidays is chosen when
+    /// it is asked for.
+    /// </summary>
+    private T AfterState<T>() where T : Form
+    {
         Form loOpened = null;
-        F.WaitUntil(() => (loOpened = F.Ui(() => Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Visible && (f is frmSelectState || f is FrmResourcesGrid)))) != null, "the state or the resources");
+        F.WaitUntil(() => (loOpened = F.Ui(() => Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Visible && (f is frmSelectState || f is T)))) != null, "the state or " + typeof(T).Name);
         if (loOpened is frmSelectState loState)
         {
             F.Ui(() =>
@@ -183,15 +303,49 @@ public class AssessmentJobsTests
                 F.Click("btnOK", loState);
             });
         }
-        FrmResourcesGrid loDialog = F.WaitForForm<FrmResourcesGrid>();
-        Assert.Contains(F.Ui(() => loDialog.SuperGrid.PrimaryGrid.Rows.Cast<GridRow>().Select(r => (r.Tag as UsersRecord)?.WinLogin).ToList()), l => l == ManagerFixture.WinUser);
-        // The grid's window stands inside the dialog (it is made with the dialog, not before it).
-        Assert.True(F.Ui(() => loDialog.RectangleToScreen(loDialog.ClientRectangle).Contains(loDialog.SuperGrid.PointToScreen(Point.Empty))));
-        F.Ui(() => F.Click("btnClose", loDialog));
-        F.Done(loOpen);
+        return F.WaitForForm<T>();
     }
 
-    #region Helpers
+    /// <summary>
+    /// The calendar's "new appointment" (context menu on an empty day): its form with the subject,
+    /// without a reminder.
+    /// </summary>
+    private frmCustomAppointment NewAppointment(string psSubject, out Task poCreate)
+    {
+        Select(() => null);
+        poCreate = F.Begin(() => F.Click("moCICreateApt", F.Field<ScheduleAssessmentController>("moScheduleAssessmentCtl")));
+        frmCustomAppointment loForm = F.WaitForForm<frmCustomAppointment>();
+        F.Ui(() => { loForm.txtSubject.Text = psSubject; loForm.chkReminder.Checked = false; });
+        return loForm;
+    }
+
+    /// <summary>
+    /// An assessment of a template of its own, whose class "Firma" holds the variable "Umsatz".
+    /// </summary>
+    private AssessmentsRecord AssessmentWithAVariable(string psName)
+    {
+        Behind.ChecksPassed();
+        string lsFile = Path.Combine(F.Service.Folder, psName + "." + F.Engine.AppHandler.BrandingSettings.TemplateFileExtension);
+        using (var loContainer = new AuditHandler.Container())
+        {
+            AuditData.DatastoreItems.BaseItem Item(Type poType, string psText)
+            {
+                var loItem = loContainer.DatastoreHandler.CreateNewItem(poType);
+                loItem.Name = loItem.Text = psText;
+                return loItem;
+            }
+            loContainer.CreateContainer("1.0.0");
+            loContainer.TemplateRecord.Name = loContainer.TemplateRecord.Identity = psName;
+            var loClass = (BaseBranchNode)Item(typeof(ClassItem), "Firma").CreateNewDeclarationNode();
+            loContainer.ClasstreeHandler.RootNode.AddNode(loClass);
+            loClass.AddNode(Item(typeof(NumericVariableItem), "Umsatz").CreateNewDeclarationNode());
+            loContainer.SaveContainerAs(false, lsFile, null, true, true, false);
+        }
+        F.Engine.InstallTemplateContainer(lsFile, false, DateTime.Now, Guid.Empty);
+        F.Engine.DAOCreateSubject(psName, "", Guid.Empty, false);
+        return F.Engine.CreateAssessment(DateTime.Today, DateTime.Today.AddDays(3), psName, "",
+                                         F.Engine.DAOReadAllTemplates().Single(t => t.Name == psName).ID, F.Engine.DAOReadSubject(psName).ID);
+    }
 
     private SubjectsRecord Subject(string psName)
     {
@@ -229,13 +383,22 @@ public class AssessmentJobsTests
         M.sgAssessments.PrimaryGrid.Rows.Cast<GridRow>().First(r => ((AssessmentsRecord)r.Tag).ID == poID);
 
     /// <summary>
-    /// A click on the assessment's entry in the calendar: it is selected, the calendar has the
-    /// focus, and its mouse-up starts the window's update of the ribbon.
+    /// The entries the calendar shows (a series by its occurrences).
     /// </summary>
-    private void Select(Guid poID) => F.Ui(() =>
+    private List<Appointment> Entries() =>
+        (List<Appointment>)typeof(SchedulerControl).GetMethod("VisibleAppointments", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(M.scAssessments, null);
+
+    private void Select(Guid poID) => Select(() => Entry(poID));
+
+    /// <summary>
+    /// A click on the entry poEntry gives in the calendar (null: an empty day): it is selected,
+    /// the calendar has the focus, and its mouse-up starts the window's update of the ribbon and
+    /// the context menu.
+    /// </summary>
+    private void Select(Func<Appointment> poEntry) => F.Ui(() =>
     {
         M.scAssessments.SelectedAppointments.Clear();
-        M.scAssessments.SelectedAppointments.Add(Entry(poID));
+        if (poEntry() != null) M.scAssessments.SelectedAppointments.Add(poEntry());
         M.ActiveControl = M.scAssessments;
         typeof(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic | BindingFlags.Instance)
             .Invoke(M.scAssessments, new object[] { new MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0) });

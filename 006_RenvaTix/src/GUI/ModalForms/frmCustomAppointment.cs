@@ -259,7 +259,7 @@ namespace RenvaTix.GUI.ModalForms
             loPattern.End = ldEnd;
             loPattern.RecurrenceInfo.Start = ldStart;
             var loRecurrenceForm = new frmCustomAppointmentRecurrence(loPattern, moScheduler.OptionsView.FirstDayOfWeek, moFormController);
-            if (loRecurrenceForm.ShowDialog(this) == DialogResult.OK)
+            if (loRecurrenceForm.ShowDialog(moAMEngine, moFrmMain, this) == DialogResult.OK)
             {
                 // The recurrence form may have moved the period of the series.
                 chkAllDay.Checked = loPattern.AllDay;

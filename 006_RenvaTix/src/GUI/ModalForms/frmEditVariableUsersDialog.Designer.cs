@@ -637,8 +637,6 @@ namespace RenvaTix.GUI.ModalForms
             this.lvUsersAndGroups.TabIndex = 0;
             this.lvUsersAndGroups.UseCompatibleStateImageBehavior = false;
             this.lvUsersAndGroups.View = System.Windows.Forms.View.Details;
-            this.lvUsersAndGroups.ColumnWidthChanged += new System.Windows.Forms.ColumnWidthChangedEventHandler(this.lvUsersAndGroups_ColumnWidthChanged);
-            this.lvUsersAndGroups.ColumnWidthChanging += new System.Windows.Forms.ColumnWidthChangingEventHandler(this.lvUsersAndGroups_ColumnWidthChanging);
             this.lvUsersAndGroups.DrawColumnHeader += new System.Windows.Forms.DrawListViewColumnHeaderEventHandler(this.lvUsersAndGroups_DrawColumnHeader);
             this.lvUsersAndGroups.DrawSubItem += new System.Windows.Forms.DrawListViewSubItemEventHandler(this.lvUsersAndGroups_DrawSubItemDefault);
             this.lvUsersAndGroups.DrawSubItem += new System.Windows.Forms.DrawListViewSubItemEventHandler(this.lvUsersAndGroups_DrawSubItem);
@@ -654,6 +652,8 @@ namespace RenvaTix.GUI.ModalForms
             this.PredictedEffort.Width = 60;
             this.Workload.Text = "%Auslastung";
             this.Workload.Width = 60;
+            this.lvUsersAndGroups.ColumnWidthChanged += new System.Windows.Forms.ColumnWidthChangedEventHandler(this.lvUsersAndGroups_ColumnWidthChanged);
+            this.lvUsersAndGroups.ColumnWidthChanging += new System.Windows.Forms.ColumnWidthChangingEventHandler(this.lvUsersAndGroups_ColumnWidthChanging);
             //
             // pnlLicense
             //
