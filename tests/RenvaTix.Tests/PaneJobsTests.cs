@@ -310,6 +310,31 @@ public class PaneJobsTests : IDisposable
     }
 
     [Fact]
+    public void Archive_DroppedOntoItsOwnParent_ThenOntoASubgroup_AndAGroupUnderAnother()
+    {
+        AssessmentsRecord loAssessment = F.NewAssessment("Prüfung Umzug", DateTime.Today, DateTime.Today.AddDays(1));
+        F.Engine.LockAssessment(F.Engine.DAOReadAssessmentById(loAssessment.ID));
+        F.Engine.ArchiveAssessment(F.Engine.DAOReadAssessmentById(loAssessment.ID));
+        F.Engine.CreateArchivesGroup("Ablage Ost", "", Guid.Empty);
+        Guid lgEast = F.Engine.GetArchivesGroup("Ablage Ost", Guid.Empty).ID;
+        F.Engine.CreateArchivesGroup("Ablage Ost 2026", "", lgEast);
+        F.Engine.CreateArchivesGroup("Ablage West", "", Guid.Empty);
+        Func<string, ArchivesRecord> loArchive = psName => F.Engine.DAOReadAllArchives().Single(a => a.Name == psName);
+        Pane(M.dciArchive);
+        F.Ui(() => F.Click("biRefreshArchives"));
+
+        Drag(M.advArchivesTree, "Prüfung Umzug");
+        Assert.Equal(Guid.Empty, loArchive("Prüfung Umzug").Parent);
+
+        Drag(M.advArchivesTree, "Prüfung Umzug", "Ablage Ost 2026");
+        Assert.Equal(loArchive("Ablage Ost 2026").ID, loArchive("Prüfung Umzug").Parent);
+        Assert.Equal("Ablage Ost 2026", F.Ui(() => Find(M.advArchivesTree.Nodes, "Prüfung Umzug").Parent.Text));
+
+        Drag(M.advArchivesTree, "Ablage West", "Ablage Ost");
+        Assert.Equal(lgEast, loArchive("Ablage West").Parent);
+    }
+
+    [Fact]
     public void Details_ShowTheReportOfTheSelectedSubject()
     {
         F.Engine.DAOCreateSubject("Firma Bericht", "", Guid.Empty, false);
@@ -428,11 +453,12 @@ public class PaneJobsTests : IDisposable
     });
 
     /// <summary>
-    /// Drags the node onto the root as the mouse does (drag over, then drop there).
+    /// Drags the node onto the named node (null: the root) as the mouse does (drag over, then drop there).
     /// </summary>
-    private void Drag(AdvTree poTree, string psText) => F.Ui(() =>
+    private void Drag(AdvTree poTree, string psText, string psOnto = null) => F.Ui(() =>
     {
-        Node loNode = Find(poTree.Nodes, psText), loRoot = poTree.Nodes[0];
+        Node loNode = Find(poTree.Nodes, psText), loRoot = psOnto == null ? poTree.Nodes[0] : Find(poTree.Nodes, psOnto);
+        loRoot.EnsureVisible();
         poTree.SelectNode(loNode, eTreeAction.Mouse);
         Point loAt = poTree.PointToScreen(new Point(loRoot.Bounds.X + 5, loRoot.Bounds.Y + loRoot.Bounds.Height / 2));
         var loDrag = new DragEventArgs(new DataObject(typeof(Node[]).FullName, new[] { loNode }), 0, loAt.X, loAt.Y, DragDropEffects.Move, DragDropEffects.Move);

@@ -209,7 +209,7 @@ namespace DevComponents.AdvTree
         public void Insert(int index, Node node, eTreeAction action)
         {
             if (_Inner != null) node.Owner?.Remove(node);
-            _List.Insert(index, node);
+            _List.Insert(Math.Min(index, _List.Count), node);
             if (_Inner == null) return;
             node.Owner = this;
             if (node.Visible) _Inner.Insert(ViewIndex(node), node);
@@ -500,6 +500,7 @@ namespace DevComponents.AdvTree
                 if (!Columns[i].Visible) continue;
                 var r = new Rectangle(_ColumnLefts[i], e.Bounds.Top, _ColumnLefts[i + 1] - _ColumnLefts[i], e.Bounds.Height);
                 var cs = node.Cells[i].StyleNormal;
+                if (selected) using (var b = new SolidBrush(back)) e.Graphics.FillRectangle(b, r);
                 DrawCell(e.Graphics, node.Cells[i], r, cs?.Font ?? font, cs != null && !cs.ResolvedTextColor.IsEmpty ? cs.ResolvedTextColor : fore);
                 if (GridColumnLines)
                     using (var p = new Pen(GridLinesColor)) e.Graphics.DrawLine(p, r.Left, r.Top, r.Left, r.Bottom - 1);
