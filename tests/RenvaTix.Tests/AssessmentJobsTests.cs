@@ -340,7 +340,7 @@ public class AssessmentJobsTests
         foreach (string lsSubject in new[] { "Einzeln", "Einzeln 2" })
         {
             Select(() => Entries().Single(a => a.RecurrencePattern != null && a.Start.Date == loSeries.StartDate.Date.AddDays(1)));
-            Task loEdit = F.Begin(() => F.Click("moCIEdit", F.Field<ScheduleAssessmentController>("moScheduleAssessmentCtl")));
+            Task loEdit = F.Begin(() => F.Click("moCIEdit", Calendar));
             frmEditRecurringAppointment loChoice = F.WaitForForm<frmEditRecurringAppointment>();
             F.Ui(() => { loChoice.rg.SelectedIndex = 0; F.Click("btnOk", loChoice); });
             loForm = F.WaitForForm<frmCustomAppointment>();
@@ -468,12 +468,11 @@ public class AssessmentJobsTests
     private frmCustomAppointment NewAppointment(string psSubject, out Task poCreate)
     {
         Select(() => null);
-        poCreate = F.Begin(() => F.Click("moCICreateApt", F.Field<ScheduleAssessmentController>("moScheduleAssessmentCtl")));
+        poCreate = F.Begin(() => F.Click("moCICreateApt", Calendar));
         frmCustomAppointment loForm = F.WaitForForm<frmCustomAppointment>();
         F.Ui(() => { loForm.txtSubject.Text = psSubject; loForm.chkReminder.Checked = false; });
         return loForm;
     }
-
 
     private SubjectsRecord Subject(string psName)
     {
@@ -504,7 +503,7 @@ public class AssessmentJobsTests
         return poAR;
     }
 
-    private RenvaTix.GUIControllers.ScheduleAssessmentController Calendar => F.Field<RenvaTix.GUIControllers.ScheduleAssessmentController>("moScheduleAssessmentCtl");
+    private ScheduleAssessmentController Calendar => F.Field<ScheduleAssessmentController>("moScheduleAssessmentCtl");
 
     private Appointment Entry(Guid poID) =>
         M.scAssessments.DataStorage.Appointments.Items.FirstOrDefault(a => (a.CustomFields["ASSESSMENT"] as AssessmentsRecord)?.ID == poID);
