@@ -29,17 +29,31 @@ namespace DevComponents.DotNetBar.Charts
     {
         public string Name { get; set; }
         public bool Visible { get; set; } = true;
+
+        // The element or chart control this one is shown in: a change is handed up to the control, which repaints.
+        internal object Owner { get; set; }
+        internal void Invalidate() { if (Owner is Control c) c.Invalidate(); else (Owner as ChartElement)?.Invalidate(); }
+    }
+
+    // A collection of what a chart shows: its items belong to its owner, and adding or removing one repaints the chart.
+    public class ChartCollection<T> : Collection<T>
+    {
+        internal ChartElement Owner { get; set; }
+        protected override void InsertItem(int index, T item) { if (item is ChartElement e) e.Owner = Owner; base.InsertItem(index, item); Owner?.Invalidate(); }
+        protected override void RemoveItem(int index) { base.RemoveItem(index); Owner?.Invalidate(); }
+        protected override void ClearItems() { base.ClearItems(); Owner?.Invalidate(); }
     }
 
     // A collection whose items can be found by name; an unknown name gives null.
-    public class CustomNamedCollection<T> : Collection<T> where T : ChartElement
+    public class CustomNamedCollection<T> : ChartCollection<T> where T : ChartElement
     {
         public T this[string name] => this.FirstOrDefault(i => i.Name == name);
     }
 
     public class ChartNote : ChartElement
     {
-        public string Text { get; set; }
+        private string _Text;
+        public string Text { get => _Text; set { _Text = value; Invalidate(); } }
     }
 
     public class ChartTitle : ChartNote
@@ -95,7 +109,7 @@ namespace DevComponents.DotNetBar.Charts
         internal double Y => ValueY != null && ValueY.Length > 0 && ValueY[0] != null ? Convert.ToDouble(ValueY[0], CultureInfo.CurrentCulture) : 0d;
     }
 
-    public class SeriesPointCollection : Collection<SeriesPoint> { }
+    public class SeriesPointCollection : ChartCollection<SeriesPoint> { }
 
     public class BaseSeries : ChartElement, IDisposable
     {
@@ -106,6 +120,7 @@ namespace DevComponents.DotNetBar.Charts
 
     public class ChartSeries : BaseSeries
     {
+        public ChartSeries() { SeriesPoints.Owner = this; }
         public SeriesPointCollection SeriesPoints { get; } = new SeriesPointCollection();
         public SeriesType SeriesType { get; set; } = SeriesType.Point;
         public ScaleType ScaleTypeX { get; set; }
@@ -132,6 +147,7 @@ namespace DevComponents.DotNetBar.Charts
 
     public class ChartContainer : ChartElement
     {
+        public ChartContainer() { Titles.Owner = this; }
         public ChartTitleCollection Titles { get; } = new ChartTitleCollection();
         public ChartLegend Legend { get; } = new ChartLegend();
         public ContainerVisualStyles ContainerVisualStyles { get; } = new ContainerVisualStyles();
@@ -171,7 +187,7 @@ namespace DevComponents.DotNetBar.Charts
     public class ChartContainerCollection : CustomNamedCollection<ChartContainer>
     {
         private readonly ChartPanel _Panel;
-        internal ChartContainerCollection(ChartPanel panel) { _Panel = panel; }
+        internal ChartContainerCollection(ChartPanel panel) { _Panel = panel; Owner = panel; }
 
         protected override void InsertItem(int index, ChartContainer item)
         {
@@ -183,6 +199,7 @@ namespace DevComponents.DotNetBar.Charts
     // An X/Y chart: bars per series side by side (or overlaid), lines or points, value labels, axes and legend.
     public class ChartXy : ChartContainer
     {
+        public ChartXy() { ChartSeries.Owner = this; }
         public ChartAxis AxisX { get; } = new ChartAxis();
         public ChartAxis AxisY { get; } = new ChartAxis();
         public ChartSeriesCollection ChartSeries { get; } = new ChartSeriesCollection();
@@ -399,6 +416,7 @@ namespace DevComponents.DotNetBar.Charts
         {
             SetStyle(ControlStyles.ResizeRedraw | ControlStyles.OptimizedDoubleBuffer | ControlStyles.AllPaintingInWmPaint | ControlStyles.UserPaint, true);
             BackColor = Color.White;
+            ChartPanel.Owner = this;
         }
 
         private readonly ToolTip _Tip = new ToolTip();
