@@ -1459,20 +1459,27 @@ namespace RenvaTix.GUIControllers
 		public void DeleteAssessmentFromGrid(AssessmentsRecord poAR)
 		{
 			Logging.TraceEnterMethods(this, "");
-			if (moScheduler.DataStorage.Appointments.Items.Count > 0)
+			Appointment loAppointment = AppointmentOf(poAR);
+			if (loAppointment != null)
 			{
-				foreach (Appointment item in moScheduler.DataStorage.Appointments.Items)
-				{
-					if (item.CustomFields["ASSESSMENT"] != null && ((AssessmentsRecord)item.CustomFields["ASSESSMENT"]).ID == poAR.ID)
-					{
-						moScheduler.DataStorage.Appointments.Remove(item);
-						moScheduler.SelectedAppointments.Clear();
-						moScheduler.SelectedAppointments.Add(item);
-						break;
-					}
-				}
+				moScheduler.DataStorage.Appointments.Remove(loAppointment);
+				moScheduler.SelectedAppointments.Clear();
+				moScheduler.SelectedAppointments.Add(loAppointment);
 			}
 			Logging.TraceLeaveMethods(this, "");
+		}
+
+		// The assessment's entry in the calendar, or null where it has none.
+		private Appointment AppointmentOf(AssessmentsRecord poAR)
+		{
+			foreach (Appointment item in moScheduler.DataStorage.Appointments.Items)
+			{
+				if (item.CustomFields["ASSESSMENT"] != null && ((AssessmentsRecord)item.CustomFields["ASSESSMENT"]).ID == poAR.ID)
+				{
+					return item;
+				}
+			}
+			return null;
 		}
 
 		private bool GetAppointmentVisibility(AssessmentsRecord.AssessmentState piST)
@@ -2053,15 +2060,7 @@ namespace RenvaTix.GUIControllers
 			Logging.TraceEnterMethods(this, "");
 			// The assessment's entry follows its row in the list: taken out while the text filter
 			// hides the row, put back (if its state is shown) when the row is shown again.
-			Appointment loAppointment = null;
-			foreach (Appointment item in moScheduler.DataStorage.Appointments.Items)
-			{
-				if (item.CustomFields["ASSESSMENT"] != null && ((AssessmentsRecord)item.CustomFields["ASSESSMENT"]).ID == poRecord.ID)
-				{
-					loAppointment = item;
-					break;
-				}
-			}
+			Appointment loAppointment = AppointmentOf(poRecord);
 			if (!pbShow && loAppointment != null)
 			{
 				moScheduler.DataStorage.Appointments.Remove(loAppointment);

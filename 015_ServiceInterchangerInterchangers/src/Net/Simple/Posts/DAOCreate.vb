@@ -63,8 +63,8 @@ Namespace Net.Simple.Posts
             ' already holds, or nothing.
             If GetType(T).GetField("Name") IsNot Nothing AndAlso loRecords.Count = 1 Then
                 With loRecords(0)
-                    NLog.ScopeContext.PushProperty("Name", .GetType.GetField("Name").GetValue(loRecords(0)))
                     msItemName = CStr(.GetType.GetField("Name").GetValue(loRecords(0)))
+                    NLog.ScopeContext.PushProperty("Name", msItemName)
                 End With
             End If
 

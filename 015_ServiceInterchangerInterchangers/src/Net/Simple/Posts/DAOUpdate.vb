@@ -69,8 +69,8 @@ Namespace Net.Simple.Posts
             If GetType(T).GetField("Name") IsNot Nothing Then
                 If loRecords.Count = 1 Then
                     With loRecords(0)
-                        NLog.ScopeContext.PushProperty("Name", .GetType.GetField("Name").GetValue(loRecords(0)))
                         msItemName = CStr(.GetType.GetField("Name").GetValue(loRecords(0)))
+                        NLog.ScopeContext.PushProperty("Name", msItemName)
                     End With
                 Else
                     Dim lsName As String = ""
