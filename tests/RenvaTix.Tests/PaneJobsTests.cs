@@ -457,10 +457,10 @@ public class PaneJobsTests : IDisposable
     /// </summary>
     private void Drag(AdvTree poTree, string psText, string psOnto = null) => F.Ui(() =>
     {
-        Node loNode = Find(poTree.Nodes, psText), loRoot = psOnto == null ? poTree.Nodes[0] : Find(poTree.Nodes, psOnto);
-        loRoot.EnsureVisible();
+        Node loNode = Find(poTree.Nodes, psText), loTarget = psOnto == null ? poTree.Nodes[0] : Find(poTree.Nodes, psOnto);
+        loTarget.EnsureVisible();
         poTree.SelectNode(loNode, eTreeAction.Mouse);
-        Point loAt = poTree.PointToScreen(new Point(loRoot.Bounds.X + 5, loRoot.Bounds.Y + loRoot.Bounds.Height / 2));
+        Point loAt = poTree.PointToScreen(new Point(loTarget.Bounds.X + 5, loTarget.Bounds.Y + loTarget.Bounds.Height / 2));
         var loDrag = new DragEventArgs(new DataObject(typeof(Node[]).FullName, new[] { loNode }), 0, loAt.X, loAt.Y, DragDropEffects.Move, DragDropEffects.Move);
         foreach (string lsStep in new[] { "OnDragOver", "OnDragDrop" })
             typeof(AdvTree).GetMethod(lsStep, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(poTree, new object[] { loDrag });

@@ -186,12 +186,11 @@ namespace DevComponents.DotNetBar.Charts
 
     public class ChartContainerCollection : CustomNamedCollection<ChartContainer>
     {
-        private readonly ChartPanel _Panel;
-        internal ChartContainerCollection(ChartPanel panel) { _Panel = panel; Owner = panel; }
+        internal ChartContainerCollection(ChartPanel panel) { Owner = panel; }
 
         protected override void InsertItem(int index, ChartContainer item)
         {
-            item.ChartPanel = _Panel;
+            item.ChartPanel = (ChartPanel)Owner;
             base.InsertItem(index, item);
         }
     }
