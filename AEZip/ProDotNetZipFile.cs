@@ -85,7 +85,7 @@ namespace AEZip
         {
             foreach (ZipEntry e in moZip.Entries)
             {
-                if (e.IsDirectory && e.FileName.Equals(psFolderPath, StringComparison.OrdinalIgnoreCase)) return true;
+                if (e.IsDirectory && e.FileName.TrimEnd('/').Equals(psFolderPath.TrimEnd('/'), StringComparison.OrdinalIgnoreCase)) return true;
             }
             return false;
         }

@@ -37,7 +37,7 @@ namespace ZipFunctions
             foreach (ZipEntry currEntry in poZip)
             {
                 // The comparison ignores case, and only directory entries can match.
-                if (currEntry.IsDirectory == true && currEntry.Name.ToUpper().Equals(psFolderPath.ToUpper()))
+                if (currEntry.IsDirectory == true && currEntry.Name.TrimEnd('/').ToUpper().Equals(psFolderPath.TrimEnd('/').ToUpper()))
                 {
                     v = true;
                     break;

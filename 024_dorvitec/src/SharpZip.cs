@@ -555,7 +555,7 @@ namespace dorvitec
             lbRetVal = false;
             foreach (ZipEntry loItem in poZip)
             {
-                if (loItem.IsDirectory && loItem.Name.ToUpper().Equals(psFolderPath.ToUpper()))
+                if (loItem.IsDirectory && loItem.Name.TrimEnd('/').ToUpper().Equals(psFolderPath.TrimEnd('/').ToUpper()))
                 {
                     lbRetVal = true;
                     break;

@@ -25,8 +25,8 @@ namespace ZipFunctions
             {
                 if (e.IsDirectory)
                 {
-                    // The comparison ignores case by upper-casing both names.
-                    if (e.Name.ToUpper().Equals(psFolderPath.ToUpper()))
+                    // The comparison ignores case and a trailing slash.
+                    if (e.Name.TrimEnd('/').ToUpper().Equals(psFolderPath.TrimEnd('/').ToUpper()))
                     {
                         r = true;
                         break;
@@ -40,9 +40,8 @@ namespace ZipFunctions
             if (FolderExists(poZip, psFolderPath) == false)
             {
                 poZip.BeginUpdate();
-                // Folder entries are stored with a trailing slash. FolderExists compares the name
-                // exactly, so callers who check before adding must pass the name with the slash
-                // for the check to match.
+                // Folder entries are stored with a trailing slash; FolderExists finds them with or
+                // without it.
                 poZip.AddDirectory(psFolderPath + "/");
                 poZip.CommitUpdate();
             }

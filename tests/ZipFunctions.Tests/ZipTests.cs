@@ -39,6 +39,18 @@ public class ZipTests
     }
 
     [Fact]
+    public void FolderCreatedWithoutSlash_IsFoundAndNotAddedAgain()
+    {
+        string file = NewContainer();
+        using (ZipFile zip = Zip.Open(file))
+        {
+            Assert.True(Zip.FolderExists(zip, "init"));
+            Zip.CreateFolderEntry(zip, "init");
+            Assert.Equal(1, zip.Count);
+        }
+    }
+
+    [Fact]
     public void MissingEntriesAndExistingContainers_AreRefused()
     {
         string file = NewContainer();
