@@ -29,7 +29,7 @@ public class DomainAssemblyLoader
                 typeof(AssemblyLoaderProxy).FullName);
 
             // Rufen Sie eine Methode im geladenen Assembly auf
-            string result = proxy.LoadAndInvoke("path/to/your.dll", "Namespace.MyClass", 42, "Hello, world!");
+            string result = proxy.LoadAndInvoke(assemblyPath, "Namespace.MyClass", 42, "Hello, world!");
             // Result can be null when the type name is not found in the loaded assembly.
             Console.WriteLine(result);
         }
