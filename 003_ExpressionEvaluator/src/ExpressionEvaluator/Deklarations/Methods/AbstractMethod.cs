@@ -179,31 +179,31 @@ namespace ExpressionEvaluator.Deklarations.Methods
             {
                 if (item.ValueType == typeof(decimal))
                 {
-                    lsText += "if " + item.LocalName + ".Value Is nothing then P_1.Value = 0.0\n";
+                    lsText += "if " + item.LocalName + ".Value Is nothing then " + item.LocalName + ".Value = 0.0\n";
                 }
                 else if (item.ValueType == typeof(double))
                 {
-                    lsText += "if " + item.LocalName + ".Value Is nothing then P_1.Value = 0.0\n";
+                    lsText += "if " + item.LocalName + ".Value Is nothing then " + item.LocalName + ".Value = 0.0\n";
                 }
                 else if (item.ValueType == typeof(long))
                 {
-                    lsText += "if " + item.LocalName + ".Value Is nothing then P_1.Value = 0\n";
+                    lsText += "if " + item.LocalName + ".Value Is nothing then " + item.LocalName + ".Value = 0\n";
                 }
                 else if (item.ValueType == typeof(uint))
                 {
-                    lsText += "if " + item.LocalName + ".Value Is nothing then P_1.Value = 0\n";
+                    lsText += "if " + item.LocalName + ".Value Is nothing then " + item.LocalName + ".Value = 0\n";
                 }
                 else if (item.ValueType == typeof(bool))
                 {
-                    lsText += "if " + item.LocalName + ".Value Is nothing then P_1.Value = false\n";
+                    lsText += "if " + item.LocalName + ".Value Is nothing then " + item.LocalName + ".Value = false\n";
                 }
                 else if (item.ValueType == typeof(string))
                 {
-                    lsText += "if " + item.LocalName + ".Value Is nothing then P_1.Value = \"\"\n";
+                    lsText += "if " + item.LocalName + ".Value Is nothing then " + item.LocalName + ".Value = \"\"\n";
                 }
                 else if (item.ValueType == typeof(DateTime))
                 {
-                    lsText += "if " + item.LocalName + ".Value Is nothing then P_1.Value = DateTime.MinValue\n";
+                    lsText += "if " + item.LocalName + ".Value Is nothing then " + item.LocalName + ".Value = DateTime.MinValue\n";
                 }
             }
             lsText = lsText.Trim(',').Trim();
