@@ -85,7 +85,7 @@ Public Class ComplexExpressionEvaluator
         Dim lsClassCode As String = GetClassCode()
         Dim lsbResults As String
         Dim loResult As System.CodeDom.Compiler.CompilerResults = MyProvider.CompileAssemblyFromSource(lcpParams, New String() {lsClassCode})
-        If loResult.Errors.Count > 0 Then
+        If loResult.Errors.HasErrors Then
             lsbResults = ""
             For Each loError As CompilerError In loResult.Errors
                 If Not loError.IsWarning Then lsbResults &= loError.ErrorText & Environment.NewLine

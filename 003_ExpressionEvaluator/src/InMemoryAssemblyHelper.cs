@@ -27,7 +27,7 @@ public class InMemoryAssemblyHelper
             var result = provider.CompileAssemblyFromSource(parameters, sourceCode);
             // Any error, including one in a partly built file, makes the method print every error
             // to the console and return null instead of bytes.
-            if (result.Errors.Count > 0)
+            if (result.Errors.HasErrors)
             {
                 foreach (var error in result.Errors)
                 {
