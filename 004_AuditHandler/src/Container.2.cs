@@ -518,6 +518,7 @@ namespace AuditHandler
             UsergroupRecords = null;
             UsergroupUserRecords = null;
             AssessmentUserRelationRecords = null;
+            AssessmentUsergroupRelationRecords = null;
             TimeEntryRecords = null;
 
         }
