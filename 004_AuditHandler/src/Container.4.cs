@@ -44,6 +44,10 @@ namespace AuditHandler
 
             if (!string.IsNullOrWhiteSpace(psFQFilename))
             {
+                if (this.IsPartialContainer() && !this._CurrentContainerFilename.Equals(psFQFilename))
+                {
+                    throw new Exception("Ein teilweise geladener Container kann nicht als neuer gespeichert werden!");
+                }
                 //vor allen anderen Speicheraktivitäten muss vorhandene Backupdatei auf Vorhandensein geprüft werden, da es noch eine Backupdatei geben könnte, ihr Ableben müßte bekannt sein.
                 if (pbUseBackupHandling)
                 {
@@ -67,8 +71,7 @@ namespace AuditHandler
                 }
 
                 // A partial container gets its structure created with false, a full one with true.
-                // A partial container must also keep its current filename, which is checked inside
-                // the try below.
+                // A partial container must also keep its current filename, which is checked above.
                 if (this.IsPartialContainer())
                 {
                     ContainerStructure.Create(psFQFilename, false);
@@ -86,13 +89,6 @@ namespace AuditHandler
                     if (IsPartialContainer())
                     {
                         moLogger.Info("Dieser Container wird nur teilweise aktualisiert!");
-                        // The filename check runs after ContainerStructure.Create has already run
-                        // for the new path. The exception is still raised inside the try, so the
-                        // finally closes the progress display.
-                        if (!this._CurrentContainerFilename.Equals(psFQFilename))
-                        {
-                            throw new Exception("Ein teilweise geladener Container kann nicht als neuer gespeichert werden!");
-                        }
                     }
 
                     if (!pbSuppressProgress)
@@ -206,10 +202,7 @@ namespace AuditHandler
                         oDialogTask.Dispose();
                     }
 
-                    // The dirty flag is cleared before the remaining entries are written and
-                    // before the zip is closed. If a later step throws, the container is reported
-                    // as clean even though the save did not finish.
-                    DirtyFlag = false;
+                    // The dirty flag is cleared only after the zip has been closed successfully.
 
                     // Any stored bookmark tree is removed from the archive on every save, so a
                     // saved container never keeps that entry.
@@ -319,6 +312,7 @@ namespace AuditHandler
                     // failed save keeps the old path as the current container.
                     this._ConvertedOnLoadAndUnsaved = false;
                     this._CurrentContainerFilename = psFQFilename;
+                    DirtyFlag = false;
 
                     if (pbUseBackupHandling)
                     {

@@ -141,6 +141,17 @@ public class ContainerTests : IDisposable
     }
 
     [Fact]
+    public void Partly_loaded_container_is_refused_under_another_name_before_that_file_is_touched()
+    {
+        string lsOther = Save(NewContainer(), "anderer.audit");
+        Container loC = Load(Save(NewContainer(), "teil.audit"));
+        loC.DialogTreeAvailable = false;
+
+        Assert.Contains("teilweise geladener", Assert.Throws<Exception>(() => loC.SaveContainerAs(true, lsOther, null, true, true, false)).Message);
+        Assert.False(loC.IsBackupFileAvailable(lsOther));
+    }
+
+    [Fact]
     public void Load_refuses_a_zip_that_is_no_container_and_a_container_of_a_newer_structure()
     {
         string lsZip = Path.Combine(_Dir, "fremd.zip");
