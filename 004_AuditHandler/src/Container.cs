@@ -460,7 +460,7 @@ namespace AuditHandler
                     if (poSearchSettings.QuestionPermissionType == QuestionSearch.QuestionPermissionTypes.PermissionSet)
                     {
                         // Keine Freigabe -> Frage wird übersprungen
-                        if (loItem.Permissions == null)
+                        if (loItem.Permissions == null || loItem.Permissions.Count == 0)
                         {
                             lbDoIgnoreItem = true;
                         }
