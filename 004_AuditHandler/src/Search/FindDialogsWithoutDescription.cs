@@ -10,8 +10,8 @@ namespace AuditHandler.Search
     {
         public override bool Match(BaseItem poItemToCheck, string psTempPath, ref string rsFindText)
         {
-            // Description is trimmed without a null check, so it must not be null on any item.
-            if (poItemToCheck is ScreenItem && string.IsNullOrEmpty(poItemToCheck.Description.Trim()))
+            // A null description is treated as empty before trimming.
+            if (poItemToCheck is ScreenItem && string.IsNullOrEmpty((poItemToCheck.Description ?? string.Empty).Trim()))
             {
                 return true;
             }
