@@ -468,7 +468,7 @@ namespace RenvaTix.GUI.ModalForms
                     {
                         return false;
                     }
-                    return (!GetValue(component).Equals(_defaultValue));
+                    return (!object.Equals(GetValue(component), _defaultValue));
                 }
 
                 private void AddValueChangedEvent()
@@ -505,7 +505,7 @@ namespace RenvaTix.GUI.ModalForms
                     {
                         return false;
                     }
-                    return (!value.Equals(_defaultValue));
+                    return (!object.Equals(value, _defaultValue));
                 }
 
                 public override object GetValue(object component)
