@@ -158,7 +158,7 @@ namespace RenvaTix.GUI.ModalForms
 		{
 			Logging.TraceEnterMethods(this);
 			poCS.SeriesType = SeriesType.VerticalBar;
-			poCS.ScaleTypeX = ScaleType.DateTime;
+			poCS.ScaleTypeX = ScaleType.Qualitative;
 			poCS.ScaleTypeY = ScaleType.Quantitative;
 			poCS.BarShadingEnabled = Tbool.False;
 			poCS.ShowHiLoBarMedianLines = false;
