@@ -399,6 +399,35 @@ public class AssessmentJobsTests
         }
     }
 
+    /// <summary>
+    /// A user group named like a user of the assessment: the permissions dialog opens and lists it.
+    /// </summary>
+    [Fact]
+    public void Permissions_OfAGroupNamedLikeAUser_ListTheGroup()
+    {
+        F.Service.Insert(new UsersRecord { ID = Guid.NewGuid(), Name = "Revisor", Identity = "1|REVISOR|E" });
+        var loGroup = new UsergroupsRecord { ID = Guid.NewGuid(), Name = "Revisor" };
+        F.Service.Insert(loGroup);
+        try
+        {
+            AssessmentsRecord loAR = Shown(F.NewAssessment("Prüfung Namen", DateTime.Today, DateTime.Today.AddDays(3)));
+            Select(loAR.ID);
+            Task loEdit = F.Begin(() => F.Click("biEditAssessment"));
+            frmAssessmentCUDialog loDialog = F.WaitForForm<frmAssessmentCUDialog>();
+            Task loOpen = F.Begin(() => F.Click("btnPermissions", loDialog));
+            frmEditVariableUsersDialog loPermissions = AfterState<frmEditVariableUsersDialog>();
+            Assert.Contains(F.Ui(() => loPermissions.lvUsersAndGroups.Items.Cast<ListViewItem>().Select(i => i.Tag).ToList()), t => (t as UsergroupsRecord)?.ID == loGroup.ID);
+            F.Ui(() => F.Click("btnClose", loPermissions));
+            F.Done(loOpen);
+            F.Ui(() => F.Click("btnCancel", loDialog));
+            F.Done(loEdit);
+        }
+        finally
+        {
+            F.Engine.DAODeleteUsergroups(new List<UsergroupsRecord> { loGroup });
+        }
+    }
+
     [Fact]
     public void FinalReport_BuiltFromTheRibbon_OnTheChosenWordTemplate_HoldsTheTextAndTheChart()
     {

@@ -65,14 +65,13 @@ namespace RenvaTix.GUI.ModalForms
         private void SetPredictedEffort(Node poNode, bool RecalcUsers)
         {
             // The audit total is rebuilt from zero. It is the sum of each top-level child's
-            // unrounded total in Cells[2].Tag, so every such child must carry a double there.
+            // unrounded total as returned by the recursion.
             moAR.PredictedEffort = 0;
             foreach (Node loChildNode in poNode.Nodes)
             {
-                // pbSetCellText is always true here, so every data_group refreshes its displayed
-                // total before it is read back.
-                CalcPredictedEffortsRec(loChildNode, true, RecalcUsers);
-                moAR.PredictedEffort += (double)loChildNode.Cells[2].Tag;
+                // pbSetCellText is always true here, so every visible data_group refreshes its
+                // displayed total.
+                moAR.PredictedEffort += CalcPredictedEffortsRec(loChildNode, true, RecalcUsers);
             }
         }
 
@@ -120,9 +119,9 @@ namespace RenvaTix.GUI.ModalForms
                         // listed gets +3 h.
                         foreach (Guid userId in mDictUsergroupUser[item.LegitimatedID])
                         {
-                            if (mDictUserGroupsTotalEffortCA.ContainsKey(item.LegitimatedID) == true)
+                            if (RecalcUsers == true && mDictUserGroupsTotalEffortCA.ContainsKey(item.LegitimatedID) == true)
                                 mDictUserGroupsTotalEffortCA[item.LegitimatedID] += lnPredEff;
-                            if (lstIDBlackList.Contains(userId) == false)
+                            if (RecalcUsers == true && lstIDBlackList.Contains(userId) == false)
                             {
                                 mDictUsersTotalEffortCA[userId] += lnPredEff;
                                 lstIDBlackList.Add(userId);
@@ -158,19 +157,18 @@ namespace RenvaTix.GUI.ModalForms
             lvUsersAndGroups.BeginUpdate();
 
             // Users and groups share one name-keyed SortedDictionary, so the list comes out
-            // alphabetical. A user and a group with the same name, or two users with the same
-            // name, make Add throw.
+            // alphabetical. A name that is already used as a key gets the record's ID appended.
             SortedDictionary<string, object> lstNames = new SortedDictionary<string, object>();
 
             moAURL = moAMEngine.DAOReadAssessmentUsers(moAR.ID);
             foreach (var item in moAURL)
             {
                 UsersRecord loUR = moAMEngine.DAOReadUser(item.idUser);
-                lstNames.Add(loUR.Name, loUR);
+                lstNames.Add(lstNames.ContainsKey(loUR.Name) ? loUR.Name + " " + loUR.ID : loUR.Name, loUR);
             }
             foreach (var item in moAMEngine.DAOReadAllUsergroups())
             {
-                lstNames.Add(item.Name, item);
+                lstNames.Add(lstNames.ContainsKey(item.Name) ? item.Name + " " + item.ID : item.Name, item);
             }
             List<UsersRecord> lstActiveUsersWAELicense = new List<UsersRecord>();
             foreach (string lsKey in lstNames.Keys)
@@ -578,7 +576,7 @@ namespace RenvaTix.GUI.ModalForms
                 SetVisibilityDownRec(advPermissionsTree.Nodes[0], false);
                 FilterTreeRec(advPermissionsTree.Nodes[0], txtTreeFilter.Text.Trim(), (FilterMode)btnFilterMode.Tag);
                 // Totals are recomputed for the visible nodes only. With RecalcUsers set to false,
-                // user totals from direct assignments are not credited again.
+                // user and group totals are not credited again.
                 SetPredictedEffort(advPermissionsTree.Nodes[0], false);
             }
             else
