@@ -57,10 +57,11 @@ namespace RenvaTix.GUI.ModalForms
 			lvUsersAndGroups.SelectedItems.Clear();
 			// Selecting the first list item and the first child topic node after the rebuild makes
 			// the selection handlers reload the permission view. This throws if the list is empty
-			// or the tree has no root with at least one child; the reset path has no such guard,
-			// unlike SetupControls.
+			// or the tree has no root; as in SetupControls, a child node is only selected when the
+			// root has at least one child.
 			lvUsersAndGroups.Items[0].Selected = true;
-			advPermissionsTree.SelectedNode = advPermissionsTree.Nodes[0].Nodes[0];
+			if (advPermissionsTree.Nodes[0].Nodes.Count > 0)
+				advPermissionsTree.SelectedNode = advPermissionsTree.Nodes[0].Nodes[0];
 			this.mbContolsAreInitialized = true;
 
 			PritaNex.Handler.NextProgressStep("");
