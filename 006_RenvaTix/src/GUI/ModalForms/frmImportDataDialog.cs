@@ -621,7 +621,7 @@ namespace RenvaTix.GUI.ModalForms
 					}
 				}
 			}
-			arrPos.Add(lsLine.Length - 1);
+			arrPos.Add(lsLine.Length);
 			for(int i = 1; i <= 23; i++)
 			{
 				int cnt = arrPos[i] - arrPos[i - 1] - 1;
