@@ -291,6 +291,26 @@ public class AssessmentJobsTests
         F.Done(loOpen);
     }
 
+    /// <summary>
+    /// With no state stored, the resource planning asks for it; cancelled there, it ends and leaves
+    /// its named lock to other users.
+    /// </summary>
+    [Fact]
+    public void Resources_StateNotChosen_LeaveTheirLockFree()
+    {
+        DatabaseInfoRecord loInfo = F.Engine.DAOReadDatabaseInfo();
+        loInfo.State = "";
+        F.Engine.DAOUpdateDatabaseinfo(loInfo);
+        Task loOpen = F.Begin(() => F.Click("btnRessourcePlanningRibbon"));
+        frmSelectState loState = F.WaitForForm<frmSelectState>();
+        F.Ui(() => F.Click("btnCancel", loState));
+        F.Done(loOpen);
+        AMEngine.Engine loOther = F.Service.NewEngine("OTHER");
+        string lsLock = PritaNex.Handler.LanguageHandler.AllText.Specials.T_NamedLockRessourceplanning;
+        loOther.StartOrRefreshLock(AMEngine.Engine.LockTarget.Utility, Guid.Empty, 60, lsLock);
+        loOther.UnLock(AMEngine.Engine.LockTarget.Utility, Guid.Empty, lsLock);
+    }
+
     [Fact]
     public void Appointment_WithTwoParticipantsChosen_IsStoredWithThem()
     {

@@ -634,7 +634,7 @@ namespace RenvaTix.GUI.ModalForms
 
     /// <summary>
     /// Entry point. The lock is taken before anything is shown, and without a configured or chosen
-    /// state the method returns while still holding the lock, because FormClosing never runs then.
+    /// state the method releases the lock before returning, because FormClosing never runs then.
     /// </summary>
     public void ShowEditDialog(AMEngine.Engine poAMEngine, Form poFrmParent, frmMain poFrmMain, DateTime pdStartupDate)
     {
@@ -662,6 +662,13 @@ namespace RenvaTix.GUI.ModalForms
 
         if (string.IsNullOrWhiteSpace(this.msState)) 
         {
+          if (this.moLockTimer != null)
+          {
+            this.moLockTimer.Stop();
+            this.moLockTimer.Dispose();
+          }
+          this.moLockTimer = null; // Clear timer reference
+          this.moAMEngine.UnLock(AMEngine.Engine.LockTarget.Utility, Guid.Empty, this.msLockName, false);
           return;
         }
 
@@ -1969,6 +1976,7 @@ namespace RenvaTix.GUI.ModalForms
           if (moCopyTarget.Count > 1)
           {
             this.PasteSelectedCellsByWeekdays();
+            lcGridPanel.Rows[miLastGridRowIndex] = this.GetGridFooterRow(false);
             return;
           }
 
@@ -2083,9 +2091,8 @@ namespace RenvaTix.GUI.ModalForms
             for (int liii = 0, loopTo2 = this.moCopySource.Count - 1; liii <= loopTo2; liii++)
             {
               liFirstTargetRowIndex++;
-              // The bound check uses >, so the footer row index itself can be reached. The delete
-              // branch guards against that row, and the set branch does not.
-              if (liFirstTargetRowIndex > miLastGridRowIndex)
+              // The bound check uses >=, so the footer row index itself is never reached.
+              if (liFirstTargetRowIndex >= miLastGridRowIndex)
               {
                 break;
               }
