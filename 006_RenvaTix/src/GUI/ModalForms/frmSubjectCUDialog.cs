@@ -274,14 +274,14 @@ public class frmSubjectCUDialog : System.Windows.Forms.Form
 		}
 		finally
 		{
-			// The lock timer is stopped and released whenever closing is handled, even if the
+			// The lock timer is stopped and released whenever the close goes ahead, even if the
 			// handling throws.
-			if (moLockTimer != null)
+			if (moLockTimer != null && !e.Cancel)
 			{
 				moLockTimer.Stop();
 				moLockTimer.Dispose();
+				moLockTimer = null;
 			}
-			moLockTimer = null;
 		}
 		Logging.TraceLeaveMethods(this, "");
 	}
