@@ -494,20 +494,14 @@ namespace RenvaTix.GUI.ModalForms
         {
             Logging.TraceEnterMethods(this);
 
-            // Is set to false when row 0 is among the kept rows, so it stays selected after the
-            // refill. When rows are kept and row 0 was not among them, row 0 is deselected later.
-            bool bKeepRow0Selected = false;
             List<Guid> sSelectedRows = new List<Guid>();
             if (pbKeepSelectedItems)
             {
-                bKeepRow0Selected = true;
                 foreach (ListViewItem oLI in lvTimeEntries.SelectedItems)
                 {
                     // Record IDs are stored rather than row indexes, because the rows are
                     // recreated and their order can change after a write.
                     sSelectedRows.Add(((TimeEntriesRecord)oLI.Tag).ID);
-                    if (oLI.Index == 0)
-                        bKeepRow0Selected = false;
                 }
             }
             else if (poID != Guid.Empty)
@@ -566,8 +560,8 @@ namespace RenvaTix.GUI.ModalForms
                     {
                         oLVI.ImageKey = "time";
                         // Display index 0 marks the image subitem, and CSV export skips keys equal
-                        // to 0. For this reason ColumnReordered cancels any move of display index
-                        // 0.
+                        // to 0. For this reason ColumnReordered cancels any move from or to
+                        // display index 0.
                         oLVI.SubItems[0].Tag = 0;
                     }
                     ListViewItem.ListViewSubItem oSI = new ListViewItem.ListViewSubItem()
@@ -602,9 +596,9 @@ namespace RenvaTix.GUI.ModalForms
                 }
                 else
                 {
-                    // With no kept selection and no requested ID, bKeepRow0Selected is false, so
-                    // the first row becomes selected.
-                    lvTimeEntries.Items[0].Selected = !bKeepRow0Selected;
+                    // With no kept selection and no requested ID, the first row becomes selected;
+                    // with kept rows, row 0 is selected only when its record was kept.
+                    lvTimeEntries.Items[0].Selected = !pbKeepSelectedItems || sSelectedRows.Contains(((TimeEntriesRecord)lvTimeEntries.Items[0].Tag).ID);
                 }
 
                 biEditTimeEntry.Enabled = AssessmentRecord.State != AssessmentsRecord.AssessmentState.Stopped;
@@ -1173,7 +1167,7 @@ namespace RenvaTix.GUI.ModalForms
             Logging.TraceEnterMethods(this);
             try
             {
-                if (e.OldDisplayIndex == 0)
+                if (e.OldDisplayIndex == 0 || e.NewDisplayIndex == 0)
                 {
                     e.Cancel = true;
                 }
