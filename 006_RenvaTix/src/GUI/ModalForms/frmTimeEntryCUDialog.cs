@@ -578,7 +578,7 @@ namespace RenvaTix.GUI.ModalForms
                     // The multiline text box needs Environment.NewLine to show line breaks; a bare
                     // "\n" would not break the line. The text is written back without converting
                     // it again.
-                    txtWork.Text = TimeEntry.Description.Replace("\n", Environment.NewLine);
+                    txtWork.Text = TimeEntry.Description.Replace("\r\n", "\n").Replace("\n", Environment.NewLine);
                     chkCharged.Checked = TimeEntry.ChargedFlag;
                 }
             }
