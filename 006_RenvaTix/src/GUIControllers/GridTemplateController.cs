@@ -317,7 +317,7 @@ namespace RenvaTix.GUIControllers
 
             AddGridRows(GetAllRecords());
             SetSelectedRowByRecordID(oID);
-            moFrmMain.SuspendAssessmentsAutoRefresh();
+            moFrmMain.ResumeAssessmentsAutoRefresh();
 
             Logging.TraceLeaveMethods(this);
         }
