@@ -72,6 +72,19 @@ public class PaneJobsTests : IDisposable
     }
 
     [Fact]
+    public void Subjects_DraggedOntoAGroupTogether_StandInNameOrder()
+    {
+        F.Engine.DAOCreateSubject("Gruppe Süd", "", Guid.Empty, true);
+        F.Engine.DAOCreateSubject("Firma Süd B", "", F.Engine.DAOReadSubjectsGroup("Gruppe Süd", Guid.Empty).ID, false);
+        F.Engine.DAOCreateSubject("Firma Süd A", "", Guid.Empty, false);
+        F.Engine.DAOCreateSubject("Firma Süd C", "", Guid.Empty, false);
+        Pane(M.dciSubjects);
+        F.Ui(() => F.Click("biRefreshSubjects"));
+        Drag(M.advSubjectsTree, new[] { "Firma Süd C", "Firma Süd A" }, "Gruppe Süd");
+        Assert.Equal("Firma Süd A, Firma Süd B, Firma Süd C", F.Ui(() => string.Join(", ", Find(M.advSubjectsTree.Nodes, "Gruppe Süd").Nodes.Cast<Node>().Select(n => n.Text))));
+    }
+
+    [Fact]
     public void Usergroup_AddedWithAMember_AndDeleted()
     {
         Pane(M.dciUsergroups);
@@ -455,13 +468,19 @@ public class PaneJobsTests : IDisposable
     /// <summary>
     /// Drags the node onto the named node (null: the root) as the mouse does (drag over, then drop there).
     /// </summary>
-    private void Drag(AdvTree poTree, string psText, string psOnto = null) => F.Ui(() =>
+    private void Drag(AdvTree poTree, string psText, string psOnto = null) => Drag(poTree, new[] { psText }, psOnto);
+
+    /// <summary>
+    /// Drags the nodes, selected together in this order, onto the named node (null: the root).
+    /// </summary>
+    private void Drag(AdvTree poTree, string[] paTexts, string psOnto) => F.Ui(() =>
     {
-        Node loNode = Find(poTree.Nodes, psText), loTarget = psOnto == null ? poTree.Nodes[0] : Find(poTree.Nodes, psOnto);
+        Node[] laNodes = paTexts.Select(t => Find(poTree.Nodes, t)).ToArray();
+        Node loTarget = psOnto == null ? poTree.Nodes[0] : Find(poTree.Nodes, psOnto);
         loTarget.EnsureVisible();
-        poTree.SelectNode(loNode, eTreeAction.Mouse);
+        poTree.SelectNode(laNodes[0], eTreeAction.Mouse);
         Point loAt = poTree.PointToScreen(new Point(loTarget.Bounds.X + 5, loTarget.Bounds.Y + loTarget.Bounds.Height / 2));
-        var loDrag = new DragEventArgs(new DataObject(typeof(Node[]).FullName, new[] { loNode }), 0, loAt.X, loAt.Y, DragDropEffects.Move, DragDropEffects.Move);
+        var loDrag = new DragEventArgs(new DataObject(typeof(Node[]).FullName, laNodes), 0, loAt.X, loAt.Y, DragDropEffects.Move, DragDropEffects.Move);
         foreach (string lsStep in new[] { "OnDragOver", "OnDragDrop" })
             typeof(AdvTree).GetMethod(lsStep, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(poTree, new object[] { loDrag });
     });

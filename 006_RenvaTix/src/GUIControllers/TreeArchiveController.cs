@@ -860,11 +860,12 @@ namespace RenvaTix.GUIControllers
                         e.NewParentNode.Nodes.Remove(nd);
                     }
 
-                    // The index is not reset per node, so several dropped nodes place each one
-                    // after the position of the previous one.
+                    // The index is reset per node, so each dropped node gets its own sorted
+                    // position.
                     Int32 i = 0;
                     foreach (Node oNdM in e.Nodes)
                     {
+                        i = 0;
                         foreach (Node oNdS in e.NewParentNode.Nodes)
                         {
                             if (((ArchivesRecord)oNdM.Tag).IsGroup)

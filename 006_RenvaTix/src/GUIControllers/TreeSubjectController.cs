@@ -813,6 +813,7 @@ namespace RenvaTix.GUIControllers
           }
           foreach (Node voNode in e.Nodes)
           {
+            vsIndex = 0;
             foreach (Node voNodeSibling in e.NewParentNode.Nodes)
             {
               if (((SubjectsRecord)voNode.Tag).IsGroup)
