@@ -630,8 +630,9 @@ namespace RenvaTix.GUIControllers
                 moEventTree.SelectedNodes.CopyTo(Nodes, 0);
                 foreach (Node DirectoryNode in Nodes.ToList<Node>())
                 {
-                    // The root has no Tag and is skipped if selected.
-                    if (DirectoryNode.Tag != null)
+                    // The root has no Tag and is skipped if selected. A node without a parent was
+                    // already removed together with a selected group and is skipped as well.
+                    if (DirectoryNode.Tag != null && DirectoryNode.Parent != null)
                     {
                         if (((DatasetsRecord)DirectoryNode.Tag).IsGroup)
                         {
