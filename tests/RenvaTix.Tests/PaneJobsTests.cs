@@ -57,6 +57,22 @@ public class PaneJobsTests : IDisposable
     }
 
     [Fact]
+    public void SubjectsGroup_DeletedTogetherWithItsSubject_BothSelected()
+    {
+        F.Engine.DAOCreateSubject("Gruppe West", "", Guid.Empty, true);
+        F.Engine.DAOCreateSubject("Firma West", "", F.Engine.DAOReadSubjectsGroup("Gruppe West", Guid.Empty).ID, false);
+        Pane(M.dciSubjects);
+        F.Ui(() => F.Click("biRefreshSubjects"));
+        Select(M.advSubjectsTree, "Gruppe West");
+        F.Ui(() => M.advSubjectsTree.SelectedNodes.Add(Find(M.advSubjectsTree.Nodes, "Firma West")));
+        Task loDelete = F.Begin(() => F.Click("biDeleteSubjectOrGroup"));
+        F.WaitForMessage(DialogResult.Yes);
+        F.Done(loDelete);
+        Assert.Null(F.Engine.DAOReadSubject("Firma West"));
+        Assert.Null(F.Engine.DAOReadSubjectsGroup("Gruppe West", Guid.Empty));
+    }
+
+    [Fact]
     public void SubjectDialog_RefusesAnEmptyName_AndStaysOpen()
     {
         Pane(M.dciSubjects);

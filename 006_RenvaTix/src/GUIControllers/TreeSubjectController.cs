@@ -511,7 +511,8 @@ namespace RenvaTix.GUIControllers
 
         foreach (Node voNode in voNodeList.ToList())
         {
-          if (voNode.Tag != null)
+          // A node without a parent was already removed together with its deleted group.
+          if ((voNode.Tag != null) && (voNode.Parent != null))
           {
             moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Subject, ((SubjectsRecord)voNode.Tag).ID, 100, "");
             try
