@@ -689,10 +689,9 @@ namespace RenvaTix
             {
 
                 TraceEnterMethods(this);
-                // This handler resumes auto-refresh here instead of suspending it, and resumes
-                // again in finally. Unlike the other actions, archiving is not shielded from
-                // auto-refresh.
-                ResumeAssessmentsAutoRefresh();
+                // This handler suspends auto-refresh here and resumes it in finally. Like the
+                // other actions, archiving is shielded from auto-refresh.
+                SuspendAssessmentsAutoRefresh();
                 if (scAssessments.Visible)
                 {
                     // The calendar path reuses the archive click handler with null sender and
@@ -967,7 +966,7 @@ namespace RenvaTix
                         liRowPos++;
                     }
                     loActiveGrid.SetActiveRow(loActiveGrid.Rows[liRowPos]);
-                    loActiveGrid.SetSelectedRows(0, 1, true);
+                    loActiveGrid.SetSelectedRows(liRowPos, 1, true);
                 }
 
                 // Passing null records asks the calendar to refresh from its current data, so it

@@ -86,7 +86,7 @@ namespace RenvaTix
               // is not off screen.
               poGridRow.EnsureVisible();
               poParentGridPanel.SetActiveRow(poParentGridPanel.Rows[i] as GridRow);
-              poParentGridPanel.SetSelectedRows(0, 1, true);
+              poParentGridPanel.SetSelectedRows(i, 1, true);
               break;
             }
           }
