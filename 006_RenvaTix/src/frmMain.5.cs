@@ -149,8 +149,15 @@ namespace RenvaTix
                         // The detail timer is stopped only for the duration of the engine build
                         // call.
                         moDetailTimer.Stop();
-                        string sFilename = moAMEngine.BuildFinalReport(poAR.ID, poAR.Name, oDlg.SelectedFQWordTemplate, this);
-                        moDetailTimer.Start();
+                        string sFilename;
+                        try
+                        {
+                            sFilename = moAMEngine.BuildFinalReport(poAR.ID, poAR.Name, oDlg.SelectedFQWordTemplate, this);
+                        }
+                        finally
+                        {
+                            moDetailTimer.Start();
+                        }
                         // Only offer to open the report when the engine returned a file name and
                         // Word is available. Otherwise the report is left on disk without asking.
                         if (sFilename != null && WordIsAvailable && YesNoMsg(this, oAllText.Messages.Questions.T_OpenReportYN, sCaption) == System.Windows.Forms.DialogResult.Yes)
