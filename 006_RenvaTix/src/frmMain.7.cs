@@ -68,7 +68,7 @@ namespace RenvaTix
 					Logging.TraceEnterMethods(this);
 
 					// Pages from the report folder are shown in the browser control; any other
-					// link is handed to the system's default handler.
+					// link is kept out of it.
 					if (new Uri(request.Url).LocalPath.ToLower().IndexOf(msResolvedApplicationReportDir.ToLower()) == -1)
 					{
 						moLogger.Debug("OnBeforeBrowse.LocalPath: {0}", new Uri(request.Url).LocalPath);
@@ -76,13 +76,16 @@ namespace RenvaTix
 
 						System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor;
 
-						// File links are URL-encoded, so decode them before opening.
+						// File links are shown selected in their folder rather than opened; only web and mail links are opened.
+						Uri loTargetUri = new Uri(request.Url);
 						if (request.Url.ToString().ToLower().StartsWith("file"))
 						{
-							System.Diagnostics.Process.Start(System.Net.WebUtility.UrlDecode(request.Url.ToString()));
+							System.Diagnostics.Process.Start("explorer.exe", "/select,\"" + loTargetUri.LocalPath + "\"");
 						}
+						else if (loTargetUri.Scheme == Uri.UriSchemeHttp || loTargetUri.Scheme == Uri.UriSchemeHttps || loTargetUri.Scheme == Uri.UriSchemeMailto)
+							System.Diagnostics.Process.Start(loTargetUri.AbsoluteUri);
 						else
-							System.Diagnostics.Process.Start(request.Url.ToString());
+							moLogger.Debug("OnBeforeBrowse: link not opened: {0}", request.Url);
 
 						return true;
 					}
