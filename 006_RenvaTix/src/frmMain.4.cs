@@ -946,7 +946,7 @@ namespace RenvaTix
                 // Reselection is suppressed if rows were already visible or the grid is not the
                 // active container. Only when everything was hidden and the grid is active does
                 // the first visible row get selected.
-                mbSgAssessmentsSupressSelectionChanged = loActiveGrid.VisibleRowCount > 0 || moActiveContainerView != dciAssessments;
+                bool lbSupressSelectionChanged = loActiveGrid.VisibleRowCount > 0 || moActiveContainerView != dciAssessments;
                 foreach (DevComponents.DotNetBar.SuperGrid.GridRow loGR in loActiveGrid.Rows)
                 {
                     // Every row Tag must be an AssessmentsRecord, otherwise this cast throws.
@@ -954,7 +954,7 @@ namespace RenvaTix
                         loGR.Visible = true;
                 }
 
-                if (!mbSgAssessmentsSupressSelectionChanged && loActiveGrid.VisibleRowCount > 0)
+                if (!lbSupressSelectionChanged && loActiveGrid.VisibleRowCount > 0)
                 {
                     // Finds the index of the first visible row. VisibleRowCount > 0 guarantees the
                     // loop breaks before running past the end.

@@ -51,10 +51,10 @@ namespace RenvaTix
         // the active container; in that case its selection is cleared and moved to another row.
         bool pbSupressSelectionChanged = (((AMRecords.AssessmentsRecord)(poParentGridPanel.ActiveRow).Tag).State == piAssessmentState) && (moActiveContainerView == dciAssessments);
 
-        // The flag is set to the inverse of the local value. sgAssessments_SelectionChanged resets
-        // the flag on the first event it sees and skips that event's work, so only the case where
-        // the active row stays visible swallows the next selection change.
-        mbSgAssessmentsSupressSelectionChanged = !pbSupressSelectionChanged;
+        // The flag is set to the local value. sgAssessments_SelectionChanged resets the flag on the
+        // first event it sees and skips that event's work, so only the case where the active row is
+        // hidden swallows the next selection change.
+        mbSgAssessmentsSupressSelectionChanged = pbSupressSelectionChanged;
 
         if (pbSupressSelectionChanged)
         {
