@@ -717,11 +717,11 @@ namespace RenvaTix
                 if (lbDownloadDone == false)
                 {
                     string tvNewVersionFile = moAMEngine.AppHandler.SystemSettings.ResolvedRemoteSupport;
-                    if (File.Exists(tvNewVersionFile) && File.Exists(tvFile))
+                    if (File.Exists(tvNewVersionFile))
                     {
                         var fiRemoteSupport = new FileInfo(tvFile);
                         var fiExeFile = new FileInfo(tvNewVersionFile);
-                        if (fiRemoteSupport.LastWriteTime <= fiExeFile.LastWriteTime)
+                        if (!fiRemoteSupport.Exists || fiRemoteSupport.LastWriteTime <= fiExeFile.LastWriteTime)
                             File.Copy(tvNewVersionFile, tvFile, true);
                     }
                 }
