@@ -151,7 +151,7 @@ namespace AuditData
       }
       else if (poItem is DatastoreItems.ClassElements.BaseClassFunctionItem)
       {
-        TreeNodes.BaseNode oTNode = null;
+        TreeNodes.BaseNode oTNode = poItem.DeclarationNode;
         foreach (TreeNodes.BaseNode oNode in poItem.NodesRefHandler.References.Values)
         {
           if (oNode.RootNode is TreeNodes.Branches.ClassTreeRootNode)
@@ -480,7 +480,7 @@ namespace AuditData
 
       CompilerResults oResult = oExprEval.Compile();
 
-      if (oResult.Errors.Count == 0 && oDuplicateNamesNodeList.Count ==0)
+      if (!oResult.Errors.HasErrors && oDuplicateNamesNodeList.Count ==0)
       {
         if (RunningEvaluator != null)
         {

@@ -114,6 +114,16 @@ namespace AuditData.Tests
         }
 
         [Fact]
+        public void Condition_whose_code_only_warns_is_compiled()
+        {
+            Sample loSample = new Sample();
+            loSample.BigRevenue.Item.FunctionText = "Dim lnUnused As Integer : result = u.Value > 100";
+
+            loSample.Compile();
+            Assert.True(loSample.BigRevenue.Item.GetIfResult());
+        }
+
+        [Fact]
         public void Values_series_merges_newer_values_into_another_container()
         {
             Sample loSource = new Sample(), loTarget = new Sample();

@@ -25,7 +25,7 @@ namespace ExpressionEvaluator.Tests
 
             CompilerResults loResults = loEval.Compile();
 
-            // AuditData takes a compile as good only when it reports nothing at all, warnings included.
+            // The generated code compiles without errors, and without warnings too.
             Assert.Empty(loResults.Errors.Cast<CompilerError>().Select(e => e.ErrorText));
             loEval.GetVariable("Doc.Values", "A").Value = 21m;
             Assert.Equal(42m, loEval.CallMethod("Doc", "Twice").Value);
