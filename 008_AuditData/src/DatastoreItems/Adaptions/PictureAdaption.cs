@@ -48,8 +48,9 @@ namespace AuditData.DatastoreItems.Adaptions
                 // With no bytes set, the result is null rather than an empty image.
                 if (PictureBytes != null)
                 {
-                    using (MemoryStream laInputStream = new MemoryStream(PictureBytes))
-                        laReturn = Image.FromStream(laInputStream);
+                    // The stream stays open, since the Image reads from it for its whole lifetime.
+                    MemoryStream laInputStream = new MemoryStream(PictureBytes);
+                    laReturn = Image.FromStream(laInputStream);
                 }
                 else
                     return null;
