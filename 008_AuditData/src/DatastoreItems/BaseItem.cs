@@ -404,9 +404,16 @@ namespace AuditData.DatastoreItems
                         lrTableItem.IndividualizationModifyWinLogin = msOldCommentModifyWinLogin;
                         moOldCommentToTransform = null;
                     }
+                    else if (this is ChartItem || this is ImageItem)
+                    {
+                        SetIndividualization(lrBlockIndividualization);
+                        SetIndividualizationModifyDate(mdOldCommentModifyDateTime);
+                        SetIndividualizationWinLogin(msOldCommentModifyWinLogin);
+                        moOldCommentToTransform = null;
+                    }
                     else
                     {
-                        // Only paragraph, list and table items can take the converted
+                        // Only paragraph, list, table, chart and image items can take the converted
                         // individualization; every other item type fails here.
                         throw new Exception("Nicht abgehandelte Transformation bei Bookmarks!");
                     }
