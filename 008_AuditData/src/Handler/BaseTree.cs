@@ -294,6 +294,7 @@ namespace AuditData.Handler
             // Referenzauflösung nach restore(deserialize) aus dem udo.XML
             poTree._TreeHolder = poTreeHolderItem;
             moDatastorehandler = poDatastoreHandler;
+            poTree.moDatastorehandler = poDatastoreHandler;
             poTree.RootNode.SetTreeReference(poTree);
 
             ResolveReferencesRec(poTree.RootNode, poTree.RootNode);
