@@ -304,7 +304,7 @@ namespace AuditData.Handler
             // Datastor setzen
             foreach (BaseItem loItem in loResultStore.GetItems())
             {
-                loItem.Datastore = this;
+                loItem.Datastore = loResultStore;
             }
 
             ValbeTo.Logging.TraceLeaveMethods();
@@ -326,7 +326,7 @@ namespace AuditData.Handler
             // Datastor setzen
             foreach (BaseItem loItem in loResultStore.GetItems())
             {
-                loItem.Datastore = this;
+                loItem.Datastore = loResultStore;
             }
 
             ValbeTo.Logging.TraceLeaveMethods();
@@ -344,7 +344,7 @@ namespace AuditData.Handler
             // Datastor setzen
             foreach (BaseItem loItem in poObj.GetItems())
             {
-                loItem.Datastore = this;
+                loItem.Datastore = poObj;
             }
 
             ValbeTo.Logging.TraceLeaveMethods();
