@@ -9,6 +9,10 @@ namespace AuditData.Handler.JumpPoints
     public class ExternalReferenceJumpPoint : TreeJumpPoint
     {
         #region Constructors
+        public ExternalReferenceJumpPoint()
+        {
+        }
+
         public ExternalReferenceJumpPoint(BaseJumpPoint poParent, string psText, string psDetailText, BaseNode poADSourceNode, TargetTreeTypes peTargetTreeType, UserReference poReference, double pdFillOrder)
             : base(poParent, psText, psDetailText, poADSourceNode, peTargetTreeType, pdFillOrder)
         {
