@@ -144,6 +144,21 @@ namespace AuditData.Tests
             Assert.Equal(100m, Convert.ToDecimal(loTarget.Revenue.Item.Assignment.Value));
         }
 
+        [Fact]
+        public void Inverted_import_negates_the_value_in_each_target_and_not_in_the_dataset()
+        {
+            Sample loSource = new Sample(), loFirst = new Sample(), loSecond = new Sample();
+            Sample.SetValue(loSource.Revenue.Item, 300m, new DateTime(2024, 6, 1));
+            loFirst.Revenue.Item.InvertImportValue = loSecond.Revenue.Item.InvertImportValue = true;
+            ValuesSeries loSeries = Fill(loSource);
+
+            loSeries.MergePartial(loFirst.Classes, "anwender", (BaseBranchNode)loFirst.Classes.RootNode, 0);
+            loSeries.MergePartial(loSecond.Classes, "anwender", (BaseBranchNode)loSecond.Classes.RootNode, 0);
+
+            Assert.Equal(-300m, Convert.ToDecimal(loFirst.Revenue.Item.Assignment.Value));
+            Assert.Equal(-300m, Convert.ToDecimal(loSecond.Revenue.Item.Assignment.Value));
+        }
+
         /// <summary>
         /// Fills a value series from the whole class tree and passes it through its file form, as a dataset travels.
         /// </summary>

@@ -109,14 +109,15 @@ namespace AuditData.Merge.Actions
                             // apply items assignment
                             oTargetItem.Assignment = oSourceItem.Assignment;
                             // Target and source share the same assignment object after the
-                            // previous line, so the sign change below also changes the source
-                            // item's value.
+                            // previous line, so the target gets its own copy before the sign
+                            // change below.
                             if (((piMergeOptions & (int)MergeOptions.IgnoreInvertImportValue) != (int)MergeOptions.IgnoreInvertImportValue)
                                 && (oTargetItem != null) && (oTargetItem.Assignment != null)
                                 && (oTargetItem is NumericVariableItem) && ((NumericVariableItem)oTargetItem).InvertImportValue)
                             {
                                 // Example: imported 150 becomes -150. The value must convert to
                                 // decimal, otherwise Convert throws.
+                                oTargetItem.Assignment = (ClassVariableAssignment)XMLFunctions.StringToObject(XMLFunctions.ObjectToString(oSourceItem.Assignment), oSourceItem.Assignment.GetType());
                                 oTargetItem.Assignment.Value = Convert.ToDecimal(oTargetItem.Assignment.Value) * (-1);
                             }
                             // Import flag and info
