@@ -206,9 +206,12 @@ namespace AuditData.Merge.Series
             ValbeTo.Logging.TraceEnterMethods();
             // The branch is looked up through the stored node key of the merge point in this tree.
             ValuesSeries voWork = int_GetValueSet(poTemplateRecord, poClasstreeHandler, poDatasetPointInfo, this.Name, this.Description, false);
-            this.DatasetRootPoint = voWork.DatasetRootPoint;
-            this.SourcePath = voWork.SourcePath;
-            this.Actions = voWork.Actions;
+            if (voWork != null)
+            {
+                this.DatasetRootPoint = voWork.DatasetRootPoint;
+                this.SourcePath = voWork.SourcePath;
+                this.Actions = voWork.Actions;
+            }
 
             ValbeTo.Logging.TraceLeaveMethods();
         }
@@ -398,8 +401,8 @@ namespace AuditData.Merge.Series
         private ValuesSeries int_GetValueSet(TemplatesRecord poTemplateRecord, Handler.ClassTree poClasstreeHandler, ValuesSeriesMergePoint poDatasetPointInfo, String psName, String psDescription, bool pbIncludeEmptyPermissions)
         {
             // The key is resolved in the given tree. A found node that is not a ClassNode makes
-            // the cast throw, while a missing key gives null here.
-            ClassNode voClassToUse = (ClassNode)poClasstreeHandler.RootNode.FindNodeByKey(poDatasetPointInfo.ClassNodeKey);
+            // the cast throw, while a missing key gives null here. The root's key gives the root itself.
+            BaseBranchNode voClassToUse = Equals(poClasstreeHandler.RootNode.Key, poDatasetPointInfo.ClassNodeKey) ? (BaseBranchNode)poClasstreeHandler.RootNode : (ClassNode)poClasstreeHandler.RootNode.FindNodeByKey(poDatasetPointInfo.ClassNodeKey);
 
             if (voClassToUse != null)
             {
@@ -444,7 +447,7 @@ namespace AuditData.Merge.Series
 
                 // The whole mapping string is trimmed as one piece. If it holds several names
                 // separated by ';', all of them stay in DatasetRootPoint.
-                seTemp.DatasetRootPoint = ((ClassItem)poSourceADNode.Item).DatasetMappingNames.Trim();
+                seTemp.DatasetRootPoint = (((ClassItem)poSourceADNode.Item).DatasetMappingNames ?? "").Trim();
             }
 
             seTemp.Name = psName;

@@ -170,13 +170,16 @@ namespace AuditData.Merge.Series
         {
             Logging.TraceEnterMethods();
 
-            // This overload returns null when the point's ClassNodeKey is not in the tree, and the
-            // next line then throws a NullReferenceException.
+            // This overload returns null when the point's ClassNodeKey is not in the tree; the
+            // series' points and actions then stay as they are.
             ValuesSeries VS = int_GetValueSet(poClasstreeHandler, poDatasetPointInfo, this.Name, this.Description,
                 pbIgnoreInverseValueFlag, pbRepetitionAnswersOnly);
-            this.DatasetRootPoint = VS.DatasetRootPoint;
-            this.SourcePath = VS.SourcePath;
-            this.Actions = VS.Actions;
+            if (VS != null)
+            {
+                this.DatasetRootPoint = VS.DatasetRootPoint;
+                this.SourcePath = VS.SourcePath;
+                this.Actions = VS.Actions;
+            }
             this.RepetitionAnswersOnly = pbRepetitionAnswersOnly;
             this.IgnoreInverseValueFlag = pbIgnoreInverseValueFlag;
             // Unlike the other fills, the template record comes from the freshly built series and
@@ -498,10 +501,11 @@ namespace AuditData.Merge.Series
         private ValuesSeries int_GetValueSet(ClassTree poClasstreeHandler, ValuesSeriesMergePoint poDatasetPointInfo, string psName, string psDescription,
             bool pbIgnorInverseValueFlag, bool pbRepetitionAnswersOnly)
         {
-            ClassNode loClassNode = null;
+            BaseBranchNode loClassNode = null;
             ValuesSeries loSet = null;
 
-            loClassNode = (ClassNode)poClasstreeHandler.RootNode.FindNodeByKey(poDatasetPointInfo.ClassNodeKey);
+            // The root's key gives the root itself.
+            loClassNode = Equals(poClasstreeHandler.RootNode.Key, poDatasetPointInfo.ClassNodeKey) ? (BaseBranchNode)poClasstreeHandler.RootNode : (ClassNode)poClasstreeHandler.RootNode.FindNodeByKey(poDatasetPointInfo.ClassNodeKey);
 
 
             if (loClassNode != null)
@@ -550,9 +554,8 @@ namespace AuditData.Merge.Series
                 // merge points and series agree on it.
                 lsPathLeftTrim = loRoot.GetClassPath(poSourceADNode.Item, false) + "|" + poSourceADNode.Item.Name.Trim('|');
                 lsPathLeftTrim = lsPathLeftTrim.Trim('|');
-                // A non-root start must be a ClassItem, and its DatasetMappingNames must be
-                // non-null or Trim throws.
-                loSet.DatasetRootPoint = ((ClassItem)poSourceADNode.Item).DatasetMappingNames.Trim();
+                // A non-root start must be a ClassItem; no DatasetMappingNames give an empty point.
+                loSet.DatasetRootPoint = (((ClassItem)poSourceADNode.Item).DatasetMappingNames ?? "").Trim();
             }
 
 
