@@ -354,7 +354,7 @@ namespace AuditData.Merge.Series
                 lsADPath = loRootNode.GetClassPath(poSourceADNode.Item) + "|" + poSourceADNode.Item.Name.Trim('|');
                 lsADPath = lsADPath.Trim('|');
 
-                loRet.DatasetRootPoint = ((ClassItem)poSourceADNode.Item).DatasetMappingNames.Trim();
+                loRet.DatasetRootPoint = (((ClassItem)poSourceADNode.Item).DatasetMappingNames ?? "").Trim();
             }
 
             loRet.Name = psName;
