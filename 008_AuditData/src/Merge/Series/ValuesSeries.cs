@@ -182,9 +182,8 @@ namespace AuditData.Merge.Series
             }
             this.RepetitionAnswersOnly = pbRepetitionAnswersOnly;
             this.IgnoreInverseValueFlag = pbIgnoreInverseValueFlag;
-            // Unlike the other fills, the template record comes from the freshly built series and
-            // not from the parameter.
-            this.TemplateRecord = VS.TemplateRecord;
+            // Like the other fills, the template record comes from the parameter.
+            this.TemplateRecord = poTemplateRecord;
             Logging.TraceLeaveMethods();
         }
 
@@ -379,9 +378,12 @@ namespace AuditData.Merge.Series
 
             foreach (BaseNode loChildNode in poClasstreeHandler.RootNode.Nodes)
             {
-                // Every direct child of the root is cast to ClassNode; any other node type here
-                // throws InvalidCastException.
-                int_AppendDatasetPointsRec((ClassNode)loChildNode, loList);
+                // Only direct children of the root that are ClassNodes are walked; other node
+                // types are skipped.
+                if (loChildNode is ClassNode)
+                {
+                    int_AppendDatasetPointsRec((ClassNode)loChildNode, loList);
+                }
             }
 
 
