@@ -41,21 +41,16 @@ namespace AuditData.Serializer
       if (wasEmpty)
         return;
 
-      // Each entry is expected as <item><key>…</key><value>…</value></item>, until the wrapper's
+      // Each entry is expected as <value>…</value>, as WriteXml emits it, until the wrapper's
       // end tag.
+      reader.MoveToContent();
       while (reader.NodeType != System.Xml.XmlNodeType.EndElement)
       {
-        reader.ReadStartElement("item");
-
-        reader.ReadStartElement("key");
-        TKey key = (TKey)keySerializer.Deserialize(reader);
-        reader.ReadEndElement();
-
         reader.ReadStartElement("value");
         TItem value = (TItem)itemSerializer.Deserialize(reader);
         reader.ReadEndElement();
 
-        reader.ReadEndElement();
+        this.Add(value);
         reader.MoveToContent();
       }
       reader.ReadEndElement();
@@ -80,6 +75,7 @@ namespace AuditData.Serializer
       catch (Exception)
       {
         System.Diagnostics.Debugger.Break();
+        throw;
       }
     }
 
