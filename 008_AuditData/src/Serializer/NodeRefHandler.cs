@@ -81,10 +81,15 @@ namespace AuditData.Serializer
           //und wir lesen das Text.
           if (poReader.NodeType == XmlNodeType.Text)
           {
-            Guid.Parse(poReader.ReadContentAsString());
+            Reference = new KeyValuePair<Guid, AuditData.TreeNodes.BaseNode>(Guid.Parse(poReader.ReadContentAsString()), Reference.Value);
           }
         poReader.Read();
         }
+        poReader.ReadEndElement();
+
+        //Überspringe die restlichen Elemente (z.B. <value>) bis zum Ende des Wrappers.
+        while (poReader.NodeType != System.Xml.XmlNodeType.EndElement)
+          poReader.Skip();
         poReader.ReadEndElement();
 
       }
