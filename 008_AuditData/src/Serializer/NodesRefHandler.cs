@@ -60,7 +60,7 @@ namespace AuditData.Serializer
           //Hat der Knoten ein Text, dann war es ein primitiver Typ 
           //und wir lesen das Text.
           if (poReader.NodeType == XmlNodeType.Text)
-            Guid.Parse(poReader.ReadContentAsString());
+            this.References[Guid.Parse(poReader.ReadContentAsString())] = null;
 
           poReader.Read();
         }
