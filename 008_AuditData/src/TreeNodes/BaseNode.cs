@@ -69,7 +69,7 @@ namespace AuditData.TreeNodes
       {
         // The If result comes from the item; a false result marks this node as the inactive
         // branch.
-        if (!((IfItem)poADNode.Item).GetIfResult())
+        if (poADNode.Item != null && !((IfItem)poADNode.Item).GetIfResult())
           return poADNode;
       }
       else if (poADNode is ElseNode)
