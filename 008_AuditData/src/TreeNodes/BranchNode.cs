@@ -498,8 +498,8 @@ namespace AuditData.TreeNodes {
 				// Chart Title
 				if(poCustomChart != null) {
 					// An empty or blank custom title falls back to the node's overload text, so
-					// the chart always carries a title; a null custom title throws here on Trim.
-					if(!String.IsNullOrEmpty(poCustomChart.Title.Trim())) {
+					// the chart always carries a title; a null custom title falls back as well.
+					if(poCustomChart.Title != null && !String.IsNullOrEmpty(poCustomChart.Title.Trim())) {
 						poChart.Title = poCustomChart.Title;
 					}
 					else {
