@@ -597,7 +597,7 @@ namespace AuditData.TreeNodes.Branches
                             if (leFunctionItem.ParameterTreeHandler.RootNode.Nodes.Count > 0)
                             {
                                 rlResult.AddRange(leFunctionItem.ParameterTreeHandler.RootNode.GetAllChildNodesByTypeRecursivly<T>(
-                                    pbOnlyTrueSwitched, pbIncludeFunctionParams, pbIncludeIfParams, poIgnorePathTypes));
+                                    pbOnlyTrueSwitched, pbIncludeFunctionParams, pbIncludeIfParams, poIgnorePathTypes) ?? new List<T>());
                             }
                         }
                     }
@@ -613,7 +613,7 @@ namespace AuditData.TreeNodes.Branches
                             if (leItem.ParameterTreeHandler.RootNode.Nodes.Count > 0)
                             {
                                 rlResult.AddRange(leItem.ParameterTreeHandler.RootNode.GetAllChildNodesByTypeRecursivly<T>(
-                                    pbOnlyTrueSwitched, pbIncludeFunctionParams, pbIncludeIfParams, poIgnorePathTypes));
+                                    pbOnlyTrueSwitched, pbIncludeFunctionParams, pbIncludeIfParams, poIgnorePathTypes) ?? new List<T>());
                             }
                         }
                     }
