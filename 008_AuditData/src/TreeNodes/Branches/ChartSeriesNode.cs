@@ -148,9 +148,10 @@ namespace AuditData.TreeNodes.Branches
                                 }
                                 catch (Exception ex)
                                 {
-                                    // A failing call adds no value, so this series becomes one
-                                    // entry shorter than the others.
+                                    // A failing call contributes 0 so positions stay aligned with
+                                    // the other series.
                                     string message = ex.Message;
+                                    loSeries.Values.Add(0.0M);
                                 }
                             }
                             else
