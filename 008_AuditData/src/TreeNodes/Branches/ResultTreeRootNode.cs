@@ -32,12 +32,12 @@ namespace AuditData.TreeNodes.Branches
 
 
         /// <summary>
-        /// Reports DocumentRootItem as its item type, while the reference handler below is typed
+        /// Reports ResultRootItem as its item type, matching the reference handler below, which is typed
         /// for ResultRootItem.
         /// </summary>
         public override Type GetItemType()
         {
-            return typeof(DatastoreItems.Branches.DocumentRootItem);
+            return typeof(DatastoreItems.Branches.ResultRootItem);
         }
 
         internal override void SetItemReferenceHandler(System.Guid poItemKey, Handler.Datastore poDS, bool bAddNodeReference = true)
