@@ -124,6 +124,18 @@ namespace AuditData.Tests
         }
 
         [Fact]
+        public void Value_with_Windows_line_breaks_is_written_line_by_line()
+        {
+            Sample loSample = new Sample();
+            StringVariableNode loAddress = loSample.Add<StringVariableNode>(loSample.Company, typeof(StringVariableItem), "Anschrift");
+            Sample.SetValue(loAddress.Item, "Hauptstraße 1\r\n12345 Musterstadt", DateTime.Now);
+            ParagraphNode loParagraph = loSample.Add<ParagraphNode>(loSample.Chapter, typeof(ParagraphItem), "Adresse");
+            loSample.Reference<StringVariableNode>(loParagraph, loAddress.Item);
+
+            Assert.Equal("Hauptstraße 1\n12345 Musterstadt", ParagraphText(loParagraph));
+        }
+
+        [Fact]
         public void Values_series_merges_newer_values_into_another_container()
         {
             Sample loSource = new Sample(), loTarget = new Sample();

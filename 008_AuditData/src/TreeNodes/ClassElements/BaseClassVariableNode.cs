@@ -83,11 +83,11 @@ namespace AuditData.TreeNodes.ClassElements
                         // Newlines become carriage returns so the text splits on one separator;
                         // each part is one output line, e.g. "a\nb" gives two parts joined by a
                         // LineFeed.
-                        larrValues = loItem.ValueReferenceString(this).Replace("\n", "\r").Replace("\n", "\r").Split(System.Convert.ToChar("\r"));
+                        larrValues = loItem.ValueReferenceString(this).Replace("\r\n", "\r").Replace("\n", "\r").Split(System.Convert.ToChar("\r"));
                     }
                     else
                     {
-                        larrValues = loItem.ValueDisplayString(this).Replace("\n", "\r").Replace("\n", "\r").Split(System.Convert.ToChar("\r"));
+                        larrValues = loItem.ValueDisplayString(this).Replace("\r\n", "\r").Replace("\n", "\r").Split(System.Convert.ToChar("\r"));
                     }
 
                     // Counts emitted parts so a LineFeed goes between lines but not after the last
