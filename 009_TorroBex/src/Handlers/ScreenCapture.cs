@@ -292,6 +292,7 @@ namespace TorroBex.Handlers
 
         private void frmEETest_FormClosing(object sender, System.Windows.Forms.FormClosingEventArgs e)
         {
+            timDo.Stop();
             pg1.Dispose();
         }
 
