@@ -17,6 +17,9 @@ namespace TorroBex
         private ImageList _ImageList40;
         private ImageList _ImageList48;
 
+        [System.Runtime.InteropServices.DllImport("user32.dll")]
+        private static extern bool DestroyIcon(IntPtr hIcon);
+
         public enum ImageSizes
         {
             Size16x16 = 0,
@@ -105,9 +108,11 @@ namespace TorroBex
                         aBitmap = (Bitmap)this._ImageList16.Images[psKey];
                         break;
                 }
-                // Icon.FromHandle does not take ownership of the HICON, so disposing the returned
-                // Icon does not release the handle.
-                aReturn = Icon.FromHandle(aBitmap.GetHicon());
+                // Icon.FromHandle does not take ownership of the HICON, so a copy is returned and the
+                // handle destroyed (without user32, as on Mono, it stays).
+                IntPtr aHIcon = aBitmap.GetHicon();
+                using (Icon aTmpIcon = Icon.FromHandle(aHIcon)) { aReturn = (Icon)aTmpIcon.Clone(); }
+                try { DestroyIcon(aHIcon); } catch (DllNotFoundException) { } catch (EntryPointNotFoundException) { }
             }
             catch (Exception)
             {
@@ -167,13 +172,19 @@ namespace TorroBex
                 // The DrawImage below then scales it to fill the bitmap exactly when no image of
                 // that exact size exists.
                 aResizedIcon = new Icon(poAlternativeIcon, aBitmapList.Size);
+                Bitmap aResizedBitmap = aResizedIcon.ToBitmap();
 
                 Graphics g = Graphics.FromImage(aBitmapList);
                 g.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic;
-                g.DrawImage(aResizedIcon.ToBitmap(), new Rectangle(0, 0, aBitmapList.Width, aBitmapList.Height), new Rectangle(0, 0, aResizedIcon.Width, aResizedIcon.Height), GraphicsUnit.Pixel);
+                g.DrawImage(aResizedBitmap, new Rectangle(0, 0, aBitmapList.Width, aBitmapList.Height), new Rectangle(0, 0, aResizedIcon.Width, aResizedIcon.Height), GraphicsUnit.Pixel);
                 g.Dispose();
+                aResizedBitmap.Dispose();
+                aResizedIcon.Dispose();
 
-                aReturn = Icon.FromHandle(aBitmapList.GetHicon());
+                IntPtr aHIcon = aBitmapList.GetHicon();
+                using (Icon aTmpIcon = Icon.FromHandle(aHIcon)) { aReturn = (Icon)aTmpIcon.Clone(); }
+                try { DestroyIcon(aHIcon); } catch (DllNotFoundException) { } catch (EntryPointNotFoundException) { }
+                aBitmapList.Dispose();
             }
 
             return aReturn;
@@ -588,7 +599,7 @@ namespace TorroBex
             //High quality image resize interpolation.
             g.InterpolationMode = poMode;
 
-            g.DrawImage(aSourceImage, 0, 0, plDestWidth - 1, plDestHeight - 1);
+            g.DrawImage(aSourceImage, 0, 0, plDestWidth, plDestHeight);
 
             return aDestImage;
         }

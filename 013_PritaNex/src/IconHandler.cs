@@ -41,6 +41,9 @@ namespace PritaNex
         private ImageList _ImageList40;
         private ImageList _ImageList48;
 
+        [System.Runtime.InteropServices.DllImport("user32.dll")]
+        private static extern bool DestroyIcon(IntPtr hIcon);
+
         private string _IconPath;
 
         ///<summary>
@@ -105,7 +108,11 @@ namespace PritaNex
 
                 // The try also covers the lookup. An unknown key yields a null image, GetHicon
                 // then fails, and the caller gets an AppFrameException naming the key.
-                return Icon.FromHandle(oBitmap.GetHicon());
+                IntPtr oHIcon = oBitmap.GetHicon();
+                Icon oIcon;
+                using (Icon oTmpIcon = Icon.FromHandle(oHIcon)) { oIcon = (Icon)oTmpIcon.Clone(); }
+                try { DestroyIcon(oHIcon); } catch (DllNotFoundException) { } catch (EntryPointNotFoundException) { }
+                return oIcon;
 
             }
             catch(Exception)
@@ -167,13 +174,19 @@ namespace PritaNex
                 // Picks the frame of the icon closest to the target size, which is then drawn
                 // scaled into the exact target, e.g. a 32x32 frame stretched into a 24x24 bitmap.
                 Icon oAdjustedIcon = new Icon(poAlternativeIcon, oBitmap.Size);
+                Bitmap oAdjustedBitmap = oAdjustedIcon.ToBitmap();
 
                 Graphics oGraphics = Graphics.FromImage(oBitmap);
                 oGraphics.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic;
-                oGraphics.DrawImage(oAdjustedIcon.ToBitmap(), new Rectangle(0, 0, oBitmap.Width, oBitmap.Height), new Rectangle(0, 0, oAdjustedIcon.Width, oAdjustedIcon.Height), GraphicsUnit.Pixel);
+                oGraphics.DrawImage(oAdjustedBitmap, new Rectangle(0, 0, oBitmap.Width, oBitmap.Height), new Rectangle(0, 0, oAdjustedIcon.Width, oAdjustedIcon.Height), GraphicsUnit.Pixel);
                 oGraphics.Dispose();
+                oAdjustedBitmap.Dispose();
+                oAdjustedIcon.Dispose();
 
-                oIcon = Icon.FromHandle(oBitmap.GetHicon());
+                IntPtr oHIcon = oBitmap.GetHicon();
+                using (Icon oTmpIcon = Icon.FromHandle(oHIcon)) { oIcon = (Icon)oTmpIcon.Clone(); }
+                try { DestroyIcon(oHIcon); } catch (DllNotFoundException) { } catch (EntryPointNotFoundException) { }
+                oBitmap.Dispose();
             }
 
             return oIcon;
@@ -538,7 +551,7 @@ namespace PritaNex
 
             Graphics graphics = Graphics.FromImage(oSmoothedBitmap);
             graphics.InterpolationMode = poMode;
-            graphics.DrawImage(oBitmap, 0, 0, plDestWidth - 1, plDestHeight - 1);
+            graphics.DrawImage(oBitmap, 0, 0, plDestWidth, plDestHeight);
 
             return oSmoothedBitmap;
         }

@@ -145,6 +145,20 @@ public class FrameworkTests : IDisposable
     }
 
     [Fact]
+    public void SmoothImage_FillsTheWholeImage()
+    {
+        Directory.CreateDirectory(Path.Combine(msStartup, "repository", "icons"));
+        var loIcons = new IconHandler(msStartup + @"\repository\icons");
+        using (var loSource = new Bitmap(10, 10))
+        {
+            using (Graphics loGraphics = Graphics.FromImage(loSource))
+                loGraphics.Clear(Color.Red);
+            using (var loSmoothed = (Bitmap)loIcons.SmoothImage(loSource))
+                Assert.Equal(255, loSmoothed.GetPixel(9, 9).A);
+        }
+    }
+
+    [Fact]
     public void LanguageTexts_HaveTheirAtDefaults_AndUnknownKeysShowNoKey()
     {
         var loLanguage = new LanguageHandler();
