@@ -26,12 +26,15 @@ namespace TorroBex
 		[DllImport("user32", EntryPoint="GetCursor")]  
 		private static extern long GetCursor();  
 
+		[DllImport("user32", EntryPoint="GetCursor")]  
+		private static extern IntPtr GetCursorHandle();  
+
 		[DllImport("user32", EntryPoint="CopyIcon")]  
 		private static extern IntPtr CopyIcon(IntPtr hcur);  
 
 		private IntPtr WaitCursorHandle;
 		/// <summary>
-		/// This is never assigned here; the caller must set it before RestoreLastCursor.
+		/// StartAnimatedCursor stores the current thread cursor here.
 		/// </summary>
 		public IntPtr OldCursorHandle;
 
@@ -63,14 +66,14 @@ namespace TorroBex
 		{    
 			// This changes only the calling thread's current cursor, and the next WM_SETCURSOR
 			// handling may replace it. The system cursors stay untouched.
+			OldCursorHandle = GetCursorHandle();
 			SetCursor(WaitCursorHandle);
 		}
   
 		public void RestoreLastCursor()
 		{
-			// This replaces the system wait cursor for every application. SetSystemCursor destroys
-			// the handle it receives, so OldCursorHandle cannot be used again.
-			SetSystemCursor(OldCursorHandle, OCR_WAIT); 
+			// This restores the calling thread's cursor; the system cursors stay untouched.
+			SetCursor(OldCursorHandle); 
 		}
 	}
 }
