@@ -51,12 +51,11 @@ namespace lanneTec.Document.Blocks
             string lsReturn = "";
             foreach (lanneTec.Document.Elements.Element loElement in _Elements)
             {
-                // Each element's text is appended after a fresh "* " prefix, so an item with
-                // several elements gets several markers in front.
-                lsReturn = "* " + lsReturn + loElement.GetPlainText();
+                // Each element's text is appended; the item gets a single "* " marker in front.
+                lsReturn = lsReturn + loElement.GetPlainText();
             }
 
-            return lsReturn;
+            return _Elements.Count > 0 ? "* " + lsReturn : lsReturn;
         }
         public ListItemBlock(Document.Generators.Attributes.Attribute[] poAttributes = null)
             : base(poAttributes)
