@@ -76,20 +76,23 @@ namespace lanneTec.Document.Blocks
             List<OpenXmlElement> loReturn = new List<OpenXmlElement>();
 
             // The SEQ field numbers captions per TypeName, so captions with the same TypeName
-            // share one counter. The cached result is the caption text, which Word replaces with
-            // the number when fields are updated.
+            // share one counter. The cached result is left empty and Word fills in the number
+            // when fields are updated; the caption text follows the field in its own run.
             var loSimpField = new SimpleField() { Instruction = " SEQ " + _TypeName + " \\* ARABIC " };
             loSimpField.Append(new OpenXmlElement[]{
                    new Run(
                      new RunProperties(
                        new NoProof()
                      ),
-                     new Text(_Text)
+                     new Text("")
                    )
                  });
 
             var loReturnParagraph = new DocumentFormat.OpenXml.Wordprocessing.Paragraph(
-               loSimpField
+               loSimpField,
+               new Run(
+                 new Text(" " + _Text) { Space = SpaceProcessingModeValues.Preserve }
+               )
              );
 
             DOCXGenerator.AddParagraphStyle(loReturnParagraph, this.GetDOCXAttributeStyleName(), Justification);
