@@ -174,6 +174,27 @@ public class DocumentTests : IDisposable
     }
 
     [Fact]
+    public void DOCXGenerator_ShadedCellWithAWidth_GivesAValidDocument()
+    {
+        string lsTemplate = MakeTemplate();
+        string lsOut = Path.Combine(_Dir, "schattiert.docx");
+        TableCellBlock loCell = new TableCellBlock(new[] { Para(new TextPart("grau")) }, 100) { ShadingProperties = new ShadingDOCXProperties { Color = "auto", Fill = "D9D9D9" } };
+        TableBlock loTable = new TableBlock(new[] { new TableRowBlock(new[] { loCell }) });
+        loTable.ColumnSizePercentDefinitions.Add(100);
+        // Word's output and the preview's.
+        foreach (Renderer loRenderer in new Renderer[] { new WordRenderer(), new GnosticeDOCXRenderer() })
+        {
+            DOM loDOM = new DOM(_Dir, null, null, null, null, loRenderer, null);
+            loDOM.AddStructureContainer(new StructureContainer(new Block[] { loTable }));
+
+            new DOCXGenerator().CreateAsFile(loDOM, lsTemplate, lsOut);
+
+            using (WordprocessingDocument loDoc = WordprocessingDocument.Open(lsOut, false))
+                Assert.Equal("", string.Join("\n", new OpenXmlValidator(FileFormatVersions.Office2010).Validate(loDoc).Select(e => e.Description + " @ " + e.Path.XPath)));
+        }
+    }
+
+    [Fact]
     public void DOCXGenerator_LandscapeSectionWidensTheFollowingTablesAndTablesNeedColumns()
     {
         string lsTemplate = MakeTemplate();

@@ -252,13 +252,13 @@ public sealed class TableCellBlock : Block
 
         if (_WidthPercent == 0)
         {
-            oCellProperties.Append(new W.TableCellWidth { Type = W.TableWidthUnitValues.Auto });
+            oCellProperties.TableCellWidth = new W.TableCellWidth { Type = W.TableWidthUnitValues.Auto };
         }
         else
         {
             // The cell width is written in fiftieths of a percent, as Word's percentage widths
             // are; 33.3 percent gives Round(1665) = "1665", and 100 percent gives "5000".
-            oCellProperties.Append(new W.TableCellWidth { Width = ((int)(System.Math.Round(_WidthPercent*50))).ToString(), Type = W.TableWidthUnitValues.Pct });
+            oCellProperties.TableCellWidth = new W.TableCellWidth { Width = ((int)(System.Math.Round(_WidthPercent*50))).ToString(), Type = W.TableWidthUnitValues.Pct };
         }
 
         // Every cell that is not merged left gets an explicit Restart, so each unmerged cell
@@ -334,17 +334,17 @@ public sealed class TableCellBlock : Block
 
         if (_WidthPercent == 0)
         {
-            oCellProperties.Append(new W.TableCellWidth { Type = W.TableWidthUnitValues.Auto });
+            oCellProperties.TableCellWidth = new W.TableCellWidth { Type = W.TableWidthUnitValues.Auto };
         }
         else
         {
-            oCellProperties.Append(new W.TableCellWidth { Width = ((int)(System.Math.Round(_WidthPercent * 50))).ToString(), Type = W.TableWidthUnitValues.Pct });
+            oCellProperties.TableCellWidth = new W.TableCellWidth { Width = ((int)(System.Math.Round(_WidthPercent * 50))).ToString(), Type = W.TableWidthUnitValues.Pct };
         }
 
         // gridSpan is written only above 1, matching the colspan rule in the HTML output.
         if (_ColSpan > 1)
         {
-            oCellProperties.Append(new W.GridSpan { Val = _ColSpan });
+            oCellProperties.GridSpan = new W.GridSpan { Val = _ColSpan };
         }
 
         if (_MergeLeft == true)
