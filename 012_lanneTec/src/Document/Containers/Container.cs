@@ -5,7 +5,6 @@ using System.Collections.Generic;
 using lanneTec.Document.Blocks;
 using lanneTec.Document.Elements;
 using lanneTec.Document.Generators.Attributes;
-using Attribute = lanneTec.Document.Generators.Attributes.Attribute;
 
 #endregion
 
@@ -93,7 +92,7 @@ namespace lanneTec.Document.Containers
 
         #region "Constructors"
 
-        public Container(Attribute[]? poAttributes = null) : base(poAttributes)
+        public Container(lanneTec.Document.Generators.Attributes.Attribute[]? poAttributes = null) : base(poAttributes)
         {
             
         }
