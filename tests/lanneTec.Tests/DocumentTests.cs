@@ -112,6 +112,19 @@ public class DocumentTests : IDisposable
     }
 
     [Fact]
+    public void HTMLGenerator_WrapsTwoContainersInOnePage()
+    {
+        DOM loDOM = new DOM(_Dir, null, null, null, null, new WordRenderer(), null);
+        loDOM.AddStructureContainer(new StructureContainer(new Block[] { Para(new TextPart("eins")) }));
+        loDOM.AddStructureContainer(new StructureContainer(new Block[] { Para(new TextPart("zwei")) }));
+
+        string lsHTML = new HTMLGenerator().GetDebugText(loDOM, "vorlage.css");
+
+        Assert.Single(lsHTML.Split(new[] { "<html>" }, StringSplitOptions.None).Skip(1));
+        Assert.True(lsHTML.IndexOf("eins") < lsHTML.IndexOf("zwei"));
+    }
+
+    [Fact]
     public void TXTGenerator_WritesThePlainText()
     {
         string lsText = new TXTGenerator().GetDebugText(BuildDOM());

@@ -42,17 +42,18 @@ namespace lanneTec.Document.Generators
             Element.Init();
 
             lsHTML = "";
+            lsStyles = "<head><link rel=\"stylesheet\" href=\"" + psStylsheetPath + "\"></head>";
 
             foreach (StyleableElement loContainer in poDOM._StructContainers)
             {
-                lsStyles = "<head><link rel=\"stylesheet\" href=\"" + psStylsheetPath + "\"></head>";
-                // Each container wraps the text built so far in a fresh html and body shell, so
-                // two containers give nested pages rather than one page.
-                lsHTML = "<html>\n" + lsStyles + "\n<body>\n" + lsHTML + loContainer.GetHTML() + "\n</body></html>";
+                // The markup of all containers is collected and wrapped once in a single html and
+                // body shell below.
+                lsHTML += loContainer.GetHTML();
             }
 
             // Trim removes the leading newline that each element puts before its own markup.
             lsHTML = lsHTML.Trim();
+            lsHTML = "<html>\n" + lsStyles + "\n<body>\n" + lsHTML + "\n</body></html>";
 
             return lsHTML;
         }
