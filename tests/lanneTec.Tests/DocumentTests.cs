@@ -233,6 +233,20 @@ public class DocumentTests : IDisposable
     }
 
     [Fact]
+    public void DOCXGenerator_TwoPageBreaks_GiveAValidDocument()
+    {
+        string lsTemplate = MakeTemplate();
+        string lsOut = Path.Combine(_Dir, "umbruch.docx");
+        DOM loDOM = new DOM(_Dir, null, null, null, null, new WordRenderer(), null);
+        loDOM.AddStructureContainer(new StructureContainer(new Block[] { Para(new TextPart("eins"), new PageBreak(), new TextPart("zwei"), new PageBreak()) }));
+
+        new DOCXGenerator().CreateAsFile(loDOM, lsTemplate, lsOut);
+
+        using (WordprocessingDocument loDoc = WordprocessingDocument.Open(lsOut, false))
+            Assert.Equal("", string.Join("\n", new OpenXmlValidator(FileFormatVersions.Office2010).Validate(loDoc).Select(e => e.Description + " @ " + e.Path.XPath)));
+    }
+
+    [Fact]
     public void ReplacePlaceholderWithValues_ReplacesEveryPlaceholderAlsoWhenSplit()
     {
         string lsTemplate = MakeTemplate();

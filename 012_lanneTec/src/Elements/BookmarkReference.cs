@@ -237,6 +237,8 @@ namespace lanneTec.Elements
 
         #region "PageBreak"
 
+        private static int _BookmarkCounter;
+
         /// <summary>
         /// Constructor for page breaks.
         /// </summary>
@@ -257,10 +259,10 @@ namespace lanneTec.Elements
 
             // A bookmark start and end pair is emitted after the break; Word requires a
             // bookmark start for a bookmark end to function.
-            string sUniqueBookmarkID = Guid.NewGuid().ToString();
-            // A new Guid per call keeps each bookmark id distinct when several page breaks are
+            string sUniqueBookmarkID = System.Threading.Interlocked.Increment(ref _BookmarkCounter).ToString();
+            // A new number per call keeps each bookmark id distinct when several page breaks are
             // rendered into one document.
-            BookmarkStart oBookmarkStart = new BookmarkStart() { Name = "_GoBack", Id = sUniqueBookmarkID };
+            BookmarkStart oBookmarkStart = new BookmarkStart() { Name = "_PageBreak" + sUniqueBookmarkID, Id = sUniqueBookmarkID };
             BookmarkEnd oBookmarkEnd = new BookmarkEnd() { Id = sUniqueBookmarkID };
 
             // The order is break, bookmark start, bookmark end; the bookmark pair is empty and
