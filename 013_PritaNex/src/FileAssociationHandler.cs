@@ -153,14 +153,19 @@ namespace PritaNex
 
                 key = Registry.CurrentUser.OpenSubKey(msRegClassesPath, false).OpenSubKey(ProperName + @"\DefaultIcon");
                 if (key == null)
-                    return false;
+                {
+                    if (!String.IsNullOrEmpty(IconPath))
+                        return false;
+                }
+                else
+                {
+                    // Expected form is "path,index", for example "app.exe,0"; Create writes the same
+                    // form.
+                    if (Convert.ToString(key.GetValue("")) != IconPath + "," + IconIndex.ToString())
+                        FileAssocIsUpToDate = false;
 
-                // Expected form is "path,index", for example "app.exe,0"; Create writes the same
-                // form.
-                if (Convert.ToString(key.GetValue("")) != IconPath + "," + IconIndex.ToString())
-                    FileAssocIsUpToDate = false;
-
-                key.Close();
+                    key.Close();
+                }
 
                 if (FileAssocIsUpToDate == false) return false;
 
@@ -222,7 +227,7 @@ namespace PritaNex
                 key.Close();
 
                 key = Registry.CurrentUser.OpenSubKey(msRegClassesPath, true).CreateSubKey(ProperName);
-                key.SetValue("", FullName);
+                key.SetValue("", FullName ?? "");
                 key.Close();
 
                 if (!String.IsNullOrEmpty(IconPath))
