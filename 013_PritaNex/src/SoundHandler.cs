@@ -33,7 +33,7 @@ namespace PritaNex
             {
                 var barray = new byte[(int)W.Length + 1];
                 W.Read(barray, 0, (int)W.Length);
-                _Waves.Add(barray, psKey);
+                _Waves.Add(psKey, barray);
             }
         }
 
