@@ -7,7 +7,7 @@ namespace PritaNex
     {
 
         /// <summary>
-        /// OldCursorHandle stays 0 unless a caller sets it; RestoreLastCursor passes it unchanged.
+        /// OldCursorHandle is captured by StartAnimatedCursor; RestoreLastCursor sets it back as the current cursor.
         /// </summary>
         public nint OldCursorHandle = 0;
         readonly nint WaitCursorHandle;
@@ -57,14 +57,14 @@ namespace PritaNex
         {
             // SetCursor changes only the current thread's cursor, and Windows Forms may reset it
             // on the next mouse move.
+            OldCursorHandle = (nint)GetCursor();
             SetCursor(WaitCursorHandle);
         }
 
         public void RestoreLastCursor()
         {
-            // SetSystemCursor replaces the system-wide wait cursor, not the cursor set by
-            // StartAnimatedCursor.
-            SetSystemCursor(OldCursorHandle, OCR_WAIT);
+            // SetCursor puts back the cursor that was current before StartAnimatedCursor.
+            SetCursor(OldCursorHandle);
         }
 
     }
