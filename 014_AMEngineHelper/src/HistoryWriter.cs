@@ -562,8 +562,9 @@ namespace AMEngine.Helper
                             // All references of one item go into one field as "Name -> Reference"
                             // pairs joined with ", ". Two references give "A -> x, B -> y".
                             string lsRefs = string.Empty;
-                            // This assumes ExternalReferences is not null for every updated item.
-                            // The merge log variant checks for null, but this one does not.
+                            // Items without ExternalReferences are logged with an empty reference
+                            // field, as in the merge log variant.
+                            if (leItem.ExternalReferences != null)
                             foreach (AuditData.UserReference loRef in leItem.ExternalReferences.References)
                             {
                                 if (!String.IsNullOrEmpty(lsRefs))
@@ -1188,8 +1189,8 @@ namespace AMEngine.Helper
 
                     if (poMergeResult.UpdatedActions.Count > 0)
                     {
-                        // lsValue is declared outside the loop and reset only for non-deleted
-                        // items.
+                        // lsValue is declared outside the loop and reset for each paragraph
+                        // item.
                         string lsValue = String.Empty;
                         foreach (AuditData.DatastoreItems.BaseItem leItem in poMergeResult.UpdatedItems)
                         {
@@ -1197,11 +1198,11 @@ namespace AMEngine.Helper
                             {
                                 AdaptionParagraphItem loItem = (AdaptionParagraphItem)leItem;
                                 // For deleted paragraphs the text is not rebuilt, and the line is
-                                // written with whatever lsValue currently holds.
+                                // written with an empty value.
+                                lsValue = string.Empty;
                                 if (!loItem.DeletedState)
                                 {
                                     bool lbFirstRun = true;
-                                    lsValue = string.Empty;
                                     foreach (BaseAdaption loAdaption in loItem.Adaptions)
                                     {
                                         if (loAdaption.GetType().Equals(typeof(PargraphAdaption)))
@@ -1292,12 +1293,12 @@ namespace AMEngine.Helper
                         string lsReferenceHistory = string.Empty;
                         foreach (AuditData.DatastoreItems.BaseItem leItem in poMergeResult.UpdatedItems)
                         {
-                            // Items without ExternalReferences are still logged. Their line uses
-                            // the value currently held in lsReferenceHistory.
+                            // Items without ExternalReferences are still logged. Their line shows
+                            // an empty reference list.
+                            lsReferenceHistory = string.Empty;
                             if (leItem.ExternalReferences != null)
                             {
                                 lbFirstRun = true;
-                                lsReferenceHistory = string.Empty;
                                 foreach (AuditData.UserReference loRef in leItem.ExternalReferences.References)
                                 {
                                     if (!lbFirstRun)
@@ -1686,6 +1687,11 @@ namespace AMEngine.Helper
                 // nicht doppelt gezählt werden)
                 List<Guid> loCountedVariableList = new List<Guid>();
 
+                // alle am Assessment zugewiesenen User
+                if (poAURL == null)
+                {
+                    poAURL = poAMEngine.DAOReadAssessmentUsers(poAR.ID);
+                }
                 // Each action stands for one item, that is one variable. Counts are per variable,
                 // not per permission.
                 foreach (AuditData.Merge.Actions.BaseAction leAction in poPermissionSeries.Actions)
@@ -1791,14 +1797,6 @@ namespace AMEngine.Helper
 
 
                 # region User Counter
-                // alle am Assessment zugewiesenen User
-                if (poAURL == null)
-                {
-                    // When no user list was passed in, it is loaded here, after the loop. In that
-                    // case SelectAssessmentUsergroupUserIds returned null for every group, so no
-                    // user was counted through a group.
-                    poAURL = poAMEngine.DAOReadAssessmentUsers(poAR.ID);
-                }
                 foreach (auditDAO.Records.AssessmentUserRecord leRecord in poAURL)
                 {
                     // DictUsers must contain every assessment user, or this debug line throws
@@ -1835,9 +1833,8 @@ namespace AMEngine.Helper
                     int liUserGroupCount = 0;
                     foreach (auditDAO.Records.AssessmentUsergroupRecord loAUG in loAssessmentUsergroupRecords)
                     {
-                        // Every group that has a record must be a key in DictUsergroupUsers, or
-                        // this lookup throws KeyNotFoundException.
-                        if (DictUsergroupUsers[loAUG.idUsergroup].Contains(leRecord.idUser))
+                        // A group without an entry in DictUsergroupUsers has no members to count.
+                        if (DictUsergroupUsers.ContainsKey(loAUG.idUsergroup) && DictUsergroupUsers[loAUG.idUsergroup].Contains(leRecord.idUser))
                         {
                             liUserGroupCount++;
                         }

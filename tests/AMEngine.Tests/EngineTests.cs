@@ -222,5 +222,27 @@ public class EngineTests
         Assert.Equal(lsSystemFile, moEngine.GetAdditionalArchiveFiles(loAR.ID));
     }
 
+    [Fact]
+    public void ReferenceHistory_KeepsItsLines_WhenAnUpdatedItemHasNoReferences()
+    {
+        Behind.ChecksPassed();
+        string lsZip = Path.Combine(moFixture.Folder, "historie.zip");
+        using (var loC = new Container())
+        using (ICSharpCode.SharpZipLib.Zip.ZipFile loZip = dorvitec.SharpZip.CreateAndLoad(lsZip))
+        {
+            loC.CreateContainer("1.0.0");
+            AuditData.DatastoreItems.BaseItem loItem = loC.DatastoreHandler.CreateNewItem(typeof(AuditData.DatastoreItems.Branches.ClassItem));
+            loItem.Name = loItem.Text = "Firma";
+            loC.ClasstreeHandler.RootNode.AddNode(loItem.CreateNewDeclarationNode());
+            dorvitec.SharpZip.AddEntryBytes(loZip, "ExterneReferenzen.csv", System.Text.Encoding.UTF8.GetBytes("\"alt\"\r\n"));
+
+            AMEngine.Helper.ContainerFunctions.HistoryWriter.CSV.WriteExternalReferencesLog(loZip, new AuditData.Merge.MergeResult { UpdatedItems = { loItem } }, null, "TESTER");
+
+            string lsHistory = dorvitec.SharpZip.ExtractEntryString(loZip, "ExterneReferenzen.csv");
+            Assert.StartsWith("\"alt\"", lsHistory);
+            Assert.Contains(": Firma\";\"\";", lsHistory);
+        }
+    }
+
     private AssessmentsRecord NewAssessment(string psName) => moFixture.NewAssessment(moEngine, psName, new DateTime(2024, 3, 1), new DateTime(2024, 3, 31));
 }
