@@ -18,13 +18,19 @@ namespace Microsoft.Office.Interop.Excel
         bool HasTitle { get; set; }
         ChartTitle ChartTitle { get; }
 
-        // The callers read through this whether the chart has an axis of the given type.
-        object this[XlAxisType Index] { get; }
+        // Excel's indexed property HasAxis[axis type, axis group]. C# declares indexed properties only for COM types,
+        // so the stand-in hands out an object with that indexer.
+        ChartAxes HasAxis { get; }
 
         dynamic SeriesCollection([Optional] object Index);
         dynamic Axes(object Type, XlAxisGroup AxisGroup);
         void SetSourceData(Range Source, object PlotBy);
         bool Export(string Filename, object FilterName);
+    }
+
+    public interface ChartAxes
+    {
+        object this[object Index1, object Index2] { get; }
     }
 
     public interface ChartArea

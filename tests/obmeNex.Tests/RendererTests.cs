@@ -63,6 +63,20 @@ public class RendererTests
         foreach (string lsFile in new[] { lsBefore, lsAfter, lsFresh }) File.Delete(lsFile);
     }
 
+    [Fact]
+    public void ExcelChartData_ScaleAll_LeavesPlotAreaAndLegendWithoutTheirScales()
+    {
+        var loChart = new Microsoft.Office.Interop.Excel.ApplicationClass.ChartClass { HasLegend = true };
+        loChart.PlotArea.Width = 300;
+        loChart.PlotArea.Height = 200;
+        loChart.Legend.Width = 80;
+        loChart.Legend.Height = 40;
+
+        new ExcelChartData("Column-Chart.xlsx", "Daten.xlsx").ScaleAll(loChart);
+
+        Assert.Equal(new[] { 300.0, 200.0, 80.0, 40.0 }, new[] { loChart.PlotArea.Width, loChart.PlotArea.Height, loChart.Legend.Width, loChart.Legend.Height });
+    }
+
     static void RunOnNewThread(Action poAction)
     {
         Exception loError = null;

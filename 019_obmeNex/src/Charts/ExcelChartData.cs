@@ -184,7 +184,7 @@ namespace obmeNex.Charts
             double OrigHeight = plotArea.Height;
 
             // increase/decrease the width and reposition if necessary
-            if (deltaW != 0)
+            if (deltaW != 0 && this._PlotAreaWidthScale > 0.0)
             {
                 // The position must be switched to custom before Left and Width are set by hand.
                 plotArea.Position = Microsoft.Office.Interop.Excel.XlChartElementPosition.xlChartElementPositionCustom;
@@ -222,7 +222,7 @@ namespace obmeNex.Charts
             }
 
             // increase/decrease the height and reposition if necessary
-            if (deltaH != 0)
+            if (deltaH != 0 && this._PlotAreaHeightScale > 0.0)
             {
                 // The height steps mirror the width steps, with Top and Bottom in place of Left
                 // and Right.
@@ -280,7 +280,7 @@ namespace obmeNex.Charts
             double deltaH = Math.Abs(legend.Height - (legend.Height * this._LegendHeightScale));
 
             // increase/decrease the width and reposition if necessary
-            if (deltaW != 0)
+            if (deltaW != 0 && this._LegendWidthScale > 0.0)
             {
                 legend.Width =  legend.Width * this._LegendWidthScale;
                 if (this.LegendWidthDock == WidthDockTypes.Right)
@@ -308,7 +308,7 @@ namespace obmeNex.Charts
             }
 
             // increase/decrease the height and reposition if necessary
-            if (deltaH !=0)
+            if (deltaH !=0 && this._LegendHeightScale > 0.0)
             {
                 legend.Height = legend.Height * this._LegendHeightScale;
                 if (this.LegendHeightDock == HeightDockTypes.Bottom)
@@ -392,7 +392,7 @@ namespace obmeNex.Charts
 
 
             // get the chart axis
-            if (Convert.ToBoolean(chart1[Microsoft.Office.Interop.Excel.XlAxisType.xlValue]))
+            if (Convert.ToBoolean(chart1.HasAxis[Microsoft.Office.Interop.Excel.XlAxisType.xlValue, Microsoft.Office.Interop.Excel.XlAxisGroup.xlPrimary]))
             {
                 // The variable is named xAxis, but here it holds the value axis.
                 Microsoft.Office.Interop.Excel.Axis xAxis = ((dynamic)chart1.Axes(Microsoft.Office.Interop.Excel.XlAxisType.xlValue, Microsoft.Office.Interop.Excel.XlAxisGroup.xlPrimary));
@@ -402,7 +402,7 @@ namespace obmeNex.Charts
             }
 
             // get the chart axis
-            if (Convert.ToBoolean(chart1[Microsoft.Office.Interop.Excel.XlAxisType.xlCategory]))
+            if (Convert.ToBoolean(chart1.HasAxis[Microsoft.Office.Interop.Excel.XlAxisType.xlCategory, Microsoft.Office.Interop.Excel.XlAxisGroup.xlPrimary]))
             {
                 Microsoft.Office.Interop.Excel.Axis xAxis = ((dynamic)chart1.Axes(Microsoft.Office.Interop.Excel.XlAxisType.xlCategory, Microsoft.Office.Interop.Excel.XlAxisGroup.xlPrimary));
 

@@ -88,7 +88,7 @@ namespace obmeNex.Renderers
                     }
                 }
 
-                if (Convert.ToBoolean(loChart[XlAxisType.xlValue]))
+                if (Convert.ToBoolean(loChart.HasAxis[XlAxisType.xlValue, XlAxisGroup.xlPrimary]))
                 {
                     Axis loValueAxis = loChart.Axes(XlAxisType.xlValue, XlAxisGroup.xlPrimary);
                     if (loDataChart.ValueAxisZeroBased)
