@@ -259,7 +259,8 @@ namespace obmeNex.Renderers
 
             // The bitmap takes the control's size, which is 1024 x 768 as set when the control was
             // built.
-            Bitmap tempBitmap = new Bitmap(chartVarsPerUser.Size.Width, chartVarsPerUser.Size.Height);
+            using (Bitmap tempBitmap = new Bitmap(chartVarsPerUser.Size.Width, chartVarsPerUser.Size.Height))
+            {
             try
             {
                 chartVarsPerUser.DrawToBitmap(tempBitmap, new Rectangle(0, 0, chartVarsPerUser.Size.Width, chartVarsPerUser.Size.Height));
@@ -279,6 +280,7 @@ namespace obmeNex.Renderers
 
             // No format is passed, so the file name's extension does not select the encoding.
             tempBitmap.Save(psImageFilename);
+            }
         }
 
         /// <summary>
