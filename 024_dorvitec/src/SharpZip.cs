@@ -163,8 +163,8 @@ namespace dorvitec
         {
             using (FileStream fileStreamIn = File.OpenRead(psFQFile2Zip))
             {
-                // The entry name is the file path relative to the base folder. A leading "." and
-                // then a leading "\" are stripped, and CleanName turns separators into "/", e.g.
+                // The entry name is the file path relative to the base folder. A leading "." before
+                // a "\" and then a leading "\" are stripped, and CleanName turns separators into "/", e.g.
                 // "C:\base\sub\f.txt" with base "C:\base" becomes "sub/f.txt".
                 ZipEntry fileEntry = new ZipEntry(ZipEntry.CleanName(FixFileNamePraefix(GetPathInZip(psBaseDir, psFQFile2Zip))))
                 {
@@ -282,6 +282,7 @@ namespace dorvitec
                 // then read by streaming through the archive again until the matching name comes
                 // up.
                 ZipEntry lzEntry = SharpZip.GetEntry( lzZip, psFQZipEntryName );
+                lzZip.Close();
 
                 if (lzEntry != null)
                 {
@@ -397,9 +398,9 @@ namespace dorvitec
         /// <returns></returns>
         private static string FixFileNamePraefix(string psFfileName)
         {
-            // At most one leading "." and then one leading "\" are removed, in that order, so
-            // ".\x" becomes "x".
-            if (psFfileName.StartsWith("."))
+            // A leading "." is removed only when a "\" follows it, then one leading "\" is
+            // removed, so ".\x" becomes "x".
+            if (psFfileName.StartsWith(@".\"))
                 psFfileName = psFfileName.Remove(0, 1);
             if (psFfileName.StartsWith(@"\"))
                 psFfileName = psFfileName.Remove(0, 1);
