@@ -236,7 +236,7 @@ namespace AuditHandler
                     {
                         foreach (BaseClassVariableNode loADClassVariableNode in loChildNodes)
                         {
-                            BaseClassVariableItem loCardItem = (BaseClassVariableItem)loADClassVariableNode.Item;
+                            BaseClassVariableItem loCardItem = loADClassVariableNode.Item;
                             if (loCardItem.IsAssigned == true )
                             {
                                 // Add Import-Flag
@@ -261,7 +261,7 @@ namespace AuditHandler
                     if (loADClassVariableNode != null)
                     {
                         // Prüfung der Kartei.
-                        BaseClassVariableItem loCardItem = (BaseClassVariableItem)loADClassVariableNode.Item;
+                        BaseClassVariableItem loCardItem = loADClassVariableNode.Item;
                         if (loCardItem.IsAssigned == true && !loCardItem.IsImportAssigned)
                         {
                             // Setze Import-Flag
@@ -845,7 +845,7 @@ namespace AuditHandler
                     {
                         foreach (BaseClassVariableNode loADClassVariableNode in loChildNodes)
                         {
-                            BaseClassVariableItem loCardItem = (BaseClassVariableItem)loADClassVariableNode.Item;
+                            BaseClassVariableItem loCardItem = loADClassVariableNode.Item;
                             if (loCardItem.Permissions != null)
                             {
                                 loCardItem.Permissions.Clear();
@@ -861,7 +861,7 @@ namespace AuditHandler
                     if (loADClassVariableNode != null)
                     {
                         // Prüfung der Kartei.
-                        BaseClassVariableItem loCardItem = (BaseClassVariableItem)loADClassVariableNode.Item;
+                        BaseClassVariableItem loCardItem = loADClassVariableNode.Item;
                         if (loCardItem.Permissions != null)
                         {
                             loCardItem.Permissions.Clear();

@@ -174,7 +174,7 @@ namespace AuditHandler
                     // name in square brackets, for example "[Total]".
                     if ((loItem is BaseClassVariableItem || loItem is BaseClassFunctionItem) && !(loItem is IfItem))
                     {
-                        poVars.Add(new Tuple<string, string>("[" + ((BaseItem)loItem).Name.Trim() + "]", loItem.ValueDisplayString(((BaseItem)loItem).DeclarationNode)));
+                        poVars.Add(new Tuple<string, string>("[" + loItem.Name.Trim() + "]", loItem.ValueDisplayString(loItem.DeclarationNode)));
                     }
                 }
 
@@ -222,7 +222,7 @@ namespace AuditHandler
                     {
                         // Item im Ziel am Baum vorhanden
 
-                        if (((BaseNode)poCurrentNode.ParentNode).Key.Equals(item.DeclarationNode.ParentNode.Key))
+                        if (poCurrentNode.ParentNode.Key.Equals(item.DeclarationNode.ParentNode.Key))
                         {
                             // Im Baum gleiche Position vergleichen
                             if(ValbeTo.XMLFunctions.ObjectToString(item.Adaptions).Equals(lcXml))

@@ -291,7 +291,7 @@ namespace AuditHandler
                         loBranch.ItemRefHandler = new ItemRefHandler();
                         loBranch.ItemRefHandler.Reference = new KeyValuePair<Guid, AuditData.DatastoreItems.BaseItem>(loTargetItem.Key, loTargetItem);
 
-                        ((BaseBranchNode)this.DocumentTreeHandler.RootNode).AddNode(loBranch);
+                        this.DocumentTreeHandler.RootNode.AddNode(loBranch);
                     }
                 }
 
@@ -325,7 +325,7 @@ namespace AuditHandler
                             else
                             {
                                 // Wenn der Ziel-Parent nicht existiert dann auf die Root Node setzen
-                                loAsItem.DeclarationNode.MoveNode((BaseBranchNode)this.DocumentTreeHandler.RootNode, 0);
+                                loAsItem.DeclarationNode.MoveNode(this.DocumentTreeHandler.RootNode, 0);
                             }
                         }
                         else
@@ -388,7 +388,7 @@ namespace AuditHandler
                     {
                         string lsClassPath = ((ClassTreeRootNode)poSourceContainer._ClasstreeHandler.RootNode).GetClassPath(loItem);
 
-                        BaseBranchNode loBranch = ((ClassTreeRootNode)this._ClasstreeHandler.RootNode).FindBranchNodeByNamePath((BaseBranchNode)this._ClasstreeHandler.RootNode, lsClassPath);
+                        BaseBranchNode loBranch = ((ClassTreeRootNode)this._ClasstreeHandler.RootNode).FindBranchNodeByNamePath(this._ClasstreeHandler.RootNode, lsClassPath);
 
                         if (loBranch != null)
                         {

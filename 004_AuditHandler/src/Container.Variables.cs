@@ -53,7 +53,7 @@ namespace AuditHandler
                 {
                     poVarItem.Assignment.Value = Convert.ToDecimal(Math.Round(rnd.Next(0, 1000000) * 0.7, 2));
                 }
-                else if (((BaseItem)poVarItem).Name.ToUpper().Contains("JAHR"))
+                else if (poVarItem.Name.ToUpper().Contains("JAHR"))
                 {
                     poVarItem.Assignment.Value = Convert.ToDecimal(rnd.Next(2016, 2040));
                 }
@@ -182,7 +182,7 @@ namespace AuditHandler
             List<BaseClassVariableNode> loVarNodes = poBranchNode.GetAllChildNodesByTypeRecursivly<BaseClassVariableNode>();
             foreach (BaseClassVariableNode loVarNode in loVarNodes)
             {
-                BaseClassVariableItem loVarItem = (BaseClassVariableItem)loVarNode.Item;
+                BaseClassVariableItem loVarItem = loVarNode.Item;
                 loVarItem.Assignment = null;
                 loVarItem.ValueModifyDateTime = pdRunDate;
                 loVarItem.ValueModifyWinLogin = psWinLogin;
@@ -194,7 +194,7 @@ namespace AuditHandler
             List<BaseClassVariableNode> loVarNodes = poBranchNode.GetAllChildNodesByTypeRecursivly<BaseClassVariableNode>();
             foreach (BaseClassVariableNode loVarNode in loVarNodes)
             {
-                BaseClassVariableItem loVarItem = (BaseClassVariableItem)loVarNode.Item;
+                BaseClassVariableItem loVarItem = loVarNode.Item;
                 if (!(loVarItem is BooleanVariableItem))
                 {
                     loVarItem.Assignment = null;
@@ -241,7 +241,7 @@ namespace AuditHandler
             foreach (BaseClassVariableNode loClsVarNode in laClsVarNodes)
             {
                 //Variable prüfen
-                BaseClassVariableItem loClsVarItem = (BaseClassVariableItem)loClsVarNode.Item;
+                BaseClassVariableItem loClsVarItem = loClsVarNode.Item;
                 if (!loClsVarItem.IsNullable)
                 {
                     //Prüfung ob irgendwo im Dokumentenbaum referenziert
@@ -307,7 +307,7 @@ namespace AuditHandler
                     TorroBex.Handler.NextProgressStep("Variable '" + loBoolNode.Item.Name + "' wird geschaltet...");
                     loBoolNode.Item.Assignment = new ClassVariableAssignment();
                     loBoolNode.Item.Assignment.Value = pbOnValue;
-                    ((BaseItem)loBoolNode.Item).DeclarationNode.SetExpressionEvaluatorValue();
+                    loBoolNode.Item.DeclarationNode.SetExpressionEvaluatorValue();
                     FillActiveVarsWithRandomValues(poBranchNode, psWinLogin, ldModifyDateTime, pbOnValue);
                     if (_DocumentTreeHandler.RootNode.IsBranchValuesCompleted(false) == BaseBranchNode.BranchCompleteTypes.NotCompleted)
                     {
@@ -339,7 +339,7 @@ namespace AuditHandler
                     BaseClassFunctionNode loFuncNode = loADNode as BaseClassFunctionNode;
                     if (loFuncNode != null)
                     {
-                        List<BaseClassVariableNode> loNodes = ((BaseBranchNode)((BaseClassFunctionItem)loFuncNode.Item).ParameterTreeHandler.RootNode).GetAllChildNodesByTypeRecursivly<BaseClassVariableNode>(false, pbIncludeSitchAndFunctionParameters, pbIncludeSitchAndFunctionParameters);
+                        List<BaseClassVariableNode> loNodes = ((BaseClassFunctionItem)loFuncNode.Item).ParameterTreeHandler.RootNode.GetAllChildNodesByTypeRecursivly<BaseClassVariableNode>(false, pbIncludeSitchAndFunctionParameters, pbIncludeSitchAndFunctionParameters);
                         if (loNodes != null)
                         {       
                             laClsVarNodes.AddRange(loNodes);                        
@@ -351,7 +351,7 @@ namespace AuditHandler
                     IfNode loIfNode = loADNode as IfNode;
                     if (loIfNode != null)
                     {
-                        List<BaseClassVariableNode> loNodes = ((BaseBranchNode)((BaseClassFunctionItem)loIfNode.Item).ParameterTreeHandler.RootNode).GetAllChildNodesByTypeRecursivly<BaseClassVariableNode>(false, pbIncludeSitchAndFunctionParameters, pbIncludeSitchAndFunctionParameters);
+                        List<BaseClassVariableNode> loNodes = loIfNode.Item.ParameterTreeHandler.RootNode.GetAllChildNodesByTypeRecursivly<BaseClassVariableNode>(false, pbIncludeSitchAndFunctionParameters, pbIncludeSitchAndFunctionParameters);
                         if (loNodes != null)
                         {
                             laClsVarNodes.AddRange(loNodes);
@@ -377,7 +377,7 @@ namespace AuditHandler
 
                 foreach (BaseClassVariableNode loVarNode in laClsVarNodes)
                 {
-                    BaseClassVariableItem loClsVarItem = ((BaseClassVariableItem)loVarNode.Item);
+                    BaseClassVariableItem loClsVarItem = loVarNode.Item;
                     if (!loClsVarItem.IsAssigned | loClsVarItem.ValueModifyWinLogin == "RANDOM")
                     {
                         DirtyFlag = true;
@@ -409,7 +409,7 @@ namespace AuditHandler
                     BaseClassFunctionNode loFuncNode = loADNode as BaseClassFunctionNode;
                     if (loFuncNode != null)
                     {
-                        List<BaseClassVariableNode> loNodes = ((BaseBranchNode)((BaseClassFunctionItem)loFuncNode.Item).ParameterTreeHandler.RootNode).GetAllChildNodesByTypeRecursivly<BaseClassVariableNode>(false, pbIncludeSitchAndFunctionParameters, pbIncludeSitchAndFunctionParameters);
+                        List<BaseClassVariableNode> loNodes = ((BaseClassFunctionItem)loFuncNode.Item).ParameterTreeHandler.RootNode.GetAllChildNodesByTypeRecursivly<BaseClassVariableNode>(false, pbIncludeSitchAndFunctionParameters, pbIncludeSitchAndFunctionParameters);
                         if (loNodes != null)
                         {
                             laClsVarNodes.AddRange(loNodes);
@@ -421,7 +421,7 @@ namespace AuditHandler
                     IfNode loIfNode = loADNode as IfNode;
                     if (loIfNode != null)
                     {
-                        List<BaseClassVariableNode> loNodes = ((BaseBranchNode)((BaseClassFunctionItem)loIfNode.Item).ParameterTreeHandler.RootNode).GetAllChildNodesByTypeRecursivly<BaseClassVariableNode>(false, pbIncludeSitchAndFunctionParameters, pbIncludeSitchAndFunctionParameters);
+                        List<BaseClassVariableNode> loNodes = loIfNode.Item.ParameterTreeHandler.RootNode.GetAllChildNodesByTypeRecursivly<BaseClassVariableNode>(false, pbIncludeSitchAndFunctionParameters, pbIncludeSitchAndFunctionParameters);
                         if (loNodes != null)
                         {
                             laClsVarNodes.AddRange(loNodes);
@@ -447,7 +447,7 @@ namespace AuditHandler
 
                 foreach (BaseClassVariableNode loVarNode in laClsVarNodes)
                 {
-                    BaseClassVariableItem loClsVarItem = ((BaseClassVariableItem)loVarNode.Item);
+                    BaseClassVariableItem loClsVarItem = loVarNode.Item;
 
                     if (pbResetModifyInformation)
                     {
@@ -494,11 +494,11 @@ namespace AuditHandler
                 {
                     foreach (TableRowNode loTableRowNode in loBranchNode.GetAllChildNodesByTypeRecursivly<TableRowNode>())
                     {
-                        ((BaseItem)loTableRowNode.Item).Name = "";
+                        loTableRowNode.Item.Name = "";
                     }
                     foreach (TableCellNode loTableCellNode in loBranchNode.GetAllChildNodesByTypeRecursivly<TableCellNode>())
                     {
-                        ((BaseItem)loTableCellNode.Item).Name = "";
+                        loTableCellNode.Item.Name = "";
                     }
                 }
                 else
@@ -587,7 +587,7 @@ namespace AuditHandler
                 MessageBox.Show(Convert.ToString((laNodeList.Count)));
                 foreach (BaseNode loNode in laNodeList)
                 {
-                    ((BaseBranchNode)loNode.RootNode).RemoveFromNodesCollection(loNode.Key);
+                    loNode.RootNode.RemoveFromNodesCollection(loNode.Key);
 
                     string lsLogMsg = "Node ohne Item entfernt:";
                     lsLogMsg += "\n--------------------------------";

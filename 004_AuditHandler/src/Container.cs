@@ -606,7 +606,7 @@ namespace AuditHandler
                         ScreenItem loScreen = loItem as ScreenItem;
                         // The cast assumes a screen item's declaration node is always a
                         // ScreenNode; any other node type throws InvalidCastException here.
-                        List<BaseClassVariableNode> loScreenVars = ((ScreenNode)loScreen.DeclarationNode).GetChildNodesByType<BaseClassVariableNode>();
+                        List<BaseClassVariableNode> loScreenVars = loScreen.DeclarationNode.GetChildNodesByType<BaseClassVariableNode>();
                         if (loScreenVars != null && loScreenVars.Count > 0)
                         {
                             // A screen is judged by the permissions of its first variable node

@@ -69,7 +69,7 @@ namespace RenvaTix
       catch (Exception ex)
       {
         frmMain.moLogger.Error<Exception>("advArchivesTree_SelectionChanged: {0}", ex);
-        this.HandleException((Control) this, ex);
+        this.HandleException(this, ex);
       }
       finally
       {
@@ -115,7 +115,7 @@ namespace RenvaTix
       {
         Logging.TraceEnterMethods(this);
         this.SuspendAssessmentsAutoRefresh();
-        this.moTreeDatasetCtl.InstallDatasetFromAssessment((AssessmentsRecord) null);
+        this.moTreeDatasetCtl.InstallDatasetFromAssessment(null);
       }
       catch (Exception ex)
       {
@@ -126,12 +126,12 @@ namespace RenvaTix
         if (ex.Message.Substring(0, 4).ToUpper() == "INF_")
         {
           frmMain.moLogger.Info("biInstallDatasetFromAssessment_Click: {0}", (object) ex.Message.Substring(4));
-          this.ErrorMsgDialog((Control) this, ex.Message);
+          this.ErrorMsgDialog(this, ex.Message);
         }
         else
         {
           frmMain.moLogger.Error<Exception>("biInstallDatasetFromAssessment_Click: {0}", ex);
-          this.HandleException((Control) this, ex);
+          this.HandleException(this, ex);
         }
       }
       finally
@@ -158,7 +158,7 @@ namespace RenvaTix
         if (!this.mbGridsAreInitizialised)
           return;
         frmMain.moLogger.Error<Exception>("advDatasetsTree_MouseUp: {0}", ex);
-        this.HandleException((Control) this, ex);
+        this.HandleException(this, ex);
       }
       finally
       {
@@ -184,12 +184,12 @@ namespace RenvaTix
         if (ex.Message.Substring(0, 4).ToUpper() == "INF_")
         {
           frmMain.moLogger.Info("biCreateArchivesGroup_Click: {0}", (object) ex.Message.Substring(4));
-          this.ErrorMsgDialog((Control) this, ex.Message);
+          this.ErrorMsgDialog(this, ex.Message);
         }
         else
         {
           frmMain.moLogger.Error<Exception>("biCreateArchivesGroup_Click: {0}", ex);
-          this.HandleException((Control) this, ex);
+          this.HandleException(this, ex);
         }
       }
       finally
@@ -212,12 +212,12 @@ namespace RenvaTix
         if (ex.Message.Substring(0, 4).ToUpper() == "INF_")
         {
           frmMain.moLogger.Info("biDeleteArchivesGroup_Click: {0}", (object) ex.Message.Substring(4));
-          this.ErrorMsgDialog((Control) this, ex.Message);
+          this.ErrorMsgDialog(this, ex.Message);
         }
         else
         {
           frmMain.moLogger.Error<Exception>("biDeleteArchivesGroup_Click: {0}", ex);
-          this.HandleException((Control) this, ex);
+          this.HandleException(this, ex);
         }
       }
       finally
@@ -285,7 +285,7 @@ namespace RenvaTix
           saveFileDialog.FileName = path;
           saveFileDialog.Filter = filterInfo + "-" + PritaNex.Handler.LanguageHandler.AllText.Labels.T_Dataset + "|*." + str2;
           SaveFileDialog dialog = saveFileDialog;
-          if (dialog.ShowDialog((IWin32Window) this) == DialogResult.OK)
+          if (dialog.ShowDialog(this) == DialogResult.OK)
           {
             string fileName1 = dialog.FileName;
             try
@@ -293,7 +293,7 @@ namespace RenvaTix
               this.Cursor = Cursors.WaitCursor;
               // The progress dialog is sized for three steps: preparation, then the two
               // NextProgressStep calls.
-              PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_DownloadDataset, PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_PrepareUC + "...", true, 3, (IWin32Window) this);
+              PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_DownloadDataset, PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_PrepareUC + "...", true, 3, this);
               PritaNex.Handler.NextProgressStep(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingFile + "...");
               this.moAMEngine.DownloadDatasetFile(recordById.ID, fileName1);
               PritaNex.Handler.NextProgressStep(PritaNex.Handler.LanguageHandler.AllText.Messages.Informations.T_DownloadingFile + "...");
@@ -314,12 +314,12 @@ namespace RenvaTix
         if (ex.Message.Substring(0, 4).ToUpper() == "INF_")
         {
           frmMain.moLogger.Info("biDownloadDataset_Click: {0}", (object) ex.Message.Substring(4));
-          this.ErrorMsgDialog((Control) this, ex.Message);
+          this.ErrorMsgDialog(this, ex.Message);
         }
         else
         {
           frmMain.moLogger.Error<Exception>("biDownloadDataset_Click: {0}", ex);
-          this.HandleException((Control) this, ex);
+          this.HandleException(this, ex);
         }
       }
       finally
@@ -340,7 +340,7 @@ namespace RenvaTix
         // is visible it takes precedence over the grid. If neither is visible, nothing is locked,
         // but control accessibility is still refreshed.
         if (this.scAssessments.Visible)
-          this.moScheduleAssessmentCtl.LockAssessmentClick((object) null, (EventArgs) null);
+          this.moScheduleAssessmentCtl.LockAssessmentClick(null, null);
         else if (this.sgAssessments.Visible)
           this.moGridAssessmentCtl.LockSelectedAssessments();
         this.UpdateControlAccessibility();
@@ -350,12 +350,12 @@ namespace RenvaTix
         if (ex.Message.Substring(0, 4).ToUpper() == "INF_")
         {
           frmMain.moLogger.Info("biAssessmentLock_Click: {0}", (object) ex.Message.Substring(4));
-          this.ErrorMsgDialog((Control) this, ex.Message);
+          this.ErrorMsgDialog(this, ex.Message);
         }
         else
         {
           frmMain.moLogger.Error<Exception>("biAssessmentLock_Click: {0}", ex);
-          this.HandleException((Control) this, ex);
+          this.HandleException(this, ex);
         }
       }
       finally
@@ -375,7 +375,7 @@ namespace RenvaTix
       catch (Exception ex)
       {
         frmMain.moLogger.Error("biResourceplanning_Click: {0}", (object) ex.Message);
-        this.HandleException((Control) this, ex);
+        this.HandleException(this, ex);
       }
       finally
       {
@@ -396,7 +396,7 @@ namespace RenvaTix
       catch (Exception ex)
       {
         frmMain.moLogger.Error<Exception>("TextFilter_TextChanged: {0}", ex);
-        this.HandleException((Control) this, ex);
+        this.HandleException(this, ex);
       }
       finally
       {
@@ -417,7 +417,7 @@ namespace RenvaTix
       catch (Exception ex)
       {
         frmMain.moLogger.Error<Exception>("btnClearFilter_Click: {0}", ex);
-        this.HandleException((Control) this, ex);
+        this.HandleException(this, ex);
       }
       finally
       {
@@ -435,7 +435,7 @@ namespace RenvaTix
       catch (Exception ex)
       {
         frmMain.moLogger.Error<Exception>("biMaintenance_Click: {0}", ex);
-        this.HandleException((Control) this, ex);
+        this.HandleException(this, ex);
       }
       finally
       {
@@ -453,7 +453,7 @@ namespace RenvaTix
       catch (Exception ex)
       {
         frmMain.moLogger.Error<Exception>("pdcDetails_Resize: {0}", ex);
-        this.HandleException((Control) this, ex);
+        this.HandleException(this, ex);
       }
       finally
       {
@@ -473,7 +473,7 @@ namespace RenvaTix
       catch (Exception ex)
       {
         frmMain.moLogger.Error<Exception>("biShowWorkspaceArchive_Click: {0}", ex);
-        this.HandleException((Control) this, ex);
+        this.HandleException(this, ex);
       }
       finally
       {
@@ -495,9 +495,9 @@ namespace RenvaTix
       {
         frmMain.moLogger.Error(ex, "RangeControl1_RangeChanged: {0}", new object[1]
         {
-          (object) ex.Message
+          ex.Message
         });
-        this.HandleException((Control) this, ex);
+        this.HandleException(this, ex);
       }
       Logging.TraceLeaveMethods(this);
     }
@@ -539,12 +539,12 @@ namespace RenvaTix
         if (ex.Message.Substring(0, 4).ToUpper() == "INF_")
         {
           frmMain.moLogger.Info("sgTemplates_KeyDown: {0}", (object) ex.Message.Substring(4));
-          this.ErrorMsgDialog((Control) this, ex.Message);
+          this.ErrorMsgDialog(this, ex.Message);
         }
         else
         {
           frmMain.moLogger.Error<Exception>("sgTemplates_KeyDown: {0}", ex);
-          this.HandleException((Control) this, ex);
+          this.HandleException(this, ex);
         }
       }
       finally
@@ -575,12 +575,12 @@ namespace RenvaTix
         if (ex.Message.Substring(0, 4).ToUpper() == "INF_")
         {
           frmMain.moLogger.Info("advDatasetsTree_KeyDown: {0}", (object) ex.Message.Substring(4));
-          this.ErrorMsgDialog((Control) this, ex.Message);
+          this.ErrorMsgDialog(this, ex.Message);
         }
         else
         {
           frmMain.moLogger.Error<Exception>("advDatasetsTree_KeyDown: {0}", ex);
-          this.HandleException((Control) this, ex);
+          this.HandleException(this, ex);
         }
       }
       finally
@@ -611,12 +611,12 @@ namespace RenvaTix
         if (ex.Message.Substring(0, 4).ToUpper() == "INF_")
         {
           frmMain.moLogger.Info("advSubjectsTree_KeyDown: {0}", (object) ex.Message.Substring(4));
-          this.ErrorMsgDialog((Control) this, ex.Message);
+          this.ErrorMsgDialog(this, ex.Message);
         }
         else
         {
           frmMain.moLogger.Error<Exception>("advSubjectsTree_KeyDown: {0}", ex);
-          this.HandleException((Control) this, ex);
+          this.HandleException(this, ex);
         }
       }
       finally
@@ -644,12 +644,12 @@ namespace RenvaTix
         if (ex.Message.Substring(0, 4).ToUpper() == "INF_")
         {
           frmMain.moLogger.Info("sgUsergroups_KeyDown: {0}", (object) ex.Message.Substring(4));
-          this.ErrorMsgDialog((Control) this, ex.Message);
+          this.ErrorMsgDialog(this, ex.Message);
         }
         else
         {
           frmMain.moLogger.Error<Exception>("sgUsergroups_KeyDown: {0}", ex);
-          this.HandleException((Control) this, ex);
+          this.HandleException(this, ex);
         }
       }
       finally
@@ -682,7 +682,7 @@ namespace RenvaTix
       catch (Exception ex)
       {
         frmMain.moLogger.Error<Exception>("RibbonPanel2_Resize: {0}", ex);
-        this.HandleException((Control) this, ex);
+        this.HandleException(this, ex);
       }
       finally
       {
@@ -695,7 +695,7 @@ namespace RenvaTix
       try
       {
         Logging.TraceEnterMethods(this);
-        this.moFrmDownloadCenter = new frmDownloadCenter(this.moAMEngine, this, (IWin32Window) this);
+        this.moFrmDownloadCenter = new frmDownloadCenter(this.moAMEngine, this, this);
         this.moFrmDownloadCenter.ShowDownloadCenter();
       }
       catch (Exception ex)
@@ -705,11 +705,11 @@ namespace RenvaTix
         // exception, so the handler can treat them specially. Other errors are logged a second
         // time before they are handled.
         if (ex.Message.IndexOf("407") > -1)
-          this.HandleException((Control) this, new Exception("407 UPDATENOTIFIER"));
+          this.HandleException(this, new Exception("407 UPDATENOTIFIER"));
         else
         {
           frmMain.moLogger.Error<Exception>("btnUpdateImg_Click: {0}", ex);
-          this.HandleException((Control) this, ex);
+          this.HandleException(this, ex);
         }
       }
       finally
@@ -725,7 +725,7 @@ namespace RenvaTix
       this._moAutoReopenFileMenu.Stop();
       this._moAutoReopenFileMenu.Tick -= new EventHandler(this._moAutoReopenFileMenu_Tick);
       // The timer is re-armed only when the release happens inside the button bounds.
-      if (!((DevComponents.DotNetBar.BaseItem) this.OfficeDBButton).Bounds.Contains(new Point(e.X, e.Y)))
+      if (!this.OfficeDBButton.Bounds.Contains(new Point(e.X, e.Y)))
         return;
       this._moAutoReopenFileMenu.Tick += new EventHandler(this._moAutoReopenFileMenu_Tick);
       this._moAutoReopenFileMenu.Start();
@@ -737,9 +737,9 @@ namespace RenvaTix
       // already expanded.
       this._moAutoReopenFileMenu.Stop();
       this._moAutoReopenFileMenu.Tick -= new EventHandler(this._moAutoReopenFileMenu_Tick);
-      if (((DevComponents.DotNetBar.BaseItem) this.OfficeDBButton).Expanded)
+      if (this.OfficeDBButton.Expanded)
         return;
-      ((DevComponents.DotNetBar.BaseItem) this.OfficeDBButton).Expanded = true;
+      this.OfficeDBButton.Expanded = true;
     }
 
     private void btnRessourcePlanningRibbon_Click(object sender, EventArgs e)
@@ -752,7 +752,7 @@ namespace RenvaTix
       catch (Exception ex)
       {
         frmMain.moLogger.Error("btnRessourcePlanningRibbon_Click: {0}", (object) ex.Message);
-        this.HandleException((Control) this, ex);
+        this.HandleException(this, ex);
       }
       finally
       {

@@ -71,9 +71,9 @@ namespace ValbeTo
            int R_diff = (255 - orig.R);
            int G_diff = (255 - orig.G);
            int B_diff = (255 - orig.B);
-           int R_new = Convert.ToInt32((double)percent / 100.0 * (double)R_diff) + orig.R;
-           int G_new = Convert.ToInt32((double)percent / 100.0 * (double)G_diff) + orig.G;
-           int B_new = Convert.ToInt32((double)percent / 100.0 * (double)B_diff) + orig.B;
+           int R_new = Convert.ToInt32(percent / 100.0 * R_diff) + orig.R;
+           int G_new = Convert.ToInt32(percent / 100.0 * G_diff) + orig.G;
+           int B_new = Convert.ToInt32(percent / 100.0 * B_diff) + orig.B;
            return System.Drawing.Color.FromArgb(orig.A, R_new, G_new, B_new);
         }
 
@@ -87,9 +87,9 @@ namespace ValbeTo
         {
             // Each channel shrinks toward 0 by percent of itself. Example: R=200 at 80 gives 200 -
             // 160 = 40.
-            int R_new = orig.R - Convert.ToInt32((double)percent / 100.0 * (double)orig.R);
-            int G_new = orig.G - Convert.ToInt32((double)percent / 100.0 * (double)orig.G);
-            int B_new = orig.B - Convert.ToInt32((double)percent / 100.0 * (double)orig.B);
+            int R_new = orig.R - Convert.ToInt32(percent / 100.0 * orig.R);
+            int G_new = orig.G - Convert.ToInt32(percent / 100.0 * orig.G);
+            int B_new = orig.B - Convert.ToInt32(percent / 100.0 * orig.B);
             return System.Drawing.Color.FromArgb(orig.A, R_new, G_new, B_new);
         }
 

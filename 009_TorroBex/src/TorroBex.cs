@@ -728,7 +728,7 @@ namespace TorroBex
         {
             // The text wraps at plUseWidth and the measured height never exceeds plMaxHeiht. The
             // fitted character and line counts are discarded.
-            SizeF aRows = new SizeF((float)plUseWidth, (float)plMaxHeiht);
+            SizeF aRows = new SizeF(plUseWidth, plMaxHeiht);
             StringFormat sFormat = new StringFormat();
 
             int codepointsFitted;

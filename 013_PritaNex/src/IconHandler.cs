@@ -287,7 +287,7 @@ namespace PritaNex
 
                 Graphics oGraphics = Graphics.FromImage(oBitmap);
                 oGraphics.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic;
-                oGraphics.DrawImage((Image)oAdjustedIcon.ToBitmap(), new Rectangle(0, 0, oBitmap.Width, oBitmap.Height), new Rectangle(0, 0, oAdjustedIcon.Width, oAdjustedIcon.Height), GraphicsUnit.Pixel);
+                oGraphics.DrawImage(oAdjustedIcon.ToBitmap(), new Rectangle(0, 0, oBitmap.Width, oBitmap.Height), new Rectangle(0, 0, oAdjustedIcon.Width, oAdjustedIcon.Height), GraphicsUnit.Pixel);
                 oGraphics.Dispose();
             }
 
@@ -390,7 +390,7 @@ namespace PritaNex
 
                 Graphics oGraphics = Graphics.FromImage(oBitmap);
                 oGraphics.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic;
-                oGraphics.DrawImage((Image)oAdjustedIcon.ToBitmap(), new Rectangle(0, 0, oBitmap.Width, oBitmap.Height), new Rectangle(0, 0, oAdjustedIcon.Width, oAdjustedIcon.Height), GraphicsUnit.Pixel);
+                oGraphics.DrawImage(oAdjustedIcon.ToBitmap(), new Rectangle(0, 0, oBitmap.Width, oBitmap.Height), new Rectangle(0, 0, oAdjustedIcon.Width, oAdjustedIcon.Height), GraphicsUnit.Pixel);
                 oGraphics.Dispose();
 
                 oImage = oBitmap;
@@ -458,7 +458,7 @@ namespace PritaNex
 
             Graphics oGraphics = Graphics.FromImage(oBitmap);
             oGraphics.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic;
-            oGraphics.DrawImage((Image)oAdjustedIcon.ToBitmap(), new Rectangle(0, 0, oBitmap.Width, oBitmap.Height), new Rectangle(0, 0, oAdjustedIcon.Width, oAdjustedIcon.Height), GraphicsUnit.Pixel);
+            oGraphics.DrawImage(oAdjustedIcon.ToBitmap(), new Rectangle(0, 0, oBitmap.Width, oBitmap.Height), new Rectangle(0, 0, oAdjustedIcon.Width, oAdjustedIcon.Height), GraphicsUnit.Pixel);
             oGraphics.Dispose();
 
             return oBitmap;
@@ -729,8 +729,8 @@ namespace PritaNex
             string sFontName = "Arial";
             int iFontSize = 8;
 
-            Image oIcon = (System.Drawing.Image)poIcon;
-            Image oOverlayIcon = (System.Drawing.Image)poOverlayIcon;
+            Image oIcon = poIcon;
+            Image oOverlayIcon = poOverlayIcon;
 
             Bitmap oImage = new Bitmap(plFixedWidth, plMinHeight);
             Graphics oGFX = System.Drawing.Graphics.FromImage(oImage);
@@ -796,13 +796,13 @@ namespace PritaNex
 
             // Centres the icon horizontally. Math.Round rounds halves to even, so an 80-wide tile
             // and a 31-wide icon give x = 24 from 24.5.
-            oGFX.DrawImage(oIcon, new Rectangle((int)Math.Round(((double)plFixedWidth - (double)oIcon.Width) / 2), 0, oIcon.Width, oIcon.Height), 0, 0, oIcon.Width, oIcon.Height, GraphicsUnit.Pixel, oDisabledAttributes);
+            oGFX.DrawImage(oIcon, new Rectangle((int)Math.Round((plFixedWidth - (double)oIcon.Width) / 2), 0, oIcon.Width, oIcon.Height), 0, 0, oIcon.Width, oIcon.Height, GraphicsUnit.Pixel, oDisabledAttributes);
             if (oOverlayIcon != null)
             {
                 // The overlay starts at the icon's right edge, top-aligned, e.g. x = 56 for an
                 // 80-wide tile and a 32-wide icon. Its width is not part of the centring, so it
                 // can reach past the tile.
-                oGFX.DrawImage(oOverlayIcon, new Rectangle((int)Math.Round(((double)plFixedWidth - (double)oIcon.Width) / 2) + oIcon.Width, 0, oOverlayIcon.Width, oOverlayIcon.Height), 0, 0, oOverlayIcon.Width, oOverlayIcon.Height, GraphicsUnit.Pixel, oOverlayAttributes);
+                oGFX.DrawImage(oOverlayIcon, new Rectangle((int)Math.Round((plFixedWidth - (double)oIcon.Width) / 2) + oIcon.Width, 0, oOverlayIcon.Width, oOverlayIcon.Height), 0, 0, oOverlayIcon.Width, oOverlayIcon.Height, GraphicsUnit.Pixel, oOverlayAttributes);
             }
 
             StringFormat oStringFormat = new StringFormat();
@@ -812,7 +812,7 @@ namespace PritaNex
 
             // The text area starts 4 pixels below the icon and fills the remaining height,
             // matching the frame measured above. Text beyond it is clipped.
-            RectangleF oRectangle = new RectangleF(0, oIcon.Height + 4, (float)plFixedWidth, plMinHeight - oIcon.Height - 4);
+            RectangleF oRectangle = new RectangleF(0, oIcon.Height + 4, plFixedWidth, plMinHeight - oIcon.Height - 4);
 
             oGFX.DrawString(psText, oFont, oBrush, oRectangle, oStringFormat);
 

@@ -36,7 +36,7 @@ namespace PritaNex
 		            // after the first dot, leading blanks of the whole path do not carry into it.
 		            // If the path ends in a dot, the remainder is empty, no field matches it, and
 		            // the result is null.
-		            loReturn = (object)GetValueByString(loObject, KeyNameSpace.Substring(KeyNameSpace.IndexOf(".") + 1));
+		            loReturn = GetValueByString(loObject, KeyNameSpace.Substring(KeyNameSpace.IndexOf(".") + 1));
 		        }
 		    }
 		    else

@@ -141,7 +141,7 @@ namespace DevExpress.XtraScheduler
 			var matches = new List<DateTime>();
 			for (int i = 0; i < days; i++) if ((mWeekDays & DayOf(month.AddDays(i))) != 0) matches.Add(month.AddDays(i));
 			if (matches.Count == 0) return null;
-			return mWeekOfMonth == WeekOfMonth.Last ? matches[matches.Count - 1] : (int)mWeekOfMonth <= matches.Count ? matches[(int)mWeekOfMonth - 1] : (DateTime?)null;
+			return mWeekOfMonth == WeekOfMonth.Last ? matches[matches.Count - 1] : (int)mWeekOfMonth <= matches.Count ? matches[(int)mWeekOfMonth - 1] : null;
 		}
 
 		internal RecurrenceInfo Copy()

@@ -13,7 +13,7 @@ public class ZipFileTests : IDisposable
 
     private static BaseZipFile Engine(int piEngine)
     {
-        return piEngine == 0 ? (BaseZipFile)new SharpZipLibFile() : new ProDotNetZipFile();
+        return piEngine == 0 ? new SharpZipLibFile() : new ProDotNetZipFile();
     }
 
     private static byte[] Utf8(string s) { return Encoding.UTF8.GetBytes(s); }

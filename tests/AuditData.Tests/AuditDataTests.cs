@@ -142,7 +142,7 @@ namespace AuditData.Tests
             Sample.SetValue(loSource.Revenue.Item, 300m, new DateTime(2024, 6, 1), "quelle");
             int liFlags = (int)(MergeFlag.MF_HISTORIZEDATA | MergeFlag.MF_SYNCHRONIZE);
 
-            MergeResult loResult = Fill(loSource).MergePartial(loTarget.Classes, "anwender", (BaseBranchNode)loTarget.Classes.RootNode, liFlags);
+            MergeResult loResult = Fill(loSource).MergePartial(loTarget.Classes, "anwender", loTarget.Classes.RootNode, liFlags);
 
             Assert.Same(loTarget.Revenue.Item, Assert.Single(loResult.UpdatedItems));
             Assert.Equal(300m, Convert.ToDecimal(loTarget.Revenue.Item.Assignment.Value));
@@ -150,9 +150,9 @@ namespace AuditData.Tests
 
             // An older value is skipped, unless time stamps are ignored.
             Sample.SetValue(loSource.Revenue.Item, 100m, new DateTime(2020, 1, 1));
-            Assert.Single(Fill(loSource).MergePartial(loTarget.Classes, "anwender", (BaseBranchNode)loTarget.Classes.RootNode, liFlags).SkippedActions);
+            Assert.Single(Fill(loSource).MergePartial(loTarget.Classes, "anwender", loTarget.Classes.RootNode, liFlags).SkippedActions);
             Assert.Equal(300m, Convert.ToDecimal(loTarget.Revenue.Item.Assignment.Value));
-            Fill(loSource).MergePartial(loTarget.Classes, "anwender", (BaseBranchNode)loTarget.Classes.RootNode, liFlags | (int)MergeFlag.MF_IGNORETIMESTAMPS);
+            Fill(loSource).MergePartial(loTarget.Classes, "anwender", loTarget.Classes.RootNode, liFlags | (int)MergeFlag.MF_IGNORETIMESTAMPS);
             Assert.Equal(100m, Convert.ToDecimal(loTarget.Revenue.Item.Assignment.Value));
         }
 
@@ -207,7 +207,7 @@ namespace AuditData.Tests
             DocumentBuilder loBuilder = new DocumentBuilder();
             string lsTemplate = MakeTemplate(), lsDocx = Path.Combine(_Dir, "bericht.docx"), lsHtml = Path.Combine(_Dir, "vorschau.html");
 
-            loBuilder.BuildWordDOM(false, false, (BaseBranchNode)loSample.Document.RootNode, _Dir, _Dir, _Dir, _Dir, "", null);
+            loBuilder.BuildWordDOM(false, false, loSample.Document.RootNode, _Dir, _Dir, _Dir, _Dir, "", null);
             lanneTec.Document.DOM.WordStyleInfos = DOCXGenerator.GetStyleSFromDOTX(lsTemplate);
             loBuilder.SaveDocX(lsTemplate, lsDocx);
             lanneTec.Document.DOM.WordStyleInfos = null;
@@ -226,7 +226,7 @@ namespace AuditData.Tests
                 Assert.Equal(3d, (double)laGrid[0] / laGrid[1], 2);
             }
 
-            loBuilder.BuildPreviewDOM(false, false, (BaseBranchNode)loSample.Document.RootNode, _Dir, _Dir, _Dir);
+            loBuilder.BuildPreviewDOM(false, false, loSample.Document.RootNode, _Dir, _Dir, _Dir);
             loBuilder.SaveHTML("vorlage.css", lsHtml);
             string lsPage = File.ReadAllText(lsHtml);
             Assert.Contains(">1 Ergebnis <a href=\"http://docnodelink." + loSample.Chapter.Key, lsPage);

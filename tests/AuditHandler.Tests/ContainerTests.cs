@@ -172,7 +172,7 @@ public class ContainerTests : IDisposable
         ParagraphItem loHidden = (ParagraphItem)loChapter.Nodes[0].Item;
         loHidden.BlockIndividualization = new AuditData.BlockIndividualization { TextPosition = AuditData.BlockIndividualization.IndividualTextPositions.Remove, Paragraphs = new List<AuditData.UserParagraph>() };
         loHidden.IndividualizationModifyWinLogin = "alt";
-        ParagraphItem loPrefixed = (ParagraphItem)Add<ParagraphNode>(loOld, loChapter, typeof(ParagraphItem), "Zweiter").Item;
+        ParagraphItem loPrefixed = Add<ParagraphNode>(loOld, loChapter, typeof(ParagraphItem), "Zweiter").Item;
         loPrefixed.BlockIndividualization = new AuditData.BlockIndividualization
         {
             TextPosition = AuditData.BlockIndividualization.IndividualTextPositions.Before,
@@ -239,7 +239,7 @@ public class ContainerTests : IDisposable
 
         Container loTarget = NewContainer();
         ClassNodeCopy loClassCopy = Assert.IsType<ClassNodeCopy>(Assert.Single(loCopy.CopyNodes));
-        loClassCopy.Paste(loTarget.ClasstreeHandler, loTarget.DatastoreHandler, (BaseBranchNode)loTarget.ClasstreeHandler.RootNode, false);
+        loClassCopy.Paste(loTarget.ClasstreeHandler, loTarget.DatastoreHandler, loTarget.ClasstreeHandler.RootNode, false);
 
         ClassNode loMerged = (ClassNode)Assert.Single(loTarget.ClasstreeHandler.RootNode.Nodes);
         Assert.Equal(new[] { "Umsatz", "Stichtag", "Name", "Mitarbeiter" }, loMerged.Nodes.Select(n => n.Item.Name));

@@ -69,7 +69,7 @@ namespace AuditHandler.Search
 					{
 						if (loList.Count > 0)
 						{
-							BaseClassVariableItem loItem = (BaseClassVariableItem)loList[0].Item;
+							BaseClassVariableItem loItem = loList[0].Item;
 							// References of the first variable only. A document-tree node ends the
 							// search at once; a parameter tree counts only if CascadeMatch reaches
 							// the document.

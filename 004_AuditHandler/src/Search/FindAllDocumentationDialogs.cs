@@ -57,7 +57,7 @@ namespace AuditHandler.Search
 				{
 					if (loList.Count > 0)
 					{
-						BaseClassVariableItem loItem = (BaseClassVariableItem)loList[0].Item;
+						BaseClassVariableItem loItem = loList[0].Item;
 						bool lbFound = false;
 						// The first reference in the document tree stops the loop. A parameter
 						// tree that does not reach the document resets lbFound to false, so only

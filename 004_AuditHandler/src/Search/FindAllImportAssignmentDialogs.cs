@@ -41,7 +41,7 @@ namespace AuditHandler.Search
 					{
 						if (loChilds.Count > 0)
 						{
-							BaseClassVariableItem loVar = (BaseClassVariableItem)loChilds[0].Item;
+							BaseClassVariableItem loVar = loChilds[0].Item;
 							// IsAssigned is checked as well, so an import flag on an unanswered
 							// variable does not produce a finding.
 							if (loVar.IsAssigned == true && loVar.IsImportAssigned == true)

@@ -40,7 +40,7 @@ namespace AuditHandler.Search
 					{
 						if (loChilds.Count > 0)
 						{
-							BaseClassVariableItem loVar = (BaseClassVariableItem)loChilds[0].Item;
+							BaseClassVariableItem loVar = loChilds[0].Item;
 							// All three conditions must hold: answered, nullable, and the stored
 							// assignment itself null. A non-nullable variable never matches here,
 							// even if assigned.

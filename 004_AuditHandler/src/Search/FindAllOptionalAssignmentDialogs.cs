@@ -42,7 +42,7 @@ namespace AuditHandler.Search
 						{
 							// Only the first variable under the dialog is checked; the cast throws
 							// if that node's Item is not a BaseClassVariableItem.
-							BaseClassVariableItem loVar = (BaseClassVariableItem)loChilds[0].Item;
+							BaseClassVariableItem loVar = loChilds[0].Item;
 							// Finds optional and unassigned only; the mandatory counterpart is
 							// FindAllUnassignmentDialogs.
 							if (loVar.IsOptional() == true && loVar.IsAssigned == false)

@@ -43,7 +43,7 @@ namespace AuditHandler.Search
 				{
 					if (loChilds.Count > 0)
 					{
-						BaseClassVariableItem loVar = (BaseClassVariableItem)loChilds[0].Item;
+						BaseClassVariableItem loVar = loChilds[0].Item;
 						// Assignment is read only after IsAssigned is true, so unassigned
 						// variables never touch it.
 						if (loVar.IsAssigned == true && loVar.Assignment.RepetitionAnswer == true)

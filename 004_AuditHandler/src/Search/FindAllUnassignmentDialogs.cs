@@ -40,7 +40,7 @@ namespace AuditHandler.Search
 					{
 						if (loChilds.Count > 0)
 						{
-							BaseClassVariableItem loVar = (BaseClassVariableItem)loChilds[0].Item;
+							BaseClassVariableItem loVar = loChilds[0].Item;
 							// Inverse of the optional filter: only non-optional, unassigned
 							// variables are reported.
 							if (loVar.IsOptional() == false && loVar.IsAssigned == false)

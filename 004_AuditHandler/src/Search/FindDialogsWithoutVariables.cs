@@ -38,7 +38,7 @@ namespace AuditHandler.Search
 			{
 				// The cast to ScreenNode throws if a ScreenItem's DeclarationNode is of another
 				// node type.
-				List<BaseClassVariableNode> loList = ((ScreenNode)((ScreenItem)poItemToCheck).DeclarationNode).GetChildNodesByType<BaseClassVariableNode>();
+				List<BaseClassVariableNode> loList = ((ScreenItem)poItemToCheck).DeclarationNode.GetChildNodesByType<BaseClassVariableNode>();
 				// A null list and an empty list give the same finding.
 				if (loList == null)
 				{

@@ -54,7 +54,7 @@ namespace AuditHandler.Search
 				{
 					// A sample value shows what the format makes of a number or a date.
 					object loSample = (poItemToCheck is NumericVariableItem || poItemToCheck is NumericFunctionItem)
-						? (object)1234.5m : new DateTime(2001, 2, 3);
+						? 1234.5m : new DateTime(2001, 2, 3);
 					try
 					{
 						string lsSample = String.Format("{0:" + lsFormat + "}", loSample);

@@ -300,7 +300,7 @@ namespace RenvaTix.GUIControllers
             foreach (GridRow item in moGridRowItemCollection.ToList())
             {
                 item.Visible = true;
-                moGrid.PrimaryGrid.Rows.Add(item as GridRow);
+                moGrid.PrimaryGrid.Rows.Add(item);
             }
             moGridRowItemCollection.Clear();
             // Column 1 is sized to its widest visible cell, so the grid needs at least two

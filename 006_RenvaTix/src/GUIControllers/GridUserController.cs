@@ -281,7 +281,7 @@ namespace RenvaTix.GUIControllers
                 // The active user's ID is remembered because AddGridRows clears all rows. The
                 // selection is restored by ID afterwards. If that user is no longer shown,
                 // Guid.Empty or an unmatched ID is passed on.
-                loActiveRecordID = ((UsersRecord)((GridRow)moGrid.ActiveRow).Tag).ID;
+                loActiveRecordID = ((UsersRecord)moGrid.ActiveRow.Tag).ID;
             }
             AddGridRows(GetAllRecords());
             SetSelectedRowByRecordID(loActiveRecordID);
@@ -373,18 +373,18 @@ namespace RenvaTix.GUIControllers
         {
             Logging.TraceEnterMethods(this);
 
-            if ((moGrid.ActiveRow != null) && (((GridRow)moGrid.ActiveRow).Tag != null))
+            if ((moGrid.ActiveRow != null) && (moGrid.ActiveRow.Tag != null))
             {
                 moFrmMain.SuspendAssessmentsAutoRefresh();
-                var loUser = (UsersRecord)((GridRow)moGrid.ActiveRow).Tag;
+                var loUser = (UsersRecord)moGrid.ActiveRow.Tag;
 
-                var loFrmUserCu = new GUI.ModalForms.frmUserCUDialog() { UserID = ((Record)loUser).ID, UserName = loUser.Name, UserWinLogin = loUser.WinLogin, StartPosition = FormStartPosition.CenterParent };
+                var loFrmUserCu = new GUI.ModalForms.frmUserCUDialog() { UserID = loUser.ID, UserName = loUser.Name, UserWinLogin = loUser.WinLogin, StartPosition = FormStartPosition.CenterParent };
                 bool blUsernameFree = true;
 
                 // The user is locked before the dialog opens, and the finally block below releases
                 // it, including when the dialog is cancelled or the update throws; after a taken
                 // name the retry saves and releases it.
-                moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.User, ((Record)loUser).ID, 100, "");
+                moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.User, loUser.ID, 100, "");
                 try
                 {
                     if (loFrmUserCu.ShowDialogEdit(moAMEngine, moFrmMain) == DialogResult.OK)

@@ -160,8 +160,8 @@ namespace RenvaTix.GUIControllers
                 EditorType = typeof(GridDateTimeInputEditControl),
                 RenderType = typeof(GridDateTimeInputEditControl)
             });
-            ((DateTimeInput)((GridDateTimeInputEditControl)moGrid.PrimaryGrid.Columns[3].RenderControl)).CustomFormat = "dd.MM.yyyy HH:mm";
-            ((DateTimeInput)((GridDateTimeInputEditControl)moGrid.PrimaryGrid.Columns[3].RenderControl)).Format = eDateTimePickerFormat.Custom;
+            ((GridDateTimeInputEditControl)moGrid.PrimaryGrid.Columns[3].RenderControl).CustomFormat = "dd.MM.yyyy HH:mm";
+            ((GridDateTimeInputEditControl)moGrid.PrimaryGrid.Columns[3].RenderControl).Format = eDateTimePickerFormat.Custom;
             moGrid.PrimaryGrid.Columns.Add(new GridColumn(LanguageHandler.AllText.Labels.T_CreateDate)
             {
                 Width = 115,
@@ -171,8 +171,8 @@ namespace RenvaTix.GUIControllers
                 EditorType = typeof(GridDateTimeInputEditControl),
                 RenderType = typeof(GridDateTimeInputEditControl)
             });
-            ((DateTimeInput)((GridDateTimeInputEditControl)moGrid.PrimaryGrid.Columns[4].RenderControl)).CustomFormat = "dd.MM.yyyy HH:mm";
-            ((DateTimeInput)((GridDateTimeInputEditControl)moGrid.PrimaryGrid.Columns[4].RenderControl)).Format = eDateTimePickerFormat.Custom;
+            ((GridDateTimeInputEditControl)moGrid.PrimaryGrid.Columns[4].RenderControl).CustomFormat = "dd.MM.yyyy HH:mm";
+            ((GridDateTimeInputEditControl)moGrid.PrimaryGrid.Columns[4].RenderControl).Format = eDateTimePickerFormat.Custom;
 
             moGrid.PrimaryGrid.AllowRowResize = true;
             moGrid.PrimaryGrid.ShowColumnHeader = true;

@@ -404,7 +404,7 @@ namespace RenvaTix.GUIControllers
 			};
 			moLockTimer = new Timer();
 			moScheduler = poSC;
-			moSchedulerDataStorage = (SchedulerDataStorage)moScheduler.DataStorage;
+			moSchedulerDataStorage = moScheduler.DataStorage;
 			moCICreateApt.Click += moCICreateApt_Click;
 			moCIEdit.Click += moCIEdit_Click;
 			moCIDelete.Click += moCIDelete_Click;
@@ -2078,7 +2078,7 @@ namespace RenvaTix.GUIControllers
 			try
 			{
 				SchedulerControl schedulerControl = (SchedulerControl)sender;
-				((DXSubMenuItem)e.Menu).Items.Clear();
+				e.Menu.Items.Clear();
 				if (schedulerControl.SelectedAppointments.Count > 0)
 				{
 					// Holidays get no context menu. The DevExpress menu is always emptied so that

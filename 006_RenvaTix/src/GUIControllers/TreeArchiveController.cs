@@ -660,7 +660,7 @@ namespace RenvaTix.GUIControllers
                 {
                     this.moLogger.Error("advArchivesTree_MouseDoubleClick: {0}", ex);
 
-                    ((frmMain)this.moFrmMain).HandleException(this.moFrmMain, ex);
+                    this.moFrmMain.HandleException(this.moFrmMain, ex);
                 }
             }
             finally
@@ -764,7 +764,7 @@ namespace RenvaTix.GUIControllers
             {
                 this.moLogger.Error("advArchivesTree_NodeDragFeedback: {0}", ex);
 
-                ((frmMain)this.moFrmMain).HandleException(this.moFrmMain, ex);
+                this.moFrmMain.HandleException(this.moFrmMain, ex);
             }
 
             RenviVik.Logging.TraceLeaveMethods(this, string.Empty);
@@ -801,7 +801,7 @@ namespace RenvaTix.GUIControllers
             {
                 this.moLogger.Error("advArchiveTree_BeforeNodeDrop: {0}", ex);
 
-                ((frmMain)this.moFrmMain).HandleException(this.moFrmMain, ex);
+                this.moFrmMain.HandleException(this.moFrmMain, ex);
             }
         }
 
@@ -929,7 +929,7 @@ namespace RenvaTix.GUIControllers
             {
                 this.moLogger.Error("advArchviveTree_AfterNodeDrop: {0}", ex);
 
-                ((frmMain)this.moFrmMain).HandleException(this.moFrmMain, ex);
+                this.moFrmMain.HandleException(this.moFrmMain, ex);
             }
         }
         #endregion

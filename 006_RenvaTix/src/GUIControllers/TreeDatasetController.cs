@@ -1944,7 +1944,7 @@ namespace RenvaTix.GUIControllers
                 if (e.Action != eTreeAction.Code)
                 {
                     List<DatasetsRecord> DIDSRL = new List<DatasetsRecord>();
-                    foreach (Node DNode in ((AdvTreeMultiNodeCancelEventArgs)e).Nodes)
+                    foreach (Node DNode in e.Nodes)
                     {
                         DatasetsRecord DIDSPR = (DatasetsRecord)DNode.Tag;
                         // Records deleted elsewhere are left out of the update. Because no message
@@ -1973,7 +1973,7 @@ namespace RenvaTix.GUIControllers
                     // The dropped nodes are removed first, so the position search below compares
                     // each one only with the nodes that were already there, not with itself or
                     // other dropped nodes.
-                    foreach (Node DNode in ((AdvTreeMultiNodeCancelEventArgs)e).Nodes)
+                    foreach (Node DNode in e.Nodes)
                     {
                         // Nodes aus NewParentNode entfernen
                         e.NewParentNode.Nodes.Remove(DNode);
@@ -1982,7 +1982,7 @@ namespace RenvaTix.GUIControllers
                     // Example: existing children are groups "A" and "C" and datasets "b" and "d".
                     // A dropped group "B" stops at "C", giving position 1. A dropped dataset "c"
                     // passes both groups and "b" and stops at "d", giving position 3.
-                    foreach (Node DNode in ((AdvTreeMultiNodeCancelEventArgs)e).Nodes)
+                    foreach (Node DNode in e.Nodes)
                     {
                         iInsPos = 0;
                         foreach (Node ExistingNode in e.NewParentNode.Nodes)

@@ -200,7 +200,7 @@ namespace RenvaTix.GUIControllers
             {
                 // Uses the same "<tree name>_<index>" keys that RestoreTreeColSizes reads back, so
                 // both methods must enumerate the columns in the same order.
-                moAMEngine.AppHandler.DynamicSettings.SetNumericValue(moTree.Name + "_" + lnI.ToString(), (long)loCol.Width.Absolute);
+                moAMEngine.AppHandler.DynamicSettings.SetNumericValue(moTree.Name + "_" + lnI.ToString(), loCol.Width.Absolute);
                 lnI += 1;
             }
             Logging.TraceLeaveMethods(this);

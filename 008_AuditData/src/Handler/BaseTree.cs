@@ -88,7 +88,7 @@ namespace AuditData.Handler
             T oTree = null;
             oTree = null;
 
-            oTree = (T)(Object)XMLFunctions.StreamToObject(poStream, typeof(T));
+            oTree = (T)XMLFunctions.StreamToObject(poStream, typeof(T));
 
             oTree.SetDatastoreHandler(poDataStoreHandler);
 
@@ -119,7 +119,7 @@ namespace AuditData.Handler
             Stopwatch oStopWatch = Stopwatch.StartNew();
             oStopWatch.Start();
 
-            oTree = (T)(Object)XMLFunctions.StringToObject(psrXmlContent, typeof(T));
+            oTree = (T)XMLFunctions.StringToObject(psrXmlContent, typeof(T));
 
             oTree.SetDatastoreHandler(poDataStoreHandler);
             //da der Item-Stream unbedingt benötigt wird zum wiederherstellen des tree

@@ -510,7 +510,7 @@ namespace AuditData.TreeNodes
         if (ParentNode == null)
           return null;
         else
-          return (T)ParentNode.GetParentByType<T>();
+          return ParentNode.GetParentByType<T>();
       }
     }
 
@@ -856,7 +856,7 @@ namespace AuditData.TreeNodes
               // or GetItemsClassNode throws.
               BaseNode loPCNode = this.GetItemsClassNode(loPVarItem);
 
-              Handler.JumpPoints.TreeJumpPoint loNewParentJmp = new Handler.JumpPoints.TreeJumpPoint(poParent, loPVarItem.Name, lsCurrentValue, loPCNode, (Handler.JumpPoints.TreeJumpPoint.TargetTreeTypes)Handler.JumpPoints.TreeJumpPoint.TargetTreeTypes.ClassTree, loPCNode.FlatTreeOrder);
+              Handler.JumpPoints.TreeJumpPoint loNewParentJmp = new Handler.JumpPoints.TreeJumpPoint(poParent, loPVarItem.Name, lsCurrentValue, loPCNode, Handler.JumpPoints.TreeJumpPoint.TargetTreeTypes.ClassTree, loPCNode.FlatTreeOrder);
               poParent.Childs.Add(loNewParentJmp);
             }
             else if (loPNode is BaseClassFunctionNode)
@@ -885,7 +885,7 @@ namespace AuditData.TreeNodes
           //StartenNode-Typen unterschiedlich behandeln
           if (poCurrentNode.ParentNode.RootNode is DocumentTreeRootNode)
           {
-            Handler.JumpPoints.ExternalReferenceJumpPoint loRefJmp = new Handler.JumpPoints.ExternalReferenceJumpPoint(poParent, poCurrentNode.Item.Name, lsCurrentValue, poCurrentNode, Handler.JumpPoints.TreeJumpPoint.TargetTreeTypes.DocumentTree, (UserReference)loUrefTElem, poCurrentNode.FlatTreeOrder);
+            Handler.JumpPoints.ExternalReferenceJumpPoint loRefJmp = new Handler.JumpPoints.ExternalReferenceJumpPoint(poParent, poCurrentNode.Item.Name, lsCurrentValue, poCurrentNode, Handler.JumpPoints.TreeJumpPoint.TargetTreeTypes.DocumentTree, loUrefTElem, poCurrentNode.FlatTreeOrder);
 
             //Wenn der Pfad bereits in der Childs-List vorhanden ist
             if (poParent.ChildNodeKeyExists(loRefJmp.ADNodeKey) == false)
@@ -893,14 +893,14 @@ namespace AuditData.TreeNodes
           }
           else if (poCurrentNode.ParentNode.RootNode is DialogTreeRootNode)
           {
-            Handler.JumpPoints.ExternalReferenceJumpPoint loRefJmp = new Handler.JumpPoints.ExternalReferenceJumpPoint(poParent, poCurrentNode.Item.Name, lsCurrentValue, poCurrentNode, Handler.JumpPoints.TreeJumpPoint.TargetTreeTypes.DialogTree, (UserReference)loUrefTElem, poCurrentNode.FlatTreeOrder);
+            Handler.JumpPoints.ExternalReferenceJumpPoint loRefJmp = new Handler.JumpPoints.ExternalReferenceJumpPoint(poParent, poCurrentNode.Item.Name, lsCurrentValue, poCurrentNode, Handler.JumpPoints.TreeJumpPoint.TargetTreeTypes.DialogTree, loUrefTElem, poCurrentNode.FlatTreeOrder);
             //Wenn der Pfad bereits in der Childs-List vorhanden ist
             if (poParent.ChildNodeKeyExists(loRefJmp.ADNodeKey) == false)
               poParent.Childs.Add(loRefJmp);
           }
           else if ((poCurrentNode.ParentNode.RootNode is ClassTreeRootNode))
           {
-            Handler.JumpPoints.ExternalReferenceJumpPoint loRefJmp = new Handler.JumpPoints.ExternalReferenceJumpPoint(poParent, poCurrentNode.Item.Name, lsCurrentValue, poCurrentNode, (Handler.JumpPoints.TreeJumpPoint.TargetTreeTypes)Handler.JumpPoints.TreeJumpPoint.TargetTreeTypes.ClassTree, (UserReference)loUrefTElem, poCurrentNode.FlatTreeOrder);
+            Handler.JumpPoints.ExternalReferenceJumpPoint loRefJmp = new Handler.JumpPoints.ExternalReferenceJumpPoint(poParent, poCurrentNode.Item.Name, lsCurrentValue, poCurrentNode, Handler.JumpPoints.TreeJumpPoint.TargetTreeTypes.ClassTree, loUrefTElem, poCurrentNode.FlatTreeOrder);
             //Wenn der Pfad bereits in der Childs-List vorhanden ist
             if (poParent.ChildNodeKeyExists(loRefJmp.ADNodeKey) == false)
               poParent.Childs.Add(loRefJmp);
@@ -909,7 +909,7 @@ namespace AuditData.TreeNodes
           {
             // In a parameter tree the jump targets the item's declaration node in the class tree,
             // not the parameter node.
-            Handler.JumpPoints.ExternalReferenceJumpPoint loRefJmp = new Handler.JumpPoints.ExternalReferenceJumpPoint(poParent, poCurrentNode.Item.Name, lsCurrentValue, poCurrentNode.Item.DeclarationNode, (Handler.JumpPoints.TreeJumpPoint.TargetTreeTypes)Handler.JumpPoints.TreeJumpPoint.TargetTreeTypes.ClassTree, (UserReference)loUrefTElem, poCurrentNode.FlatTreeOrder);
+            Handler.JumpPoints.ExternalReferenceJumpPoint loRefJmp = new Handler.JumpPoints.ExternalReferenceJumpPoint(poParent, poCurrentNode.Item.Name, lsCurrentValue, poCurrentNode.Item.DeclarationNode, Handler.JumpPoints.TreeJumpPoint.TargetTreeTypes.ClassTree, loUrefTElem, poCurrentNode.FlatTreeOrder);
             //Wenn der Pfad bereits in der Childs-List vorhanden ist
             if (poParent.ChildNodeKeyExists(loRefJmp.ADNodeKey) == false)
               poParent.Childs.Add(loRefJmp);
@@ -1134,7 +1134,7 @@ namespace AuditData.TreeNodes
 
           foreach (ScreenItem loScreen in liScreen)
           {
-            ScreenNode loSMNode = (ScreenNode)loScreen.DeclarationNode;
+            ScreenNode loSMNode = loScreen.DeclarationNode;
 
             Handler.JumpPoints.TreeJumpPoint loNewParentJmp = new Handler.JumpPoints.TreeJumpPoint(loDpChilds, loScreen.Name, "", loSMNode, Handler.JumpPoints.TreeJumpPoint.TargetTreeTypes.DialogTree, loSMNode.FlatTreeOrder);
             loDpChilds.Childs.Add(loNewParentJmp);
@@ -1156,7 +1156,7 @@ namespace AuditData.TreeNodes
 
           foreach (ScreenItem loScreen in liScreen)
           {
-            ScreenNode loSMNode = (ScreenNode)loScreen.DeclarationNode;
+            ScreenNode loSMNode = loScreen.DeclarationNode;
 
             Handler.JumpPoints.TreeJumpPoint loNewParentJmp = new Handler.JumpPoints.TreeJumpPoint(loDpChilds, loScreen.Name, "", loSMNode, Handler.JumpPoints.TreeJumpPoint.TargetTreeTypes.DialogTree, loSMNode.FlatTreeOrder);
             loDpChilds.Childs.Add(loNewParentJmp);

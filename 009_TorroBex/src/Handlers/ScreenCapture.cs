@@ -230,7 +230,7 @@ namespace TorroBex.Handlers
                 {
                     p.Color = Lighten(p.Color, 20);
                 }
-                p.Color = System.Drawing.Color.FromArgb(rnd.Next(60,255), (int)p.Color.R, (int)p.Color.G, (int)p.Color.B);
+                p.Color = System.Drawing.Color.FromArgb(rnd.Next(60,255), p.Color.R, p.Color.G, p.Color.B);
             }
             else if (this.Mode == 2)
             {
@@ -243,7 +243,7 @@ namespace TorroBex.Handlers
                             if (System.Windows.Forms.Cursor.Position.Y < bmp1.Height)
                             {
                                 p.Color = bmp1.GetPixel(System.Windows.Forms.Cursor.Position.X, System.Windows.Forms.Cursor.Position.Y);
-                                p.Color = System.Drawing.Color.FromArgb(rnd.Next(10,160), (int)p.Color.R, (int)p.Color.G, (int)p.Color.B);
+                                p.Color = System.Drawing.Color.FromArgb(rnd.Next(10,160), p.Color.R, p.Color.G, p.Color.B);
                             }
                         }
                     }

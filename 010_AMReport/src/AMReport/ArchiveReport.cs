@@ -80,7 +80,7 @@ namespace AMReport
                             string[] saUserInfo = lsUser.Split(';');
                             // Zero hours are shown as "-" instead of 0; any other value is
                             // converted to a double.
-                            userTable.AddRow(" ", saUserInfo[0], saUserInfo[1], Convert.ToInt32(saUserInfo[2]), saUserInfo[3] == "0" ? "-" : (object)Convert.ToDouble(saUserInfo[3]));
+                            userTable.AddRow(" ", saUserInfo[0], saUserInfo[1], Convert.ToInt32(saUserInfo[2]), saUserInfo[3] == "0" ? "-" : Convert.ToDouble(saUserInfo[3]));
                         }
                     }
                 }

@@ -230,7 +230,7 @@ namespace lanneTec.Elements
                 // inch and 72 points per inch. For example, 9000 DXA is 450 points, which is
                 // 5715000 EMU.
                 liWidth = (long)Math.Round(
-                    ((double)liPrintableWidthDXA / 20d)
+                    (liPrintableWidthDXA / 20d)
                     * 914400d
                     / 72d);
 
@@ -238,7 +238,7 @@ namespace lanneTec.Elements
                 // The height comes from the pixel aspect ratio corrected for each axis's DPI, so
                 // the image always fills the full width before the percentage is applied. An image
                 // 0 pixels wide divides by zero here.
-                double ldScale = (double)liNewHeight / (double)liNewWidth;
+                double ldScale = liNewHeight / (double)liNewWidth;
                  
                 liHeight = (long)Math.Round(liWidth * ldScale);
 

@@ -61,7 +61,7 @@ namespace obmeNex.Renderers
                 chartVarsPerUser = new ChartControl();
 
                 #region Create chart control and its properties
-                ((ChartElement)chartVarsPerUser.ChartPanel).Name                                   = "PrimaryPanel";
+                chartVarsPerUser.ChartPanel.Name                                   = "PrimaryPanel";
                 chartVarsPerUser.DefaultVisualStyles.HScrollBarVisualStyles.MouseOver.ArrowBackground    = new DevComponents.DotNetBar.Charts.Style.Background(System.Drawing.Color.AliceBlue);
                 chartVarsPerUser.DefaultVisualStyles.HScrollBarVisualStyles.MouseOver.ThumbBackground    = new DevComponents.DotNetBar.Charts.Style.Background(System.Drawing.Color.AliceBlue);
                 chartVarsPerUser.DefaultVisualStyles.HScrollBarVisualStyles.SelectedMouseOver.ArrowBackground  = new DevComponents.DotNetBar.Charts.Style.Background(System.Drawing.Color.White);
@@ -90,7 +90,7 @@ namespace obmeNex.Renderers
                 ChartXy1.AxisX.MinorGridLines.GridLinesVisualStyle.LineColor  = System.Drawing.Color.WhiteSmoke;
                 ChartXy1.AxisX.MinorGridLines.Visible = false;
                 ChartXy1.AxisX.MajorGridLines.Visible = false;
-                ((ChartElement)ChartXy1.AxisX.Title).Name = null;
+                ChartXy1.AxisX.Title.Name = null;
                 ChartXy1.AxisX.MajorTickmarks.LabelVisualStyle.Font                                   = new System.Drawing.Font("Calibri", 12F);
                 ChartXy1.AxisX.MajorTickmarks.LabelVisualStyle.AllowWrap = DevComponents.DotNetBar.Charts.Style.Tbool.True;
                 ChartXy1.AxisX.MinorTickmarks.Visible = false;
@@ -102,7 +102,7 @@ namespace obmeNex.Renderers
                 ChartXy1.AxisY.MinorGridLines.GridLinesVisualStyle.LineColor  = System.Drawing.Color.WhiteSmoke;
                 ChartXy1.AxisY.MinorGridLines.Visible = false;
                 ChartXy1.AxisY.MinorTickmarks.Visible = false;
-                ((ChartElement)ChartXy1.AxisY.Title).Name = null;
+                ChartXy1.AxisY.Title.Name = null;
                 ChartXy1.AxisY.MajorTickmarks.LabelVisualStyle.Font                                   = new System.Drawing.Font("Calibri", 13F);
                 // Y tick labels use thousands grouping and one decimal. For example 12345.67 shows
                 // as 12,345.7; the separators follow the current culture.
@@ -165,7 +165,7 @@ namespace obmeNex.Renderers
             // Legend and title are reapplied on every call because the control is reused.
             ChartXy1.Legend.Visible = poChart.ShowLegend;
 
-            ((ChartNote)ChartXy1.Titles[0]).Text = poChart.Title;
+            ChartXy1.Titles[0].Text = poChart.Title;
 
             #region Clear chart series
             // Removes the previous call's series and their points so they do not reappear in this

@@ -81,8 +81,8 @@ namespace DevComponents.DotNetBar
         internal virtual ToolStripItem CreateView(bool inMenu)
         {
             ToolStripItem v = SubItems.Count > 0 && ShowSubItems
-                ? (inMenu ? new ToolStripMenuItem() : (ToolStripItem)new ToolStripDropDownButton())
-                : inMenu ? new ToolStripMenuItem() : (ToolStripItem)new ToolStripButton();
+                ? (inMenu ? new ToolStripMenuItem() : new ToolStripDropDownButton())
+                : inMenu ? new ToolStripMenuItem() : new ToolStripButton();
             if (v is ToolStripDropDownItem dd)
                 foreach (var sub in SubItems) ItemViews.Add(sub, dd.DropDownItems, true);
             return v;
@@ -238,7 +238,7 @@ namespace DevComponents.DotNetBar
 
         internal override ToolStripItem CreateView(bool inMenu)
         {
-            ToolStripItem v = inMenu ? new ToolStripMenuItem() : (ToolStripItem)new ToolStripButton { DisplayStyle = ToolStripItemDisplayStyle.ImageAndText };
+            ToolStripItem v = inMenu ? new ToolStripMenuItem() : new ToolStripButton { DisplayStyle = ToolStripItemDisplayStyle.ImageAndText };
             View = v;
             UpdateView();
             return v;

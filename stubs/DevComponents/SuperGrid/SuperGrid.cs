@@ -542,7 +542,7 @@ namespace DevComponents.DotNetBar.SuperGrid
             _Dirty = true;
             if (!IsHandleCreated || _SyncPosted) return;
             _SyncPosted = true;
-            BeginInvoke((Action)(() => { _SyncPosted = false; Sync(); }));
+            BeginInvoke(() => { _SyncPosted = false; Sync(); });
         }
 
         internal void ColumnsChanged() { _ColumnsDirty = true; ModelChanged(); }

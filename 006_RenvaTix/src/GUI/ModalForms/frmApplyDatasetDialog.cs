@@ -848,7 +848,7 @@ namespace RenvaTix.GUI.ModalForms
                                 }
                              // The start node is cast to a branch node, so a merge point must
                              // always refer to a branch in the class tree.
-                             moResults = (MergeResult)loDS.MergePartial(AssessmentContainer.ClasstreeHandler, moAMEngine.CurrentWinUser, (AuditData.TreeNodes.Branches.BaseBranchNode)loStartNode, liMergeFlags);
+                             moResults = loDS.MergePartial(AssessmentContainer.ClasstreeHandler, moAMEngine.CurrentWinUser, (AuditData.TreeNodes.Branches.BaseBranchNode)loStartNode, liMergeFlags);
                                 // 'Write History directely in Zip
                             using (ZipFile loZipHistoryWriter = dorvitec.SharpZip.LoadFile(FQLocalWorkingCopyHistoryFile, "", UseZip64.On))
                                 {
@@ -882,7 +882,7 @@ namespace RenvaTix.GUI.ModalForms
                                 {
                             throw new Exception(string.Format("Das Notizen-Datenset '{0}' konnte nicht geladen werden", moTreeActionsetCtl.GetActiveRecord().Name));
                             }
-                            moResults = (MergeResult)loDatasetNotes.Merge(AssessmentContainer.DatastoreHandler, AssessmentContainer.ClasstreeHandler, AssessmentContainer.DocumentTreeHandler, AssessmentContainer.DialogTreeHandler, moAMEngine.CurrentWinUser, liMergeFlagsGw);
+                            moResults = loDatasetNotes.Merge(AssessmentContainer.DatastoreHandler, AssessmentContainer.ClasstreeHandler, AssessmentContainer.DocumentTreeHandler, AssessmentContainer.DialogTreeHandler, moAMEngine.CurrentWinUser, liMergeFlagsGw);
                         using (ZipFile loZipHistoryWriter = dorvitec.SharpZip.LoadFile(FQLocalWorkingCopyHistoryFile, "", UseZip64.On))
                             {
                             AMEngine.Helper.ContainerFunctions.HistoryWriter.Merge.WriteNotesLog(loZipHistoryWriter, moResults, loDatasetNotes.Name, moAMEngine.CurrentWinUser);
@@ -912,7 +912,7 @@ namespace RenvaTix.GUI.ModalForms
                                 {
                     throw new Exception(string.Format("Das Abschnitte-Datenset '{0}' konnte nicht geladen werden", moTreeActionsetCtl.GetActiveRecord().Name));
                     }
-                            moResults = (MergeResult)loDatasetAdaptionNodes.Merge(AssessmentContainer.DatastoreHandler, AssessmentContainer.ClasstreeHandler, AssessmentContainer.DocumentTreeHandler, AssessmentContainer.DialogTreeHandler, moAMEngine.CurrentWinUser, liMergeFlagsPk);
+                            moResults = loDatasetAdaptionNodes.Merge(AssessmentContainer.DatastoreHandler, AssessmentContainer.ClasstreeHandler, AssessmentContainer.DocumentTreeHandler, AssessmentContainer.DialogTreeHandler, moAMEngine.CurrentWinUser, liMergeFlagsPk);
                         using (ZipFile loZipHistoryWriter = dorvitec.SharpZip.LoadFile(FQLocalWorkingCopyHistoryFile, "", UseZip64.On))
                             {
                             AMEngine.Helper.ContainerFunctions.HistoryWriter.Merge.WriteAdaptionNodesLog(loZipHistoryWriter, moResults, loDatasetAdaptionNodes.Name, moAMEngine.CurrentWinUser);
@@ -944,7 +944,7 @@ namespace RenvaTix.GUI.ModalForms
                                 {
                             throw new Exception(string.Format("Das Referenzen-Datenset '{0}' konnte nicht geladen werden", moTreeActionsetCtl.GetActiveRecord().Name));
                             }
-                            moResults = (MergeResult)loDatasetReferences.Merge(AssessmentContainer.DatastoreHandler, AssessmentContainer.ClasstreeHandler, AssessmentContainer.DocumentTreeHandler, AssessmentContainer.DialogTreeHandler, moAMEngine.CurrentWinUser, liMergeFlagsGd);
+                            moResults = loDatasetReferences.Merge(AssessmentContainer.DatastoreHandler, AssessmentContainer.ClasstreeHandler, AssessmentContainer.DocumentTreeHandler, AssessmentContainer.DialogTreeHandler, moAMEngine.CurrentWinUser, liMergeFlagsGd);
                         using (ZipFile loZipHistoryWriter = dorvitec.SharpZip.LoadFile(FQLocalWorkingCopyHistoryFile, "", UseZip64.On))
                             {
                             AMEngine.Helper.ContainerFunctions.HistoryWriter.Merge.WriteExternalReferencesLog(loZipHistoryWriter, moResults, loDatasetReferences.Name, moAMEngine.CurrentWinUser);
@@ -975,7 +975,7 @@ namespace RenvaTix.GUI.ModalForms
                             AMEngine.Helper.ContainerFunctions.HistoryWriter.RemoveNonExistingLegitimatedIDs(loDatasetPermissions, AssessmentContainer);
                             // The permissions merge runs with no flags, so the "replace existing
                             // values" option has no effect on it.
-                            moResults = (MergeResult)(loDatasetPermissions.Merge(AssessmentContainer.ClasstreeHandler, moAMEngine.CurrentWinUser, 0));
+                            moResults = loDatasetPermissions.Merge(AssessmentContainer.ClasstreeHandler, moAMEngine.CurrentWinUser, 0);
                             // FillAll and the counter calculation must follow the merge, because
                             // they work on the merged permission state and the assessment's
                             // current users.
@@ -1012,7 +1012,7 @@ namespace RenvaTix.GUI.ModalForms
                                 {
                     throw new Exception(string.Format("Das Entfernungen-Datenset '{0}' konnte nicht geladen werden", moTreeActionsetCtl.GetActiveRecord().Name));
                     }
-                            moResults = (MergeResult)loDatasetAdaptionFlags.Merge(AssessmentContainer.DatastoreHandler, AssessmentContainer.ClasstreeHandler, AssessmentContainer.DocumentTreeHandler, AssessmentContainer.DialogTreeHandler, moAMEngine.CurrentWinUser, liMergeFlagsEs);
+                            moResults = loDatasetAdaptionFlags.Merge(AssessmentContainer.DatastoreHandler, AssessmentContainer.ClasstreeHandler, AssessmentContainer.DocumentTreeHandler, AssessmentContainer.DialogTreeHandler, moAMEngine.CurrentWinUser, liMergeFlagsEs);
                         using (ZipFile loZipHistoryWriter = dorvitec.SharpZip.LoadFile(FQLocalWorkingCopyHistoryFile, "", UseZip64.On))
                             {
                             AMEngine.Helper.ContainerFunctions.HistoryWriter.Merge.WriteAdaptionFlagsLog(loZipHistoryWriter, moResults, loDatasetAdaptionFlags.Name, moAMEngine.CurrentWinUser);
@@ -1042,7 +1042,7 @@ namespace RenvaTix.GUI.ModalForms
                                 {
                             throw new Exception(string.Format("Das Aufwände-Datenset '{0}' konnte nicht geladen werden", moTreeActionsetCtl.GetActiveRecord().Name));
                             }
-                            moResults = (MergeResult)loDatasetPredictedEfforts.Merge(AssessmentContainer.DatastoreHandler, AssessmentContainer.ClasstreeHandler, AssessmentContainer.DocumentTreeHandler, AssessmentContainer.DialogTreeHandler, moAMEngine.CurrentWinUser, liMergeFlagsGa);
+                            moResults = loDatasetPredictedEfforts.Merge(AssessmentContainer.DatastoreHandler, AssessmentContainer.ClasstreeHandler, AssessmentContainer.DocumentTreeHandler, AssessmentContainer.DialogTreeHandler, moAMEngine.CurrentWinUser, liMergeFlagsGa);
                         using (ZipFile loZipHistoryWriter = dorvitec.SharpZip.LoadFile(FQLocalWorkingCopyHistoryFile, "", UseZip64.On))
                             {
                             AMEngine.Helper.ContainerFunctions.HistoryWriter.Merge.WritePredictedEffortsLog(loZipHistoryWriter, moResults, loDatasetPredictedEfforts.Name, moAMEngine.CurrentWinUser);

@@ -179,7 +179,7 @@ namespace RenvaTix.GUI.ModalForms
             Logging.TraceEnterMethods(this, "");
             try
             {
-                GUIFunctions.SetFocus(mbEditMode ? (Control)txtDescription : txtName, !mbEditMode);
+                GUIFunctions.SetFocus(mbEditMode ? txtDescription : txtName, !mbEditMode);
             }
             catch (Exception errExc)
             {

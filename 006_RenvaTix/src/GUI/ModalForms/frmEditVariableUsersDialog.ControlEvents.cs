@@ -22,75 +22,75 @@ namespace RenvaTix.GUI.ModalForms
 	{
 		private void RestoreTreeColSizes()
 		{
-			Logging.TraceEnterMethods((object)this, "");
-			((Control)advPermissionsTree).Width = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(((Control)advPermissionsTree).Name, (long)((Control)advPermissionsTree).Width);
+			Logging.TraceEnterMethods(this, "");
+			advPermissionsTree.Width = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(advPermissionsTree.Name, advPermissionsTree.Width);
 			int num = 0;
 			// Column widths are stored under the tree name plus the column index, so the column
 			// order must match the order used when saving.
 			foreach (DevComponents.AdvTree.ColumnHeader column in (CollectionBase)advPermissionsTree.Columns)
 			{
-				column.Width.Absolute = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(((Control)advPermissionsTree).Name + "_" + num, (long)column.Width.Absolute);
+				column.Width.Absolute = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(advPermissionsTree.Name + "_" + num, column.Width.Absolute);
 				num++;
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void RestoreListViewColSizes()
 		{
-			Logging.TraceEnterMethods((object)this, "");
-			((SplitContainer)SplitContainer1).SplitterDistance = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(((Control)lvUsersAndGroups).Name, (long)((Control)lvUsersAndGroups).Width);
+			Logging.TraceEnterMethods(this, "");
+			SplitContainer1.SplitterDistance = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(lvUsersAndGroups.Name, lvUsersAndGroups.Width);
 			int num = 0;
-			foreach (System.Windows.Forms.ColumnHeader column in ((ListView)lvUsersAndGroups).Columns)
+			foreach (System.Windows.Forms.ColumnHeader column in lvUsersAndGroups.Columns)
 			{
 				// Without the planning license only the first two columns are restored; columns 2
 				// to 4 are held at width 0 by the width-change handlers.
 				if (moFrmMain.PlanningIsLicensed)
 				{
-					column.Width = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(((Control)lvUsersAndGroups).Name + "_" + num, (long)column.Width);
+					column.Width = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(lvUsersAndGroups.Name + "_" + num, column.Width);
 				}
 				else if (num < 2)
 				{
-					column.Width = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(((Control)lvUsersAndGroups).Name + "_" + num, (long)column.Width);
+					column.Width = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(lvUsersAndGroups.Name + "_" + num, column.Width);
 				}
 				num++;
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void SaveTreeColSizes()
 		{
-			Logging.TraceEnterMethods((object)this, "");
-			moAMEngine.AppHandler.DynamicSettings.SetNumericValue(((Control)advPermissionsTree).Name, (long)((Control)advPermissionsTree).Width);
+			Logging.TraceEnterMethods(this, "");
+			moAMEngine.AppHandler.DynamicSettings.SetNumericValue(advPermissionsTree.Name, advPermissionsTree.Width);
 			int num = 0;
 			foreach (DevComponents.AdvTree.ColumnHeader column in (CollectionBase)advPermissionsTree.Columns)
 			{
-				moAMEngine.AppHandler.DynamicSettings.SetNumericValue(((Control)advPermissionsTree).Name + "_" + num, (long)column.Width.Absolute);
+				moAMEngine.AppHandler.DynamicSettings.SetNumericValue(advPermissionsTree.Name + "_" + num, column.Width.Absolute);
 				num++;
 			}
 			// Saves the splitter distance under the list view name, matching what
 			// RestoreListViewColSizes reads back.
-			moAMEngine.AppHandler.DynamicSettings.SetNumericValue(((Control)lvUsersAndGroups).Name, (long)((SplitContainer)SplitContainer1).SplitterDistance);
+			moAMEngine.AppHandler.DynamicSettings.SetNumericValue(lvUsersAndGroups.Name, SplitContainer1.SplitterDistance);
 			num = 0;
-			foreach (System.Windows.Forms.ColumnHeader column2 in ((ListView)lvUsersAndGroups).Columns)
+			foreach (System.Windows.Forms.ColumnHeader column2 in lvUsersAndGroups.Columns)
 			{
 				// Mirrors the restore logic: unlicensed, only columns 0 and 1 are saved so hidden
 				// columns keep no width.
 				if (moFrmMain.PlanningIsLicensed)
 				{
-					moAMEngine.AppHandler.DynamicSettings.SetNumericValue(((Control)lvUsersAndGroups).Name + "_" + num, (long)column2.Width);
+					moAMEngine.AppHandler.DynamicSettings.SetNumericValue(lvUsersAndGroups.Name + "_" + num, column2.Width);
 				}
 				else if (num < 2)
 				{
-					moAMEngine.AppHandler.DynamicSettings.SetNumericValue(((Control)lvUsersAndGroups).Name + "_" + num, (long)column2.Width);
+					moAMEngine.AppHandler.DynamicSettings.SetNumericValue(lvUsersAndGroups.Name + "_" + num, column2.Width);
 				}
 				num++;
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void lvUsersAndGroups_MouseDoubleClick(object sender, MouseEventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
 				AssignUsersAndGroups();
@@ -102,12 +102,12 @@ namespace RenvaTix.GUI.ModalForms
 				moLogger.Error<Exception>("lvUsersAndGroups_MouseDoubleClick: {0}", exception);
 				moFrmMain.HandleException(this, exception, pbLogException: true);
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void btnPredictedEffort_Click(object sender, EventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
 				if (advPermissionsTree.SelectedNode != null)
@@ -120,12 +120,12 @@ namespace RenvaTix.GUI.ModalForms
 				moLogger.Error<Exception>("btnPredictedEffort_Click: {0}", exception);
 				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void dtpStart_ValueChanged(object sender, EventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
 				// Keeps the end strictly after the start; e.g. start moved to the 10th with end on
@@ -146,12 +146,12 @@ namespace RenvaTix.GUI.ModalForms
 				moLogger.Error<Exception>("dtpStart_ValueChanged: {0}", exception);
 				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void dtpEnd_ValueChanged(object sender, EventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
 				AssessmentEndDate = dtpEnd.Value;
@@ -162,16 +162,16 @@ namespace RenvaTix.GUI.ModalForms
 				moLogger.Error<Exception>("dtpEnd_ValueChanged: {0}", exception);
 				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void btnRessourceplanning_Click(object sender, EventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
 				FrmResourcesGrid frmResourcesGrid = new FrmResourcesGrid();
-				frmResourcesGrid.ShowEditDialog(moAMEngine, (Form)this, moFrmMain, AssessmentStartDate);
+				frmResourcesGrid.ShowEditDialog(moAMEngine, this, moFrmMain, AssessmentStartDate);
 				// Only when the resource grid changed values are the active users reloaded, so the
 				// counter reflects new availabilities.
 				if (frmResourcesGrid.ValuesChanged)
@@ -190,12 +190,12 @@ namespace RenvaTix.GUI.ModalForms
 				moLogger.Error<Exception>("btnResourceplanning_Click: {0}", exception);
 				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void lvUsersAndGroups_SelectedIndexChanged(object sender, EventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
 				Cursor.Current = Cursors.WaitCursor;
@@ -215,12 +215,12 @@ namespace RenvaTix.GUI.ModalForms
 				moLogger.Error<Exception>("lvUsersAndGroups_SelectedIndexChanged: {0}", exception);
 				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void lvChangeDelayTimer_Tick(object sender, EventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
 				// Tick clears the timer first so the next selection change can start a new delay.
@@ -238,48 +238,48 @@ namespace RenvaTix.GUI.ModalForms
 				moLogger.Error<Exception>("lvChangeDelayTimer_Tick_Tick: {0}", exception);
 				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void dtpStart_DropDown(object sender, EventArgs e)
 		{
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 			// While the calendar is open, value changes are not handled one by one; CloseUp runs
 			// the handler once with the final pick and reattaches it.
 			dtpStart.ValueChanged -= dtpStart_ValueChanged;
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void dtpStart_CloseUp(object sender, EventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			// Must run before reattaching, so the handler is not attached twice or skipped for the
 			// chosen date.
 			dtpStart_ValueChanged(sender, EventArgs.Empty);
 			dtpStart.ValueChanged += dtpStart_ValueChanged;
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void dtpEnd_DropDown(object sender, EventArgs e)
 		{
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 			dtpEnd.ValueChanged -= dtpEnd_ValueChanged;
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void dtpEnd_CloseUp(object sender, EventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			// Same as the start picker: apply the final end date once, then listen to changes
 			// again.
 			dtpEnd_ValueChanged(sender, EventArgs.Empty);
 			dtpEnd.ValueChanged += dtpEnd_ValueChanged;
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void CapacityChart_GetCrosshairLabelItem(object sender, GetCrosshairLabelItemEventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
 				// Assumes the chart's first container is the ChartXy that holds all three series;
@@ -288,18 +288,18 @@ namespace RenvaTix.GUI.ModalForms
 				// The availability value shown is what remains after subtracting effort and
 				// overlapping effort; e.g. availability 8, effort 5 of which overlapping 2, gives
 				// efforts 3 and remaining 8 - (3 + 2) = 3, shown as "3 von 8".
-				object[] array = Enumerable.ElementAtOrDefault(Enumerable.Where(((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[((ChartElement)moChartSeriesAvailabilities).Name].SeriesPoints, (SeriesPoint f) => ((object)f.ValueX).Equals((object)e.CrosshairPoint.ValueX)), 0).ValueY;
+				object[] array = Enumerable.ElementAtOrDefault(Enumerable.Where(((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[moChartSeriesAvailabilities.Name].SeriesPoints, (SeriesPoint f) => f.ValueX.Equals(e.CrosshairPoint.ValueX)), 0).ValueY;
 				double num = Convert.ToDouble(array[0]);
-				array = Enumerable.ElementAtOrDefault(Enumerable.Where(((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[((ChartElement)moChartSeriesEfforts).Name].SeriesPoints, (SeriesPoint f) => ((object)f.ValueX).Equals((object)e.CrosshairPoint.ValueX)), 0).ValueY;
+				array = Enumerable.ElementAtOrDefault(Enumerable.Where(((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[moChartSeriesEfforts.Name].SeriesPoints, (SeriesPoint f) => f.ValueX.Equals(e.CrosshairPoint.ValueX)), 0).ValueY;
 				double num2 = Convert.ToDouble(array[0]);
 				double num3 = 0.0;
 				// The overlapping-efforts series may be absent or have no point at this X value,
 				// so its share stays 0 and the label math still works.
-				if (((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[((ChartElement)moChartSeriesOverlappingEfforts).Name] != null)
+				if (((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[moChartSeriesOverlappingEfforts.Name] != null)
 				{
-					if (Enumerable.ElementAtOrDefault(Enumerable.Where(((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[((ChartElement)moChartSeriesOverlappingEfforts).Name].SeriesPoints, (SeriesPoint f) => ((object)f.ValueX).Equals((object)e.CrosshairPoint.ValueX)), 0) != null)
+					if (Enumerable.ElementAtOrDefault(Enumerable.Where(((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[moChartSeriesOverlappingEfforts.Name].SeriesPoints, (SeriesPoint f) => f.ValueX.Equals(e.CrosshairPoint.ValueX)), 0) != null)
 					{
-						array = Enumerable.ElementAtOrDefault(Enumerable.Where(((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[((ChartElement)moChartSeriesOverlappingEfforts).Name].SeriesPoints, (SeriesPoint f) => ((object)f.ValueX).Equals((object)e.CrosshairPoint.ValueX)), 0).ValueY;
+						array = Enumerable.ElementAtOrDefault(Enumerable.Where(((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[moChartSeriesOverlappingEfforts.Name].SeriesPoints, (SeriesPoint f) => f.ValueX.Equals(e.CrosshairPoint.ValueX)), 0).ValueY;
 						num3 = Convert.ToDouble(array[0]);
 					}
 				}
@@ -315,8 +315,8 @@ namespace RenvaTix.GUI.ModalForms
 				// which series this label belongs to by that prefix and rewrites only that one.
 				foreach (ChartSeries val in chartXy.ChartSeries)
 				{
-					text = ((DevComponents.DotNetBar.Charts.BaseSeries)val).LegendText;
-					if ((((ChartElement)val).Name ?? "") == (((ChartElement)moChartSeriesAvailabilities).Name ?? ""))
+					text = val.LegendText;
+					if ((val.Name ?? "") == (moChartSeriesAvailabilities.Name ?? ""))
 					{
 						// Substring throws if the label is shorter than the legend text; the
 						// surrounding catch then reports it.
@@ -335,7 +335,7 @@ namespace RenvaTix.GUI.ModalForms
 						}
 						break;
 					}
-					if ((((ChartElement)val).Name ?? "") == (((ChartElement)moChartSeriesEfforts).Name ?? ""))
+					if ((val.Name ?? "") == (moChartSeriesEfforts.Name ?? ""))
 					{
 						if ((e.Text.Substring(0, text.Length) ?? "") != (text ?? ""))
 						{
@@ -344,7 +344,7 @@ namespace RenvaTix.GUI.ModalForms
 						e.Text = $"{text}: {Math.Round(num2, 2)}";
 						break;
 					}
-					if ((((ChartElement)val).Name ?? "") == (((ChartElement)moChartSeriesOverlappingEfforts).Name ?? "") && (e.Text.Substring(0, text.Length) ?? "") == (text ?? ""))
+					if ((val.Name ?? "") == (moChartSeriesOverlappingEfforts.Name ?? "") && (e.Text.Substring(0, text.Length) ?? "") == (text ?? ""))
 					{
 						e.Text = $"{text}: {Math.Round(num3, 2)}";
 						break;
@@ -356,24 +356,24 @@ namespace RenvaTix.GUI.ModalForms
 				moLogger.Error<Exception>("CapacityChart_GetCrosshairLabelItem: {0}", exception);
 				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void SplitContainer1_SplitterMoved(object sender, SplitterEventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
 				int num = 0;
-				if (((ListView)lvUsersAndGroups).Columns.Count > 0)
+				if (lvUsersAndGroups.Columns.Count > 0)
 				{
 					// Sums all columns except the last; the last column takes the remaining panel
 					// width, minus a 10 pixel margin.
-					for (int i = 0; i <= ((ListView)lvUsersAndGroups).Columns.Count - 2; i++)
+					for (int i = 0; i <= lvUsersAndGroups.Columns.Count - 2; i++)
 					{
-						num += ((ListView)lvUsersAndGroups).Columns[i].Width;
+						num += lvUsersAndGroups.Columns[i].Width;
 					}
-					((ListView)lvUsersAndGroups).Columns[((ListView)lvUsersAndGroups).Columns.Count - 1].Width = ((Control)((SplitContainer)SplitContainer1).Panel1).Width - num - 10;
+					lvUsersAndGroups.Columns[lvUsersAndGroups.Columns.Count - 1].Width = ((Control)SplitContainer1.Panel1).Width - num - 10;
 				}
 			}
 			catch (Exception exception)
@@ -381,12 +381,12 @@ namespace RenvaTix.GUI.ModalForms
 				moLogger.Error<Exception>("SplitContainer1_SplitterMoved: {0}", exception);
 				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void btnReset_Click(object sender, EventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
 				if (moFrmMain.YesNoMsg(this, "Möchten Sie die Formulardaten wirklich zurücksetzen?") == DialogResult.Yes)
@@ -399,12 +399,12 @@ namespace RenvaTix.GUI.ModalForms
 				moLogger.Error<Exception>("btnReset_Click: {0}", exception);
 				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void cmiRemoveFromTree_Click(object sender, EventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
 				if (advPermissionsTree.SelectedNode != null)
@@ -417,33 +417,33 @@ namespace RenvaTix.GUI.ModalForms
 				moLogger.Error<Exception>("cmiRemoveFromTree_Click: {0}", exception);
 				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private List<AssessmentsRecord> GetAssessmentRecordsFromGrid(SuperGridControl poSGCtrl, Guid poID2Exclude)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			List<AssessmentsRecord> list = new List<AssessmentsRecord>();
-			foreach (GridRow row in ((GridContainer)poSGCtrl.PrimaryGrid).Rows)
+			foreach (GridRow row in poSGCtrl.PrimaryGrid.Rows)
 			{
 				// Rows without a Tag are skipped; every tagged row is expected to hold an
 				// AssessmentsRecord.
 				if (row.Tag != null)
 				{
 					AssessmentsRecord assessmentsRecord = (AssessmentsRecord)row.Tag;
-					if (((Record)assessmentsRecord).ID != poID2Exclude)
+					if (assessmentsRecord.ID != poID2Exclude)
 					{
 						list.Add(assessmentsRecord);
 					}
 				}
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 			return list;
 		}
 
 		private string SelectState()
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			string text = "";
 			DatabaseInfoRecord databaseInfoRecord = moAMEngine.DAOReadDatabaseInfo();
 			// Asks for the state only when none is stored; if the user cancels, an empty string is
@@ -464,13 +464,13 @@ namespace RenvaTix.GUI.ModalForms
 			{
 				text = databaseInfoRecord.State;
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 			return text;
 		}
 
 		private List<BaseSeries> GetPermsAndEffortsFromContainer()
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			PritaNex.Handler.NextProgressStep("Daten werden geladen...");
 			PermissionsSeries permissionsSeries = new PermissionsSeries
 			{
@@ -484,7 +484,7 @@ namespace RenvaTix.GUI.ModalForms
 			};
 			predictedEffortSeries.FillAll(AssessmentContainer.TemplateRecord, AssessmentContainer.ClasstreeHandler);
 			moLogger.Info("GetPermsAndEffortsFromContainer: PredictionEffortSeries.Actions.Count: {0}", predictedEffortSeries.Actions.Count.ToString());
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 			return new List<BaseSeries>
 			{
 				permissionsSeries,
@@ -494,7 +494,7 @@ namespace RenvaTix.GUI.ModalForms
 
 		private void ApplyPermsAndEffortsToContainer()
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			// The record is set on the container first, as the later steps read the container.
 			AssessmentContainer.AssessmentRecord = moAR;
 			// Legitimated IDs that no longer exist are removed before merging, so the merge does
@@ -523,12 +523,12 @@ namespace RenvaTix.GUI.ModalForms
 				ContainerFunctions.HistoryWriter.CSV.WritePredictedEffortsLog(zipFile, peMergeResult);
 				zipFile.Close();
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void lvUsersAndGroups_ColumnWidthChanging(object sender, ColumnWidthChangingEventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
 				// Unlicensed users cannot resize the planning columns 2 to 4.
@@ -542,19 +542,19 @@ namespace RenvaTix.GUI.ModalForms
 				moLogger.Error<Exception>("lvUsersAndGroups_ColumnWidthChanging: {0}", exception);
 				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void lvUsersAndGroups_ColumnWidthChanged(object sender, ColumnWidthChangedEventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
 				// Forces any nonzero width on those columns back to 0; the width check stops the
 				// reset from looping on its own change event.
-				if (!moFrmMain.PlanningIsLicensed && e.ColumnIndex >= 2 && e.ColumnIndex <= 4 && ((ListView)lvUsersAndGroups).Columns[e.ColumnIndex].Width > 0)
+				if (!moFrmMain.PlanningIsLicensed && e.ColumnIndex >= 2 && e.ColumnIndex <= 4 && lvUsersAndGroups.Columns[e.ColumnIndex].Width > 0)
 				{
-					((ListView)lvUsersAndGroups).Columns[e.ColumnIndex].Width = 0;
+					lvUsersAndGroups.Columns[e.ColumnIndex].Width = 0;
 				}
 			}
 			catch (Exception exception)
@@ -562,12 +562,12 @@ namespace RenvaTix.GUI.ModalForms
 				moLogger.Error<Exception>("lvUsersAndGroups_ColumnWidthChanging: {0}", exception);
 				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void txtTreeFilter_KeyUp(object sender, KeyEventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
 				if (e.KeyCode == Keys.Return)
@@ -580,16 +580,16 @@ namespace RenvaTix.GUI.ModalForms
 				moLogger.Error<Exception>("lvUsersAndGroups_ApplyTreeFilter: {0}", exception);
 				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void biUserFilter_Click(object sender, EventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
-				((Control)btnFilterMode).Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_User;
-				((Control)btnFilterMode).Tag = FilterMode.UserName;
+				btnFilterMode.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_User;
+				btnFilterMode.Tag = FilterMode.UserName;
 				btnFilterMode.Image = moAMEngine.AppHandler.IconHandler.GetImage("user");
 				FilterTree();
 			}
@@ -597,16 +597,16 @@ namespace RenvaTix.GUI.ModalForms
 			{
 				moFrmMain.HandleException(this, exception, pbLogException: false);
 			}
-			Logging.TraceLeaveMethods((object)this, "");
+			Logging.TraceLeaveMethods(this, "");
 		}
 
 		private void biGroupFilter_Click(object sender, EventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
-				((Control)btnFilterMode).Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Topics;
-				((Control)btnFilterMode).Tag = FilterMode.GroupName;
+				btnFilterMode.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Topics;
+				btnFilterMode.Tag = FilterMode.GroupName;
 				btnFilterMode.Image = moAMEngine.AppHandler.IconHandler.GetImage("data_group");
 				FilterTree();
 			}
@@ -618,11 +618,11 @@ namespace RenvaTix.GUI.ModalForms
 
 		private void biVariableFilter_Click(object sender, EventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
-				((Control)btnFilterMode).Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Questions;
-				((Control)btnFilterMode).Tag = FilterMode.VarText;
+				btnFilterMode.Text = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Questions;
+				btnFilterMode.Tag = FilterMode.VarText;
 				btnFilterMode.Image = moAMEngine.AppHandler.IconHandler.GetImage("variable");
 				FilterTree();
 			}
@@ -634,7 +634,7 @@ namespace RenvaTix.GUI.ModalForms
 
 		private void btnMode_Click(object sender, EventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
 				FilterTree();
@@ -647,10 +647,10 @@ namespace RenvaTix.GUI.ModalForms
 
 		private void btnRemoveFilter_Click(object sender, EventArgs e)
 		{
-			Logging.TraceEnterMethods((object)this, "");
+			Logging.TraceEnterMethods(this, "");
 			try
 			{
-				((Control)txtTreeFilter).Text = "";
+				txtTreeFilter.Text = "";
 				FilterTree();
 			}
 			catch (Exception exception)

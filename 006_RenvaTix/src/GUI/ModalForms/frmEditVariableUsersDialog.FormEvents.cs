@@ -118,7 +118,7 @@ namespace RenvaTix.GUI.ModalForms
                                                 mDictUserGroupsTotalEffortCA[loGroup.ID] -= lPredictedEffort;
 
                                             // update counter of group users
-                                            foreach (Guid liUserIDinGroup in mDictUsergroupUser[((Record)loRecord).ID])
+                                            foreach (Guid liUserIDinGroup in mDictUsergroupUser[loRecord.ID])
                                             {
                                                 // A member of several groups is decremented only
                                                 // once per node, because each id is added to

@@ -446,7 +446,7 @@ namespace RenvaTix.GUI.ModalForms
 				string lsTemp;
 				string lsCRealname;
 				string lsWert;
-				long lnLineNumber = (long)0;
+				long lnLineNumber = 0;
 				string lsHHYear;
 
 				int liValueIndex = -1;
@@ -454,7 +454,7 @@ namespace RenvaTix.GUI.ModalForms
 				int liKontoIndex = -1;
 				int liVortragIndex = -1;
 				int liAbschlussIndex = -1;
-				long bookingCounter = (long)0;
+				long bookingCounter = 0;
 				// Progress is reported about 20 times per file. Example: 1000 lines gives a report
 				// every 50 lines; 10 lines gives Round(0.5) = 0 under midpoint-to-even rounding,
 				// and the Max keeps the step at 1 so the modulo never divides by zero.
@@ -473,7 +473,7 @@ namespace RenvaTix.GUI.ModalForms
 						// Counts before the read, so the two header lines are included, matching
 						// the total from FileLineCount.
 						bookingCounter += 1;
-						if (bookingCounter % iReportAtCount == (long)0)
+						if (bookingCounter % iReportAtCount == 0)
 						{
 							string lsPcounter = bookingCounter.ToString("N", oNMIDE);
 							Thread.Sleep(5);
@@ -564,7 +564,7 @@ namespace RenvaTix.GUI.ModalForms
 							poATRootNode.ImportValue(lsNS, lsHHYear, decimal.Parse(lsWert, moCIde), oRules.ToArray(), decimal.Parse(lsWert, moCIde));
 
 						}
-						lnLineNumber += (long)1;
+						lnLineNumber += 1;
 
 					}
 					catch (Exception ex)

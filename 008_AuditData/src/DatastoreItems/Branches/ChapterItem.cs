@@ -37,7 +37,7 @@ namespace AuditData.DatastoreItems.Branches
         {
             // new Guid() is Guid.Empty, so the node is created without an explicit key and
             // InitNewItemNode decides how to handle that.
-            return (BaseNode)this.InitNewItemNode((BaseNode)new ChapterNode(), new Guid());
+            return this.InitNewItemNode(new ChapterNode(), new Guid());
         }
 
         public override string DisplayNameOrType(bool pbDisplayItemType = false)

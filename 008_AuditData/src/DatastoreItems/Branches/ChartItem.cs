@@ -92,7 +92,7 @@ namespace AuditData.DatastoreItems.Branches
 
         public override BaseNode CreateNewReferenceNode()
         {
-            return (BaseNode)this.InitNewItemNode((BaseNode)new ChartNode(), new Guid());
+            return this.InitNewItemNode(new ChartNode(), new Guid());
         }
 
         public override string DisplayNameOrType(bool pbDisplayItemType = false)

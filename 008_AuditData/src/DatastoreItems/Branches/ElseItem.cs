@@ -35,7 +35,7 @@ namespace AuditData.DatastoreItems.Branches
         public override BaseNode CreateNewReferenceNode()
         {
             // Guid.Empty key is passed; key handling is left to InitNewItemNode.
-            return (BaseNode)this.InitNewItemNode((BaseNode)new ElseNode(), new Guid());
+            return this.InitNewItemNode(new ElseNode(), new Guid());
         }
 
         public override string DisplayNameOrType(bool pbDisplayItemType = false)

@@ -72,7 +72,7 @@ namespace AuditData.DatastoreItems.Branches
 
 		public override BaseNode CreateNewReferenceNode()
 		{
-			return (BaseNode)this.InitNewItemNode((BaseNode)new ListNode(), new Guid());
+			return this.InitNewItemNode(new ListNode(), new Guid());
 		}
 
 		public override string DisplayNameOrType(bool pbDisplayItemType = false)

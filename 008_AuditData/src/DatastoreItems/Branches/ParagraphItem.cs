@@ -49,7 +49,7 @@ namespace AuditData.DatastoreItems.Branches
 
         public override BaseNode CreateNewReferenceNode()
         {
-            return (BaseNode)this.InitNewItemNode((BaseNode)new ParagraphNode(), new Guid());
+            return this.InitNewItemNode(new ParagraphNode(), new Guid());
         }
 
         public override string DisplayNameOrType(bool pbDisplayItemType = false)

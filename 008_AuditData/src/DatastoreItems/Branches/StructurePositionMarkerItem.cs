@@ -34,7 +34,7 @@ namespace AuditData.DatastoreItems.Branches
 
         public override BaseNode CreateNewReferenceNode()
         {
-            return (BaseNode)this.InitNewItemNode((BaseNode)new StructurePositionMarkerNode(), new Guid());
+            return this.InitNewItemNode(new StructurePositionMarkerNode(), new Guid());
         }
 
         public override string DisplayNameOrType(bool pbDisplayItemType = false)

@@ -55,7 +55,7 @@ namespace AuditData.DatastoreItems.Branches
 
         public override BaseNode CreateNewReferenceNode()
         {
-            return (BaseNode)this.InitNewItemNode((BaseNode)new TableCellNode(), new Guid());
+            return this.InitNewItemNode(new TableCellNode(), new Guid());
         }
 
         public override string DisplayNameOrType(bool pbDisplayItemType = false)

@@ -61,7 +61,7 @@ namespace AuditData.DatastoreItems.Branches
 
         public override BaseNode CreateNewReferenceNode()
         {
-            return (BaseNode)this.InitNewItemNode((BaseNode)new TableNode(), new Guid());
+            return this.InitNewItemNode(new TableNode(), new Guid());
         }
 
         public override string DisplayNameOrType(bool pbDisplayItemType = false)

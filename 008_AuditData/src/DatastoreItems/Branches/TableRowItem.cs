@@ -41,7 +41,7 @@ namespace AuditData.DatastoreItems.Branches
 
         public override BaseNode CreateNewReferenceNode()
         {
-            return (BaseNode)this.InitNewItemNode((BaseNode)new TableRowNode(), new Guid());
+            return this.InitNewItemNode(new TableRowNode(), new Guid());
         }
 
         public override string DisplayNameOrType(bool pbDisplayItemType = false)

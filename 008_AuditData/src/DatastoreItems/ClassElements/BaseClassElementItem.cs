@@ -104,7 +104,7 @@ namespace AuditData.DatastoreItems.ClassElements
 			if (poDisplayNode != null && poDisplayNode != null)
 			{
 				// The node's own format wins; the declaration node's format is the fallback.
-				lsFormat = ((BaseClassElementNode)poDisplayNode).ValueFormat;
+				lsFormat = poDisplayNode.ValueFormat;
 
 				if (String.IsNullOrEmpty(lsFormat))
 				{

@@ -101,7 +101,7 @@ namespace AuditData.DatastoreItems.ClassElements
 
         public override  SharedClass RegisterToExpressionEvaluator(Evaluator poEvaluator, SharedClass poEvaluatorClass)
         {
-            ((AbstractClass)poEvaluatorClass).RegisterPropertyDeklaration(new BooleanProperty(GetEvaluatorMethodName()));            
+            poEvaluatorClass.RegisterPropertyDeklaration(new BooleanProperty(GetEvaluatorMethodName()));            
 
             return poEvaluatorClass;
 

@@ -112,7 +112,7 @@ namespace AuditData.DatastoreItems.ClassElements
 
         public override  SharedClass RegisterToExpressionEvaluator(Evaluator poEvaluator, SharedClass poEvaluatorClass)
         {
-            ((AbstractClass)poEvaluatorClass).RegisterPropertyDeklaration(new DateTimeProperty(GetEvaluatorMethodName()) );            
+            poEvaluatorClass.RegisterPropertyDeklaration(new DateTimeProperty(GetEvaluatorMethodName()) );            
 
             return poEvaluatorClass;
         }

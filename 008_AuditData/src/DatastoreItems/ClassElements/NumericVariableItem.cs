@@ -118,7 +118,7 @@ namespace AuditData.DatastoreItems.ClassElements
 
         public override  SharedClass RegisterToExpressionEvaluator(Evaluator poEvaluator, SharedClass poEvaluatorClass)
         {
-            ((AbstractClass)poEvaluatorClass).RegisterPropertyDeklaration(new DecimalProperty(GetEvaluatorMethodName()) );            
+            poEvaluatorClass.RegisterPropertyDeklaration(new DecimalProperty(GetEvaluatorMethodName()) );            
 
             return poEvaluatorClass;
 

@@ -122,7 +122,7 @@ namespace AuditData.Merge.Actions
 
             this.MergeMessage = "Abschnitt im Ziel angelegt.";
 
-            prResult.UpdatedItems.Add((BaseItem)loNewItem);
+            prResult.UpdatedItems.Add(loNewItem);
             prResult.CreatedActions.Add(this);
 
             return true;
@@ -209,7 +209,7 @@ namespace AuditData.Merge.Actions
   
                 this.MergeMessage = "Abschnitt im Ziel aktualisiert.";
 
-                prResult.UpdatedItems.Add((BaseItem)loCurrentItem);
+                prResult.UpdatedItems.Add(loCurrentItem);
                 prResult.UpdatedActions.Add(this);
                 lbResult = true;
 

@@ -281,7 +281,7 @@ namespace AuditData.Merge.Series
                         {
                             // The cast requires every returned variable node to carry a
                             // BaseClassVariableItem.
-                            if (((BaseClassVariableItem)voChildVarNode.Item).IsAssigned) voAddMergepoint.AssignedCounter++;
+                            if (voChildVarNode.Item.IsAssigned) voAddMergepoint.AssignedCounter++;
                         }
                     }
 
@@ -335,7 +335,7 @@ namespace AuditData.Merge.Series
                 voAddMergepoint.VariableCounter = voChildVariableNodes.Count;
                 foreach (BaseClassVariableNode voChildVarNode in voChildVariableNodes)
                 {
-                    if (((BaseClassVariableItem)voChildVarNode.Item).IsAssigned) voAddMergepoint.AssignedCounter++;
+                    if (voChildVarNode.Item.IsAssigned) voAddMergepoint.AssignedCounter++;
                 }
             }
 
@@ -402,7 +402,7 @@ namespace AuditData.Merge.Series
         {
             // The key is resolved in the given tree. A found node that is not a ClassNode makes
             // the cast throw, while a missing key gives null here. The root's key gives the root itself.
-            BaseBranchNode voClassToUse = Equals(poClasstreeHandler.RootNode.Key, poDatasetPointInfo.ClassNodeKey) ? (BaseBranchNode)poClasstreeHandler.RootNode : (ClassNode)poClasstreeHandler.RootNode.FindNodeByKey(poDatasetPointInfo.ClassNodeKey);
+            BaseBranchNode voClassToUse = Equals(poClasstreeHandler.RootNode.Key, poDatasetPointInfo.ClassNodeKey) ? poClasstreeHandler.RootNode : (ClassNode)poClasstreeHandler.RootNode.FindNodeByKey(poDatasetPointInfo.ClassNodeKey);
 
             if (voClassToUse != null)
             {

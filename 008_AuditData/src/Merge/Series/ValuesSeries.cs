@@ -290,10 +290,10 @@ namespace AuditData.Merge.Series
                             {
                                 // Only assigned variables count as answered, and a repetition
                                 // answer is counted only among assigned ones.
-                                if (((BaseClassVariableItem)loVarNode.Item).IsAssigned)
+                                if (loVarNode.Item.IsAssigned)
                                 {
                                     loPoint.AssignedCounter++;
-                                    if (((BaseClassVariableItem)loVarNode.Item).Assignment.RepetitionAnswer)
+                                    if (loVarNode.Item.Assignment.RepetitionAnswer)
                                     {
                                         loPoint.RepetitionAnswersCounter++;
                                     }
@@ -362,10 +362,10 @@ namespace AuditData.Merge.Series
                 loPoint.VariableCounter = bvList.Count;
                 foreach (BaseClassVariableNode loVarNode in bvList)
                 {
-                    if (((BaseClassVariableItem)loVarNode.Item).IsAssigned)
+                    if (loVarNode.Item.IsAssigned)
                     {
                         loPoint.AssignedCounter++;
-                        if (((BaseClassVariableItem)loVarNode.Item).Assignment.RepetitionAnswer)
+                        if (loVarNode.Item.Assignment.RepetitionAnswer)
                         {
                             loPoint.RepetitionAnswersCounter++;
                         }
@@ -407,7 +407,7 @@ namespace AuditData.Merge.Series
             if (poADNodeToAdd is BaseClassVariableNode)
             {
                 loVarNode = (BaseClassVariableNode)poADNodeToAdd;
-                loTempValue = (BaseClassVariableItem)loVarNode.Item;
+                loTempValue = loVarNode.Item;
 
                 lbSkipValue = false;
                 // Unassigned variables are always skipped. Assigned ones are skipped only in
@@ -444,7 +444,7 @@ namespace AuditData.Merge.Series
                     loAction.ActionTargetPath = loParentRoot.GetClassPath(loVarNode.Item,false).Substring(psPathLeftTrim.Length).Trim('|');
                     // InitNodeAndItem runs before the sign flip, so the negation is applied to the
                     // action's item.
-                    loAction.InitNodeAndItem((BaseNode)loVarNode);
+                    loAction.InitNodeAndItem(loVarNode);
                     if (!pbIgnorInverseValueFlag && loAction.Item is NumericVariableItem)
                     {
                         NumericVariableItem loNum = (NumericVariableItem)loAction.Item;
@@ -480,7 +480,7 @@ namespace AuditData.Merge.Series
                         loAction.ActionTargetPath = loParentRoot.GetClassPath(loFuncItem, false).Substring(psPathLeftTrim.Length).Trim('|');
                         // The function result is stamped with ExportWinUser and ExportDateTime,
                         // not with the function's own modify data.
-                        loAction.InitNodeAndItemFromFunction((BaseClassFunctionNode)loFuncNode, ExportWinUser, ExportDateTime);
+                        loAction.InitNodeAndItemFromFunction(loFuncNode, ExportWinUser, ExportDateTime);
 
                         poSet.Actions.Add(loAction);
                     }
@@ -650,7 +650,7 @@ namespace AuditData.Merge.Series
                         {
                             //Target ist Variable
 
-                            loValueAction.MergeTo((BaseNode)loTargetNode, psMergeWinUser, piMergeOptions, loResult);
+                            loValueAction.MergeTo(loTargetNode, psMergeWinUser, piMergeOptions, loResult);
                         }
                         else
                         {

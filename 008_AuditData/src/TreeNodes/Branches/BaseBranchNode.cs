@@ -1086,7 +1086,7 @@ namespace AuditData.TreeNodes.Branches
             }
             else if (poCurrentNode is BaseClassVariableNode lbClassVariableNode)
             {
-                BaseClassVariableItem lbItem = (BaseClassVariableItem)lbClassVariableNode.Item;
+                BaseClassVariableItem lbItem = lbClassVariableNode.Item;
                 bool lbAddValue = false;
 
                 // Only active nodes can fall into the four value lists. Inactive nodes can only

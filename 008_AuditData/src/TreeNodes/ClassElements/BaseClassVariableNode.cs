@@ -67,7 +67,7 @@ namespace AuditData.TreeNodes.ClassElements
             // Variables only write into paragraph blocks; any other block type is left untouched.
             if (poBlock is lanneTec.Document.Blocks.ParagraphBlock)
             {
-                DatastoreItems.ClassElements.BaseClassVariableItem loItem = (DatastoreItems.ClassElements.BaseClassVariableItem)this.Item;
+                DatastoreItems.ClassElements.BaseClassVariableItem loItem = this.Item;
 
                 bool lbSkipValue = false;
                 // An assignment that is null hides the value unless ShowNullValueTextDOM is set; a
