@@ -87,7 +87,7 @@ namespace RenvaTix
     private bool AllowArchiveDeletion(ArchivesRecord poArR)
     {
       Logging.TraceEnterMethods(this);
-      bool flag = true;
+      bool lbAllowed = true;
       List<ArchivesRecord> records = this.moAMEngine.DAOReadArchiveNodeChilds(poArR.ID);
       if (records.Count > 0)
       {
@@ -95,18 +95,18 @@ namespace RenvaTix
         {
           if (!archivesRecord.IsGroup)
           {
-            flag = false;
+            lbAllowed = false;
             break;
           }
           // The result of each child group overwrites the flag, and the loop breaks on the first
           // false. The final value is therefore true only when every child group passed.
-          flag = this.AllowArchiveDeletion(archivesRecord);
-          if (!flag)
+          lbAllowed = this.AllowArchiveDeletion(archivesRecord);
+          if (!lbAllowed)
             break;
         }
       }
       Logging.TraceLeaveMethods(this);
-      return flag;
+      return lbAllowed;
     }
 
     private void biInstallDatasetFromAssessment_Click(object sender, EventArgs e)
@@ -238,52 +238,52 @@ namespace RenvaTix
         if (recordById != null)
         {
           string filterInfo = string.Empty;
-          string str2 = "";
+          string lsExtension = "";
           // Each dataset type maps to its own file extension and filter label. Types 1 and 8 both
           // use the value-set extension. Any type not listed here leaves the extension empty,
           // which gives a name such as "Name." and the filter "*.".
           switch (recordById.Type)
           {
             case 1:
-              str2 = this.moAMEngine.AppHandler.BrandingSettings.ValueSetFileExtension;
+              lsExtension = this.moAMEngine.AppHandler.BrandingSettings.ValueSetFileExtension;
               filterInfo = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Values;
               break;
             case 2:
-              str2 = this.moAMEngine.AppHandler.BrandingSettings.NoteSetFileExtension;
+              lsExtension = this.moAMEngine.AppHandler.BrandingSettings.NoteSetFileExtension;
               filterInfo = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Notes;
               break;
             case 3:
-              str2 = this.moAMEngine.AppHandler.BrandingSettings.AdaptionNodeSetFileExtension;
+              lsExtension = this.moAMEngine.AppHandler.BrandingSettings.AdaptionNodeSetFileExtension;
               filterInfo = PritaNex.Handler.LanguageHandler.AllText.Labels.T_AdaptionNodes;
               break;
             case 4:
-              str2 = this.moAMEngine.AppHandler.BrandingSettings.ReferenceSetFileExtension;
+              lsExtension = this.moAMEngine.AppHandler.BrandingSettings.ReferenceSetFileExtension;
               filterInfo = PritaNex.Handler.LanguageHandler.AllText.Labels.T_ExternalReferences;
               break;
             case 5:
-              str2 = this.moAMEngine.AppHandler.BrandingSettings.PermissionSetFileExtension;
+              lsExtension = this.moAMEngine.AppHandler.BrandingSettings.PermissionSetFileExtension;
               filterInfo = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Permissions;
               break;
             case 7:
-              str2 = this.moAMEngine.AppHandler.BrandingSettings.AdaptionFlagSetFileExtension;
+              lsExtension = this.moAMEngine.AppHandler.BrandingSettings.AdaptionFlagSetFileExtension;
               filterInfo = PritaNex.Handler.LanguageHandler.AllText.Labels.T_AdaptionFlags;
               break;
             case 8:
-              str2 = this.moAMEngine.AppHandler.BrandingSettings.ValueSetFileExtension;
+              lsExtension = this.moAMEngine.AppHandler.BrandingSettings.ValueSetFileExtension;
               filterInfo = PritaNex.Handler.LanguageHandler.AllText.Labels.T_RepetitionAnswers;
               break;
             case 9:
-              str2 = this.moAMEngine.AppHandler.BrandingSettings.PredictedEffortSetFileExtension;
+              lsExtension = this.moAMEngine.AppHandler.BrandingSettings.PredictedEffortSetFileExtension;
               filterInfo = PritaNex.Handler.LanguageHandler.AllText.Labels.T_PredictionEfforts;
               break;
           }
           // Characters that are invalid in file names are replaced with '_' in the proposed name.
           // For example, "Q1/Q2" with the "vls" extension becomes "Q1_Q2.vls".
-          string path = AMEngine.Helper.StringExtensions.CleanInvalidFilenameChars(recordById.Name, '_') + "." + str2;
+          string path = AMEngine.Helper.StringExtensions.CleanInvalidFilenameChars(recordById.Name, '_') + "." + lsExtension;
           SaveFileDialog saveFileDialog = new SaveFileDialog();
           saveFileDialog.InitialDirectory = this.moAMEngine.AppHandler.SystemSettings.ResolvedApplicationDownloadDir;
           saveFileDialog.FileName = path;
-          saveFileDialog.Filter = filterInfo + "-" + PritaNex.Handler.LanguageHandler.AllText.Labels.T_Dataset + "|*." + str2;
+          saveFileDialog.Filter = filterInfo + "-" + PritaNex.Handler.LanguageHandler.AllText.Labels.T_Dataset + "|*." + lsExtension;
           SaveFileDialog dialog = saveFileDialog;
           if (dialog.ShowDialog(this) == DialogResult.OK)
           {

@@ -24,13 +24,13 @@ namespace RenvaTix.GUI.ModalForms
 		{
 			Logging.TraceEnterMethods(this, "");
 			advPermissionsTree.Width = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(advPermissionsTree.Name, advPermissionsTree.Width);
-			int num = 0;
+			int liColumnIndex = 0;
 			// Column widths are stored under the tree name plus the column index, so the column
 			// order must match the order used when saving.
 			foreach (DevComponents.AdvTree.ColumnHeader column in (CollectionBase)advPermissionsTree.Columns)
 			{
-				column.Width.Absolute = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(advPermissionsTree.Name + "_" + num, column.Width.Absolute);
-				num++;
+				column.Width.Absolute = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(advPermissionsTree.Name + "_" + liColumnIndex, column.Width.Absolute);
+				liColumnIndex++;
 			}
 			Logging.TraceLeaveMethods(this, "");
 		}
@@ -39,20 +39,20 @@ namespace RenvaTix.GUI.ModalForms
 		{
 			Logging.TraceEnterMethods(this, "");
 			SplitContainer1.SplitterDistance = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(lvUsersAndGroups.Name, lvUsersAndGroups.Width);
-			int num = 0;
+			int liColumnIndex = 0;
 			foreach (System.Windows.Forms.ColumnHeader column in lvUsersAndGroups.Columns)
 			{
 				// Without the planning license only the first two columns are restored; columns 2
 				// to 4 are held at width 0 by the width-change handlers.
 				if (moFrmMain.PlanningIsLicensed)
 				{
-					column.Width = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(lvUsersAndGroups.Name + "_" + num, column.Width);
+					column.Width = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(lvUsersAndGroups.Name + "_" + liColumnIndex, column.Width);
 				}
-				else if (num < 2)
+				else if (liColumnIndex < 2)
 				{
-					column.Width = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(lvUsersAndGroups.Name + "_" + num, column.Width);
+					column.Width = (int)moAMEngine.AppHandler.DynamicSettings.RestoreNumericValue(lvUsersAndGroups.Name + "_" + liColumnIndex, column.Width);
 				}
-				num++;
+				liColumnIndex++;
 			}
 			Logging.TraceLeaveMethods(this, "");
 		}
@@ -61,29 +61,29 @@ namespace RenvaTix.GUI.ModalForms
 		{
 			Logging.TraceEnterMethods(this, "");
 			moAMEngine.AppHandler.DynamicSettings.SetNumericValue(advPermissionsTree.Name, advPermissionsTree.Width);
-			int num = 0;
+			int liColumnIndex = 0;
 			foreach (DevComponents.AdvTree.ColumnHeader column in (CollectionBase)advPermissionsTree.Columns)
 			{
-				moAMEngine.AppHandler.DynamicSettings.SetNumericValue(advPermissionsTree.Name + "_" + num, column.Width.Absolute);
-				num++;
+				moAMEngine.AppHandler.DynamicSettings.SetNumericValue(advPermissionsTree.Name + "_" + liColumnIndex, column.Width.Absolute);
+				liColumnIndex++;
 			}
 			// Saves the splitter distance under the list view name, matching what
 			// RestoreListViewColSizes reads back.
 			moAMEngine.AppHandler.DynamicSettings.SetNumericValue(lvUsersAndGroups.Name, SplitContainer1.SplitterDistance);
-			num = 0;
+			liColumnIndex = 0;
 			foreach (System.Windows.Forms.ColumnHeader column2 in lvUsersAndGroups.Columns)
 			{
 				// Mirrors the restore logic: unlicensed, only columns 0 and 1 are saved so hidden
 				// columns keep no width.
 				if (moFrmMain.PlanningIsLicensed)
 				{
-					moAMEngine.AppHandler.DynamicSettings.SetNumericValue(lvUsersAndGroups.Name + "_" + num, column2.Width);
+					moAMEngine.AppHandler.DynamicSettings.SetNumericValue(lvUsersAndGroups.Name + "_" + liColumnIndex, column2.Width);
 				}
-				else if (num < 2)
+				else if (liColumnIndex < 2)
 				{
-					moAMEngine.AppHandler.DynamicSettings.SetNumericValue(lvUsersAndGroups.Name + "_" + num, column2.Width);
+					moAMEngine.AppHandler.DynamicSettings.SetNumericValue(lvUsersAndGroups.Name + "_" + liColumnIndex, column2.Width);
 				}
-				num++;
+				liColumnIndex++;
 			}
 			Logging.TraceLeaveMethods(this, "");
 		}
@@ -288,65 +288,65 @@ namespace RenvaTix.GUI.ModalForms
 				// The availability value shown is what remains after subtracting effort and
 				// overlapping effort; e.g. availability 8, effort 5 of which overlapping 2, gives
 				// efforts 3 and remaining 8 - (3 + 2) = 3, shown as "3 von 8".
-				object[] array = Enumerable.ElementAtOrDefault(Enumerable.Where(((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[moChartSeriesAvailabilities.Name].SeriesPoints, (SeriesPoint f) => f.ValueX.Equals(e.CrosshairPoint.ValueX)), 0).ValueY;
-				double num = Convert.ToDouble(array[0]);
-				array = Enumerable.ElementAtOrDefault(Enumerable.Where(((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[moChartSeriesEfforts.Name].SeriesPoints, (SeriesPoint f) => f.ValueX.Equals(e.CrosshairPoint.ValueX)), 0).ValueY;
-				double num2 = Convert.ToDouble(array[0]);
-				double num3 = 0.0;
+				object[] laValues = Enumerable.ElementAtOrDefault(Enumerable.Where(((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[moChartSeriesAvailabilities.Name].SeriesPoints, (SeriesPoint f) => f.ValueX.Equals(e.CrosshairPoint.ValueX)), 0).ValueY;
+				double ldAvailability = Convert.ToDouble(laValues[0]);
+				laValues = Enumerable.ElementAtOrDefault(Enumerable.Where(((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[moChartSeriesEfforts.Name].SeriesPoints, (SeriesPoint f) => f.ValueX.Equals(e.CrosshairPoint.ValueX)), 0).ValueY;
+				double ldEffort = Convert.ToDouble(laValues[0]);
+				double ldOverlappingEffort = 0.0;
 				// The overlapping-efforts series may be absent or have no point at this X value,
 				// so its share stays 0 and the label math still works.
 				if (((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[moChartSeriesOverlappingEfforts.Name] != null)
 				{
 					if (Enumerable.ElementAtOrDefault(Enumerable.Where(((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[moChartSeriesOverlappingEfforts.Name].SeriesPoints, (SeriesPoint f) => f.ValueX.Equals(e.CrosshairPoint.ValueX)), 0) != null)
 					{
-						array = Enumerable.ElementAtOrDefault(Enumerable.Where(((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[moChartSeriesOverlappingEfforts.Name].SeriesPoints, (SeriesPoint f) => f.ValueX.Equals(e.CrosshairPoint.ValueX)), 0).ValueY;
-						num3 = Convert.ToDouble(array[0]);
+						laValues = Enumerable.ElementAtOrDefault(Enumerable.Where(((CustomNamedCollection<ChartSeries>)chartXy.ChartSeries)[moChartSeriesOverlappingEfforts.Name].SeriesPoints, (SeriesPoint f) => f.ValueX.Equals(e.CrosshairPoint.ValueX)), 0).ValueY;
+						ldOverlappingEffort = Convert.ToDouble(laValues[0]);
 					}
 				}
 				// Effort includes the overlapping part, so the overlap is taken out here to show
 				// the two shares separately.
-				num2 -= num3;
+				ldEffort -= ldOverlappingEffort;
 				// The unreduced availability is kept so the label can show "remaining von total"
 				// only when something was subtracted.
-				double num4 = num;
-				num -= num2 + num3;
-				string text = "";
+				double ldTotalAvailability = ldAvailability;
+				ldAvailability -= ldEffort + ldOverlappingEffort;
+				string lsLegendText = "";
 				// The crosshair label text begins with the series legend text; the loop finds
 				// which series this label belongs to by that prefix and rewrites only that one.
-				foreach (ChartSeries val in chartXy.ChartSeries)
+				foreach (ChartSeries loSeries in chartXy.ChartSeries)
 				{
-					text = val.LegendText;
-					if ((val.Name ?? "") == (moChartSeriesAvailabilities.Name ?? ""))
+					lsLegendText = loSeries.LegendText;
+					if ((loSeries.Name ?? "") == (moChartSeriesAvailabilities.Name ?? ""))
 					{
 						// Substring throws if the label is shorter than the legend text; the
 						// surrounding catch then reports it.
-						if ((e.Text.Substring(0, text.Length) ?? "") != (text ?? ""))
+						if ((e.Text.Substring(0, lsLegendText.Length) ?? "") != (lsLegendText ?? ""))
 						{
 							continue;
 						}
-						text += ": ";
-						if (num == num4)
+						lsLegendText += ": ";
+						if (ldAvailability == ldTotalAvailability)
 						{
-							e.Text = $"{text}{Math.Round(num, 2)}";
+							e.Text = $"{lsLegendText}{Math.Round(ldAvailability, 2)}";
 						}
 						else
 						{
-							e.Text = $"{text}{Math.Round(num, 2)} von {Math.Round(num4, 2)}";
+							e.Text = $"{lsLegendText}{Math.Round(ldAvailability, 2)} von {Math.Round(ldTotalAvailability, 2)}";
 						}
 						break;
 					}
-					if ((val.Name ?? "") == (moChartSeriesEfforts.Name ?? ""))
+					if ((loSeries.Name ?? "") == (moChartSeriesEfforts.Name ?? ""))
 					{
-						if ((e.Text.Substring(0, text.Length) ?? "") != (text ?? ""))
+						if ((e.Text.Substring(0, lsLegendText.Length) ?? "") != (lsLegendText ?? ""))
 						{
 							continue;
 						}
-						e.Text = $"{text}: {Math.Round(num2, 2)}";
+						e.Text = $"{lsLegendText}: {Math.Round(ldEffort, 2)}";
 						break;
 					}
-					if ((val.Name ?? "") == (moChartSeriesOverlappingEfforts.Name ?? "") && (e.Text.Substring(0, text.Length) ?? "") == (text ?? ""))
+					if ((loSeries.Name ?? "") == (moChartSeriesOverlappingEfforts.Name ?? "") && (e.Text.Substring(0, lsLegendText.Length) ?? "") == (lsLegendText ?? ""))
 					{
-						e.Text = $"{text}: {Math.Round(num3, 2)}";
+						e.Text = $"{lsLegendText}: {Math.Round(ldOverlappingEffort, 2)}";
 						break;
 					}
 				}
@@ -364,16 +364,16 @@ namespace RenvaTix.GUI.ModalForms
 			Logging.TraceEnterMethods(this, "");
 			try
 			{
-				int num = 0;
+				int liOtherColumnsWidth = 0;
 				if (lvUsersAndGroups.Columns.Count > 0)
 				{
 					// Sums all columns except the last; the last column takes the remaining panel
 					// width, minus a 10 pixel margin.
 					for (int i = 0; i <= lvUsersAndGroups.Columns.Count - 2; i++)
 					{
-						num += lvUsersAndGroups.Columns[i].Width;
+						liOtherColumnsWidth += lvUsersAndGroups.Columns[i].Width;
 					}
-					lvUsersAndGroups.Columns[lvUsersAndGroups.Columns.Count - 1].Width = ((Control)SplitContainer1.Panel1).Width - num - 10;
+					lvUsersAndGroups.Columns[lvUsersAndGroups.Columns.Count - 1].Width = ((Control)SplitContainer1.Panel1).Width - liOtherColumnsWidth - 10;
 				}
 			}
 			catch (Exception exception)
