@@ -14,6 +14,7 @@ using DevExpress.XtraEditors;
 using DevExpress.XtraEditors.Repository;
 using DevExpress.XtraScheduler;
 using NLog;
+using ServiceInterchanger.Interchangers.Net.Complex;
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
@@ -244,35 +245,35 @@ namespace RenvaTix
           // which gives a name such as "Name." and the filter "*.".
           switch (recordById.Type)
           {
-            case 1:
+            case (int)BaseInterchangerComplex.DatasetContentType.Values:
               lsExtension = this.moAMEngine.AppHandler.BrandingSettings.ValueSetFileExtension;
               filterInfo = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Values;
               break;
-            case 2:
+            case (int)BaseInterchangerComplex.DatasetContentType.Notes:
               lsExtension = this.moAMEngine.AppHandler.BrandingSettings.NoteSetFileExtension;
               filterInfo = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Notes;
               break;
-            case 3:
+            case (int)BaseInterchangerComplex.DatasetContentType.AdaptionNodes:
               lsExtension = this.moAMEngine.AppHandler.BrandingSettings.AdaptionNodeSetFileExtension;
               filterInfo = PritaNex.Handler.LanguageHandler.AllText.Labels.T_AdaptionNodes;
               break;
-            case 4:
+            case (int)BaseInterchangerComplex.DatasetContentType.ExternalReferences:
               lsExtension = this.moAMEngine.AppHandler.BrandingSettings.ReferenceSetFileExtension;
               filterInfo = PritaNex.Handler.LanguageHandler.AllText.Labels.T_ExternalReferences;
               break;
-            case 5:
+            case (int)BaseInterchangerComplex.DatasetContentType.Permissions:
               lsExtension = this.moAMEngine.AppHandler.BrandingSettings.PermissionSetFileExtension;
               filterInfo = PritaNex.Handler.LanguageHandler.AllText.Labels.T_Permissions;
               break;
-            case 7:
+            case (int)BaseInterchangerComplex.DatasetContentType.AdaptionFlags:
               lsExtension = this.moAMEngine.AppHandler.BrandingSettings.AdaptionFlagSetFileExtension;
               filterInfo = PritaNex.Handler.LanguageHandler.AllText.Labels.T_AdaptionFlags;
               break;
-            case 8:
+            case (int)BaseInterchangerComplex.DatasetContentType.RepetitionAnswersOnly:
               lsExtension = this.moAMEngine.AppHandler.BrandingSettings.ValueSetFileExtension;
               filterInfo = PritaNex.Handler.LanguageHandler.AllText.Labels.T_RepetitionAnswers;
               break;
-            case 9:
+            case (int)BaseInterchangerComplex.DatasetContentType.PredictedEfforts:
               lsExtension = this.moAMEngine.AppHandler.BrandingSettings.PredictedEffortSetFileExtension;
               filterInfo = PritaNex.Handler.LanguageHandler.AllText.Labels.T_PredictionEfforts;
               break;
