@@ -285,10 +285,9 @@ namespace RenvaTix
           saveFileDialog.InitialDirectory = this.moAMEngine.AppHandler.SystemSettings.ResolvedApplicationDownloadDir;
           saveFileDialog.FileName = path;
           saveFileDialog.Filter = filterInfo + "-" + PritaNex.Handler.LanguageHandler.AllText.Labels.T_Dataset + "|*." + lsExtension;
-          SaveFileDialog dialog = saveFileDialog;
-          if (dialog.ShowDialog(this) == DialogResult.OK)
+          if (saveFileDialog.ShowDialog(this) == DialogResult.OK)
           {
-            string fileName1 = dialog.FileName;
+            string fileName1 = saveFileDialog.FileName;
             try
             {
               this.Cursor = Cursors.WaitCursor;
