@@ -20,6 +20,19 @@ namespace TorroBex
         [System.Runtime.InteropServices.DllImport("user32.dll")]
         private static extern bool DestroyIcon(IntPtr hIcon);
 
+        /// <summary>
+        /// Icon.FromHandle does not take ownership of the HICON, so a copy is returned and the handle destroyed
+        /// (without user32, as on Mono, it stays).
+        /// </summary>
+        private static Icon IconFromBitmap(Bitmap poBitmap)
+        {
+            IntPtr aHIcon = poBitmap.GetHicon();
+            Icon aReturn;
+            using (Icon aTmpIcon = Icon.FromHandle(aHIcon)) { aReturn = (Icon)aTmpIcon.Clone(); }
+            try { DestroyIcon(aHIcon); } catch (DllNotFoundException) { } catch (EntryPointNotFoundException) { }
+            return aReturn;
+        }
+
         public enum ImageSizes
         {
             Size16x16 = 0,
@@ -108,11 +121,7 @@ namespace TorroBex
                         aBitmap = (Bitmap)this._ImageList16.Images[psKey];
                         break;
                 }
-                // Icon.FromHandle does not take ownership of the HICON, so a copy is returned and the
-                // handle destroyed (without user32, as on Mono, it stays).
-                IntPtr aHIcon = aBitmap.GetHicon();
-                using (Icon aTmpIcon = Icon.FromHandle(aHIcon)) { aReturn = (Icon)aTmpIcon.Clone(); }
-                try { DestroyIcon(aHIcon); } catch (DllNotFoundException) { } catch (EntryPointNotFoundException) { }
+                aReturn = IconFromBitmap(aBitmap);
             }
             catch (Exception)
             {
@@ -181,9 +190,7 @@ namespace TorroBex
                 aResizedBitmap.Dispose();
                 aResizedIcon.Dispose();
 
-                IntPtr aHIcon = aBitmapList.GetHicon();
-                using (Icon aTmpIcon = Icon.FromHandle(aHIcon)) { aReturn = (Icon)aTmpIcon.Clone(); }
-                try { DestroyIcon(aHIcon); } catch (DllNotFoundException) { } catch (EntryPointNotFoundException) { }
+                aReturn = IconFromBitmap(aBitmapList);
                 aBitmapList.Dispose();
             }
 

@@ -26,9 +26,6 @@ namespace TorroBex
 		[DllImport("user32", EntryPoint="GetCursor")]  
 		private static extern long GetCursor();  
 
-		[DllImport("user32", EntryPoint="GetCursor")]  
-		private static extern IntPtr GetCursorHandle();  
-
 		[DllImport("user32", EntryPoint="CopyIcon")]  
 		private static extern IntPtr CopyIcon(IntPtr hcur);  
 
@@ -66,7 +63,7 @@ namespace TorroBex
 		{    
 			// This changes only the calling thread's current cursor, and the next WM_SETCURSOR
 			// handling may replace it. The system cursors stay untouched.
-			OldCursorHandle = GetCursorHandle();
+			OldCursorHandle = new IntPtr(GetCursor());
 			SetCursor(WaitCursorHandle);
 		}
   

@@ -44,6 +44,19 @@ namespace PritaNex
         [System.Runtime.InteropServices.DllImport("user32.dll")]
         private static extern bool DestroyIcon(IntPtr hIcon);
 
+        /// <summary>
+        /// Icon.FromHandle does not take ownership of the HICON, so a copy is returned and the handle destroyed
+        /// (without user32, as on Mono, it stays).
+        /// </summary>
+        private static Icon IconFromBitmap(Bitmap poBitmap)
+        {
+            IntPtr oHIcon = poBitmap.GetHicon();
+            Icon oIcon;
+            using (Icon oTmpIcon = Icon.FromHandle(oHIcon)) { oIcon = (Icon)oTmpIcon.Clone(); }
+            try { DestroyIcon(oHIcon); } catch (DllNotFoundException) { } catch (EntryPointNotFoundException) { }
+            return oIcon;
+        }
+
         private string _IconPath;
 
         ///<summary>
@@ -108,11 +121,7 @@ namespace PritaNex
 
                 // The try also covers the lookup. An unknown key yields a null image, GetHicon
                 // then fails, and the caller gets an AppFrameException naming the key.
-                IntPtr oHIcon = oBitmap.GetHicon();
-                Icon oIcon;
-                using (Icon oTmpIcon = Icon.FromHandle(oHIcon)) { oIcon = (Icon)oTmpIcon.Clone(); }
-                try { DestroyIcon(oHIcon); } catch (DllNotFoundException) { } catch (EntryPointNotFoundException) { }
-                return oIcon;
+                return IconFromBitmap(oBitmap);
 
             }
             catch(Exception)
@@ -183,9 +192,7 @@ namespace PritaNex
                 oAdjustedBitmap.Dispose();
                 oAdjustedIcon.Dispose();
 
-                IntPtr oHIcon = oBitmap.GetHicon();
-                using (Icon oTmpIcon = Icon.FromHandle(oHIcon)) { oIcon = (Icon)oTmpIcon.Clone(); }
-                try { DestroyIcon(oHIcon); } catch (DllNotFoundException) { } catch (EntryPointNotFoundException) { }
+                oIcon = IconFromBitmap(oBitmap);
                 oBitmap.Dispose();
             }
 
