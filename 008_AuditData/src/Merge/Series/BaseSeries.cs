@@ -46,5 +46,14 @@ namespace AuditData.Merge.Series
         /// Collects actions from the source template and records TemplateRecord.
         /// </summary>
         public abstract void Fill(auditDAO.Records.TemplatesRecord poTemplateRecord, Datastore poDatastoreHandler, ClassTree poClasstreeHandler, DocumentTree poDocumentTreeHandler, DialogTree poDialogTreeHandler);
+
+        /// <summary>
+        /// The branch a merge point's key stands for: the root itself for the root's key, else the ClassNode with that
+        /// key. A missing key gives null; a found node that is not a ClassNode makes the cast throw.
+        /// </summary>
+        protected static TreeNodes.Branches.BaseBranchNode FindMergePointNode(ClassTree poClasstreeHandler, Guid poClassNodeKey)
+        {
+            return Equals(poClasstreeHandler.RootNode.Key, poClassNodeKey) ? (TreeNodes.Branches.BaseBranchNode)poClasstreeHandler.RootNode : (TreeNodes.Branches.ClassNode)poClasstreeHandler.RootNode.FindNodeByKey(poClassNodeKey);
+        }
     }
 }

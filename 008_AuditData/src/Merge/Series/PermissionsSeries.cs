@@ -400,9 +400,8 @@ namespace AuditData.Merge.Series
 
         private ValuesSeries int_GetValueSet(TemplatesRecord poTemplateRecord, Handler.ClassTree poClasstreeHandler, ValuesSeriesMergePoint poDatasetPointInfo, String psName, String psDescription, bool pbIncludeEmptyPermissions)
         {
-            // The key is resolved in the given tree. A found node that is not a ClassNode makes
-            // the cast throw, while a missing key gives null here. The root's key gives the root itself.
-            BaseBranchNode voClassToUse = Equals(poClasstreeHandler.RootNode.Key, poDatasetPointInfo.ClassNodeKey) ? poClasstreeHandler.RootNode : (ClassNode)poClasstreeHandler.RootNode.FindNodeByKey(poDatasetPointInfo.ClassNodeKey);
+            // The key is resolved in the given tree.
+            BaseBranchNode voClassToUse = FindMergePointNode(poClasstreeHandler, poDatasetPointInfo.ClassNodeKey);
 
             if (voClassToUse != null)
             {

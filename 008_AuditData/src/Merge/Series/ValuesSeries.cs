@@ -506,8 +506,7 @@ namespace AuditData.Merge.Series
             BaseBranchNode loClassNode = null;
             ValuesSeries loSet = null;
 
-            // The root's key gives the root itself.
-            loClassNode = Equals(poClasstreeHandler.RootNode.Key, poDatasetPointInfo.ClassNodeKey) ? (BaseBranchNode)poClasstreeHandler.RootNode : (ClassNode)poClasstreeHandler.RootNode.FindNodeByKey(poDatasetPointInfo.ClassNodeKey);
+            loClassNode = FindMergePointNode(poClasstreeHandler, poDatasetPointInfo.ClassNodeKey);
 
 
             if (loClassNode != null)
