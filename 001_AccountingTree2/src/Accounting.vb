@@ -60,6 +60,7 @@ Public Class Accounting
 
     ' The abort flag is read before the next line is read. The line read in that same pass is
     ' still processed, and the loop ends afterwards.
+    Try
     While Not srReader.EndOfStream And Not userCanceled
 
       ' Host is late-bound. It must expose AbortScript, RaiseBreakpointEvent and
@@ -127,7 +128,9 @@ Public Class Accounting
 
     End While
 
-    srReader.Close()
+    Finally
+      srReader.Close()
+    End Try
     ' Runs only after the whole file has been read, so every item exists before any calculation.
     ' It also runs after a cancel, on whatever lines were loaded.
     poRootItem.Calculate(poAggregationPlanRootNode, poRootItemSource)
@@ -135,8 +138,8 @@ Public Class Accounting
   End Sub
 
   ''' <summary>
-  ''' Returns False only when the node's own namespace matches at least one item; in every other
-  ''' case the result is True, whatever the children return.
+  ''' Returns False when the node's own namespace matches at least one item, or when it has children
+  ''' and none of them is open; otherwise the result is True.
   ''' </summary>
   Private Shared Function recHasOpenPaths(ByVal poCurrentNode As Node, ByVal poCalculationRoot As Item) As Boolean
 
@@ -155,6 +158,7 @@ Public Class Accounting
 
       For Each loChild As Node In poCurrentNode.Nodes
 
+        lbReturn = False
         If recHasOpenPaths(loChild, poCalculationRoot) Then
 
           lbReturn = True
@@ -291,6 +295,7 @@ Public Class Accounting
     Dim lnLine As Integer = 0
     Dim userCanceled As Boolean = False
 
+    Try
     While Not srReader.EndOfStream And Not userCanceled
 
       If Host IsNot Nothing Then userCanceled = Host.AbortScript
@@ -315,9 +320,11 @@ Public Class Accounting
           Next
         End If
 
-        ' ID and name are not reset per line. A line with fewer than two or three fields keeps the
-        ' previous line's ID or name.
+        ' ID and name are reset per line. A line with fewer than two or three fields leaves the ID
+        ' or name empty.
+        lsID = ""
         If laLine.Length > 1 Then lsID = laLine(1).Trim
+        lsName = ""
         If laLine.Length > 2 Then lsName = laLine(2).Trim
         lsTextStyle = ""
         If laLine.Length > 3 AndAlso laLine(3).Trim.Length > 0 Then lsTextStyle = laLine(3).Trim
@@ -352,7 +359,9 @@ Public Class Accounting
 
     End While
 
-    srReader.Close()
+    Finally
+      srReader.Close()
+    End Try
 
   End Sub
 
@@ -527,24 +536,31 @@ Public Class Accounting
         Dim loAbschluss As AccountValues = Nothing
         Dim lnAbschluss As Long
         Dim lnVortrag As Long
+        loNewNode.Cells.Add(loCell)
 
         If loAggregate.FlagValues.TryGetValue("VORTRAG", loVortrag) Then
 
+          loAggregate.FlagCounts.TryGetValue("VORTRAG", lnVortrag)
           Dim loVortragCell As New DevComponents.AdvTree.Cell(Format(loVortrag.getSaldo(AccountValues.TYPES.TOTAL), "#,##0.00") & " (" & Format(lnVortrag, "#,###") & ")")
+          loNewNode.Cells.Add(loVortragCell)
 
         Else
 
           Dim loVortragCell As New DevComponents.AdvTree.Cell(Format(0, "#,##0.00") & " (" & Format(0, "#,###") & ")")
+          loNewNode.Cells.Add(loVortragCell)
 
         End If
 
         If loAggregate.FlagValues.TryGetValue("ABSCHLUSS", loAbschluss) Then
 
+          loAggregate.FlagCounts.TryGetValue("ABSCHLUSS", lnAbschluss)
           Dim loAbschlussCell As New DevComponents.AdvTree.Cell(Format(loAbschluss.getSaldo(AccountValues.TYPES.TOTAL), "#,##0.00") & " (" & Format(lnAbschluss, "#,###") & ")")
+          loNewNode.Cells.Add(loAbschlussCell)
 
         Else
 
           Dim loAbschlussCell As New DevComponents.AdvTree.Cell(Format(0, "#,##0.00") & " (" & Format(0, "#,###") & ")")
+          loNewNode.Cells.Add(loAbschlussCell)
 
         End If
 

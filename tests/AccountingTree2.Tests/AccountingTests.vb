@@ -97,4 +97,17 @@ Public Class AccountingTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Node_tree_root_row_shows_each_years_sum_and_flag_counts()
+        Dim loRoot As Node = BuildTree()
+        Using loTree As New DevComponents.AdvTree.AdvTree()
+            Accounting.FillNodeTreeview(loTree, loRoot, False)
+            Dim loColumns = loTree.Columns.Cast(Of DevComponents.AdvTree.ColumnHeader)().Select(Function(c) c.Text).ToList()
+            Dim loRootRow = loTree.Nodes(0)
+            Assert.Equal(loTree.Columns.Count, loRootRow.Cells.Count)
+            Assert.Equal(Format(250.0, "#,##0.00") & " (3)", loRootRow.Cells(loColumns.IndexOf("2023")).Text)
+            Assert.Equal(Format(200.0, "#,##0.00") & " (1)", loRootRow.Cells(loColumns.IndexOf("2023 Vorträge")).Text)
+        End Using
+    End Sub
+
 End Class
