@@ -48,7 +48,7 @@ Public Class Aggregation
     End Sub
 
     Public Sub AddValueBilanz(pdValue As Decimal, psFlags As String())
-        If psFlags Is Nothing OrElse psFlags.Count = 0 Or psFlags.Contains("VORTRAG") Then
+        If psFlags Is Nothing OrElse psFlags.Count = 0 OrElse psFlags.Contains("VORTRAG") Then
             'just adding non flaged value or vortrag
             Sum += pdValue
 
