@@ -469,9 +469,9 @@ Public Class Item
             loComplexExpressionEvaluator.Add(lsCalcName, loCEE)
             ' All expressions must be added before CompileClass, and values can only be invoked
             ' after compiling.
-            recAddExpressions(loCEE, lsCalcName, poRootNode.NamespacePart)
+            recAddExpressions(loCEE, lsCalcName, NamespacePart)
             loCEE.CompileClass()
-            recCallFunctions(loCEE, lsCalcName, poRootNode.NamespacePart)
+            recCallFunctions(loCEE, lsCalcName, NamespacePart)
         Next
     End Sub
     ''' <summary>
