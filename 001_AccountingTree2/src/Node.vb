@@ -122,7 +122,9 @@ Imports System.Drawing
                 Next
             Else
                 Dim moAggregation As Aggregation = poCurrentNode.GetAggregation(psAggregation)
-                If psFlag.Trim = "" Then
+                If moAggregation Is Nothing Then
+                    ' A node without an aggregation of this name adds nothing.
+                ElseIf psFlag.Trim = "" Then
                     mdRet += moAggregation.Sum
                 Else
                     If moAggregation.FlagValues.ContainsKey(psFlag) Then
