@@ -113,42 +113,45 @@ Friend Class CryptoHandler
 
     Private Shared Function truncateHash(key As String, length As Integer) As Byte()
 
-        Dim sha1 = New SHA1CryptoServiceProvider()
+        Using sha1 = New SHA1CryptoServiceProvider()
 
-        ' Hash the key 
-        Dim keyBytes = Encoding.Unicode.GetBytes(key)
-        Dim hash = sha1.ComputeHash(keyBytes)
+            ' Hash the key 
+            Dim keyBytes = Encoding.Unicode.GetBytes(key)
+            Dim hash = sha1.ComputeHash(keyBytes)
 
-        ' Truncate or pad the hash 
-        ReDim Preserve hash(length - 1)
-        Return hash
+            ' Truncate or pad the hash 
+            ReDim Preserve hash(length - 1)
+            Return hash
+        End Using
     End Function
 
     Protected Friend Shared Function encryptTripleDES(psPlaintext As String) As String
-        Dim crypto = getTripleDESCryptoServiceProvider()
-        Dim plaintextBytes = Encoding.Unicode.GetBytes(psPlaintext)
-        Dim ciphertextStream = New MemoryStream()
-        Dim cs = New CryptoStream(ciphertextStream, crypto.CreateEncryptor(), CryptoStreamMode.Write)
+        Using crypto = getTripleDESCryptoServiceProvider()
+            Dim plaintextBytes = Encoding.Unicode.GetBytes(psPlaintext)
+            Using ciphertextStream = New MemoryStream(), transform = crypto.CreateEncryptor(), cs = New CryptoStream(ciphertextStream, transform, CryptoStreamMode.Write)
 
-        cs.Write(plaintextBytes, 0, plaintextBytes.Length)
-        cs.FlushFinalBlock()
+                cs.Write(plaintextBytes, 0, plaintextBytes.Length)
+                cs.FlushFinalBlock()
 
-        Dim ciphertextStr = Convert.ToBase64String(ciphertextStream.ToArray())
+                Dim ciphertextStr = Convert.ToBase64String(ciphertextStream.ToArray())
 
-        Return ciphertextStr
+                Return ciphertextStr
+            End Using
+        End Using
     End Function
 
     Protected Friend Shared Function decryptTripleDES(psEncryptedtext As String) As String
-        Dim crypto = getTripleDESCryptoServiceProvider()
-        Dim ciphertextBytes = Convert.FromBase64String(psEncryptedtext)
-        Dim plaintextStream = New MemoryStream()
-        Dim cs = New CryptoStream(plaintextStream, crypto.CreateDecryptor(), CryptoStreamMode.Write)
+        Using crypto = getTripleDESCryptoServiceProvider()
+            Dim ciphertextBytes = Convert.FromBase64String(psEncryptedtext)
+            Using plaintextStream = New MemoryStream(), transform = crypto.CreateDecryptor(), cs = New CryptoStream(plaintextStream, transform, CryptoStreamMode.Write)
 
-        cs.Write(ciphertextBytes, 0, ciphertextBytes.Length)
-        cs.FlushFinalBlock()
+                cs.Write(ciphertextBytes, 0, ciphertextBytes.Length)
+                cs.FlushFinalBlock()
 
-        Dim plaintextStr = Encoding.Unicode.GetString(plaintextStream.ToArray())
+                Dim plaintextStr = Encoding.Unicode.GetString(plaintextStream.ToArray())
 
-        Return plaintextStr
+                Return plaintextStr
+            End Using
+        End Using
     End Function
 End Class

@@ -14,43 +14,44 @@ Namespace Global.ServiceInterchanger.Helper
         End Function
 
         Private Shared Function truncateHash(key As String, length As Integer) As Byte()
-            Dim sha1 As New SHA1CryptoServiceProvider
+            Using sha1 As New SHA1CryptoServiceProvider
 
-            Dim keyBytes As Byte() = Encoding.Unicode.GetBytes(key)
-            Dim hash As Byte() = sha1.ComputeHash(keyBytes)
+                Dim keyBytes As Byte() = Encoding.Unicode.GetBytes(key)
+                Dim hash As Byte() = sha1.ComputeHash(keyBytes)
 
-            ReDim Preserve hash(length - 1)
-            Return hash
+                ReDim Preserve hash(length - 1)
+                Return hash
+            End Using
         End Function
 
         Friend Shared Function encryptTripleDES(psPlaintext As String) As String
-            Dim loTripleDES As TripleDESCryptoServiceProvider = getTripleDESCryptoServiceProvider()
-            Dim loEncryptor As ICryptoTransform = loTripleDES.CreateEncryptor()
+            Using loTripleDES As TripleDESCryptoServiceProvider = getTripleDESCryptoServiceProvider(), loEncryptor As ICryptoTransform = loTripleDES.CreateEncryptor()
 
-            Dim asciiPlaintext As Byte() = Encoding.Unicode.GetBytes(psPlaintext)
+                Dim asciiPlaintext As Byte() = Encoding.Unicode.GetBytes(psPlaintext)
 
-            Dim loMemoryStream As New MemoryStream()
-            Dim loCryptoStream As New CryptoStream(loMemoryStream, loEncryptor, CryptoStreamMode.Write)
-            loCryptoStream.Write(asciiPlaintext, 0, asciiPlaintext.Length)
-            loCryptoStream.FlushFinalBlock()
+                Using loMemoryStream As New MemoryStream(), loCryptoStream As New CryptoStream(loMemoryStream, loEncryptor, CryptoStreamMode.Write)
+                    loCryptoStream.Write(asciiPlaintext, 0, asciiPlaintext.Length)
+                    loCryptoStream.FlushFinalBlock()
 
-            Dim encryptedBytes As Byte() = loMemoryStream.ToArray()
-            Return Convert.ToBase64String(encryptedBytes)
+                    Dim encryptedBytes As Byte() = loMemoryStream.ToArray()
+                    Return Convert.ToBase64String(encryptedBytes)
+                End Using
+            End Using
         End Function
 
         Friend Shared Function decryptTripleDES(psEncryptedtext As String) As String
-            Dim loTripleDES As TripleDESCryptoServiceProvider = getTripleDESCryptoServiceProvider()
-            Dim loEncryptor As ICryptoTransform = loTripleDES.CreateDecryptor()
+            Using loTripleDES As TripleDESCryptoServiceProvider = getTripleDESCryptoServiceProvider(), loEncryptor As ICryptoTransform = loTripleDES.CreateDecryptor()
 
-            Dim encryptedBytes As Byte() = Convert.FromBase64String(psEncryptedtext)
+                Dim encryptedBytes As Byte() = Convert.FromBase64String(psEncryptedtext)
 
-            Dim loMemoryStream As New MemoryStream()
-            Dim loCryptoStream As New CryptoStream(loMemoryStream, loEncryptor, CryptoStreamMode.Write)
-            loCryptoStream.Write(encryptedBytes, 0, encryptedBytes.Length)
-            loCryptoStream.FlushFinalBlock()
+                Using loMemoryStream As New MemoryStream(), loCryptoStream As New CryptoStream(loMemoryStream, loEncryptor, CryptoStreamMode.Write)
+                    loCryptoStream.Write(encryptedBytes, 0, encryptedBytes.Length)
+                    loCryptoStream.FlushFinalBlock()
 
-            Dim asciiPlaintext As Byte() = loMemoryStream.ToArray()
-            Return Encoding.Unicode.GetString(asciiPlaintext)
+                    Dim asciiPlaintext As Byte() = loMemoryStream.ToArray()
+                    Return Encoding.Unicode.GetString(asciiPlaintext)
+                End Using
+            End Using
         End Function
 
     End Class
