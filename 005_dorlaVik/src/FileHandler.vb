@@ -25,9 +25,11 @@ Friend Class FileHandler
         Dim oFile As New IO.FileStream(psFilename, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
         Dim oReader As New IO.MemoryStream(oFile.Length)
 
-        Do While oFile.Read(oReader.GetBuffer, 0, oFile.Length) > 0
-            ' Zusammenfügen nicht nötig, da ToArray() sich den Inhalt genau auf einmal holt
-            oReader.Write(oReader.GetBuffer, 0, oFile.Length)
+        Dim aBuffer(CInt(oFile.Length) - 1) As Byte
+        Dim iCount As Integer = oFile.Read(aBuffer, 0, aBuffer.Length)
+        Do While iCount > 0
+            oReader.Write(aBuffer, 0, iCount)
+            iCount = oFile.Read(aBuffer, 0, aBuffer.Length)
         Loop
 
         oFile.Close()

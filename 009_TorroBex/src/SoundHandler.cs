@@ -68,7 +68,9 @@ namespace TorroBex
             {
                 // PlaySound with SND_MEMORY reads the wave data straight from this array.
                 byte[] bytearr = new byte[(int)stream.Length + 1];
-                stream.Read(bytearr, 0, (int)stream.Length);
+                int offset = 0, count;
+                while (offset < stream.Length && (count = stream.Read(bytearr, offset, (int)stream.Length - offset)) > 0)
+                    offset += count;
 
                 _Waves.Add(psKey, bytearr);
             }

@@ -32,7 +32,9 @@ namespace PritaNex
             if (W != null)
             {
                 var barray = new byte[(int)W.Length + 1];
-                W.Read(barray, 0, (int)W.Length);
+                int offset = 0, count;
+                while (offset < W.Length && (count = W.Read(barray, offset, (int)W.Length - offset)) > 0)
+                    offset += count;
                 _Waves.Add(psKey, barray);
             }
         }
