@@ -70,11 +70,12 @@ Public Class FileExistsInterchanger
         Try
             ThrowExceptionOnInvalidBaseChecks(poContext, loRequestID, pdMaxRequestDuration)
 
-            Dim lsFileName As String = System.Web.HttpUtility.UrlDecode(System.Web.HttpUtility.ParseQueryString(poContext.Request.Url.Query, System.Text.Encoding.UTF8).Item("filename"))
-            Dim lsFileNameWithPath As String = ServerRootPath & "\" & lsFileName.Replace("/", "\").Trim(New Char() {"\"c})
+            Dim lsFileName As String = System.Web.HttpUtility.ParseQueryString(poContext.Request.Url.Query, System.Text.Encoding.UTF8).Item("filename")
+            Dim lsRootPath As String = IO.Path.GetFullPath(ServerRootPath).TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar
+            Dim lsFileNameWithPath As String = IO.Path.GetFullPath(ServerRootPath & "\" & lsFileName.Replace("/", "\").Trim(New Char() {"\"c}))
             Dim lsStatus As String = ""
 
-            If IO.File.Exists(lsFileNameWithPath) Then
+            If lsFileNameWithPath.StartsWith(lsRootPath, StringComparison.OrdinalIgnoreCase) AndAlso IO.File.Exists(lsFileNameWithPath) Then
                 lsStatus = Boolean.TrueString
             Else
                 lsStatus = Boolean.FalseString
@@ -119,8 +120,7 @@ Public Class FileExistsInterchanger
             Dim bFileExists As Boolean = False
             Dim loWebClient As ExtendedWebClient = GetNewWebClient()
             Dim loUri As New Uri(GetURI.ToString & "&filename=" & System.Web.HttpUtility.UrlEncode(RemoteFilename, System.Text.Encoding.UTF8))
-            loWebClient.DownloadString(loUri)
-            bFileExists = True
+            bFileExists = String.Equals(loWebClient.DownloadString(loUri).Trim(), Boolean.TrueString, StringComparison.OrdinalIgnoreCase)
             Return bFileExists
         Catch ex As System.Net.WebException When ex.Status = System.Net.WebExceptionStatus.ProtocolError
             Dim response As HttpWebResponse = CType(ex.Response, HttpWebResponse)
