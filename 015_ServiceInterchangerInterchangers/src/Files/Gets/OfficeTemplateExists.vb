@@ -59,7 +59,7 @@ Namespace Files.Gets
                 ThrowExceptionOnInvalidBaseChecks(poContext, loGuid, pdMaxRequestDuration)
 
                 Dim vsQueryParams = System.Web.HttpUtility.ParseQueryString(poContext.Request.Url.Query, System.Text.Encoding.UTF8)
-                Dim vsTemplateFilename As String = System.Web.HttpUtility.UrlDecode(vsQueryParams("templatefilename"))
+                Dim vsTemplateFilename As String = vsQueryParams("templatefilename")
 
                 Dim vsResult As String = ""
 
