@@ -70,11 +70,11 @@ Public Class ReceiveFileInterchanger
         Try
             ThrowExceptionOnInvalidBaseChecks(poContext, loRequestID, pdMaxRequestDuration)
 
-            Dim lsFileName As String = System.Web.HttpUtility.UrlDecode(System.Web.HttpUtility.ParseQueryString(poContext.Request.Url.Query, System.Text.Encoding.UTF8).Item("filename"))
+            Dim lsFileName As String = System.Web.HttpUtility.ParseQueryString(poContext.Request.Url.Query, System.Text.Encoding.UTF8).Item("filename")
             Dim lsFileNameWithPath As String = ServerRootPath & "\" & lsFileName.Replace("/", "\").Trim(New Char() {"\"c})
 
             With poContext.Response
-                If IO.File.Exists(lsFileNameWithPath) Then
+                If IO.File.Exists(lsFileNameWithPath) AndAlso IO.Path.GetFullPath(lsFileNameWithPath).StartsWith(IO.Path.GetFullPath(ServerRootPath).TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) Then
                     Dim lbBytes() As Byte = IO.File.ReadAllBytes(lsFileNameWithPath)
                     .AddHeader("Content-disposition", "attachment; filename=" & System.Web.HttpUtility.UrlEncode(IO.Path.GetFileName(lsFileName), System.Text.Encoding.UTF8))
                     .ContentType = "application/octet-stream"
@@ -141,6 +141,7 @@ Public Class ReceiveFileInterchanger
 
     Private Sub DownloadCompleted(ByVal poSender As Object, ByVal poEventArgs As System.Net.DownloadDataCompletedEventArgs)
         Dim loArgs As ReceiveFileProgressToken = CType(poEventArgs.UserState, ReceiveFileProgressToken)
+        CType(poSender, IDisposable).Dispose()
         If poEventArgs.Cancelled = True Then
             moLogger.Info(String.Format("{0}: download canceled", poEventArgs.Error.Message))
         ElseIf poEventArgs.Error IsNot Nothing Then
@@ -166,7 +167,7 @@ Public Class ReceiveFileInterchanger
             Dim loWebClient As ExtendedWebClient = GetNewWebClient()
             AddHandler loWebClient.DownloadProgressChanged, AddressOf DownloadProgressChanged
             AddHandler loWebClient.DownloadDataCompleted, AddressOf DownloadCompleted
-            Dim loUri As New Uri(GetURI.ToString & "&filename=" & System.Web.HttpUtility.UrlEncode(IO.Path.GetFileName(lsLocalFilePath), System.Text.Encoding.UTF8))
+            Dim loUri As New Uri(GetURI.ToString & "&filename=" & System.Web.HttpUtility.UrlEncode(lsRemoteFilename, System.Text.Encoding.UTF8))
             loWebClient.DownloadDataAsync(loUri, New ReceiveFileProgressToken() With {.LocalPath = lsLocalFilePath, .RemotePath = lsRemoteFilename})
         Catch ex As System.Net.WebException When ex.Status = System.Net.WebExceptionStatus.ProtocolError
             Dim response As HttpWebResponse = CType(ex.Response, HttpWebResponse)
