@@ -40,15 +40,16 @@ Namespace Files.Posts
       Dim loGUID As Guid = Guid.NewGuid()
       Try
         ThrowExceptionOnInvalidBaseChecks(poContext, loGUID, pdMaxRequestDuration)
-        Dim lsFileName As String = HttpUtility.UrlDecode(HttpUtility.ParseQueryString(poContext.Request.Url.Query, Encoding.UTF8)("filename"))
+        Dim lsFileName As String = HttpUtility.ParseQueryString(poContext.Request.Url.Query, Encoding.UTF8)("filename")
         Dim lsTargetFile As String = ServerRootPath + "\" + lsFileName.Replace("/", "\")
         If Not IsInsideFolder(ServerRootPath + "\", lsTargetFile) Then
           Throw New ArgumentException(String.Format("Ungültiger Dateiname '{0}'", lsFileName))
         End If
         Dim lyData As Byte() = New BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64))
-        Dim loFS As New FileStream(lsTargetFile, FileMode.Create)
-        loFS.Write(lyData, 0, lyData.Length)
-        loFS.Close()
+        Using loFS As New FileStream(lsTargetFile, FileMode.Create)
+          loFS.Write(lyData, 0, lyData.Length)
+          loFS.Close()
+        End Using
         With poContext.Response
           ' RückMeldung senden
           Dim loResponseBuffer As Byte() = Encoding.UTF8.GetBytes("ACK")
