@@ -110,9 +110,9 @@ Namespace Files.Posts
                 File.Delete(updatedest)
                 Dim reader As New BinaryReader(poContext.Request.InputStream)
                 Dim bytes As Byte() = reader.ReadBytes(CInt(poContext.Request.ContentLength64))
-                Dim fs As New FileStream(updatedest, FileMode.Create)
-                fs.Write(bytes, 0, bytes.Length)
-                fs.Close()
+                Using fs As New FileStream(updatedest, FileMode.Create)
+                    fs.Write(bytes, 0, bytes.Length)
+                End Using
 
                 moLogger.Debug("ServiceUpdate.zip in {0} abgelegt.", updatedir)
 
