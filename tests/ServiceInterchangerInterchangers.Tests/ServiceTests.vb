@@ -240,4 +240,16 @@ Public Class ServiceTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A file attached to an archive is stored under its own name, also with a plus sign in it.
+    ''' </summary>
+    <Fact>
+    Public Sub ArchiveFile_StoredUnderItsName()
+        Dim oArchiveID As Guid = Guid.NewGuid
+        Dim sFile As String = IO.Path.Combine(moFixture.Folder, "Bericht+Anlage.txt")
+        IO.File.WriteAllText(sFile, "Bericht")
+        Call New Files.Posts.UploadArchiveFile().SendRequest(sFile, oArchiveID)
+        Assert.Equal("Bericht", IO.File.ReadAllText(IO.Path.Combine(Interchanger.ArchivesFolder, oArchiveID.ToString, "customer", "Bericht+Anlage.txt")))
+    End Sub
+
 End Class

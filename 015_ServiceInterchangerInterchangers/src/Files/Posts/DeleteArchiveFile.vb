@@ -44,7 +44,7 @@ Namespace Files.Posts
         ThrowExceptionOnInvalidBaseChecks(poContext, loGUID, pdMaxRequestDuration)
         Dim loNVC As Specialized.NameValueCollection = HttpUtility.ParseQueryString(poContext.Request.Url.Query, Encoding.UTF8)
         Dim lsIDNucleus As String = HttpUtility.UrlDecode(loNVC("idassessment"))
-        Dim lsArchiveFilename As String = HttpUtility.UrlDecode(loNVC("filename"))
+        Dim lsArchiveFilename As String = loNVC("filename")
         Dim lsPartFolder As String = Path.Combine(ArchivesFolder, lsIDNucleus, If(loNVC("issystemfile") = Boolean.TrueString, "system", "customer"))
         Dim lsFQArchiveFileName As String = Path.Combine(lsPartFolder, lsArchiveFilename)
         If Not IsInsideFolder(ArchivesFolder, lsPartFolder) OrElse Not IsInsideFolder(lsPartFolder, lsFQArchiveFileName) Then

@@ -40,9 +40,9 @@ Namespace Files.Posts
       Try
         ThrowExceptionOnInvalidBaseChecks(poContext, loGUID, pdMaxRequestDuration)
         Dim loNVC As Specialized.NameValueCollection = HttpUtility.ParseQueryString(poContext.Request.Url.Query, Encoding.UTF8)
-        lsIDNucleus = HttpUtility.UrlDecode(loNVC("idassessment"))
+        lsIDNucleus = loNVC("idassessment")
 
-        Dim lsArchiveFilename As String = HttpUtility.UrlDecode(loNVC("filename"))
+        Dim lsArchiveFilename As String = loNVC("filename")
         ' Die Systemdateien eines Archivs (der Container der archivierten Prüfung) liegen unter "system".
         Dim lsPart As String = If(loNVC("issystemfile") = Boolean.TrueString, "system", "customer")
 
