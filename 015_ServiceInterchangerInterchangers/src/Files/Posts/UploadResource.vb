@@ -51,7 +51,7 @@ Namespace Files.Posts
         Dim lyData As Byte()
         Try
           lyData = New BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64))
-          Using loFS As New FileStream(lsFQResourceFilename, FileMode.OpenOrCreate, FileAccess.Write, FileShare.None)
+          Using loFS As New FileStream(lsFQResourceFilename, FileMode.Create, FileAccess.Write, FileShare.None)
             loFS.Write(lyData, 0, lyData.Length)
             moLogger.Debug("SendResponse.FILE WRITTEN: ResourceFile '{0}'", lsFQResourceFilename)
           End Using
