@@ -55,11 +55,10 @@ Namespace Files.Posts
         Directory.CreateDirectory(Path.Combine(ArchivesFolder, lsIDNucleus, "system"))
         Directory.CreateDirectory(Path.Combine(ArchivesFolder, lsIDNucleus, "customer"))
 
-        File.Delete(lsFQArchiveFileName)
-
         Dim lyData As Byte()
         Try
           lyData = New BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64))
+          File.Delete(lsFQArchiveFileName)
           Using loFS As New FileStream(lsFQArchiveFileName, FileMode.Create, FileAccess.Write, FileShare.None)
             loFS.Write(lyData, 0, lyData.Length)
             moLogger.Debug("SendResponse.FILE WRITTEN: ArchiveFile '{0}'", lsFQArchiveFileName)

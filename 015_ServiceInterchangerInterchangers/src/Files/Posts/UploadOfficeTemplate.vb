@@ -95,9 +95,9 @@ Public Class UploadOfficeTemplate
       sPlsTemplateFileName = GetTemplateFilePath(oUriQuery.Item("officetemplatefilename"))
 
       Try
-        File.Delete(sPlsTemplateFileName)
-
         Dim bBody() As Byte = New BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64))
+
+        File.Delete(sPlsTemplateFileName)
 
         Using file = New FileStream(sPlsTemplateFileName, FileMode.Create, FileAccess.Write, FileShare.None)
           file.Write(bBody, 0, bBody.Length)

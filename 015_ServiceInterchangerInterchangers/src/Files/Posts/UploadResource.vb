@@ -46,11 +46,10 @@ Namespace Files.Posts
           Throw New ArgumentException(String.Format("Ungültiger Dateiname '{0}'", lsResourceFilename))
         End If
 
-        File.Delete(lsFQResourceFilename)
-
         Dim lyData As Byte()
         Try
           lyData = New BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64))
+          File.Delete(lsFQResourceFilename)
           Using loFS As New FileStream(lsFQResourceFilename, FileMode.Create, FileAccess.Write, FileShare.None)
             loFS.Write(lyData, 0, lyData.Length)
             moLogger.Debug("SendResponse.FILE WRITTEN: ResourceFile '{0}'", lsFQResourceFilename)
@@ -116,10 +115,11 @@ Namespace Files.Posts
     Public Sub SendRequest(psFQUploadFile As String)
       Logging.TraceEnterMethods(Me)
       Try
-        Dim loWC As ExtendedWebClient = GetNewWebClient()
-        Dim lyFile() As Byte = IO.File.ReadAllBytes(psFQUploadFile)
-        Dim loUri As Uri = New Uri(GetURI().ToString() & "&resourcefilename=" & HttpUtility.UrlEncode(Path.GetFileName(psFQUploadFile), Encoding.UTF8))
-        loWC.UploadData(loUri, "POST", lyFile)
+        Using loWC As ExtendedWebClient = GetNewWebClient()
+          Dim lyFile() As Byte = IO.File.ReadAllBytes(psFQUploadFile)
+          Dim loUri As Uri = New Uri(GetURI().ToString() & "&resourcefilename=" & HttpUtility.UrlEncode(Path.GetFileName(psFQUploadFile), Encoding.UTF8))
+          loWC.UploadData(loUri, "POST", lyFile)
+        End Using
       Catch ex As WebException When ex.Status = WebExceptionStatus.ProtocolError
         Dim rsp As HttpWebResponse = CType(ex.Response, HttpWebResponse)
         Dim lsMsg As String = WebUtility.HtmlDecode(rsp.StatusDescription).Replace("<br>", vbCrLf)

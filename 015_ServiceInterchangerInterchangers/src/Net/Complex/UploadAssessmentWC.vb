@@ -88,11 +88,6 @@ Namespace Net.Complex
                 If Not IsInsideFolder(TempFolder, lsFQWorkingcopyFile) Then
                     Throw New Exception(String.Format("ERR_Ungültige Prüfungs-ID '{0}'", lsIdAssessment))
                 End If
-                ' FileMode.OpenOrCreate below does not truncate, so deleting first stops a shorter
-                ' upload from leaving bytes of an older file at its end. Deleting a file that does
-                ' not exist is not an error.
-                File.Delete(lsFQWorkingcopyFile)
-
                 ' --- get rawrequest and create file ---
                 Try
                     ' The whole body is buffered in memory. CInt overflows above Int32.MaxValue,
@@ -100,6 +95,10 @@ Namespace Net.Complex
                     ' error.
                     Dim lyBuffer As Byte() = New BinaryReader(poContext.Request.InputStream()).ReadBytes(CInt(poContext _
                             .Request.ContentLength64))
+                    ' FileMode.OpenOrCreate below does not truncate, so deleting first stops a shorter
+                    ' upload from leaving bytes of an older file at its end. The body is read before, so
+                    ' a failed upload keeps the old file. Deleting a file that does not exist is not an error.
+                    File.Delete(lsFQWorkingcopyFile)
                     ' FileShare.None makes a second concurrent upload of the same id fail with
                     ' IOException, which is then reported as "being uploaded by another user".
                     Using loStreamFile As New FileStream(lsFQWorkingcopyFile, FileMode.OpenOrCreate,
