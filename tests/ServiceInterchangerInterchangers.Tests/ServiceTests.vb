@@ -41,6 +41,16 @@ Public Class ServiceTests
         Assert.StartsWith("404 ERR_Unbekannte Aktion 'NoSuchAction'", RawGet("?action=NoSuchAction"))
     End Sub
 
+    ''' <summary>
+    ''' The page is sent as HTML, so that a browser (the connection test's) shows it.
+    ''' </summary>
+    <Fact>
+    Public Sub Website_IsSentAsHtml()
+        Dim oClient As New WebClient
+        oClient.DownloadString(moFixture.Prefix)
+        Assert.StartsWith("text/html", oClient.ResponseHeaders(HttpResponseHeader.ContentType))
+    End Sub
+
     <Fact>
     Public Sub GetServerDateTime_AnswersTheServersTime()
         Dim dServerTime As Date = CDate(New GetServerDateTime().SendRequest())

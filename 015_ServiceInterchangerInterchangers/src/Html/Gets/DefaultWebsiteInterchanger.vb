@@ -84,7 +84,7 @@ Namespace Html.Gets
             Try
                 Dim mbResponse() As Byte = System.Text.Encoding.UTF8.GetBytes(BuildWebsite)
                 With poContext.Response
-                    .ContentType = "application/octet-stream"
+                    .ContentType = "text/html; charset=utf-8"
                     .ContentLength64 = mbResponse.Length
                     .SendChunked = False
                     .StatusCode = 200
