@@ -264,7 +264,7 @@ Public MustInherit Class Interchanger
             Case TargetFolders.TemplatesFolder
                 lsTargetPath = TemplatesFolder
             Case TargetFolders.ResourcesFolder
-                lsTargetPath = AssessmentsFolder
+                lsTargetPath = ResourcesFolder
             Case TargetFolders.OfficeTemplatesFolder
                 lsTargetPath = OfficeTemplatesFolder
             Case TargetFolders.ArchivesFolder
