@@ -129,9 +129,9 @@ Public MustInherit Class BaseInstallDatasetFromAssessment
 			oC.LoadContainer(False, sWorkingCopyFileName, True, Nothing)
 			oC.BuildAssembly()
 
-			' createdate must use the same pattern that SendRequest writes. With no provider, both
-			' sides use the current culture's time separator.
-			InstallDataset(oC, oQueryString("actionsetname"), oQueryString("actionsetdescription"), oQueryString("classnodekey"), CBool(oQueryString("ignoreinvertvalueflag")), sFQDatasetFile, oAsr.Name, sNewActionsetId, CBool(oQueryString("isreplacement")), Date.ParseExact(oQueryString("createdate"), "dd.MM.yyyy HH:mm:ss", Nothing), oQueryString("createuser"), oQueryString("winuser"), oQueryString("source"), oQueryString("parentid"), CBool(oQueryString("repetitionanswersonly")))
+			' createdate must use the same pattern that SendRequest writes. Both sides use the
+			' invariant culture, so the time separator does not depend on the machine's culture.
+			InstallDataset(oC, oQueryString("actionsetname"), oQueryString("actionsetdescription"), oQueryString("classnodekey"), CBool(oQueryString("ignoreinvertvalueflag")), sFQDatasetFile, oAsr.Name, sNewActionsetId, CBool(oQueryString("isreplacement")), Date.ParseExact(oQueryString("createdate"), "dd.MM.yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), oQueryString("createuser"), oQueryString("winuser"), oQueryString("source"), oQueryString("parentid"), CBool(oQueryString("repetitionanswersonly")))
 
 			poContext.Response.StatusCode = HttpStatusCode.OK
 
@@ -252,7 +252,7 @@ Public MustInherit Class BaseInstallDatasetFromAssessment
 				"&classnodekey=" & HttpUtility.UrlEncode(poClassNodeKey.ToString(), System.Text.Encoding.UTF8) &
 				"&source=" & HttpUtility.UrlEncode(psSource, System.Text.Encoding.UTF8) &
 				"&isreplacement=" & HttpUtility.UrlEncode(pbIsReplacement.ToString(), System.Text.Encoding.UTF8) &
-				"&createdate=" & HttpUtility.UrlEncode(pdtCreateDate.ToString("dd.MM.yyyy HH:mm:ss"), System.Text.Encoding.UTF8) &
+				"&createdate=" & HttpUtility.UrlEncode(pdtCreateDate.ToString("dd.MM.yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), System.Text.Encoding.UTF8) &
 				"&createuser=" & HttpUtility.UrlEncode(psCreateUser, System.Text.Encoding.UTF8) &
 				"&ignoreinvertvalueflag=" & HttpUtility.UrlEncode(pbIgnoreInvertValueFlag.ToString(), System.Text.Encoding.UTF8) &
 				"&workingcopyfilename=" & HttpUtility.UrlEncode(psWorkingCopyFileName, System.Text.Encoding.UTF8) &

@@ -140,7 +140,7 @@ Namespace Net.Complex
 					.Targetflag = loQuery("targetflag"),
 					.ElementCount = CInt(loQuery("valuecount")),
 					.ModifyDate = Date.Now,
-					.CreateDate = If(lbIsReplacement, Date.ParseExact(loQuery("createdate"), "dd.MM.yyyy HH:mm:ss", Nothing), .ModifyDate),
+					.CreateDate = If(lbIsReplacement, Date.ParseExact(loQuery("createdate"), "dd.MM.yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), .ModifyDate),
 					.ModifiedBy = lsWinUser,
 					.CreatedBy = If(lbIsReplacement, loQuery("createuser"), .ModifiedBy),
 					.Datasource = loQuery("source"),
@@ -214,7 +214,7 @@ Namespace Net.Complex
 										"&valuecount=" + HttpUtility.UrlEncode(piValueCount.ToString, sEncoding) +
 										"&isreplacement=" + HttpUtility.UrlEncode(pbIsReplacement.ToString, sEncoding) +
 										"&replacedid=" + HttpUtility.UrlEncode(poDatasetToReplaceID.ToString, sEncoding) +
-										"&createdate=" + HttpUtility.UrlEncode(pdtCreateDate.ToString("dd.MM.yyyy HH:mm:ss"), sEncoding) +
+										"&createdate=" + HttpUtility.UrlEncode(pdtCreateDate.ToString("dd.MM.yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), sEncoding) +
 										"&createuser=" + HttpUtility.UrlEncode(psCreateUser, sEncoding) +
 										"&targetflag=" + HttpUtility.UrlEncode(psTargetFlag, sEncoding) +
 										"&parentid=" + HttpUtility.UrlEncode(poParentId.ToString, sEncoding) +

@@ -128,7 +128,7 @@ Namespace Net.Complex
 
                 With loTemplateRecord
                     .ID = loTemplateID
-                    .CreateDate = Date.ParseExact(loParameters("createdate"), "dd.MM.yyyy HH:mm:ss", Nothing)
+                    .CreateDate = Date.ParseExact(loParameters("createdate"), "dd.MM.yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
                     .ModifyDate = Date.Now
                 End With
 
@@ -194,7 +194,7 @@ Namespace Net.Complex
                 ' Only the file name is sent, not its local path. The create date goes in the
                 ' fixed pattern "dd.MM.yyyy HH:mm:ss", and the replacement flag as "True" or
                 ' "False".
-                Dim loUri = New Uri(GetURI.ToString & ("&lockowner=" & HttpUtility.UrlEncode(poLockOwner.ToString, Encoding.UTF8) & "&filename=" & HttpUtility.UrlEncode(Path.GetFileName(psFilenameToInstall), Encoding.UTF8) & "&createdate=" & HttpUtility.UrlEncode(pdtCreateDate.ToString("dd.MM.yyyy HH:mm:ss"), Encoding.UTF8) & "&isreplacement=" & HttpUtility.UrlEncode(pbIsReplacement.ToString, Encoding.UTF8) & "&templateid=" & HttpUtility.UrlEncode(poTemplateId.ToString, Encoding.UTF8)))
+                Dim loUri = New Uri(GetURI.ToString & ("&lockowner=" & HttpUtility.UrlEncode(poLockOwner.ToString, Encoding.UTF8) & "&filename=" & HttpUtility.UrlEncode(Path.GetFileName(psFilenameToInstall), Encoding.UTF8) & "&createdate=" & HttpUtility.UrlEncode(pdtCreateDate.ToString("dd.MM.yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), Encoding.UTF8) & "&isreplacement=" & HttpUtility.UrlEncode(pbIsReplacement.ToString, Encoding.UTF8) & "&templateid=" & HttpUtility.UrlEncode(poTemplateId.ToString, Encoding.UTF8)))
                 loClient.UploadData(loUri, "POST", lbyFileBuffer)
 
             Catch ex As WebException When ex.Status = WebExceptionStatus.ProtocolError
