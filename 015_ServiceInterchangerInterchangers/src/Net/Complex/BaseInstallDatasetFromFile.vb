@@ -222,14 +222,15 @@ Namespace Net.Complex
 
 				loWebClient.UploadData(loURI, "POST", lbyDataSet)
 			Catch ex As System.Net.WebException When ex.Status = System.Net.WebExceptionStatus.ProtocolError
-				Dim loHttpResponse = CType(ex.Response, System.Net.HttpWebResponse)
-				Dim lsReturnData As String = System.Net.WebUtility.HtmlDecode(loHttpResponse.StatusDescription).Replace("<br>", vbCrLf)
-				' A "_" as fourth character marks a three-letter prefix: "ERR_Locked" becomes
-				' "Locked", but "INF_" messages keep theirs. Without a prefix the status is
-				' appended, e.g. "Failed (status=NotFound)".
-				Throw New Exception(IIf(Mid(lsReturnData, 4, 1) = "_",
-									IIf(Left(lsReturnData, 3).ToUpper <> "INF", Mid(lsReturnData, 5), lsReturnData),
-									lsReturnData + String.Format(" (status={0})", loHttpResponse.StatusCode.ToString)).ToString, ex)
+				Using loHttpResponse = CType(ex.Response, System.Net.HttpWebResponse)
+					Dim lsReturnData As String = System.Net.WebUtility.HtmlDecode(loHttpResponse.StatusDescription).Replace("<br>", vbCrLf)
+					' A "_" as fourth character marks a three-letter prefix: "ERR_Locked" becomes
+					' "Locked", but "INF_" messages keep theirs. Without a prefix the status is
+					' appended, e.g. "Failed (status=NotFound)".
+					Throw New Exception(IIf(Mid(lsReturnData, 4, 1) = "_",
+										IIf(Left(lsReturnData, 3).ToUpper <> "INF", Mid(lsReturnData, 5), lsReturnData),
+										lsReturnData + String.Format(" (status={0})", loHttpResponse.StatusCode.ToString)).ToString, ex)
+				End Using
 			Finally
 				Logging.TraceLeaveMethods(Me, "")
 			End Try
