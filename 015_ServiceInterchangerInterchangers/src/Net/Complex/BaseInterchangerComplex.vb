@@ -513,12 +513,12 @@ Public MustInherit Class BaseInterchangerComplex
                                 loTmp.GetDisplayableName & """;" & _
                          """"
 
-                ' With an empty psWinUser the current note text and the item's own modifier and
-                ' time are written. Otherwise the note column is GELÖSCHT, and psWinUser with the
-                ' current time is recorded.
+                ' With an empty psWinUser the current note text (GELÖSCHT when the item has no
+                ' note) and the item's own modifier and time are written. Otherwise the note
+                ' column is GELÖSCHT, and psWinUser with the current time is recorded.
                 If psWinUser = "" Then
                     loSB.AppendLine(lsLine &
-                                    Replace(loTmp.Note.Text, """", "'") & """;" & _
+                                    If(loTmp.Note Is Nothing, "GELÖSCHT", Replace(loTmp.Note.Text, """", "'")) & """;" & _
                                     """" & loTmp.NoteModifyWinLogin & """;" & _
                                     """" & loTmp.NoteModifyDateTime.ToString("yyyy.MM.dd HH:mm:ss") & """")
                 Else
@@ -648,9 +648,13 @@ Public MustInherit Class BaseInterchangerComplex
                             lsTmpString &= Replace(DirectCast(loAdaption, AuditData.DatastoreItems.Adaptions.PargraphAdaption).Text,
                                                    """", "'")
                         ElseIf loAdaption.GetType().Equals(GetType(AuditData.DatastoreItems.Adaptions.TableAdaption)) Then
+                            If lsTmpString <> "" Then lsTmpString &= ", "
+                            lsTmpString &= "Tabelle"
                         ElseIf loAdaption.GetType().Equals(GetType(AuditData.DatastoreItems.Adaptions.ChartAdaption)) Then
+                            If lsTmpString <> "" Then lsTmpString &= ", "
                             lsTmpString &= "Diagramm"
                         ElseIf loAdaption.GetType().Equals(GetType(AuditData.DatastoreItems.Adaptions.PictureAdaption)) Then
+                            If lsTmpString <> "" Then lsTmpString &= ", "
                             lsTmpString &= "Bild"
                         End If
                     Next
