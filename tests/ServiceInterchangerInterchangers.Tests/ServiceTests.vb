@@ -262,4 +262,25 @@ Public Class ServiceTests
         Assert.Equal("Bericht", IO.File.ReadAllText(IO.Path.Combine(Interchanger.ArchivesFolder, oArchiveID.ToString, "customer", "Bericht+Anlage.txt")))
     End Sub
 
+    ''' <summary>
+    ''' A dataset whose file is already gone, locked by another user: the uninstall is refused and
+    ''' the record stays.
+    ''' </summary>
+    <Fact>
+    Public Sub Dataset_WithoutFileLockedByOtherIsNotUninstalled()
+        Dim sName As String = "Notizen " & Guid.NewGuid.ToString("N")
+        Dim sFile As String = IO.Path.Combine(moFixture.Folder, "ohne_datei.aenotes")
+        Using oWriter As New IO.StreamWriter(sFile)
+            Call New Xml.Serialization.XmlSerializer(GetType(AuditData.Merge.Series.NotesSeries)).Serialize(oWriter, New AuditData.Merge.Series.NotesSeries With {.Name = sName})
+        End Using
+        Call New InstallNoteSetFromFile().SendRequest(Guid.NewGuid, sFile, sName, "", "", "Datei", 0, False, Guid.Empty, Date.Now, "", Guid.Empty, False)
+        Dim oDataset As DatasetsRecord = New DAOReadAllDatasets().SendRequest().Single(Function(d) d.Name = sName)
+        IO.File.Delete(IO.Path.Combine(Interchanger.DatasetsFolder, oDataset.ID.ToString & ".aenotes"))
+        Call New CreateLocks().SendRequest(New UninstallNoteSetFile().GetLockChain(Guid.NewGuid, "OTHER", 60, oDataset.ID))
+
+        Dim oRefused = Assert.ThrowsAny(Of Exception)(Sub() Call New UninstallNoteSetFile().SendRequest(Guid.NewGuid, oDataset.ID))
+        Assert.Contains("nicht vom Ausführenden für die Bearbeitung gesperrt", oRefused.Message)
+        Assert.Contains(New DAOReadAllDatasets().SendRequest(), Function(d) d.ID = oDataset.ID)
+    End Sub
+
 End Class

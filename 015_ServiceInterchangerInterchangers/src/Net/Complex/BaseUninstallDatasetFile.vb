@@ -75,16 +75,15 @@ Namespace Net.Complex
                 Dim oRecord As DatasetsRecord = SelectDatasetRecord(sDSID)
                 If oRecord IsNot Nothing Then
                     Try
+                        'Lock überprüfen
+                        Dim sWinUser As String = HttpUtility.UrlDecode(Params("winuser"))
+                        Dim sUser As UsersRecord = SelectUserRecord(sWinUser)
+                        Dim sUserName As String = sUser.Name
+                        Dim sLockOwner As String = HttpUtility.UrlDecode(Params("lockowner"))
+                        ThrowExceptionOnMissingLocks(GetLockChain(Guid.Parse(sLockOwner), sWinUser, 0, Guid.Parse(sDSID)))
+
                         'Datei löschen
                         If File.Exists(sFilePath) Then
-
-                            'Lock überprüfen
-                            Dim sWinUser As String = HttpUtility.UrlDecode(Params("winuser"))
-                            Dim sUser As UsersRecord = SelectUserRecord(sWinUser)
-                            Dim sUserName As String = sUser.Name
-                            Dim sLockOwner As String = HttpUtility.UrlDecode(Params("lockowner"))
-                            ThrowExceptionOnMissingLocks(GetLockChain(Guid.Parse(sLockOwner), sWinUser, 0, Guid.Parse(sDSID)))
-
                             File.Delete(sFilePath)
                         End If
 

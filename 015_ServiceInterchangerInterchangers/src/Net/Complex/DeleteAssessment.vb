@@ -68,7 +68,7 @@ Namespace Net.Complex
         ''' Deletes the assessment file and the assessment record with its user, user group and
         ''' external reference rows, as UninstallTemplateContainer does for templates: without a
         ''' record there is nothing to delete and the answer is still 200, and the locks are checked
-        ''' only while the file exists.
+        ''' also when the file is already gone.
         ''' </summary>
         Public Overrides Sub SendResponse(ByVal poContext As HttpListenerContext, ByVal pdMaxRequestDuration As Double)
             Dim loswAction As Stopwatch = Nothing
@@ -86,11 +86,11 @@ Namespace Net.Complex
                 Dim loAssessmentRecord = SelectAssessmentRecord(Guid.Parse(lsAssessmentID))
                 If Not loAssessmentRecord Is Nothing Then
                     Try
-                        If IO.File.Exists(lsFQAssessmentFile) Then
-                            Dim lsWinUser As String = HttpUtility.UrlDecode(loParameters("winuser"))
-                            Dim lsLockOwner As String = HttpUtility.UrlDecode(loParameters("lockowner"))
-                            ThrowExceptionOnMissingLocks(GetLockChain(Guid.Parse(lsLockOwner), lsWinUser, 0.0, Guid.Parse(lsAssessmentID)))
+                        Dim lsWinUser As String = HttpUtility.UrlDecode(loParameters("winuser"))
+                        Dim lsLockOwner As String = HttpUtility.UrlDecode(loParameters("lockowner"))
+                        ThrowExceptionOnMissingLocks(GetLockChain(Guid.Parse(lsLockOwner), lsWinUser, 0.0, Guid.Parse(lsAssessmentID)))
 
+                        If IO.File.Exists(lsFQAssessmentFile) Then
                             IO.File.Delete(lsFQAssessmentFile)
                         End If
 

@@ -107,16 +107,15 @@ Namespace Net.Complex
 
                     Try
 
-                        ' Locks are checked only when the file exists; if the file is already
-                        ' gone, the record is deleted without a lock check. The file is deleted
-                        ' first, so if that fails the record remains and the uninstall can be
-                        ' repeated.
-                        If File.Exists(lsFQTemplateFile) Then
-                            Dim lsWinUser As String = HttpUtility.UrlDecode(loParameters("winuser"))
-                            Dim lsLockOwner As String = HttpUtility.UrlDecode(loParameters("lockowner"))
-                            Dim loLockChain As ICLockChain = GetLockChain(Guid.Parse(lsLockOwner), lsWinUser, 0.0, Guid.Parse(lsTemplateID))
-                            ThrowExceptionOnMissingLocks(loLockChain)
+                        ' Locks are checked also when the file is already gone. The file is
+                        ' deleted first, so if that fails the record remains and the uninstall
+                        ' can be repeated.
+                        Dim lsWinUser As String = HttpUtility.UrlDecode(loParameters("winuser"))
+                        Dim lsLockOwner As String = HttpUtility.UrlDecode(loParameters("lockowner"))
+                        Dim loLockChain As ICLockChain = GetLockChain(Guid.Parse(lsLockOwner), lsWinUser, 0.0, Guid.Parse(lsTemplateID))
+                        ThrowExceptionOnMissingLocks(loLockChain)
 
+                        If File.Exists(lsFQTemplateFile) Then
                             'Delete Template File
                             File.Delete(lsFQTemplateFile)
                         End If
