@@ -248,11 +248,12 @@ Namespace Net.Complex
                 loToReturn = StringToObject(Encoding.UTF8.GetString(lByResponse), GetType(AuditDAO.Records.AssessmentsRecord), DeSerializationType.XML)
             Catch ex As WebException When ex.Status = WebExceptionStatus.ProtocolError
                 'protocol without connection in error case
-                Dim loResponse As HttpWebResponse = CType(ex.Response, HttpWebResponse)
-                Dim lsStatusDescription As String = WebUtility.HtmlDecode(loResponse.StatusDescription).Replace("<br>", vbNewLine)
-                ' Coded non-INF server messages lose their code, and INF ones keep it. Uncoded
-                ' ones get the status appended.
-                Throw New Exception(IIf(Mid(lsStatusDescription, 4, 1) = "_", IIf(Left(lsStatusDescription, 3).ToUpper <> "INF", Mid(lsStatusDescription, 5), lsStatusDescription), lsStatusDescription & String.Format(" (status={0})", loResponse.StatusCode.ToString)).ToString, ex)
+                Using loResponse As HttpWebResponse = CType(ex.Response, HttpWebResponse)
+                    Dim lsStatusDescription As String = WebUtility.HtmlDecode(loResponse.StatusDescription).Replace("<br>", vbNewLine)
+                    ' Coded non-INF server messages lose their code, and INF ones keep it. Uncoded
+                    ' ones get the status appended.
+                    Throw New Exception(IIf(Mid(lsStatusDescription, 4, 1) = "_", IIf(Left(lsStatusDescription, 3).ToUpper <> "INF", Mid(lsStatusDescription, 5), lsStatusDescription), lsStatusDescription & String.Format(" (status={0})", loResponse.StatusCode.ToString)).ToString, ex)
+                End Using
 
             Finally
                 Logging.TraceLeaveMethods(Me, "")
