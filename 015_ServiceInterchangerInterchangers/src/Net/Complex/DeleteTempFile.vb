@@ -71,7 +71,7 @@ Namespace Net.Complex
 
         Dim loQueryString = Web.HttpUtility.ParseQueryString(poContext.Request.Url.Query, Encoding.UTF8)
 
-        Dim lsTmpFileName As String = IO.Path.Combine(Interchanger.TempFolder, Web.HttpUtility.UrlDecode(loQueryString("tmpfilename")))
+        Dim lsTmpFileName As String = IO.Path.Combine(Interchanger.TempFolder, loQueryString("tmpfilename"))
 
         ' Path.Combine returns a rooted second argument unchanged, and ".." segments are only
         ' resolved by GetFullPath. So the combined name is checked after resolution.
