@@ -283,4 +283,19 @@ Public Class ServiceTests
         Assert.Contains(New DAOReadAllDatasets().SendRequest(), Function(d) d.ID = oDataset.ID)
     End Sub
 
+    ''' <summary>
+    ''' An archive with customer files only: its names come after the "|" that parts system from
+    ''' customer names.
+    ''' </summary>
+    <Fact>
+    Public Sub ArchiveFilenames_CustomerFilesOnlyFollowTheSeparator()
+        Dim oArchiveID As Guid = Guid.NewGuid
+        Dim sArchive As String = IO.Path.Combine(Interchanger.ArchivesFolder, oArchiveID.ToString)
+        IO.Directory.CreateDirectory(IO.Path.Combine(sArchive, "system"))
+        IO.Directory.CreateDirectory(IO.Path.Combine(sArchive, "customer"))
+        IO.File.WriteAllText(IO.Path.Combine(sArchive, "customer", "bericht.pdf"), "Bericht")
+
+        Assert.Equal("|bericht.pdf", New GetAdditionalArchiveFilenames().SendRequest(oArchiveID))
+    End Sub
+
 End Class

@@ -83,7 +83,7 @@ Namespace Net.Complex
                     sReturnFiles &= IO.Path.GetFileName(sFile)
                     bIsFirst = False
                 Next
-                If sReturnFiles.Length > 0 And sCustomerFiles.Count > 0 Then sReturnFiles &= "|"
+                If sCustomerFiles.Count > 0 Then sReturnFiles &= "|"
                 bIsFirst = True
                 For Each sFile As String In sCustomerFiles
                     If Not bIsFirst Then sReturnFiles &= ";"
