@@ -126,9 +126,12 @@ Namespace Net.Complex
         Dim loTemplateRecord As TemplatesRecord = Nothing
 
         ' The zip is closed right after the record is read, before the response is written.
-        Dim loZipFile As BaseZipFile = Open(lsSourceAssessmentFilePath, "")
-        loTemplateRecord = SelectTemplateRecordFromZipFile(loZipFile)
-        loZipFile.Close()
+        Dim loZipFile As BaseZipFile = Open(lsTmpFilePath, "")
+        Try
+          loTemplateRecord = SelectTemplateRecordFromZipFile(loZipFile)
+        Finally
+          loZipFile.Close()
+        End Try
         loZipFile = Nothing
 
         ' The XML is deserialized into TemplatesRecord by SendRequest, so the type and

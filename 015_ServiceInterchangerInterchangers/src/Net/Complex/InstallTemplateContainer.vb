@@ -120,8 +120,12 @@ Namespace Net.Complex
                 moLogger.Debug("SendResponse.FILE WRITTEN: Template '{0}' to '{1}'", loParameters("filename"), lsFQUploadFile)
 
                 Dim loZipFile As AEZip.BaseZipFile = AuditHandler.ContainerStructure.Open(lsFQUploadFile, "")
-                Dim loTemplateRecord As AuditDAO.Records.TemplatesRecord = SelectTemplateRecordFromZipFile(loZipFile)
-                loZipFile.Close()
+                Dim loTemplateRecord As AuditDAO.Records.TemplatesRecord = Nothing
+                Try
+                    loTemplateRecord = SelectTemplateRecordFromZipFile(loZipFile)
+                Finally
+                    loZipFile.Close()
+                End Try
                 If loTemplateRecord Is Nothing Then
                     Throw New Exception(String.Format("ERR_Die Datei '{0}' enthält keine Vorlageninformationen", loParameters("filename")))
                 End If
