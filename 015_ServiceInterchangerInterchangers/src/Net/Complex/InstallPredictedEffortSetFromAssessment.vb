@@ -58,7 +58,7 @@ Namespace Net.Complex
                         .ID = poNewActionsetId,
                         .Name = psName,
                         .Targetflag = "",
-                        .ElementCount = IIf(oSeries.Actions Is Nothing, 0, oSeries.Actions.Count),
+                        .ElementCount = If(oSeries.Actions Is Nothing, 0, oSeries.Actions.Count),
                         .Description = psDescription,
                         .ModifyDate = DateTime.Now
                     }
