@@ -176,6 +176,23 @@ Public Class ServiceTests
     End Sub
 
     ''' <summary>
+    ''' A container that holds no last sync result, as an assessment that was never synced, replaces
+    ''' the assessment on sync (under the assessment's locks); the old file goes to the backups.
+    ''' </summary>
+    <Fact>
+    Public Sub Assessment_ReplacedOnSyncByContainerWithoutSyncResult()
+        Dim oOwner As Guid = Guid.NewGuid
+        Dim oAssessment As AssessmentsRecord = NewAssessment(oOwner, New SubjectsRecord With {.ID = Guid.NewGuid, .Name = "Firma " & Guid.NewGuid.ToString("N")})
+        Dim oReplace As New ReplaceAssessmentContainerSync
+        Call New CreateLocks().SendRequest(oReplace.GetLockChain(oOwner, ServiceFixture.WinUser, 60, oAssessment.ID))
+        Dim sReplacement As String = IO.Path.Combine(moFixture.Folder, "ersatz.aec")
+        IO.File.Copy(IO.Path.Combine(Interchanger.AssessmentsFolder, oAssessment.ID.ToString & ".aec"), sReplacement, True)
+
+        oReplace.SendRequest(oOwner, sReplacement, oAssessment.ID)
+        Assert.Single(IO.Directory.GetFiles(Interchanger.BackupsFolder, oAssessment.ID.ToString & "_ReplacedAssessment_*.aeb"))
+    End Sub
+
+    ''' <summary>
     ''' The service's licence checks: the logon compares the client's bindings with the database's
     ''' (empty here, the test data hold no licence row), and a new service licence file that cannot
     ''' be verified is refused and not put beside the service.

@@ -163,12 +163,14 @@ Namespace Net.Complex
                     .ModifyDate = DateTime.Now
                     .ModifiedBy = lsWinUser
                     .ModifiedBySync = True
-                    .SyncChangesTotal += loReplacementContainer.MetaData.LastSyncResult.SyncAdaptionFlags.Count _
-                                        + loReplacementContainer.MetaData.LastSyncResult.SyncAdaptionNodes.Count _
-                                        + loReplacementContainer.MetaData.LastSyncResult.SyncExternalReferences.Count _
-                                        + loReplacementContainer.MetaData.LastSyncResult.SyncNotes.Count _
-                                        + loReplacementContainer.MetaData.LastSyncResult.SyncTimeEntries.Count _
-                                        + loReplacementContainer.MetaData.LastSyncResult.SyncValues.Count
+                    If Not loReplacementContainer.MetaData.LastSyncResult Is Nothing Then
+                        .SyncChangesTotal += loReplacementContainer.MetaData.LastSyncResult.SyncAdaptionFlags.Count _
+                                            + loReplacementContainer.MetaData.LastSyncResult.SyncAdaptionNodes.Count _
+                                            + loReplacementContainer.MetaData.LastSyncResult.SyncExternalReferences.Count _
+                                            + loReplacementContainer.MetaData.LastSyncResult.SyncNotes.Count _
+                                            + loReplacementContainer.MetaData.LastSyncResult.SyncTimeEntries.Count _
+                                            + loReplacementContainer.MetaData.LastSyncResult.SyncValues.Count
+                    End If
                 End With
                 UpdateAssessmentRecord(loAssessment)
                 moLogger.Debug("ReplaceAssessmentContainerSync.After: UpdateAssessmentRecord")
@@ -242,7 +244,7 @@ Namespace Net.Complex
                 moLogger.Info("Step 11")
                 'Wenn bis hierhin kein Fehler, Ersetzt die alte Datei
                 Dim lsFQBackupFilename As String = ""
-                lsFQBackupFilename = Path.Combine(Interchanger.BackupsFolder, lsAssessmentID & "_ReplacedAssessment_" & Format(Date.Now, "yyyyMMddhhmmss") & ".aeb")
+                lsFQBackupFilename = Path.Combine(Interchanger.BackupsFolder, lsAssessmentID & "_ReplacedAssessment_" & Format(Date.Now, "yyyyMMddHHmmss") & ".aeb")
                 If File.Exists(lsFQAssessmentFilename) Then
                     File.Move(lsFQAssessmentFilename, lsFQBackupFilename)
                 End If

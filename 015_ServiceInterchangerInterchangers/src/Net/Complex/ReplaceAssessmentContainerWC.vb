@@ -94,7 +94,7 @@ Namespace Net.Complex
                     UpdateAssessmentFromContainer(oAssessmentsRecord, sAssessmentId, oContainer)
                     oContainer = Nothing
 
-                    Dim sFQBackupFile As String = Path.Combine(Interchanger.BackupsFolder, sAssessmentId & "_ReplacedAssessment_" & Format(Date.Now, "yyyyMMddhhmmss") & ".aeb")
+                    Dim sFQBackupFile As String = Path.Combine(Interchanger.BackupsFolder, sAssessmentId & "_ReplacedAssessment_" & Format(Date.Now, "yyyyMMddHHmmss") & ".aeb")
                     File.Move(sFQAssessmentFile, sFQBackupFile)
                     File.Copy(sWorkingCopyFile, sFQAssessmentFile, True)
                     moLogger.Info("SendResponse: ASSESSMENT '{0}' REPLACED (backup '{1}')", oAssessmentsRecord.Name, sFQBackupFile)
