@@ -26,24 +26,32 @@ Namespace Net.Complex
 
             Dim loStream As Stream = loRequest.GetRequestStream()
 
-            loStream.Write(lbyPostBuffer, 0, lbyPostBuffer.Length)
-            loStream.Close()
+            Try
+                loStream.Write(lbyPostBuffer, 0, lbyPostBuffer.Length)
+            Finally
+                loStream.Close()
+            End Try
 
             Dim loResponse As HttpWebResponse = CType(loRequest.GetResponse(), HttpWebResponse)
 
-            loStream = loResponse.GetResponseStream()
+            Try
+                loStream = loResponse.GetResponseStream()
 
-            Dim loReader As New StreamReader(loStream)
-            Dim lsTemp As String = loReader.ReadToEnd()
+                Dim loReader As New StreamReader(loStream)
+                Try
+                    Dim lsTemp As String = loReader.ReadToEnd()
 
-            loReader.Dispose()
-            loReader.Close()
-            loStream.Dispose()
-            loStream.Close()
-            loResponse.Dispose()
-            loResponse.Close()
-
-            lsResult = lsTemp
+                    lsResult = lsTemp
+                Finally
+                    loReader.Dispose()
+                    loReader.Close()
+                    loStream.Dispose()
+                    loStream.Close()
+                End Try
+            Finally
+                loResponse.Dispose()
+                loResponse.Close()
+            End Try
 
             Return lsResult
         End Function
