@@ -19,8 +19,8 @@ Namespace Net
                 If XMLCache.ContainsKey(key) = False Then
                     XMLCache.Add(key, New XmlSerializer(type, New Type() {}))
                 End If
+                Return XMLCache.Item(key)
             End SyncLock
-            Return XMLCache.Item(key)
         End Function
 
         Protected Enum DeSerializationType
@@ -64,8 +64,8 @@ Namespace Net
                 Using sr As New StringReader(psSerializedObject)
                     miRet = miSerializer.Deserialize(XmlReader.Create(sr, New XmlReaderSettings() With {.IgnoreWhitespace = False}))
                 End Using
-                Logging.TraceLeaveMethods(Me)
             End If
+            Logging.TraceLeaveMethods(Me)
 
             Return miRet
 
