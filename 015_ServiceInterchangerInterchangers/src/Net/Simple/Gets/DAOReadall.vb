@@ -413,6 +413,7 @@ Namespace Net.Simple.Gets
 
         Public Overrides ReadOnly Property ActionKey As String
             Get
+                ' The key that the manager sends for this read; it is part of the wire protocol.
                 Return "DAOCreateDocumenttemplateRecord"
             End Get
         End Property
@@ -666,9 +667,10 @@ Namespace Net.Simple.Gets
             Logging.TraceEnterMethods(Me)
             Dim loUserhandler As New MSSQLDataHandler(Of UsersRecord)(Interchanger.MSSQLConnectionString)
             loUserhandler.BeginTransaction()
-            Dim loUsers As List(Of UsersRecord) = loUserhandler.SelectObjects(Nothing)
+            Dim loUsers As List(Of UsersRecord) = Nothing
 
             Try
+                loUsers = loUserhandler.SelectObjects(Nothing)
                 ' Committed straight after the select. The decoding loop below works only on the
                 ' loaded objects.
                 loUserhandler.CommitTransaction()
