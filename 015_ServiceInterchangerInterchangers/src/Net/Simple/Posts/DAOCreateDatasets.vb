@@ -742,7 +742,7 @@ Namespace Net.Simple.Posts
             loRecList.Add(loRecord)
             moLogger.Debug("buildUserRecords: {0}-{1}", loRecord.Name, loRecord.Active.ToString)
           Else
-            If .WinLogin.ToUpper = psWinLogin.ToUpper Then
+            If Not String.IsNullOrWhiteSpace(psWinLogin) AndAlso .WinLogin.ToUpper = psWinLogin.ToUpper Then
               loRecList.Add(loRecord)
               Exit For
             ElseIf String.IsNullOrWhiteSpace(psWinLogin) AndAlso pbIsActive = False Then
