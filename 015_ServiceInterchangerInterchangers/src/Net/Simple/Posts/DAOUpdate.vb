@@ -76,9 +76,8 @@ Namespace Net.Simple.Posts
                     Dim lsName As String = ""
                     For Each loRec In loRecords
                         If lsName <> "" Then lsName &= ", "
-                        ' A record whose Name field is Nothing throws here, before the transaction
-                        ' is opened.
-                        lsName &= loRec.GetType.GetField("Name").GetValue(loRec).ToString
+                        ' A record whose Name field is Nothing contributes an empty name.
+                        lsName &= Convert.ToString(loRec.GetType.GetField("Name").GetValue(loRec))
                     Next
                     NLog.ScopeContext.PushProperty(Of String)("Name", lsName)
                 End If
@@ -156,7 +155,7 @@ Namespace Net.Simple.Posts
                 Dim loWebClient As ExtendedWebClient = GetNewWebClient()
                 Dim loUploadUri As New Uri(GetURI.ToString)
                 Dim lnBytesSent As Byte() = System.Text.Encoding.UTF8.GetBytes(ObjectToString(poRecords, InterchangerNET.DeSerializationType.XML))
-                loWebClient.UploadData(loUploadUri, "POST", lnBytesSent)
+                lsResponse = System.Text.Encoding.UTF8.GetString(loWebClient.UploadData(loUploadUri, "POST", lnBytesSent))
 
             Catch e As WebException When e.Status = WebExceptionStatus.ProtocolError
                 Dim loWebResponse As HttpWebResponse = e.Response
