@@ -56,7 +56,14 @@ Namespace Net.Simple.Posts
                 miCol = HttpUtility.ParseQueryString(poContext.Request.Url.Query, System.Text.Encoding.UTF8)
 
                 Dim mbBytes() As Byte
-                mbBytes = New System.IO.BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64))
+                If poContext.Request.ContentLength64 >= 0 Then
+                    mbBytes = New System.IO.BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64))
+                Else
+                    Using msBody As New System.IO.MemoryStream
+                        poContext.Request.InputStream.CopyTo(msBody)
+                        mbBytes = msBody.ToArray
+                    End Using
+                End If
                 'Der Stream liegt byteweise im Array, umgewandelt wird mit Default-Encoding => damit ein korrektes Umwandeln stattfindet, muss der SendStream mit dem Encoding arbeiten das auch beim Einlesen verwendet wird => siehe oben
                 Dim mSerializedObject As String
                 mSerializedObject = System.Text.Encoding.UTF8.GetString(mbBytes)
@@ -113,6 +120,7 @@ Namespace Net.Simple.Posts
                                 ' with name "abc" gives "INF_Benutzername 'abc' bereits vergeben".
                                 .StatusDescription = EncodeHTML(String.Format("INF_{0} bereits vergeben", String.Format(sRecordType, msItemName)))
                             Else
+                                sRecordType = sRecordType.Replace(" '{0}'", "")
                                 moLogger.Info("SendResponse: INF_{0} schon vergeben", sRecordType)
                                 .StatusDescription = EncodeHTML(String.Format("INF_{0} schon vergeben", sRecordType))
                             End If
