@@ -116,6 +116,24 @@ Public Class ServiceTests
     End Sub
 
     ''' <summary>
+    ''' A lock held under a login that no user row carries (its user deleted or renamed) refuses
+    ''' another owner with that login.
+    ''' </summary>
+    <Fact>
+    Public Sub Locks_HeldByLoginWithoutUserRefuseAnotherWithTheLogin()
+        Dim oSubject As New SubjectsRecord With {.ID = Guid.NewGuid, .Name = "Gesperrt " & Guid.NewGuid.ToString("N")}
+        Call New DAOCreateSubjects().SendRequest({oSubject})
+        Dim oChainA As New ICLockChain(Guid.NewGuid)
+        oChainA.Locks.Add(New ICSubjectRecordLock(oChainA.OwnerID, oSubject.ID, 1, 60, "GELOESCHT"))
+        Call New CreateLocks().SendRequest(oChainA)
+        Dim oChainB As New ICLockChain(Guid.NewGuid)
+        oChainB.Locks.Add(New ICSubjectRecordLock(oChainB.OwnerID, oSubject.ID, 1, 60, ServiceFixture.WinUser))
+
+        Dim oRefused = Assert.ThrowsAny(Of Exception)(Sub() Call New CreateLocks().SendRequest(oChainB))
+        Assert.Equal("INF_Das Element wird gerade von 'GELOESCHT' bearbeitet.", oRefused.Message)
+    End Sub
+
+    ''' <summary>
     ''' A template installed from its container file and an assessment of oSubject created from it
     ''' (under the template's locks).
     ''' </summary>

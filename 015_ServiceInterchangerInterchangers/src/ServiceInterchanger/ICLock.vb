@@ -235,7 +235,9 @@ Namespace Global.ServiceInterchanger
       Else
         ' Another owner holds the target, so the caller gets the holder's display name. It is
         ' looked up from LockUser, the Windows login stored with the record.
-        Dim lsLockBesitzer As String = Me.SelectUserRecord(psMSSQLConnectionString, roLock.LockUser).Name
+        Dim roBesitzer As auditDAO.Records.UsersRecord = Me.SelectUserRecord(psMSSQLConnectionString, roLock.LockUser)
+        Dim lsLockBesitzer As String = roLock.LockUser
+        If roBesitzer IsNot Nothing Then lsLockBesitzer = roBesitzer.Name
         Throw New Exception(String.Format("INF_Das Element wird gerade von '{0}' bearbeitet.", lsLockBesitzer))
       End If
     End If
@@ -409,6 +411,11 @@ Namespace Global.ServiceInterchanger
 
 
       Catch ex As Exception
+        If Not roLockDcl Is Nothing _
+            AndAlso Not roLockDcl.DBConnection Is Nothing _
+            AndAlso Not roLockDcl.Transaction Is Nothing Then
+          roLockDcl.RollbackTransaction()
+        End If
         Throw
       Finally
         roLockDcl = Nothing
