@@ -111,7 +111,9 @@ Public Class ICLockChain
 
     Public Function TargetsLocked(psMSSQLConnectionString As String) As Boolean
         For Each loLock In Locks
-            loLock.IsTargetLocked(psMSSQLConnectionString)
+            If Not loLock.IsTargetLocked(psMSSQLConnectionString) Then
+                Return False
+            End If
         Next
         Return True
     End Function
