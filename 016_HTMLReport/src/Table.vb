@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Xml.Linq
 
 Public Class Table
@@ -29,9 +30,9 @@ Public Class Table
         Dim oRow As New TableRow
         For Each oHeaderElement In poHeader
             If TypeOf (oHeaderElement) Is BaseHtmlElement Then
-                ' An element header goes into a TableData cell inside a div, and the break class
+                ' An element header goes into a TableHeader cell inside a div, and the break class
                 ' is added to the element itself, not to the div.
-                oRow.AddElement(New TableData(New Div().AddElement(CType(oHeaderElement, BaseHtmlElement).AddAttribute(New ClassAttribute("break")))))
+                oRow.AddElement(New TableHeader(New Div().AddElement(CType(oHeaderElement, BaseHtmlElement).AddAttribute(New ClassAttribute("break")))))
             Else
                 oRow.AddElement(New TableHeader(New Div(oHeaderElement.ToString).AddAttribute(New ClassAttribute("break"))))
             End If
@@ -110,9 +111,8 @@ Public Class Table
     Function AdjustColWidthRelative(ParamArray widths() As Decimal) As Table
         Dim oColGroup As New ColGroup
         For Each iWidth In widths
-            ' Interpolation uses the current culture, so 12.5 can become "12,5%" where the comma
-            ' is the decimal separator.
-            oColGroup.AddElement(New Col().AddAttribute(New StyleAttribute($"width: {iWidth}%")))
+            ' The width is formatted with the invariant culture, so 12.5 always becomes "12.5%".
+            oColGroup.AddElement(New Col().AddAttribute(New StyleAttribute($"width: {iWidth.ToString(CultureInfo.InvariantCulture)}%")))
         Next
         AddElement(oColGroup)
 
