@@ -51,10 +51,10 @@ Public Class frmMain
       Else
 
         Dim xcfg As XDocument = New XDocument
-        Dim fs As FileStream = New FileStream(msSystemConfig, FileMode.Open, FileAccess.Read)
-
-        xcfg = XDocument.Load(fs)
-        fs.Close()
+        Using fs As FileStream = New FileStream(msSystemConfig, FileMode.Open, FileAccess.Read)
+          xcfg = XDocument.Load(fs)
+          fs.Close()
+        End Using
         ' Value comes from the first matching element and is Nothing when the tag is absent, which
         ' selects the Listener fallback. An empty tag gives an empty string and takes the direct
         ' branch instead.
@@ -91,6 +91,8 @@ Public Class frmMain
 
       End If
     Catch ex As Exception
+      mbIsError = True
+      lbl1.Text = Me.Text & "  [Fehler]"
       pb1.Image = My.Resources.network_server_error
       wb.DocumentText = "<html><body>" & msSystemConfig & ": " & System.Web.HttpUtility.HtmlEncode(ex.Message) & "</body></html>"
     End Try
@@ -128,6 +130,7 @@ Public Class frmMain
 
           If srvc.Status <> ServiceControllerStatus.Running Then
             srvc.Start()
+            srvc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(30))
           End If
           btnRepeat_Click(Nothing, Nothing)
           Exit For
@@ -157,6 +160,7 @@ Public Class frmMain
 
           If srvc.Status <> ServiceControllerStatus.Stopped Then
             srvc.Stop()
+            srvc.WaitForStatus(ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(30))
           End If
           btnRepeat_Click(Nothing, Nothing)
           Exit For

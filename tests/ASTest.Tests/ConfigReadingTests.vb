@@ -60,4 +60,11 @@ Public Class ConfigReadingTests
     Next
   End Sub
 
+  <Fact>
+  Public Sub AnUnreadableFileIsAnError()
+    Using loForm As frmMain = RunTest("<SystemConfig><ServerListenerPrefix>")
+      Assert.EndsWith("[Fehler]", LabelText(loForm, "lbl1"))
+    End Using
+  End Sub
+
 End Class
