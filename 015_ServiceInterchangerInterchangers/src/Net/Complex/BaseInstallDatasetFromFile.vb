@@ -92,7 +92,7 @@ Namespace Net.Complex
 			Return True
 		End Function
 
-		Private RepetetiveFileType As Integer = 8
+		Private RepetetiveFileType As Integer = DatasetContentType.RepetitionAnswersOnly
 #End Region
 
 		''' <summary>

@@ -89,7 +89,7 @@ Public Class InstallAdaptionFlagSetFromAssessment
 
 	Public Overrides ReadOnly Property FileType As Integer
 		Get
-			Return 7
+			Return DatasetContentType.AdaptionFlags
 		End Get
 	End Property
 

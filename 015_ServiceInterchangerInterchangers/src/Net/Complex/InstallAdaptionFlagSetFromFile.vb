@@ -18,7 +18,7 @@ Namespace Net.Complex
 
 		Public Overrides ReadOnly Property FileType As Integer
 			Get
-				Return 7
+				Return DatasetContentType.AdaptionFlags
 			End Get
 		End Property
 	End Class

@@ -19,7 +19,7 @@ Namespace Net.Complex
 
 		Public Overrides ReadOnly Property FileType As Integer
 			Get
-				Return 3
+				Return DatasetContentType.AdaptionNodes
 			End Get
 		End Property
 	End Class

@@ -92,7 +92,7 @@ Public Class InstallAdaptionNodesSetFromAssessment
 
 	Public Overrides ReadOnly Property FileType As Integer
 		Get
-			Return 3
+			Return DatasetContentType.AdaptionNodes
 		End Get
 	End Property
 

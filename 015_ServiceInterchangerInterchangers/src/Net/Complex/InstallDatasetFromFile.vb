@@ -20,7 +20,7 @@ Public Class InstallPermissionSetFromFile
 
 	Public Overrides ReadOnly Property FileType As Integer
 		Get
-			Return 5
+			Return DatasetContentType.Permissions
 		End Get
 	End Property
 
@@ -47,7 +47,7 @@ Public Class InstallExternalReferenceSetFromFile
 
 	Public Overrides ReadOnly Property FileType As Integer
 		Get
-			Return 4
+			Return DatasetContentType.ExternalReferences
 		End Get
 	End Property
 

@@ -92,7 +92,7 @@ Public Class InstallExternalReferenceSetFromAssessment
 
 	Public Overrides ReadOnly Property FileType As Integer
 		Get
-			Return 4
+			Return DatasetContentType.ExternalReferences
 		End Get
 	End Property
 

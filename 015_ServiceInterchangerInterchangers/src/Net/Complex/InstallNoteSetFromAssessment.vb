@@ -93,7 +93,7 @@ Public Class InstallNoteSetFromAssessment
 
 	Public Overrides ReadOnly Property FileType As Integer
 		Get
-			Return 2
+			Return DatasetContentType.Notes
 		End Get
 	End Property
 

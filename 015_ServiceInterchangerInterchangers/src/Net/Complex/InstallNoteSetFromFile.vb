@@ -18,7 +18,7 @@ Namespace Net.Complex
 
 		Public Overrides ReadOnly Property FileType As Integer
 			Get
-				Return 2
+				Return DatasetContentType.Notes
 			End Get
 		End Property
 	End Class

@@ -89,7 +89,7 @@ Public Class InstallPermissionSetFromAssessment
 
 	Public Overrides ReadOnly Property FileType As Integer
 		Get
-			Return 5
+			Return DatasetContentType.Permissions
 		End Get
 	End Property
 

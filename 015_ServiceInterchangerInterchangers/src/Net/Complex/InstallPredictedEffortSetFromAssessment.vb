@@ -94,7 +94,7 @@ Namespace Net.Complex
             Get
                 ' The record's Type comes from here. The install-from-file action also uses 9 and
                 ' ".aepefforts".
-                Return 9
+                Return DatasetContentType.PredictedEfforts
             End Get
         End Property
 

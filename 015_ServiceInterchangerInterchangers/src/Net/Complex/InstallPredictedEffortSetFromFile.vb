@@ -26,7 +26,7 @@ Namespace Net.Complex
 
         Public Overrides ReadOnly Property FileType As Integer
             Get
-                Return 9
+                Return DatasetContentType.PredictedEfforts
             End Get
         End Property
 

@@ -104,13 +104,13 @@ Public Class InstallValueSetFromAssessment
 
 	Public Overrides ReadOnly Property FileType As Integer
 		Get
-			Return 1
+			Return DatasetContentType.Values
 		End Get
 	End Property
 
 	Private ReadOnly Property RepetetiveFileType() As Integer
 		Get
-			Return 8
+			Return DatasetContentType.RepetitionAnswersOnly
 		End Get
 	End Property
 

@@ -19,13 +19,13 @@ Namespace Net.Complex
 
 		Public Overrides ReadOnly Property FileType As Integer
 			Get
-				Return 1
+				Return DatasetContentType.Values
 			End Get
 		End Property
 
 		Private ReadOnly Property RepetetiveFileType As Integer
 			Get
-				Return 8
+				Return DatasetContentType.RepetitionAnswersOnly
 			End Get
 		End Property
 	End Class
