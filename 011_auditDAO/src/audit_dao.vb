@@ -317,7 +317,7 @@ Namespace Records
 			' last value that itself starts or ends with such a character is shortened too.
 			lsResult = lsResult.Trim(psDelimiter.ToCharArray)
 
-			Return lsResult.ToString
+			Return lsResult
 		End Function
 
 		''' <summary>

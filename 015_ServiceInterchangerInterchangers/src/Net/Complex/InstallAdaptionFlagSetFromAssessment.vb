@@ -62,7 +62,7 @@ Public Class InstallAdaptionFlagSetFromAssessment
 				.ID = poNewActionsetId,
 				.Name = psName,
 				.Targetflag = "",
-				.ElementCount = CInt(If(oAdaptionFlagsData.Actions Is Nothing, 0, oAdaptionFlagsData.Actions.Count)),
+				.ElementCount = If(oAdaptionFlagsData.Actions Is Nothing, 0, oAdaptionFlagsData.Actions.Count),
 				.Description = psDescription,
 				.ModifyDate = Date.Now(),
 				.CreateDate = CDate(IIf(pbIsReplacement, pdtCreateDate, .ModifyDate)),

@@ -65,7 +65,7 @@ Public Class InstallAdaptionNodesSetFromAssessment
 				.ID = poNewActionsetId,
 				.Name = psName,
 				.Targetflag = "",
-				.ElementCount = CInt(If(oAdaptionNodesData.Actions Is Nothing, 0, oAdaptionNodesData.Actions.Count)),
+				.ElementCount = If(oAdaptionNodesData.Actions Is Nothing, 0, oAdaptionNodesData.Actions.Count),
 				.Description = psDescription,
 				.ModifyDate = Date.Now(),
 				.CreateDate = CDate(IIf(pbIsReplacement, pdtCreateDate, .ModifyDate)),

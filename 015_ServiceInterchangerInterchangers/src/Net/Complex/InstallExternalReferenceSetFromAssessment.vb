@@ -66,7 +66,7 @@ Public Class InstallExternalReferenceSetFromAssessment
 					.ID = poNewActionsetId,
 					.Name = psName,
 					.Targetflag = "",
-					.ElementCount = CInt(If(oExtrefData.Actions Is Nothing, 0, oExtrefData.Actions.Count)),
+					.ElementCount = If(oExtrefData.Actions Is Nothing, 0, oExtrefData.Actions.Count),
 					.Description = psDescription,
 					.ModifyDate = Date.Now(),
 					.CreateDate = CDate(IIf(pbIsReplacement, pdtCreateDate, .ModifyDate)),

@@ -67,7 +67,7 @@ Public Class InstallNoteSetFromAssessment
 				.ID = poNewActionsetId,
 				.Name = psName,
 				.Targetflag = "",
-				.ElementCount = CInt(If(oNotesData.Actions Is Nothing, 0, oNotesData.Actions.Count)),
+				.ElementCount = If(oNotesData.Actions Is Nothing, 0, oNotesData.Actions.Count),
 				.Description = psDescription,
 				.ModifyDate = Date.Now(),
 				.CreateDate = CDate(IIf(pbIsReplacement, pdtCreateDate, .ModifyDate)),

@@ -62,7 +62,7 @@ Public Class InstallPermissionSetFromAssessment
 				.ID = poNewActionsetId,
 				.Name = psName,
 				.Targetflag = oPermissionsData.DatasetRootPoint,
-				.ElementCount = CInt(If(oPermissionsData.Actions Is Nothing, 0, oPermissionsData.Actions.Count)),
+				.ElementCount = If(oPermissionsData.Actions Is Nothing, 0, oPermissionsData.Actions.Count),
 				.Description = psDescription,
 				.ModifyDate = Date.Now(),
 				.CreateDate = CDate(IIf(pbIsReplacement, pdtCreateDate, .ModifyDate)),

@@ -69,7 +69,7 @@ Public Class InstallValueSetFromAssessment
 				.ID = poNewActionsetId,
 				.Name = psName,
 				.Targetflag = oVData.DatasetRootPoint,
-				.ElementCount = CInt(If(oVData.Actions Is Nothing, 0, oVData.Actions.Count)),
+				.ElementCount = If(oVData.Actions Is Nothing, 0, oVData.Actions.Count),
 				.Description = psDescription,
 				.ModifyDate = Date.Now(),
 				.CreateDate = CDate(IIf(pbIsReplacement, pdtCreateDate, .ModifyDate)),

@@ -177,7 +177,7 @@ Namespace Net.Complex
 
       Catch ex As System.Net.WebException When ex.Status = System.Net.WebExceptionStatus.ProtocolError
         Dim loResponse As System.Net.HttpWebResponse = ex.Response
-        Dim lsMessage As String = System.Net.WebUtility.HtmlDecode(CType(loResponse, System.Net.HttpWebResponse).StatusDescription).Replace("<br>", vbNewLine)
+        Dim lsMessage As String = System.Net.WebUtility.HtmlDecode(loResponse.StatusDescription).Replace("<br>", vbNewLine)
         Throw New Exception(IIf(Mid(lsMessage, 4, 1) = "_",
                           IIf(Left(lsMessage, 3).ToUpper <> "INF", Mid(lsMessage, 5), lsMessage),
                           lsMessage & $" (status={loResponse.StatusCode.ToString})").ToString, ex)
