@@ -221,7 +221,7 @@ Namespace Net.Complex
 
       Catch ex As System.Net.WebException When ex.Status = WebExceptionStatus.ProtocolError
         Dim response As System.Net.HttpWebResponse = ex.Response
-        Dim sMsg As String = WebUtility.HtmlDecode(response.StatusDescription).Replace("<br>", Chr(13) & Chr(10))
+        Dim sMsg As String = WebUtility.HtmlDecode(response.StatusDescription).Replace("<br>", vbNewLine)
         Throw New Exception(IIf(Strings.Mid(sMsg, 4, 1) = "_", IIf(Left(sMsg, 3).ToUpper <> "INF", Mid(sMsg, 5), sMsg), sMsg & String.Format(" (status={0})", response.StatusCode.ToString)).ToString, ex)
 
       Finally
