@@ -150,7 +150,7 @@ namespace RenvaTix.GUIControllers
             }
             else
             {
-                bool flag = false;
+                bool rowFound = false;
                 moGrid.PrimaryGrid.ClearSelectedRows();
                 // Guid.Empty means no record; it skips the search and falls through to
                 // SelectGridRow, so the active or first row is selected instead of leaving nothing
@@ -178,7 +178,7 @@ namespace RenvaTix.GUIControllers
                                 }
                                 moGrid.PrimaryGrid.GetRowFromIndex(index).EnsureVisible();
                                 moGrid.PrimaryGrid.GetRowFromIndex(index).SetActive(true);
-                                flag = true;
+                                rowFound = true;
                                 if (resumeLayoutNeeded)
                                 {
                                     moGrid.PrimaryGrid.GridPanel.ClearSort();
@@ -187,7 +187,7 @@ namespace RenvaTix.GUIControllers
                                 }
                                 break;
                             }
-                if (!flag)
+                if (!rowFound)
                     SelectGridRow();
                 // Context menu states are refreshed on every path because the selected row may
                 // have changed even when no match was found.

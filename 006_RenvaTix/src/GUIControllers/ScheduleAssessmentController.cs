@@ -1571,7 +1571,7 @@ namespace RenvaTix.GUIControllers
 					Cursor.Current = Cursors.WaitCursor;
 					moFrmMain.SuspendAssessmentsAutoRefresh();
 					AssessmentsRecord assessmentsRecord = (AssessmentsRecord)moScheduler.SelectedAppointments[0].CustomFields["ASSESSMENT"];
-					bool flag = false;
+					bool stateChanged = false;
 					if (assessmentsRecord != null)
 					{
 						if (moFrmMain.AssessmentIsDeleted(assessmentsRecord, pbShowMsg: true))
@@ -1593,17 +1593,17 @@ namespace RenvaTix.GUIControllers
 								if (pbOnOff && assessmentsRecord2.State == AssessmentsRecord.AssessmentState.Stopped)
 								{
 									base.moAMEngine.ActivateAssessment(assessmentsRecord);
-									flag = true;
+									stateChanged = true;
 								}
 								else if (assessmentsRecord2.State == AssessmentsRecord.AssessmentState.Activated)
 								{
 									base.moAMEngine.DeactivateAssessment(assessmentsRecord);
-									flag = true;
+									stateChanged = true;
 								}
 							}
 						}
 					}
-					if (flag)
+					if (stateChanged)
 					{
 						RefreshCalendarAssessment(moScheduler.SelectedAppointments[0], assessmentsRecord);
 						UpdateContextMenuStates();
@@ -1644,7 +1644,7 @@ namespace RenvaTix.GUIControllers
 					AssessmentsRecord assessmentsRecord = (AssessmentsRecord)moScheduler.SelectedAppointments[0].CustomFields["ASSESSMENT"];
 					if (assessmentsRecord != null)
 					{
-						bool flag = false;
+						bool locked = false;
 						try
 						{
 							if (!moFrmMain.AssessmentIsDeleted(assessmentsRecord, pbShowMsg: true))
@@ -1655,7 +1655,7 @@ namespace RenvaTix.GUIControllers
 									base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Assessment, assessmentsRecord.ID, 1);
 									Cursor.Current = Cursors.WaitCursor;
 									base.moAMEngine.LockAssessment(assessmentsRecord);
-									flag = true;
+									locked = true;
 								}
 							}
 						}
@@ -1663,7 +1663,7 @@ namespace RenvaTix.GUIControllers
 						{
 							throw;
 						}
-						if (flag)
+						if (locked)
 						{
 							RefreshCalendarAssessment(moScheduler.SelectedAppointments[0], assessmentsRecord);
 							UpdateContextMenuStates();
@@ -1728,7 +1728,7 @@ namespace RenvaTix.GUIControllers
 					AssessmentsRecord assessmentsRecord = (AssessmentsRecord)moScheduler.SelectedAppointments[0].CustomFields["ASSESSMENT"];
 					if (assessmentsRecord != null)
 					{
-						bool flag = false;
+						bool reopened = false;
 						try
 						{
 							if (!moFrmMain.AssessmentIsDeleted(assessmentsRecord, pbShowMsg: true))
@@ -1741,7 +1741,7 @@ namespace RenvaTix.GUIControllers
 									// Reopening a locked assessment is done through
 									// DeactivateAssessment, so it comes back as deactivated.
 									base.moAMEngine.DeactivateAssessment(assessmentsRecord);
-									flag = true;
+									reopened = true;
 								}
 							}
 						}
@@ -1749,7 +1749,7 @@ namespace RenvaTix.GUIControllers
 						{
 							throw;
 						}
-						if (flag)
+						if (reopened)
 						{
 							RefreshCalendarAssessment(moScheduler.SelectedAppointments[0], assessmentsRecord);
 							UpdateContextMenuStates();
@@ -2741,10 +2741,10 @@ namespace RenvaTix.GUIControllers
 			}
 			else
 			{
-				bool flag = false;
+				bool deleteSeries = false;
 				if (!pbShowDeleteQuestion)
 				{
-					flag = true;
+					deleteSeries = true;
 				}
 				else
 				{
@@ -2758,11 +2758,11 @@ namespace RenvaTix.GUIControllers
 						}
 						else
 						{
-							flag = true;
+							deleteSeries = true;
 						}
 					}
 				}
-				if (flag)
+				if (deleteSeries)
 				{
 					Appointment appointment2 = moScheduler.SelectedAppointments[0];
 					// A series delete has to act on the pattern. If the selection is an

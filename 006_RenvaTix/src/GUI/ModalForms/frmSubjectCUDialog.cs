@@ -204,11 +204,11 @@ public class frmSubjectCUDialog : System.Windows.Forms.Form
 			{
 				if (mbNameChanged)
 				{
-					var flag = false;
+					var nameRejected = false;
 					if (string.IsNullOrEmpty(txtName.Text))
 					{
 						MessageBoxEx.Show(this, LanguageHandler.AllText.Messages.Informations.T_NameMustBeEntered, msMsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
-						flag = true;
+						nameRejected = true;
 					}
 					else
 					{
@@ -222,7 +222,7 @@ public class frmSubjectCUDialog : System.Windows.Forms.Form
 								if ((row.Name ?? "") != (msPrevSubjectName ?? ""))
 								{
 									MessageBoxEx.Show(this, string.Format(LanguageHandler.AllText.Messages.Informations.T1_NameExistsInGroup, txtName.Text), msMsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
-									flag = true;
+									nameRejected = true;
 								}
 							}
 						}
@@ -234,12 +234,12 @@ public class frmSubjectCUDialog : System.Windows.Forms.Form
 								if ((row2.Name ?? "") != (msPrevSubjectName ?? ""))
 								{
 									MessageBoxEx.Show(this, LanguageHandler.AllText.Messages.Informations.T_SubjectNameExists, msMsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
-									flag = true;
+									nameRejected = true;
 								}
 							}
 						}
 					}
-					if (flag)
+					if (nameRejected)
 					{
 						// Restores the name the dialog started with: the existing name when
 						// editing, or the generated default name when creating. An empty previous
