@@ -165,14 +165,14 @@ public partial class frmMain : Office2007RibbonForm
                             biBuildFinalReport.Enabled = true;
                             // The single-selection case reads the active row, not the selected
                             // row.
-                            var assessmentRecord2 = (AssessmentsRecord)primaryGrid.ActiveRow.Tag;
-                            if (assessmentRecord2.State == AssessmentsRecord.AssessmentState.Activated)
+                            var activeRecord = (AssessmentsRecord)primaryGrid.ActiveRow.Tag;
+                            if (activeRecord.State == AssessmentsRecord.AssessmentState.Activated)
                             {
                                 biEditAssessment.Enabled = true;
                                 biAssessmentTimeEntries.Enabled = TimeEntriesAreLicensed;
                                 biAssessmentDeactivate.Enabled = true;
                             }
-                            else if (assessmentRecord2.State == AssessmentsRecord.AssessmentState.Stopped)
+                            else if (activeRecord.State == AssessmentsRecord.AssessmentState.Stopped)
                             {
                                 biEditAssessment.Enabled = true;
                                 biAssessmentTimeEntries.Enabled = TimeEntriesAreLicensed;
@@ -181,7 +181,7 @@ public partial class frmMain : Office2007RibbonForm
                                 biAssessmentActivate.Enabled = true;
                                 biDeleteAssessment.Enabled = true;
                             }
-                            else if (assessmentRecord2.State == AssessmentsRecord.AssessmentState.Completed)
+                            else if (activeRecord.State == AssessmentsRecord.AssessmentState.Completed)
                             {
                                 biAssessmentArchive.Enabled = true;
                                 biAssessmentCopy.Enabled = true;

@@ -1052,15 +1052,15 @@ namespace RenvaTix.GUIControllers
 				moFrmMain.SuspendAssessmentsAutoRefresh();
 				PritaNex.Handler.ShowProgress(PritaNex.Handler.LanguageHandler.AllText.Labels.T_CopyingAssessment, "", pbDelayed: true, 3, moFrmMain);
 				PritaNex.Handler.NextProgressStep("");
-				string text = activeRecord.Name + " - " + PritaNex.Handler.LanguageHandler.AllText.Labels.T_IsCopy;
-				int nextFileNumber4Name = GetNextFileNumber4Name(text, pbIncludeParentheses: true);
+				string copyName = activeRecord.Name + " - " + PritaNex.Handler.LanguageHandler.AllText.Labels.T_IsCopy;
+				int nextFileNumber4Name = GetNextFileNumber4Name(copyName, pbIncludeParentheses: true);
 				// GetNextFileNumber4Name returns 0 when the name is still free, and the suffix is
 				// added only otherwise; for example an existing "X - Copy" yields "X - Copy (1)".
 				if (nextFileNumber4Name > 0)
 				{
-					text = text + " (" + nextFileNumber4Name + ")";
+					copyName = copyName + " (" + nextFileNumber4Name + ")";
 				}
-				activeRecord = base.moAMEngine.CopyAsNewAssessment(activeRecord.ID, text);
+				activeRecord = base.moAMEngine.CopyAsNewAssessment(activeRecord.ID, copyName);
 				PritaNex.Handler.NextProgressStep(PritaNex.Handler.LanguageHandler.AllText.Labels.T_AssessmentStatistics);
 				base.moAMEngine.RecalcCopyStatistics(activeRecord.ID);
 				PritaNex.Handler.NextProgressStep(PritaNex.Handler.LanguageHandler.AllText.Labels.T_AssessmentStatistics);
@@ -1580,8 +1580,8 @@ namespace RenvaTix.GUIControllers
 						}
 						else
 						{
-							AssessmentsRecord assessmentsRecord2 = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
-							if (assessmentsRecord2 != null)
+							AssessmentsRecord storedRecord = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
+							if (storedRecord != null)
 							{
 								// A short lock of duration 1 guards the state change. The fresh
 								// database read decides whether the change applies, not the cached
@@ -1590,12 +1590,12 @@ namespace RenvaTix.GUIControllers
 								// Activation is done only from the deactivated state. With pbOnOff
 								// true on an activated record, the else branch still deactivates
 								// it.
-								if (pbOnOff && assessmentsRecord2.State == AssessmentsRecord.AssessmentState.Stopped)
+								if (pbOnOff && storedRecord.State == AssessmentsRecord.AssessmentState.Stopped)
 								{
 									base.moAMEngine.ActivateAssessment(assessmentsRecord);
 									stateChanged = true;
 								}
-								else if (assessmentsRecord2.State == AssessmentsRecord.AssessmentState.Activated)
+								else if (storedRecord.State == AssessmentsRecord.AssessmentState.Activated)
 								{
 									base.moAMEngine.DeactivateAssessment(assessmentsRecord);
 									stateChanged = true;
@@ -1649,8 +1649,8 @@ namespace RenvaTix.GUIControllers
 						{
 							if (!moFrmMain.AssessmentIsDeleted(assessmentsRecord, pbShowMsg: true))
 							{
-								AssessmentsRecord assessmentsRecord2 = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
-								if (assessmentsRecord2 != null && assessmentsRecord2.State == AssessmentsRecord.AssessmentState.Stopped && moFrmMain.YesNoMsg(moFrmMain, string.Format(PritaNex.Handler.LanguageHandler.AllText.Messages.Questions.T2_LockAssessmentYN, assessmentsRecord2.Name, Environment.NewLine + Environment.NewLine), PritaNex.Handler.LanguageHandler.AllText.Labels.T_LockAssessment) == DialogResult.Yes)
+								AssessmentsRecord storedRecord = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
+								if (storedRecord != null && storedRecord.State == AssessmentsRecord.AssessmentState.Stopped && moFrmMain.YesNoMsg(moFrmMain, string.Format(PritaNex.Handler.LanguageHandler.AllText.Messages.Questions.T2_LockAssessmentYN, storedRecord.Name, Environment.NewLine + Environment.NewLine), PritaNex.Handler.LanguageHandler.AllText.Labels.T_LockAssessment) == DialogResult.Yes)
 								{
 									base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Assessment, assessmentsRecord.ID, 1);
 									Cursor.Current = Cursors.WaitCursor;
@@ -1733,8 +1733,8 @@ namespace RenvaTix.GUIControllers
 						{
 							if (!moFrmMain.AssessmentIsDeleted(assessmentsRecord, pbShowMsg: true))
 							{
-								AssessmentsRecord assessmentsRecord2 = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
-								if (assessmentsRecord2 != null && assessmentsRecord2.State == AssessmentsRecord.AssessmentState.Completed)
+								AssessmentsRecord storedRecord = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
+								if (storedRecord != null && storedRecord.State == AssessmentsRecord.AssessmentState.Completed)
 								{
 									base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Assessment, assessmentsRecord.ID, 1);
 									Cursor.Current = Cursors.WaitCursor;
@@ -1795,14 +1795,14 @@ namespace RenvaTix.GUIControllers
 					{
 						if (!moFrmMain.AssessmentIsDeleted(assessmentsRecord, pbShowMsg: true))
 						{
-							AssessmentsRecord assessmentsRecord2 = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
+							AssessmentsRecord storedRecord = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
 							// When the cached state says locked but the database holds activated
 							// or deactivated, only the display is corrected. No archive happens.
 							if (assessmentsRecord.State == AssessmentsRecord.AssessmentState.Completed)
 							{
-								if (assessmentsRecord2.State == AssessmentsRecord.AssessmentState.Activated || assessmentsRecord2.State == AssessmentsRecord.AssessmentState.Stopped)
+								if (storedRecord.State == AssessmentsRecord.AssessmentState.Activated || storedRecord.State == AssessmentsRecord.AssessmentState.Stopped)
 								{
-									assessmentsRecord.State = assessmentsRecord2.State;
+									assessmentsRecord.State = storedRecord.State;
 									RefreshCalendarAssessment(moScheduler.SelectedAppointments[0], assessmentsRecord);
 									this.AssessmentUpdated?.Invoke(assessmentsRecord);
 								}
@@ -2309,14 +2309,14 @@ namespace RenvaTix.GUIControllers
 				if (e.EditedAppointment.CustomFields["ASSESSMENT"] != null)
 				{
 					AssessmentsRecord assessmentsRecord = (AssessmentsRecord)e.EditedAppointment.CustomFields["ASSESSMENT"];
-					AssessmentsRecord assessmentsRecord2 = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
+					AssessmentsRecord storedRecord = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
 					// The dropped or resized End is the scheduler's exclusive end and is stored
 					// unchanged as EndDate. RefreshCalendarAssessment, by contrast, adds a day
 					// when it displays EndDate.
-					assessmentsRecord2.StartDate = e.EditedAppointment.Start;
-					assessmentsRecord2.EndDate = e.EditedAppointment.End;
-					base.moAMEngine.DAOUpdateAssessments(new List<AssessmentsRecord> { assessmentsRecord2 }, true);
-					this.AssessmentUpdated?.Invoke(assessmentsRecord2);
+					storedRecord.StartDate = e.EditedAppointment.Start;
+					storedRecord.EndDate = e.EditedAppointment.End;
+					base.moAMEngine.DAOUpdateAssessments(new List<AssessmentsRecord> { storedRecord }, true);
+					this.AssessmentUpdated?.Invoke(storedRecord);
 				}
 			}
 			catch (Exception exception)
@@ -2379,11 +2379,11 @@ namespace RenvaTix.GUIControllers
 				if (e.EditedAppointment.CustomFields["ASSESSMENT"] != null)
 				{
 					AssessmentsRecord assessmentsRecord = (AssessmentsRecord)e.EditedAppointment.CustomFields["ASSESSMENT"];
-					AssessmentsRecord assessmentsRecord2 = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
-					assessmentsRecord2.StartDate = e.EditedAppointment.Start;
-					assessmentsRecord2.EndDate = e.EditedAppointment.End;
-					base.moAMEngine.DAOUpdateAssessments(new List<AssessmentsRecord> { assessmentsRecord2 }, true);
-					this.AssessmentUpdated?.Invoke(assessmentsRecord2);
+					AssessmentsRecord storedRecord = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
+					storedRecord.StartDate = e.EditedAppointment.Start;
+					storedRecord.EndDate = e.EditedAppointment.End;
+					base.moAMEngine.DAOUpdateAssessments(new List<AssessmentsRecord> { storedRecord }, true);
+					this.AssessmentUpdated?.Invoke(storedRecord);
 				}
 			}
 			catch (Exception exception)
@@ -2764,15 +2764,15 @@ namespace RenvaTix.GUIControllers
 				}
 				if (deleteSeries)
 				{
-					Appointment appointment2 = moScheduler.SelectedAppointments[0];
+					Appointment seriesAppointment = moScheduler.SelectedAppointments[0];
 					// A series delete has to act on the pattern. If the selection is an
 					// occurrence, its RecurrencePattern carries the series DBID.
 					if (moScheduler.SelectedAppointments[0].IsOccurrence && moScheduler.SelectedAppointments[0].RecurrencePattern != null)
 					{
-						appointment2 = moScheduler.SelectedAppointments[0].RecurrencePattern;
+						seriesAppointment = moScheduler.SelectedAppointments[0].RecurrencePattern;
 					}
-					base.moAMEngine.DeleteAppointmentSeries(Guid.Parse(appointment2.CustomFields["DBID"].ToString()), pbCreateNewBase: false);
-					appointment2.Delete();
+					base.moAMEngine.DeleteAppointmentSeries(Guid.Parse(seriesAppointment.CustomFields["DBID"].ToString()), pbCreateNewBase: false);
+					seriesAppointment.Delete();
 				}
 			}
 			Logging.TraceLeaveMethods(this, "");

@@ -444,7 +444,7 @@ namespace RenvaTix.GUI.ModalForms
 		private string SelectState()
 		{
 			Logging.TraceEnterMethods(this, "");
-			string text = "";
+			string state = "";
 			DatabaseInfoRecord databaseInfoRecord = moAMEngine.DAOReadDatabaseInfo();
 			// Asks for the state only when none is stored; if the user cancels, an empty string is
 			// returned.
@@ -457,15 +457,15 @@ namespace RenvaTix.GUI.ModalForms
 				if (frmSelectState.ShowDialog(moFrmParent, moFrmMain, moAMEngine) == DialogResult.OK)
 				{
 					moAMEngine.DAOUpdateDatabaseinfo(frmSelectState.DBInfoRecord);
-					text = frmSelectState.DBInfoRecord.State;
+					state = frmSelectState.DBInfoRecord.State;
 				}
 			}
 			else
 			{
-				text = databaseInfoRecord.State;
+				state = databaseInfoRecord.State;
 			}
 			Logging.TraceLeaveMethods(this, "");
-			return text;
+			return state;
 		}
 
 		private List<BaseSeries> GetPermsAndEffortsFromContainer()

@@ -214,12 +214,12 @@ public class frmSubjectCUDialog : System.Windows.Forms.Form
 					{
 						if (IsGroup)
 						{
-							auditDAO.Records.SubjectsRecord row = moAMEngine.DAOReadSubjectsGroup(txtName.Text, IdParentGroup);
-							if (row is not null)
+							auditDAO.Records.SubjectsRecord existingGroup = moAMEngine.DAOReadSubjectsGroup(txtName.Text, IdParentGroup);
+							if (existingGroup is not null)
 							{
 								// A hit whose name equals the name the dialog opened with is the
 								// record being edited, so it is not treated as a duplicate.
-								if ((row.Name ?? "") != (msPrevSubjectName ?? ""))
+								if ((existingGroup.Name ?? "") != (msPrevSubjectName ?? ""))
 								{
 									MessageBoxEx.Show(this, string.Format(LanguageHandler.AllText.Messages.Informations.T1_NameExistsInGroup, txtName.Text), msMsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
 									nameRejected = true;
@@ -228,10 +228,10 @@ public class frmSubjectCUDialog : System.Windows.Forms.Form
 						}
 						else
 						{
-							auditDAO.Records.SubjectsRecord row2 = moAMEngine.DAOReadSubject(txtName.Text);
-							if (row2 is not null)
+							auditDAO.Records.SubjectsRecord existingSubject = moAMEngine.DAOReadSubject(txtName.Text);
+							if (existingSubject is not null)
 							{
-								if ((row2.Name ?? "") != (msPrevSubjectName ?? ""))
+								if ((existingSubject.Name ?? "") != (msPrevSubjectName ?? ""))
 								{
 									MessageBoxEx.Show(this, LanguageHandler.AllText.Messages.Informations.T_SubjectNameExists, msMsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 									nameRejected = true;
