@@ -53,7 +53,6 @@ Public Class frmMain
         Dim xcfg As XDocument = New XDocument
         Using fs As FileStream = New FileStream(msSystemConfig, FileMode.Open, FileAccess.Read)
           xcfg = XDocument.Load(fs)
-          fs.Close()
         End Using
         ' Value comes from the first matching element and is Nothing when the tag is absent, which
         ' selects the Listener fallback. An empty tag gives an empty string and takes the direct

@@ -48,7 +48,6 @@ Namespace Files.Posts
         Dim lyData As Byte() = New BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64))
         Using loFS As New FileStream(lsTargetFile, FileMode.Create)
           loFS.Write(lyData, 0, lyData.Length)
-          loFS.Close()
         End Using
         With poContext.Response
           ' RückMeldung senden
