@@ -133,9 +133,7 @@ Friend Class CryptoHandler
                 cs.Write(plaintextBytes, 0, plaintextBytes.Length)
                 cs.FlushFinalBlock()
 
-                Dim ciphertextStr = Convert.ToBase64String(ciphertextStream.ToArray())
-
-                Return ciphertextStr
+                Return Convert.ToBase64String(ciphertextStream.ToArray())
             End Using
         End Using
     End Function
@@ -148,9 +146,7 @@ Friend Class CryptoHandler
                 cs.Write(ciphertextBytes, 0, ciphertextBytes.Length)
                 cs.FlushFinalBlock()
 
-                Dim plaintextStr = Encoding.Unicode.GetString(plaintextStream.ToArray())
-
-                Return plaintextStr
+                Return Encoding.Unicode.GetString(plaintextStream.ToArray())
             End Using
         End Using
     End Function

@@ -39,9 +39,7 @@ Namespace Net.Complex
 
                 Dim loReader As New StreamReader(loStream)
                 Try
-                    Dim lsTemp As String = loReader.ReadToEnd()
-
-                    lsResult = lsTemp
+                    lsResult = loReader.ReadToEnd()
                 Finally
                     loReader.Dispose()
                     loReader.Close()
