@@ -149,8 +149,8 @@ Public Class DeleteLogFiles
 
     Catch wex As WebException When wex.Status = WebExceptionStatus.ProtocolError
       Dim response As HttpWebResponse = wex.Response
-      Dim blubb As String = WebUtility.HtmlDecode(response.StatusDescription).Replace("<br>", vbNewLine)
-      Throw New Exception(IIf(Mid(blubb, 4, 1) = "_", IIf(Not Left(blubb, 3).ToUpper = "INF", Mid(blubb, 5), blubb), blubb & $" (status={response.StatusCode.ToString})").ToString, wex)
+      Dim sMsg As String = WebUtility.HtmlDecode(response.StatusDescription).Replace("<br>", vbNewLine)
+      Throw New Exception(IIf(Mid(sMsg, 4, 1) = "_", IIf(Not Left(sMsg, 3).ToUpper = "INF", Mid(sMsg, 5), sMsg), sMsg & $" (status={response.StatusCode.ToString})").ToString, wex)
 
     Finally
       ASCommon.Logging.TraceLeaveMethods(Me)

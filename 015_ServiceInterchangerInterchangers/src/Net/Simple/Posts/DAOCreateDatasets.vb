@@ -684,21 +684,21 @@ Namespace Net.Simple.Posts
         loDataHandler.BeginTransaction()
         Try
           Dim lsWinLogin As String = "", lbVerbose As Boolean = False
-          Dim llo As New List(Of auditDAO.Records.UsersRecord)
+          Dim loUsers As New List(Of auditDAO.Records.UsersRecord)
 
           If loQuery.OrConditions(0).ColumnName.ToUpper = "WINLOGIN" Then
             lsWinLogin = loQuery.OrConditions(0).Value.ToString
-            llo = loDataHandler.SelectObjects(Nothing)
+            loUsers = loDataHandler.SelectObjects(Nothing)
           ElseIf loQuery.OrConditions(0).ColumnName.ToUpper = "ACTIVE" Then
             lbVerbose = True
-            llo = loDataHandler.SelectObjects(Nothing)
+            loUsers = loDataHandler.SelectObjects(Nothing)
           Else
-            llo = loDataHandler.SelectObjects(loQuery)
+            loUsers = loDataHandler.SelectObjects(loQuery)
           End If
           loDataHandler.CommitTransaction()
 
-          If llo IsNot Nothing Then
-            lsResultXML = buildUserRecords(llo, lsWinLogin, lbVerbose)
+          If loUsers IsNot Nothing Then
+            lsResultXML = buildUserRecords(loUsers, lsWinLogin, lbVerbose)
           End If
 
         Catch loEx As Exception

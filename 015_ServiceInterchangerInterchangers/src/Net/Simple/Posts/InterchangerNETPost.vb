@@ -48,9 +48,9 @@ Namespace Net.Simple.Posts
                 mookTimer = Stopwatch.StartNew
                 Logging.TraceEnterMethods(Me)
             End If
-            Dim mg As Guid = Guid.NewGuid
+            Dim loRequestExecutionUID As Guid = Guid.NewGuid
             Try
-                ThrowExceptionOnInvalidBaseChecks(poContext, mg, pdMaxRequestDuration)
+                ThrowExceptionOnInvalidBaseChecks(poContext, loRequestExecutionUID, pdMaxRequestDuration)
 
                 Dim miCol As Specialized.NameValueCollection
                 miCol = HttpUtility.ParseQueryString(poContext.Request.Url.Query, System.Text.Encoding.UTF8)
@@ -158,9 +158,9 @@ Namespace Net.Simple.Posts
                 ' Kept in its own Try so a failure while removing the queue entry or tracing
                 ' cannot stop the response from being closed below.
                 Try
-                    ' mg is the same Guid handed to the base checks at the start, so this entry is
+                    ' loRequestExecutionUID is the same Guid handed to the base checks at the start, so this entry is
                     ' removed on success and on every error path.
-                    DeleteFromRequestQueue(mg)
+                    DeleteFromRequestQueue(loRequestExecutionUID)
                     If ConfigSettings.ActivateMethodTrace Then
                         With mookTimer
                             .Stop()
