@@ -58,7 +58,6 @@ Namespace Files.Posts
         Dim lyData As Byte()
         Try
           lyData = New BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64))
-          File.Delete(lsFQArchiveFileName)
           Using loFS As New FileStream(lsFQArchiveFileName, FileMode.Create, FileAccess.Write, FileShare.None)
             loFS.Write(lyData, 0, lyData.Length)
             moLogger.Debug("SendResponse.FILE WRITTEN: ArchiveFile '{0}'", lsFQArchiveFileName)

@@ -97,8 +97,6 @@ Public Class UploadOfficeTemplate
       Try
         Dim bBody() As Byte = New BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64))
 
-        File.Delete(sPlsTemplateFileName)
-
         Using file = New FileStream(sPlsTemplateFileName, FileMode.Create, FileAccess.Write, FileShare.None)
           file.Write(bBody, 0, bBody.Length)
           moLogger.Debug("SendResponse.FILE WRITTEN: '{0}'", sPlsTemplateFileName)

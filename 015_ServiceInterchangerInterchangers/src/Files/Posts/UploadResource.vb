@@ -49,7 +49,6 @@ Namespace Files.Posts
         Dim lyData As Byte()
         Try
           lyData = New BinaryReader(poContext.Request.InputStream).ReadBytes(CInt(poContext.Request.ContentLength64))
-          File.Delete(lsFQResourceFilename)
           Using loFS As New FileStream(lsFQResourceFilename, FileMode.Create, FileAccess.Write, FileShare.None)
             loFS.Write(lyData, 0, lyData.Length)
             moLogger.Debug("SendResponse.FILE WRITTEN: ResourceFile '{0}'", lsFQResourceFilename)

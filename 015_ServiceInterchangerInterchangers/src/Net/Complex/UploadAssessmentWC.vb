@@ -83,7 +83,7 @@ Namespace Net.Complex
                 Dim lsFQWorkingcopyFile As String =
                         Path.Combine(TempFolder, lsIdAssessment & msAssessmentWCFileExtension)
                 ' An idassessment containing ".." or a rooted path makes Path.Combine resolve
-                ' outside TempFolder. This check rejects it before anything is deleted. The ERR_
+                ' outside TempFolder. This check rejects it before anything is written. The ERR_
                 ' prefix sends the message to the Error log below.
                 If Not IsInsideFolder(TempFolder, lsFQWorkingcopyFile) Then
                     Throw New Exception(String.Format("ERR_Ungültige Prüfungs-ID '{0}'", lsIdAssessment))
@@ -95,13 +95,11 @@ Namespace Net.Complex
                     ' error.
                     Dim lyBuffer As Byte() = New BinaryReader(poContext.Request.InputStream()).ReadBytes(CInt(poContext _
                             .Request.ContentLength64))
-                    ' FileMode.OpenOrCreate below does not truncate, so deleting first stops a shorter
-                    ' upload from leaving bytes of an older file at its end. The body is read before, so
-                    ' a failed upload keeps the old file. Deleting a file that does not exist is not an error.
-                    File.Delete(lsFQWorkingcopyFile)
+                    ' FileMode.Create truncates an older file only now that the body is read, so a
+                    ' failed upload keeps the old file.
                     ' FileShare.None makes a second concurrent upload of the same id fail with
                     ' IOException, which is then reported as "being uploaded by another user".
-                    Using loStreamFile As New FileStream(lsFQWorkingcopyFile, FileMode.OpenOrCreate,
+                    Using loStreamFile As New FileStream(lsFQWorkingcopyFile, FileMode.Create,
                                                          FileAccess.Write,
                                                          FileShare.None)
                         loStreamFile.Write(lyBuffer, 0, lyBuffer.Length)
