@@ -3,7 +3,7 @@
 -- written for MS SQL Server; PostgreSQL stands in here (auditDAL reaches it through Npgsql).
 -- Create a database from this file with create-db.sh beside it.
 -- The UNIQUE constraints are the names the service answers "... bereits vergeben" for (its handling
--- of a duplicate key).
+-- of a duplicate key), and the lock names: one lock per target, however many owners ask at once.
 
 -- NamedLocksRecord
 CREATE TABLE sperrungen (
@@ -12,7 +12,8 @@ CREATE TABLE sperrungen (
   benutzer text,
   dauer double precision,
   zeit timestamp,
-  besitzerid uuid
+  besitzerid uuid,
+  UNIQUE (name)
 );
 
 -- AbsenceReasonsRecord

@@ -1,6 +1,8 @@
 Imports System.Net
+Imports System.Threading.Tasks
 Imports auditDAO.Queries
 Imports auditDAO.Records
+Imports Npgsql
 Imports ServiceInterchanger
 Imports ServiceInterchanger.Interchangers
 Imports ServiceInterchanger.Interchangers.Files.Gets
@@ -113,6 +115,37 @@ Public Class ServiceTests
         oCreate = New CreateLocks
         oCreate.SendRequest(oChainB)
         Assert.True(oCreate.Result)
+    End Sub
+
+    ''' <summary>
+    ''' Two owners that lock one target at the same moment, both looking before either inserts: one
+    ''' of them gets it. The test holds the inserts back (not the look-ups) until both wait.
+    ''' </summary>
+    <Fact>
+    Public Sub Locks_TakenAtOnceGoToOneOwner()
+        Dim oSubject As New SubjectsRecord With {.ID = Guid.NewGuid, .Name = "Gesperrt " & Guid.NewGuid.ToString("N")}
+        Call New DAOCreateSubjects().SendRequest({oSubject})
+        Dim aoTasks() As Task
+        Using oConnection As New NpgsqlConnection(moFixture.ConnectionString)
+            oConnection.Open()
+            Dim oHold As NpgsqlTransaction = oConnection.BeginTransaction
+            Call New NpgsqlCommand("LOCK TABLE sperrungen IN SHARE MODE", oConnection, oHold).ExecuteNonQuery()
+            aoTasks = {ServiceFixture.WinUser, "OTHER"}.Select(
+                Function(sUser) Task.Run(
+                    Sub()
+                        Dim oChain As New ICLockChain(Guid.NewGuid)
+                        oChain.Locks.Add(New ICSubjectRecordLock(oChain.OwnerID, oSubject.ID, 1, 60, sUser))
+                        Call New CreateLocks().SendRequest(oChain)
+                    End Sub)).ToArray
+            Dim oWaiting As New NpgsqlCommand("SELECT count(*) FROM pg_locks WHERE NOT granted AND relation = 'sperrungen'::regclass", oConnection, oHold)
+            Dim dUntil As Date = Date.Now.AddSeconds(30)
+            While CLng(oWaiting.ExecuteScalar) < 2 AndAlso Date.Now < dUntil
+                Threading.Thread.Sleep(50)
+            End While
+            oHold.Commit()
+        End Using
+        Assert.ThrowsAny(Of Exception)(Sub() Task.WaitAll(aoTasks))
+        Assert.Equal(1, aoTasks.Count(Function(oTask) oTask.Status = TaskStatus.RanToCompletion))
     End Sub
 
     ''' <summary>
