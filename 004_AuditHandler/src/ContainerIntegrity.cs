@@ -27,13 +27,14 @@ namespace AuditHandler
             CheckFile(psFQFilename);
             using (var loZip = ContainerStructure.Open(psFQFilename, ""))
             {
-                //Container without seal is accepted too, if the structure version is lower than 1.8
+                //Container without seal and a structure version lower than 1.8 was written before seals: its version
+                //is read from the unsealed content itself, so it is reported as unsealed and not as valid
                 if (!ZipIntegrity.HasSeal(loZip))
                 {
                     var loMetaData = Container.ExtractMetaData(loZip);
                     var dStructureVersion = loMetaData?.StructureVersion ?? 0;
                     if (dStructureVersion < 1.8)
-                        return IntegrityResult.Create(IntegrityStatus.Valid, "");
+                        return IntegrityResult.Create(IntegrityStatus.SealMissing, "Kein Integritätssiegel vorhanden.");
                 }
 
                 var loResult = ZipIntegrity.Verify(loZip, IntegrityKey);

@@ -286,6 +286,15 @@ public class ContainerTests : IDisposable
     }
 
     [Fact]
+    public void Unsealed_container_of_an_older_structure_is_not_reported_valid()
+    {
+        Container loC = NewContainer();
+        loC.MetaData.StructureVersion = 1.7;
+        string lsFile = Save(loC, "alt.audit", false);
+        Assert.Equal(IntegrityStatus.SealMissing, ContainerIntegrity.CheckContainerFile(lsFile).Status);
+    }
+
+    [Fact]
     public void Signing_and_signature_check_refuse_a_key_the_vendor_key_list_does_not_name()
     {
         Container loC = NewContainer();
