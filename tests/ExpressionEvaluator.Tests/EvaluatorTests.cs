@@ -34,6 +34,22 @@ namespace ExpressionEvaluator.Tests
         }
 
         [Fact]
+        public void Method_over_a_variable_is_evaluated_on_another_thread()
+        {
+            var loEval = new Evaluator();
+            loEval.RegisterPropertyDeklaration("Doc", new DecimalProperty("A"));
+            loEval.RegisterMethodDeklaration("Doc", new DecimalMethod("Twice", Params("a", "Doc.A"), "result = a.Value * 2", "ref-1"));
+            Assert.False(loEval.Compile().Errors.HasErrors);
+            loEval.GetVariable("Doc", "A").Value = 21m;
+
+            object loResult = null;
+            var loThread = new System.Threading.Thread(() => loResult = loEval.CallMethod("Doc", "Twice").Value);
+            loThread.Start();
+            loThread.Join();
+            Assert.Equal(42m, loResult);
+        }
+
+        [Fact]
         public void Syntax_error_is_a_CompilerError_whose_line_leads_to_the_methods_external_ref()
         {
             var loEval = new Evaluator();

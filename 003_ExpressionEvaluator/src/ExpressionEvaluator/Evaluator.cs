@@ -441,7 +441,7 @@ namespace ExpressionEvaluator
                 if (loClassType != null)
                 {
                     // Returns the live variable object stored in the shared field, so changing its
-                    // Value affects later method calls on this thread.
+                    // Value affects later method calls on every thread.
                     FieldInfo loField = loClassType.GetField(psPropertyID, BindingFlags.Public | BindingFlags.Static | BindingFlags.FlattenHierarchy);
                     if (loField != null)
                     {

@@ -85,9 +85,9 @@ namespace ExpressionEvaluator.Deklarations.Properties
         /// </summary>
         public override string GetDeclarationText()
         {
-            // Produces e.g. " <ThreadStatic> Public Shared Total as New StringVariable()";
-            // ThreadStatic gives each thread its own field.
-            return " <ThreadStatic> Public Shared " + this.ID + " as " + this.CurrentVariable.GetDeclarationText();
+            // Produces e.g. " Public Shared Total as New StringVariable()"; one field for all threads,
+            // since a shared field's initializer runs only once.
+            return " Public Shared " + this.ID + " as " + this.CurrentVariable.GetDeclarationText();
         }
     }
     /// <summary>
@@ -100,7 +100,7 @@ namespace ExpressionEvaluator.Deklarations.Properties
         /// </summary>
         public override string GetDeclarationText()
         {
-            return " <ThreadStatic> Public Shared " + this.ID + " as " + this.CurrentVariable.GetDeclarationText();
+            return " Public Shared " + this.ID + " as " + this.CurrentVariable.GetDeclarationText();
         }
         public DoubleProperty(string psID)
             : base(psID, new DoubleVariable())
@@ -119,7 +119,7 @@ namespace ExpressionEvaluator.Deklarations.Properties
         /// </summary>
         public override string GetDeclarationText()
         {
-            return " <ThreadStatic> Public Shared " + this.ID + " as " + this.CurrentVariable.GetDeclarationText();
+            return " Public Shared " + this.ID + " as " + this.CurrentVariable.GetDeclarationText();
         }
         public DecimalProperty(string psID)
             : base(psID, new DecimalVariable())
@@ -137,7 +137,7 @@ namespace ExpressionEvaluator.Deklarations.Properties
         /// </summary>
         public override string GetDeclarationText()
         {
-            return " <ThreadStatic> Public Shared " + this.ID + " as " + this.CurrentVariable.GetDeclarationText();
+            return " Public Shared " + this.ID + " as " + this.CurrentVariable.GetDeclarationText();
         }
         public LongProperty(string psID)
             : base(psID, new LongVariable())
@@ -155,7 +155,7 @@ namespace ExpressionEvaluator.Deklarations.Properties
         /// </summary>
         public override string GetDeclarationText()
         {
-            return " <ThreadStatic> Public Shared " + this.ID + " as " + this.CurrentVariable.GetDeclarationText();
+            return " Public Shared " + this.ID + " as " + this.CurrentVariable.GetDeclarationText();
         }
         public BooleanProperty(string psID)
             : base(psID, new BooleanVariable())
@@ -174,7 +174,7 @@ namespace ExpressionEvaluator.Deklarations.Properties
         /// </summary>
         public override string GetDeclarationText()
         {
-            return " <ThreadStatic> Public Shared " + this.ID + " as " + this.CurrentVariable.GetDeclarationText();
+            return " Public Shared " + this.ID + " as " + this.CurrentVariable.GetDeclarationText();
         }
         public DateTimeProperty(string psID)
             : base(psID, new DateTimeVariable())
