@@ -31,8 +31,8 @@ namespace ValbeTo
                 {
                     XMLCache.Add(key, new XmlSerializer(type));
                 }
+                return XMLCache[key];
             }
-            return XMLCache[key];
         }
 
         /// <summary>
