@@ -912,8 +912,8 @@ namespace AuditHandler
                                                             , AssessmentsRecord poAssessmentRecord
                                                             , PermissionsSeries poPermissionSeries
                                                             , PredictedEffortSeries poPredictedEffortsSeries
-                                                            , MergeResult roPermissionMergeResult
-                                                            , MergeResult roEffortMergeResult)
+                                                            , ref MergeResult roPermissionMergeResult
+                                                            , ref MergeResult roEffortMergeResult)
         {
 
             // The partially loaded container is disposed after the save, so nothing from it may be

@@ -9,6 +9,8 @@ using AuditData.DatastoreItems.Branches;
 using AuditData.DatastoreItems.ClassElements;
 using AuditData.DatastoreItems.Contents;
 using AuditData.Handler.JumpPoints;
+using AuditData.Merge;
+using AuditData.Merge.Series;
 using AuditData.TreeNodes;
 using AuditData.TreeNodes.Branches;
 using AuditData.TreeNodes.ClassElements;
@@ -16,6 +18,7 @@ using AuditHandler;
 using AuditHandler.Archive;
 using AuditHandler.CopyPaste;
 using AuditHandler.Search;
+using auditDAO.Records;
 using dorlaVik;
 using Xunit;
 
@@ -292,6 +295,21 @@ public class ContainerTests : IDisposable
         loC.MetaData.StructureVersion = 1.7;
         string lsFile = Save(loC, "alt.audit", false);
         Assert.Equal(IntegrityStatus.SealMissing, ContainerIntegrity.CheckContainerFile(lsFile).Status);
+    }
+
+    [Fact]
+    public void Permissions_and_efforts_set_to_a_file_hand_back_their_merge_results()
+    {
+        string lsFile = Save(NewContainer(), "rechte.audit");
+        var loPermissions = new PermissionsSeries();
+        var loEfforts = new PredictedEffortSeries();
+        Container.AMGetPermissonsAndEffortsFromFile(lsFile, ref loPermissions, loEfforts);
+
+        MergeResult loPermissionResult = null, loEffortResult = null;
+        Container.AMSetPermissionsAndEffortsToFile(lsFile, "pruefer", new AssessmentsRecord(), loPermissions, loEfforts,
+            ref loPermissionResult, ref loEffortResult);
+        Assert.Equal(loPermissions.Actions.Count, loPermissionResult.TotalActionCount);
+        Assert.Equal(loEfforts.Actions.Count, loEffortResult.TotalActionCount);
     }
 
     [Fact]
