@@ -231,7 +231,7 @@ namespace AMEngine.Helper
                     else
                     {
                         // UserAbsences
-                        List<UserAbsencesRecord> loOAUserAbsences = poAMEngine.DAOReadUserAbsences(poAR.StartDate, poAR.EndDate);
+                        List<UserAbsencesRecord> loOAUserAbsences = poAMEngine.DAOReadUserAbsences(loOA.StartDate, loOA.EndDate);
                         foreach (UserAbsencesRecord loOUAR in loOAUserAbsences)
                         {
                             if (!loOA.DailyUserAbsences.ContainsKey(loOUAR.AbsenceDate))
