@@ -989,9 +989,12 @@ namespace AMEngine.Helper
 
             // recurse down to the child
             while (loCtrl != null && (loCtrl.GetType() == typeof(SplitContainer) || loCtrl.GetType() == typeof(PanelEx)))
-                loCtrl = loCtrl.ActiveControl as ContainerControl;
+            {
+                poCtrl = loCtrl.ActiveControl;
+                loCtrl = poCtrl as ContainerControl;
+            }
 
-            return loCtrl;
+            return poCtrl;
         }
     }
 }

@@ -40,3 +40,21 @@ public class PlanningTests
         Assert.Equal(7 * 8, loUser.TotalAvailability);
     }
 }
+
+/// <summary>
+/// The GUI and colour helpers that the manager's windows call.
+/// </summary>
+public class HelperFunctionTests
+{
+    [Fact]
+    public void FindFocussedControl_ReturnsThePlainControlFocusedInASplitContainer()
+    {
+        using (var loSplit = new System.Windows.Forms.SplitContainer())
+        {
+            var loText = new System.Windows.Forms.TextBox();
+            loSplit.Panel1.Controls.Add(loText);
+            loSplit.ActiveControl = loText;
+            Assert.Same(loText, GUIFunctions.FindFocussedControl(loSplit));
+        }
+    }
+}
