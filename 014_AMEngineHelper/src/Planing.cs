@@ -875,7 +875,7 @@ namespace AMEngine.Helper
                 }
             }
 
-            return Color.FromArgb(a, (int)Math.Round(r), (int)Math.Round(g), (int)Math.Round(b));
+            return Color.FromArgb(a, (int)Math.Round(r * 255), (int)Math.Round(g * 255), (int)Math.Round(b * 255));
         }
     }
 

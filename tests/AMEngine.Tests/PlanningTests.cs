@@ -57,4 +57,10 @@ public class HelperFunctionTests
             Assert.Same(loText, GUIFunctions.FindFocussedControl(loSplit));
         }
     }
+
+    [Fact]
+    public void ColorFromAHSL_GivesFullRedForHueZero()
+    {
+        Assert.Equal(System.Drawing.Color.FromArgb(255, 255, 0, 0), ColorFunctions.ColorFromAHSL(255, 0, 1, 0.5));
+    }
 }
