@@ -854,10 +854,10 @@ namespace AMEngine.Helper
             {
                 temp1 = l + l - temp2;
                 double saturation = (temp2 - temp1) / temp2;
-                h *= 6;
-                // h runs from 0 to 2160 after the multiplication, so only sectors 0 to 5 are
-                // switched on and larger values leave r, g and b at the lightness.
-                int sextant = (int)Math.Round(h);
+                h = h % 360 / 60;
+                // h runs from 0 to below 6 after the division (360 degrees is 0), one sector of
+                // 60 degrees each, and fraction is the part of its sector already passed.
+                int sextant = (int)Math.Floor(h);
                 double fraction = h - sextant;
                 double delta = temp2 * saturation * fraction;
                 double rising = temp1 + delta;

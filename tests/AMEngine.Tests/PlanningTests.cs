@@ -63,4 +63,10 @@ public class HelperFunctionTests
     {
         Assert.Equal(System.Drawing.Color.FromArgb(255, 255, 0, 0), ColorFunctions.ColorFromAHSL(255, 0, 1, 0.5));
     }
+
+    [Fact]
+    public void ColorFromAHSL_GivesYellowGreenForHue90Degrees()
+    {
+        Assert.Equal(System.Drawing.Color.FromArgb(255, 128, 255, 0), ColorFunctions.ColorFromAHSL(255, 90, 1, 0.5));
+    }
 }
