@@ -605,7 +605,7 @@ namespace RenvaTix
                 TraceEnterMethods(this);
                 SuspendAssessmentsAutoRefresh();
 
-                // The calendar toggles the single active assessment, while the grid acts on all
+                // The calendar activates the single active assessment, while the grid acts on all
                 // selected rows. Control accessibility is then refreshed because the allowed
                 // actions depend on state.
                 if (scAssessments.Visible)

@@ -489,6 +489,20 @@ public class AssessmentJobsTests
         }
     }
 
+    /// <summary>
+    /// Activate on an entry the calendar still shows deactivated, while the assessment was
+    /// activated meanwhile (from another place), leaves it activated.
+    /// </summary>
+    [Fact]
+    public void Activate_OfAnAssessmentActivatedMeanwhile_LeavesItActivated()
+    {
+        AssessmentsRecord loAR = Shown(F.NewAssessment("Prüfung Zweitaktivierung", DateTime.Today, DateTime.Today.AddDays(1)));
+        F.Engine.ActivateAssessment(F.Engine.DAOReadAssessmentById(loAR.ID));
+        Select(loAR.ID);
+        F.Ui(() => F.Click("biAssessmentActivate"));
+        Assert.Equal(AssessmentsRecord.AssessmentState.Activated, F.Engine.DAOReadAssessmentById(loAR.ID).State);
+    }
+
     #region Helpers
 
     /// <summary>

@@ -1587,15 +1587,15 @@ namespace RenvaTix.GUIControllers
 								// database read decides whether the change applies, not the cached
 								// record.
 								base.moAMEngine.StartOrRefreshLock(AMEngine.Engine.LockTarget.Assessment, assessmentsRecord.ID, 1);
-								// Activation is done only from the deactivated state. With pbOnOff
-								// true on an activated record, the else branch still deactivates
-								// it.
+								// Activation is done only from the deactivated state and
+								// deactivation only from the activated state; otherwise nothing
+								// changes.
 								if (pbOnOff && storedRecord.State == AssessmentsRecord.AssessmentState.Stopped)
 								{
 									base.moAMEngine.ActivateAssessment(assessmentsRecord);
 									stateChanged = true;
 								}
-								else if (storedRecord.State == AssessmentsRecord.AssessmentState.Activated)
+								else if (!pbOnOff && storedRecord.State == AssessmentsRecord.AssessmentState.Activated)
 								{
 									base.moAMEngine.DeactivateAssessment(assessmentsRecord);
 									stateChanged = true;
