@@ -503,6 +503,17 @@ public class AssessmentJobsTests
         Assert.Equal(AssessmentsRecord.AssessmentState.Activated, F.Engine.DAOReadAssessmentById(loAR.ID).State);
     }
 
+    /// <summary>
+    /// The entry's end pulled one day further ends the assessment a day later.
+    /// </summary>
+    [Fact]
+    public void Resize_OfTheEntryByOneDay_EndsTheAssessmentOneDayLater()
+    {
+        AssessmentsRecord loAR = Shown(F.NewAssessment("Prüfung Verlängert", DateTime.Today, DateTime.Today.AddDays(1)));
+        Released("AppointmentResized", loAR.ID, 0, 1);
+        Assert.Equal(DateTime.Today.AddDays(2), F.Engine.DAOReadAssessmentById(loAR.ID).EndDate);
+    }
+
     #region Helpers
 
     /// <summary>
@@ -581,6 +592,20 @@ public class AssessmentJobsTests
         (List<Appointment>)typeof(SchedulerControl).GetMethod("VisibleAppointments", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(M.scAssessments, null);
 
     private void Select(Guid poID) => Select(() => Entry(poID));
+
+    /// <summary>
+    /// The calendar's event psEvent (AppointmentResized or AppointmentDrop) as it raises it when
+    /// the entry of poID is let go with its start and end moved by the days given.
+    /// </summary>
+    private void Released(string psEvent, Guid poID, int piStartDays, int piEndDays) => F.Ui(() =>
+    {
+        var loEdited = (Appointment)typeof(Appointment).GetMethod("Copy", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(Entry(poID), null);
+        DateTime ldEnd = loEdited.End.AddDays(piEndDays);
+        loEdited.Start = loEdited.Start.AddDays(piStartDays);
+        loEdited.End = ldEnd;
+        EventArgs loArgs = psEvent == "AppointmentDrop" ? new AppointmentDragEventArgs(loEdited) : (EventArgs)new AppointmentResizeEventArgs(loEdited);
+        ((Delegate)typeof(SchedulerControl).GetField(psEvent, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(M.scAssessments)).DynamicInvoke(M.scAssessments, loArgs);
+    });
 
     /// <summary>
     /// A click on the entry poEntry gives in the calendar (null: an empty day): it is selected,

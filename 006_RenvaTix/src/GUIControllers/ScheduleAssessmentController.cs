@@ -2310,11 +2310,11 @@ namespace RenvaTix.GUIControllers
 				{
 					AssessmentsRecord assessmentsRecord = (AssessmentsRecord)e.EditedAppointment.CustomFields["ASSESSMENT"];
 					AssessmentsRecord storedRecord = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
-					// The dropped or resized End is the scheduler's exclusive end and is stored
-					// unchanged as EndDate. RefreshCalendarAssessment, by contrast, adds a day
-					// when it displays EndDate.
+					// The resized End is the scheduler's exclusive end, so one day is taken off
+					// to store the inclusive EndDate. RefreshCalendarAssessment adds the day
+					// back when it displays EndDate.
 					storedRecord.StartDate = e.EditedAppointment.Start;
-					storedRecord.EndDate = e.EditedAppointment.End;
+					storedRecord.EndDate = e.EditedAppointment.End.AddDays(-1.0);
 					base.moAMEngine.DAOUpdateAssessments(new List<AssessmentsRecord> { storedRecord }, true);
 					this.AssessmentUpdated?.Invoke(storedRecord);
 				}
