@@ -514,6 +514,19 @@ public class AssessmentJobsTests
         Assert.Equal(DateTime.Today.AddDays(2), F.Engine.DAOReadAssessmentById(loAR.ID).EndDate);
     }
 
+    /// <summary>
+    /// The entry dropped two days later moves the assessment and keeps its length.
+    /// </summary>
+    [Fact]
+    public void Drop_OfTheEntryTwoDaysLater_MovesTheAssessment_AndKeepsItsLength()
+    {
+        AssessmentsRecord loAR = Shown(F.NewAssessment("Prüfung Verschoben", DateTime.Today, DateTime.Today.AddDays(1)));
+        Released("AppointmentDrop", loAR.ID, 2, 2);
+        AssessmentsRecord loStored = F.Engine.DAOReadAssessmentById(loAR.ID);
+        Assert.Equal(DateTime.Today.AddDays(2), loStored.StartDate);
+        Assert.Equal(DateTime.Today.AddDays(3), loStored.EndDate);
+    }
+
     #region Helpers
 
     /// <summary>

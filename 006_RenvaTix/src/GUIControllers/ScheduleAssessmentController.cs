@@ -2381,7 +2381,7 @@ namespace RenvaTix.GUIControllers
 					AssessmentsRecord assessmentsRecord = (AssessmentsRecord)e.EditedAppointment.CustomFields["ASSESSMENT"];
 					AssessmentsRecord storedRecord = base.moAMEngine.DAOReadAssessmentById(assessmentsRecord.ID);
 					storedRecord.StartDate = e.EditedAppointment.Start;
-					storedRecord.EndDate = e.EditedAppointment.End;
+					storedRecord.EndDate = e.EditedAppointment.End.AddDays(-1.0);
 					base.moAMEngine.DAOUpdateAssessments(new List<AssessmentsRecord> { storedRecord }, true);
 					this.AssessmentUpdated?.Invoke(storedRecord);
 				}
