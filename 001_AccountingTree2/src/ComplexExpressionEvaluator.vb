@@ -226,6 +226,7 @@ Public Class ComplexExpressionEvaluator
         Dim endpos As Integer = getNextPosition(poString, ")", curStart)
         Dim endPattern = ")"
         Dim startpattern = "("
+        If endpos = poString.Length Then Throw New Exception("endpattern " & endPattern & " is missing")
 
         Do
             Do While startpos < endpos

@@ -81,6 +81,15 @@ Public Class AccountingTests
     End Sub
 
     <Fact>
+    Public Sub Plan_with_a_divisor_left_open_is_refused_and_does_not_hang()
+        Dim loRoot As Node = BuildTree()
+
+        Dim loLoad As Task = Task.Run(Sub() LoadPlan(loRoot, "A;A;;[1200]/([4000]+1"))
+        Assert.Equal(0, Task.WaitAny({loLoad}, 60000))
+        Assert.True(loLoad.IsFaulted)
+    End Sub
+
+    <Fact>
     Public Sub Tree_views_show_each_years_values_under_its_own_column()
         Dim loRoot As Node = BuildTree()
         Dim loPlan As Item = LoadPlan(loRoot, "A;A;Bank;[1200]", "B;B;Umsatz;[4000.-]")
