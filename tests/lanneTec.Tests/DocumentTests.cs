@@ -125,6 +125,17 @@ public class DocumentTests : IDisposable
     }
 
     [Fact]
+    public void HTMLGenerator_LinkWithQuotesInItsAddress_KeepsThemInTheAttribute()
+    {
+        DOM loDOM = new DOM(_Dir, null, null, null, null, new WordRenderer(), null);
+        loDOM.AddStructureContainer(new StructureContainer(new Block[] { Para(new URIReference("Suche", new Uri("http://example.org/suche?q=\"Bilanz\""))) }));
+
+        string lsHTML = new HTMLGenerator().GetDebugText(loDOM, "vorlage.css");
+
+        Assert.Contains("<a href=\"http://example.org/suche?q=&quot;Bilanz&quot;\" style=", lsHTML);
+    }
+
+    [Fact]
     public void TXTGenerator_WritesThePlainText()
     {
         string lsText = new TXTGenerator().GetDebugText(BuildDOM());

@@ -111,9 +111,16 @@ namespace lanneTec.Elements
 
         public override string GetHTML()
         {
-            // Only the link text goes through HTML preparation. The URI is inserted as it stands,
-            // and a null URI throws here.
-            return "<a href=\"" + _URI.ToString() + "\" style=\"color:" + ColorTranslator.ToHtml(Color) + ";\">" + lanneTec.Document.Generators.HTMLGenerator.PrepareForHTML(_Text) + "</a>";
+            // The URI is encoded for the attribute. A browser reads it without tabs and line breaks:
+            // if it then names a scheme other than web, mail or file (a script, say), the link gets
+            // "#" instead. The link text goes through HTML preparation, and a null URI throws here.
+            string lsHref = _URI.ToString();
+            Uri loTarget;
+            if (Uri.TryCreate(lsHref.Replace("\t", "").Replace("\r", "").Replace("\n", ""), UriKind.Absolute, out loTarget) && loTarget.Scheme != Uri.UriSchemeHttp && loTarget.Scheme != Uri.UriSchemeHttps && loTarget.Scheme != Uri.UriSchemeMailto && loTarget.Scheme != Uri.UriSchemeFile)
+            {
+                lsHref = "#";
+            }
+            return "<a href=\"" + System.Net.WebUtility.HtmlEncode(lsHref) + "\" style=\"color:" + ColorTranslator.ToHtml(Color) + ";\">" + lanneTec.Document.Generators.HTMLGenerator.PrepareForHTML(_Text) + "</a>";
         }
 
         /// <summary>
