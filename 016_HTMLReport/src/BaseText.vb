@@ -24,7 +24,9 @@ Public MustInherit Class BaseText
     End Function
 
     Friend Overrides Function BuildHTML(psPath As String) As XNode
-        ' Runs at build time, so inserts added after construction still count.
+        ' Runs at build time, so inserts added after construction still count. The parts it adds
+        ' are taken out again after the build, so a second build gives the same content.
+        Dim iChildCount As Integer = Children.Count
         BuildString()
         Dim oReturn As New XElement(Name)
         For Each oAttrib As BaseHtmlAttribute In Attributes
@@ -33,6 +35,7 @@ Public MustInherit Class BaseText
         For Each oChild As BaseHtmlElement In Children
             oReturn.Add(oChild.BuildHTML(psPath))
         Next
+        Children.RemoveRange(iChildCount, Children.Count - iChildCount)
         Return oReturn
     End Function
 

@@ -38,6 +38,17 @@ Public Class HtmlTests
     End Sub
 
     <Fact>
+    Public Sub CreateHTMLFile_SecondTime_WritesTheSamePage()
+        Dim sDir = Directory.CreateDirectory(NewFolder()).FullName
+        Dim oHtml As New Html
+        oHtml.Body.AddTitle("<0> Bericht", 1, New Hyperlink("start.html", "Start"))
+
+        Dim sFirst = File.ReadAllText(oHtml.CreateHTMLFile(sDir, "seite"))
+
+        Assert.Equal(sFirst, File.ReadAllText(oHtml.CreateHTMLFile(sDir, "seite")))
+    End Sub
+
+    <Fact>
     Public Sub Table_WithoutRows_RendersNotice()
         Dim sDir = Directory.CreateDirectory(NewFolder()).FullName
         Dim oHtml As New Html
