@@ -52,7 +52,7 @@ Public MustInherit Class BaseText
                     ' A marker whose index has no matching insert throws at build time.
                     If Index >= Inserts.Count Then Throw New ArgumentOutOfRangeException("Too few Arguments were given in 'Insert' method")
                     ' For example, "<0>B" puts insert 0 first and then the text "B".
-                    Part = Part.Split(">"c)(1)
+                    Part = Part.Substring(2)
                     AddElement(Inserts(Index))
                     bMatchFound = True
                 End If

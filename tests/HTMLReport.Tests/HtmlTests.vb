@@ -15,7 +15,7 @@ Public Class HtmlTests
         File.WriteAllText(sCss, "body {}")
         Dim oHtml As New Html
         oHtml.Head.AddElement(New Stylesheet(sCss))
-        oHtml.Body.AddTitle("<0> Bericht", 1, New Hyperlink("start.html", "Start"))
+        oHtml.Body.AddTitle("<0> Bericht > Kasse", 1, New Hyperlink("start.html", "Start"))
         oHtml.Body.AddParagraph("Erster Absatz")
         oHtml.Body.AddParagraph("Kosten < 100")
         oHtml.Body.AddElement(New Table("werte").AddHeader("Konto", "Betrag").AddRow("Kasse", 12))
@@ -27,7 +27,7 @@ Public Class HtmlTests
         Assert.Equal("html", oPage.Name.LocalName)
         Dim sText = File.ReadAllText(sFile)
         Assert.Contains("<h1 class=""headline"">", sText)
-        Assert.Contains(">Start</a> Bericht</h1>", sText)
+        Assert.Contains(">Start</a> Bericht &gt; Kasse</h1>", sText)
         Assert.Contains("<p>Erster Absatz</p>", sText)
         Assert.Contains("<p>Kosten &lt; 100</p>", sText)
         Assert.Contains("<table id=""werte"">", sText)
