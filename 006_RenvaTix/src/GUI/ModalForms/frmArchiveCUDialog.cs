@@ -576,17 +576,9 @@ namespace RenvaTix.GUI.ModalForms
                             var sAttachedFilename = oLI.SubItems[0].Text;
                             if (oLI.SubItems[1].Text == oLabels.Labels.T_System)
                             {
-                                // System files are stored under the record id plus the part after
-                                // the last '_' of the shown name, e.g. "Q1_report.pdf" becomes
-                                // "<id>_report.pdf"; without '_' the id plus the extension.
-                                if (sAttachedFilename.IndexOf("_") > -1)
-                                {
-                                    sAttachedFilename = IdArchivesRecord.ToString() + sAttachedFilename.Substring(sAttachedFilename.LastIndexOf("_"));
-                                }
-                                else
-                                {
-                                    sAttachedFilename = IdArchivesRecord.ToString() + Path.GetExtension(sAttachedFilename);
-                                }
+                                // System files are shown under the archive name, but requested
+                                // under their stored name, which FillListview keeps in Tag.
+                                sAttachedFilename = (string)oLI.Tag;
                             }
 
                             Handler.ShowProgress(oLabels.Labels.T_Download, oLabels.Messages.Informations.T_PrepareUC + @"...", true, piMaxSteps: 3, poOwner: this);
