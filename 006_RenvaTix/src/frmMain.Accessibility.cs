@@ -219,64 +219,70 @@ public partial class frmMain : Office2007RibbonForm
         Logging.TraceEnterMethods(this);
         Cursor.Current = Cursors.WaitCursor;
         UpdateControlAccessibility();
-        // Repainting of the window is suspended here and released only at the end of the method.
+        // Repainting of the window is suspended here and released in finally, also when there
+        // is no assessment controller yet or a report fails.
         LockWindowUpdate(Handle);
-        if (moGridAssessmentCtl == null)
+        try
         {
-            return;
-        }
+            if (moGridAssessmentCtl == null)
+            {
+                return;
+            }
 
-        // The browser is added to the panel once and reused for every report.
-        if (pnlDetailsAll.Controls.Count == 0)
-        {
-            pnlDetailsAll.Controls.Add(moBrowser);
-        }
+            // The browser is added to the panel once and reused for every report.
+            if (pnlDetailsAll.Controls.Count == 0)
+            {
+                pnlDetailsAll.Controls.Add(moBrowser);
+            }
 
-        // Every file in the report directory is deleted before a new report is written, so only
-        // the current report remains there. Any other file placed in that directory is removed
-        // too.
-        var enumerateFiles = new DirectoryInfo(moAMEngine.AppHandler.SystemSettings.ResolvedApplicationReportDir).EnumerateFiles();
-        foreach (var fileInfo in enumerateFiles)
-        {
-            fileInfo.Delete();
-        }
+            // Every file in the report directory is deleted before a new report is written, so only
+            // the current report remains there. Any other file placed in that directory is removed
+            // too.
+            var enumerateFiles = new DirectoryInfo(moAMEngine.AppHandler.SystemSettings.ResolvedApplicationReportDir).EnumerateFiles();
+            foreach (var fileInfo in enumerateFiles)
+            {
+                fileInfo.Delete();
+            }
 
-        // Which report is shown depends on the active container view. If that view has no active
-        // record, the browser keeps its previous page.
-        if (moActiveContainerView == dciAssessments && moGridAssessmentCtl.GetActiveRecord() != null)
-        {
-            var containerReport = new ContainerReport(moGridAssessmentCtl.GetActiveRecord(), moGridAssessmentCtl.UserData, moGridAssessmentCtl.ExternalReferencesData, moAMEngine, TimeEntriesAreLicensed, PlanningIsLicensed);
-            // The assessment report is laid out for 76% of the details pane width, rounded; a pane
-            // 1000 pixels wide gives 760.
-            moBrowser.Load(containerReport.GenerateReport(moAMEngine.AppHandler.SystemSettings.ResolvedApplicationReportDir, (int)Math.Round(dciDetails.Width * 0.76)));
+            // Which report is shown depends on the active container view. If that view has no active
+            // record, the browser keeps its previous page.
+            if (moActiveContainerView == dciAssessments && moGridAssessmentCtl.GetActiveRecord() != null)
+            {
+                var containerReport = new ContainerReport(moGridAssessmentCtl.GetActiveRecord(), moGridAssessmentCtl.UserData, moGridAssessmentCtl.ExternalReferencesData, moAMEngine, TimeEntriesAreLicensed, PlanningIsLicensed);
+                // The assessment report is laid out for 76% of the details pane width, rounded; a pane
+                // 1000 pixels wide gives 760.
+                moBrowser.Load(containerReport.GenerateReport(moAMEngine.AppHandler.SystemSettings.ResolvedApplicationReportDir, (int)Math.Round(dciDetails.Width * 0.76)));
+            }
+            else if (moActiveContainerView == dciUsers && moGridUserCtl.GetActiveRecord() != null)
+            {
+                moBrowser.Load(new UserReport(moGridUserCtl.GetActiveRecord(), moAMEngine, TimeEntriesAreLicensed, PlanningIsLicensed).GenerateReport(moAMEngine.AppHandler.SystemSettings.ResolvedApplicationReportDir));
+            }
+            else if (moActiveContainerView == dciUsergroups && moGridUsergroupCtl.GetActiveRecord() != null)
+            {
+                moBrowser.Load(new UserGroupReport(moGridUsergroupCtl.GetActiveRecord(), moAMEngine).GenerateReport(moAMEngine.AppHandler.SystemSettings.ResolvedApplicationReportDir));
+            }
+            else if (moActiveContainerView == dciSubjects && moTreeSubjectCtl.GetActiveRecord() != null)
+            {
+                moBrowser.Load(new SubjectReport(moTreeSubjectCtl.GetActiveRecord(), moAMEngine).GenerateReport(moAMEngine.AppHandler.SystemSettings.ResolvedApplicationReportDir));
+            }
+            else if (moActiveContainerView == dciTemplates && moGridTemplateCtl.GetActiveRecord() != null)
+            {
+                moBrowser.Load(new TemplateReport(moGridTemplateCtl.GetActiveRecord(), moAMEngine).GenerateReport(moAMEngine.AppHandler.SystemSettings.ResolvedApplicationReportDir));
+            }
+            else if (moActiveContainerView == dciDatasets && moTreeDatasetCtl.GetActiveRecord() != null)
+            {
+                moBrowser.Load(new DatasetReport(moTreeDatasetCtl.GetActiveRecord(), moAMEngine).GenerateReport(moAMEngine.AppHandler.SystemSettings.ResolvedApplicationReportDir));
+            }
+            else if (moActiveContainerView == dciArchive && moTreeArchivesCtl.GetActiveRecord() != null)
+            {
+                moBrowser.Load(new ArchiveReport(moTreeArchivesCtl.GetActiveRecord(), moAMEngine).GenerateReport(moAMEngine.AppHandler.SystemSettings.ResolvedApplicationReportDir));
+            }
         }
-        else if (moActiveContainerView == dciUsers && moGridUserCtl.GetActiveRecord() != null)
+        finally
         {
-            moBrowser.Load(new UserReport(moGridUserCtl.GetActiveRecord(), moAMEngine, TimeEntriesAreLicensed, PlanningIsLicensed).GenerateReport(moAMEngine.AppHandler.SystemSettings.ResolvedApplicationReportDir));
+            LockWindowUpdate(IntPtr.Zero);
+            Cursor.Current = Cursors.Default;
         }
-        else if (moActiveContainerView == dciUsergroups && moGridUsergroupCtl.GetActiveRecord() != null)
-        {
-            moBrowser.Load(new UserGroupReport(moGridUsergroupCtl.GetActiveRecord(), moAMEngine).GenerateReport(moAMEngine.AppHandler.SystemSettings.ResolvedApplicationReportDir));
-        }
-        else if (moActiveContainerView == dciSubjects && moTreeSubjectCtl.GetActiveRecord() != null)
-        {
-            moBrowser.Load(new SubjectReport(moTreeSubjectCtl.GetActiveRecord(), moAMEngine).GenerateReport(moAMEngine.AppHandler.SystemSettings.ResolvedApplicationReportDir));
-        }
-        else if (moActiveContainerView == dciTemplates && moGridTemplateCtl.GetActiveRecord() != null)
-        {
-            moBrowser.Load(new TemplateReport(moGridTemplateCtl.GetActiveRecord(), moAMEngine).GenerateReport(moAMEngine.AppHandler.SystemSettings.ResolvedApplicationReportDir));
-        }
-        else if (moActiveContainerView == dciDatasets && moTreeDatasetCtl.GetActiveRecord() != null)
-        {
-            moBrowser.Load(new DatasetReport(moTreeDatasetCtl.GetActiveRecord(), moAMEngine).GenerateReport(moAMEngine.AppHandler.SystemSettings.ResolvedApplicationReportDir));
-        }
-        else if (moActiveContainerView == dciArchive && moTreeArchivesCtl.GetActiveRecord() != null)
-        {
-            moBrowser.Load(new ArchiveReport(moTreeArchivesCtl.GetActiveRecord(), moAMEngine).GenerateReport(moAMEngine.AppHandler.SystemSettings.ResolvedApplicationReportDir));
-        }
-
-        LockWindowUpdate(IntPtr.Zero);
-        Cursor.Current = Cursors.Default;
 
         Logging.TraceLeaveMethods(this);
     }
