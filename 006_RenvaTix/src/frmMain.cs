@@ -38,12 +38,12 @@ namespace RenvaTix
             // As with the refresh timer, moLockTimer_Tick is connected only once a Timer instance
             // is assigned through this property.
             moLockTimer = null;
-            moActiveContainerView = dciAssessments;
 
             //
             // Erforderlich für die Windows Form-Designerunterstützung
             //
             this.InitializeComponent();
+            moActiveContainerView = dciAssessments;
             // moAMEngine is readonly, so this constructor is the only place it can be set. Code
             // that runs during InitializeComponent sees it as null, because it is assigned
             // afterwards.
