@@ -176,13 +176,14 @@ public class EngineFixture : IDisposable
 
     /// <summary>
     /// The template psName as the customer's editor leaves it (its checks passed): class "Firma"
-    /// with the numeric variable "Umsatz" (250), and chapter "Ergebnis" whose paragraph holds the
+    /// with the numeric variable "Umsatz" (250) and, if given, the numeric variable
+    /// psSecondVariable, and chapter "Ergebnis" whose paragraph holds the
     /// text "Umsatz im Bild:" and the column chart "Umsatzentwicklung" (data point "2024", series
     /// "Umsatz" showing the variable). Signed (unless pbSigned is false) with Behind.VendorKey, the
     /// customer's key that the loaded key list names, through the container's own SignAll, and
     /// saved with its installable state checked (compiled). Returns the file.
     /// </summary>
-    public string SignedTemplateFile(string psName = "Vorlage", bool pbSigned = true)
+    public string SignedTemplateFile(string psName = "Vorlage", bool pbSigned = true, string psSecondVariable = null)
     {
         Behind.ChecksPassed();
         string lsFile = Path.Combine(Folder, psName + ".aet");
@@ -198,7 +199,9 @@ public class EngineFixture : IDisposable
             }
             loC.CreateContainer("1.0.0");
             loC.TemplateRecord.Name = loC.TemplateRecord.Identity = psName;
-            var loRevenue = Add<NumericVariableNode>(Add<ClassNode>(loC.ClasstreeHandler.RootNode, typeof(ClassItem), "Firma"), typeof(NumericVariableItem), "Umsatz");
+            var loCompany = Add<ClassNode>(loC.ClasstreeHandler.RootNode, typeof(ClassItem), "Firma");
+            var loRevenue = Add<NumericVariableNode>(loCompany, typeof(NumericVariableItem), "Umsatz");
+            if (psSecondVariable != null) Add<NumericVariableNode>(loCompany, typeof(NumericVariableItem), psSecondVariable);
             loRevenue.Item.Assignment = new ClassVariableAssignment { Value = 250m };
             var loParagraph = Add<ParagraphNode>(Add<ChapterNode>(loC.DocumentTreeHandler.RootNode, typeof(ChapterItem), "Ergebnis"), typeof(ParagraphItem), "Absatz");
             Add<TextNode>(loParagraph, typeof(TextItem), "Umsatz im Bild:");

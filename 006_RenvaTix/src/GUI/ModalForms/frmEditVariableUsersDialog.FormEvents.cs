@@ -115,7 +115,7 @@ namespace RenvaTix.GUI.ModalForms
                                             if (mDictUserAndGroupsPermissionCounter[loGroup.ID] == 0)
                                                 mDictUserGroupsTotalEffortCA[loGroup.ID] = 0.0;
                                             else
-                                                mDictUserGroupsTotalEffortCA[loGroup.ID] -= lPredictedEffort;
+                                                mDictUserGroupsTotalEffortCA[loGroup.ID] -= lPredictedEffort * mDictUsergroupUser[loGroup.ID].Count;
 
                                             // update counter of group users
                                             foreach (Guid liUserIDinGroup in mDictUsergroupUser[loRecord.ID])
