@@ -401,7 +401,7 @@ Public Class ProxyProvider
                     New UriBuilder With {
                         .Scheme = lsProxyElements(0),
                         .Host = Mid(lsProxyElements(1), 3),
-                        .Port = CInt(lsProxyElements(2))
+                        .Port = If(lsProxyElements.Length > 2, CInt(lsProxyElements(2)), -1)
                     }.Uri,
                     ManualProxyBypassOnLocal
                 )

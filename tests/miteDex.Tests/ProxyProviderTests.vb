@@ -57,4 +57,14 @@ Public Class ProxyProviderTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ProxyExists_ManualProxyWithoutPort_TakesTheSchemesPort()
+        ProxyProvider.ManualProxyAddress = "http://127.0.0.1"
+        Dim sResult As String = ""
+
+        Assert.True(New ProxyProvider().ProxyExists(TestUri, sResult))
+
+        Assert.Equal(New Uri("http://127.0.0.1/"), ProxyProvider.Proxy.Address)
+    End Sub
+
 End Class
