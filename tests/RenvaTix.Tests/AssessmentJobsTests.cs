@@ -527,6 +527,19 @@ public class AssessmentJobsTests
         Assert.Equal(DateTime.Today.AddDays(3), loStored.EndDate);
     }
 
+    /// <summary>
+    /// A new appointment from the calendar's menu over three selected days spans those three days.
+    /// </summary>
+    [Fact]
+    public void Appointment_CreatedOverThreeSelectedDays_SpansThem()
+    {
+        frmCustomAppointment loForm = NewAppointment("Termin drei Tage", out Task loCreate, new TimeInterval(DateTime.Today, DateTime.Today.AddDays(3)));
+        F.Ui(() => F.Click("btnOK", loForm));
+        F.Done(loCreate);
+        AppointmentsRecord loStored = F.Engine.DAOReadAllAppointments().Single(a => a.Subject == "Termin drei Tage");
+        Assert.Equal((DateTime.Today, DateTime.Today.AddDays(3)), (loStored.StartDate, loStored.EndDate));
+    }
+
     #region Helpers
 
     /// <summary>
@@ -549,12 +562,13 @@ public class AssessmentJobsTests
     }
 
     /// <summary>
-    /// The calendar's "new appointment" (context menu on an empty day): its form with the subject,
-    /// without a reminder.
+    /// The calendar's "new appointment" (context menu on the days poDays selected, default today):
+    /// its form with the subject, without a reminder.
     /// </summary>
-    private frmCustomAppointment NewAppointment(string psSubject, out Task poCreate)
+    private frmCustomAppointment NewAppointment(string psSubject, out Task poCreate, TimeInterval poDays = null)
     {
         Select(() => null);
+        F.Ui(() => typeof(SchedulerControl).GetProperty("SelectedInterval").SetValue(M.scAssessments, poDays ?? new TimeInterval(DateTime.Today, DateTime.Today.AddDays(1))));
         poCreate = F.Begin(() => F.Click("moCICreateApt", Calendar));
         frmCustomAppointment loForm = F.WaitForForm<frmCustomAppointment>();
         F.Ui(() => { loForm.txtSubject.Text = psSubject; loForm.chkReminder.Checked = false; });

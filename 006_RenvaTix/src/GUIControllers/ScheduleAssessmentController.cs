@@ -2630,10 +2630,10 @@ namespace RenvaTix.GUIControllers
 			loApt.End = moScheduler.SelectedInterval.End;
 			if (moScheduler.SelectedInterval.End > moScheduler.SelectedInterval.Start.AddDays(1.0))
 			{
-				loApt.End = moScheduler.SelectedInterval.End.AddDays(1.0);
+				loApt.End = moScheduler.SelectedInterval.End;
 			}
-			// A selection longer than one day is extended by a day and marked all-day. For
-			// example, selecting 3 to 5 March gives an End of 6 March and AllDay true.
+			// A selection longer than one day keeps its end, which is already exclusive, and is
+			// marked all-day. For example, selecting 3 to 5 March gives an End of 6 March and AllDay true.
 			loApt.AllDay = (loApt.End - loApt.Start).TotalDays > 1.0;
 			loApt.CreateNewReminder();
 			loApt.HasReminder = true;
