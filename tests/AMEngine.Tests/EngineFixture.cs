@@ -215,7 +215,7 @@ public class EngineFixture : IDisposable
         return lsFile;
     }
 
-    private static void Execute(string psConnectionString, string psSql)
+    public static void Execute(string psConnectionString, string psSql)
     {
         using (var loConnection = new NpgsqlConnection(psConnectionString))
         using (var loCommand = new NpgsqlCommand(psSql, loConnection))

@@ -540,6 +540,29 @@ public class AssessmentJobsTests
         Assert.Equal((DateTime.Today, DateTime.Today.AddDays(3)), (loStored.StartDate, loStored.EndDate));
     }
 
+    /// <summary>
+    /// After a reload of the calendar failed on the database, a new appointment is still stored.
+    /// </summary>
+    [Fact]
+    public void Appointment_CreatedAfterAFailedReload_IsStored()
+    {
+        string lsDatabase = F.Field<string>("msConnectionString", F.Service);
+        EngineFixture.Execute(lsDatabase, "ALTER TABLE termine RENAME TO termine_weg");
+        try
+        {
+            F.Ui(() => Assert.ThrowsAny<Exception>(() => Calendar.RefreshOrReloadCalendarEntries(null)));
+        }
+        finally
+        {
+            EngineFixture.Execute(lsDatabase, "ALTER TABLE termine_weg RENAME TO termine");
+        }
+        frmCustomAppointment loForm = NewAppointment("Termin nach Fehler", out Task loCreate);
+        F.Ui(() => F.Click("btnOK", loForm));
+        F.Done(loCreate);
+        F.Done(F.Begin(() => F.Click("biRefreshWS")));
+        Assert.Contains(F.Engine.DAOReadAllAppointments(), a => a.Subject == "Termin nach Fehler");
+    }
+
     #region Helpers
 
     /// <summary>

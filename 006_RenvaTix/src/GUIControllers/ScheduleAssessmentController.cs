@@ -1938,38 +1938,49 @@ namespace RenvaTix.GUIControllers
 			// are imported, then the assessments are added. All of it happens between
 			// BeginInit/EndInit and BeginUpdate/EndUpdate so the scheduler redraws once.
 			moScheduler.BeginUpdate();
-			moScheduler.SelectedAppointments.Clear();
-			moSchedulerDataStorage.BeginInit();
-			moScheduler.DataStorage.Appointments.Clear();
-			// Insert and change persistence is switched off while the calendar is rebuilt; without
-			// this, each assessment and holiday added below would be written back to the database
-			// as a new or changed appointment.
-			mbProcessAptInserts = false;
-			mbProcessAptChanges = false;
-			LoadAppointmentsFromDB();
-			ReloadHolidays();
-			foreach (AssessmentsRecord record in moARL)
+			try
 			{
-				AddAssessment(record, pbSetActive: false);
+				moScheduler.SelectedAppointments.Clear();
+				moSchedulerDataStorage.BeginInit();
+				try
+				{
+					moScheduler.DataStorage.Appointments.Clear();
+					// Insert and change persistence is switched off while the calendar is rebuilt; without
+					// this, each assessment and holiday added below would be written back to the database
+					// as a new or changed appointment.
+					mbProcessAptInserts = false;
+					mbProcessAptChanges = false;
+					LoadAppointmentsFromDB();
+					ReloadHolidays();
+					foreach (AssessmentsRecord record in moARL)
+					{
+						AddAssessment(record, pbSetActive: false);
+					}
+				}
+				finally
+				{
+					moSchedulerDataStorage.EndInit();
+				}
+				// When the caller names no record, the current selection is captured here. This must
+				// happen before the selection is restored below; the selection was already cleared
+				// above, so in that case this yields null and nothing is reselected.
+				if (poAR == null)
+				{
+					poAR = GetActiveRecord();
+				}
+				if (poAR != null)
+				{
+					SetSelectedAppointmentByRecordID(poAR, pbIsAutorefresh);
+				}
 			}
-			moSchedulerDataStorage.EndInit();
-			// When the caller names no record, the current selection is captured here. This must
-			// happen before the selection is restored below; the selection was already cleared
-			// above, so in that case this yields null and nothing is reselected.
-			if (poAR == null)
+			finally
 			{
-				poAR = GetActiveRecord();
+				// Both flags are restored only after EndInit and after reselection, so later edits by
+				// the user are persisted again, also when the reload threw.
+				mbProcessAptInserts = true;
+				mbProcessAptChanges = true;
+				moScheduler.EndUpdate();
 			}
-			if (poAR != null)
-			{
-				SetSelectedAppointmentByRecordID(poAR, pbIsAutorefresh);
-			}
-			// Both flags are restored only after EndInit and after reselection, so later edits by
-			// the user are persisted again. An exception thrown before this point leaves both
-			// flags false.
-			mbProcessAptInserts = true;
-			mbProcessAptChanges = true;
-			moScheduler.EndUpdate();
 			if (pbRaiseevent)
 			{
 				this.AssessmentsReloaded?.Invoke(moARL, poAR);
