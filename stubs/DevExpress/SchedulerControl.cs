@@ -697,14 +697,14 @@ namespace DevExpress.XtraScheduler
 			mEditor.SelectAll();
 		}
 
-		// Enter or leaving keeps the typed subject, Escape the old one; either way the edit is committed.
+		// Enter or leaving keeps the typed subject and commits the edit, Escape keeps the old one and rolls it back.
 		private void CloseEditor(bool keep)
 		{
 			InplaceEditorEx editor = mEditor;
 			if (editor == null) return;
 			mEditor = null;
 			mEditorApt.Subject = keep ? editor.Text : (string)editor.Tag;
-			editor.OnCommitChanges();
+			if (keep) editor.OnCommitChanges(); else editor.OnRollbackChanges();
 			Controls.Remove(editor);
 			editor.Dispose();
 			Focus();

@@ -456,7 +456,9 @@ namespace DevExpress.XtraScheduler
 	public class InplaceEditorEx : TextBox
 	{
 		public event EventHandler CommitChanges;
+		public event EventHandler RollbackChanges;
 		internal void OnCommitChanges() { CommitChanges?.Invoke(this, EventArgs.Empty); }
+		internal void OnRollbackChanges() { RollbackChanges?.Invoke(this, EventArgs.Empty); }
 	}
 
 	public class InplaceEditorEventArgs : EventArgs

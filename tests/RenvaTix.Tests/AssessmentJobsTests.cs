@@ -563,6 +563,30 @@ public class AssessmentJobsTests
         Assert.Contains(F.Engine.DAOReadAllAppointments(), a => a.Subject == "Termin nach Fehler");
     }
 
+    /// <summary>
+    /// The in-place editor of an appointment (F2) left with Escape frees the appointment's lock.
+    /// </summary>
+    [Fact]
+    public void InplaceEditor_OfAnAppointmentLeftWithEscape_FreesItsLock()
+    {
+        // On the last day shown, which the other tests' entries leave free, so that it gets a bar.
+        DateTime ldDay = F.Field<DateTime>("mVisibleEnd", M.scAssessments).AddDays(-1);
+        frmCustomAppointment loForm = NewAppointment("Termin Umbenennen", out Task loCreate, new TimeInterval(ldDay, ldDay.AddDays(1)));
+        F.Ui(() => F.Click("btnOK", loForm));
+        F.Done(loCreate);
+        F.Done(F.Begin(() => F.Click("biRefreshWS")));
+        Guid loID = F.Engine.DAOReadAllAppointments().Single(a => a.Subject == "Termin Umbenennen").ID;
+        Select(() => M.scAssessments.DataStorage.Appointments.Items.Single(a => a.Subject == "Termin Umbenennen"));
+        F.Ui(() =>
+        {
+            KeyDown(M.scAssessments, Keys.F2);
+            KeyDown(F.Field<InplaceEditorEx>("mEditor", M.scAssessments), Keys.Escape);
+        });
+        AMEngine.Engine loOther = F.Service.NewEngine("OTHER");
+        loOther.StartOrRefreshLock(AMEngine.Engine.LockTarget.Appointment, loID, 60);
+        loOther.UnLock(AMEngine.Engine.LockTarget.Appointment, loID, "", false);
+    }
+
     #region Helpers
 
     /// <summary>
@@ -642,6 +666,9 @@ public class AssessmentJobsTests
         (List<Appointment>)typeof(SchedulerControl).GetMethod("VisibleAppointments", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(M.scAssessments, null);
 
     private void Select(Guid poID) => Select(() => Entry(poID));
+
+    private static void KeyDown(Control poControl, Keys peKey) =>
+        typeof(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(poControl, new object[] { new KeyEventArgs(peKey) });
 
     /// <summary>
     /// The calendar's event psEvent (AppointmentResized or AppointmentDrop) as it raises it when

@@ -3044,6 +3044,7 @@ namespace RenvaTix.GUIControllers
 				};
 				moLockTimer.Start();
 				e.InplaceEditorEx.CommitChanges += InplaceEditor_CommitChanges;
+				e.InplaceEditorEx.RollbackChanges += InplaceEditor_CommitChanges;
 			}
 			catch (Exception exception)
 			{
